@@ -8,7 +8,7 @@ Partial Module PmsModDos1
     ''' written. The arrays must already hold every enabled column, plus one slot per size row when
     ''' the size columns are on.
     ''' </summary>
-    Function ProdColumnHeaderCustom(ByRef Tabs() As Short, ByRef tval() As String, ByRef RecordNamePrintdistpara) As Object
+    Function ProdColumnHeaderCustom(ByRef Tabs() As Short, ByRef tval() As String, ByRef RecordNamePrintdistpara As Object) As Object
         ' With this active, any statement that raises is skipped and the next statement runs, so
         ' errors never reach the caller. Examples are reading a field the table lacks, or writing
         ' past the end of Tabs or tval.

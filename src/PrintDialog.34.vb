@@ -13,10 +13,6 @@ Imports System.Runtime.InteropServices
 Partial Friend Class PrintDialog
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Win32 predefined handle for the local machine registry hive.
-    ''' </summary>
-    Public Const HKEY_LOCAL_MACHINE As Integer = &H80000002
 
     Sub K_Change_Text_File(ByRef fname As String)
 

@@ -5,7 +5,7 @@ Partial Friend Class PrintDialog
                                  ByVal rhead As Boolean, ByVal printmode As Integer,
                                  ByVal footer As Boolean, ByVal note As Integer,
                                  ByVal remarks As String, ByVal pagelen As Integer, ByVal linespace As Integer, ByVal PageNo As Boolean,
-                                 ByVal tar As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByVal pX)
+                                 ByVal tar As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByVal pX As Object)
         On Error GoTo RhsErr
         Dim TFlexGrd As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid
         TFlexGrd = tar

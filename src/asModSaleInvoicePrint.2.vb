@@ -67,7 +67,7 @@ Partial Module asModSaleInvoicePrint
         ' Every failing statement is logged by ErrLoop, and the next statement then runs. A
         ' missing argument field therefore does not stop the program.
         On Error GoTo ErrLoop
-        TmpStr = Command()
+        TmpStr = Interaction.Command()
         ' Fields 8 to 12 must be present. Fields 13 to 16 are optional and fall back to the
         ' defaults given below.
         TmpPath = Split(TmpStr, "|PMS|", , CompareMethod.Binary)

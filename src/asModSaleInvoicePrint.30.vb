@@ -4,12 +4,6 @@ Imports CrystalDecisions.Shared
 
 Partial Module asModSaleInvoicePrint
 
-    Public Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer,
-                             ByVal lpOperation As String,
-                             ByVal lpFile As String,
-                             ByVal lpParameters As String,
-                             ByVal lpDirectory As String,
-                             ByVal nShowCmd As Integer) As Integer
 
     Public Function SK_BreakageInvoicePreview(ByRef P_RptName As String, ByRef P_Invno As String, ByRef P_MTable As String, ByRef P_Dtable As String, Optional ByRef P_Type As Integer = 0, Optional ByRef P_PrtSetup As Integer = 0, Optional ByRef P_Papersize As Integer = 0, Optional ByRef P_Height As Integer = 0, Optional ByRef P_Width As Integer = 0, Optional ByRef P_Orientation As Integer = 0, Optional ByRef P_Top As Integer = 0, Optional ByRef P_Bottom As Integer = 0, Optional ByRef P_Left As Integer = 0, Optional ByRef P_Right As Integer = 0, Optional ByRef NoofCopies As Short = 0)
         On Error Resume Next
