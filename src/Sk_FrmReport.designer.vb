@@ -29,6 +29,7 @@ Partial Class Sk_FrmReport
         Me.btnWhatsAppShare = New System.Windows.Forms.Button()
         Me.Sk_CViewer = New CrystalDecisions.Windows.Forms.CrystalReportViewer()
         Me.SK_Report = New CrystalDecisions.CrystalReports.Engine.ReportDocument()
+        Me.CRDesignerCtrl1 = New CrystalDecisions.Windows.Forms.CRDesignerCtrl()
         Me.pnlTop.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -105,11 +106,20 @@ Partial Class Sk_FrmReport
         Me.Sk_CViewer.Size = New System.Drawing.Size(688, 410)
         Me.Sk_CViewer.TabIndex = 0
         '
+        'CRDesignerCtrl1
+        '
+        Me.CRDesignerCtrl1.Location = New System.Drawing.Point(0, 44)
+        Me.CRDesignerCtrl1.Name = "CRDesignerCtrl1"
+        Me.CRDesignerCtrl1.Size = New System.Drawing.Size(688, 410)
+        Me.CRDesignerCtrl1.TabIndex = 2
+        Me.CRDesignerCtrl1.Visible = False
+        '
         'Sk_FrmReport
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(688, 454)
+        Me.Controls.Add(Me.CRDesignerCtrl1)
         Me.Controls.Add(Me.Sk_CViewer)
         Me.Controls.Add(Me.pnlTop)
         Me.Name = "Sk_FrmReport"
@@ -125,5 +135,6 @@ Partial Class Sk_FrmReport
     Friend WithEvents lblWhatsAppMobile As System.Windows.Forms.Label
     Friend WithEvents txtWhatsAppMobile As System.Windows.Forms.TextBox
     Friend WithEvents Sk_CViewer As CrystalDecisions.Windows.Forms.CrystalReportViewer
+    Friend WithEvents CRDesignerCtrl1 As CrystalDecisions.Windows.Forms.CRDesignerCtrl
     Public WithEvents SK_Report As CrystalDecisions.CrystalReports.Engine.ReportDocument
 End Class

@@ -68,6 +68,11 @@ Partial Module asModSaleInvoicePrint
         ' missing argument field therefore does not stop the program.
         On Error GoTo ErrLoop
         TmpStr = Interaction.Command()
+        ' Started with no command line, the program shows its menu window.
+        If Trim(TmpStr) = "" Then
+            Application.Run(New MDIParent1)
+            Exit Sub
+        End If
         ' Fields 8 to 12 must be present. Fields 13 to 16 are optional and fall back to the
         ' defaults given below.
         TmpPath = Split(TmpStr, "|PMS|", , CompareMethod.Binary)

@@ -1,0 +1,58 @@
+Imports System.Diagnostics
+Imports Mono.Data.Sqlite
+
+''' <summary>Shared by the tests: a database made from db/pms12.sql, and the program run as a child process.</summary>
+Public Module TestSupport
+    ''' <summary>The folder of the built program (the test project copies AlneLor.exe beside itself).</summary>
+    Public ReadOnly ProgramDir As String = AppDomain.CurrentDomain.BaseDirectory
+
+    ''' <summary>The repository's root, found upwards from the test's folder by db/pms12.sql.</summary>
+    Public Function RepoRoot() As String
+        Dim d As String = ProgramDir
+        Do Until File.Exists(Path.Combine(d, "db", "pms12.sql"))
+            d = Path.GetDirectoryName(d.TrimEnd("/"c))
+        Loop
+        Return d
+    End Function
+
+    ''' <summary>A new folder holding pms12.accdb made from db/pms12.sql, then <paramref name="rows"/> run on it.</summary>
+    Public Function NewDatabase(rows As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "alnelor-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim file As String = Path.Combine(dir, "pms12.accdb")
+        Using con As New SqliteConnection("Data Source=" & file)
+            con.Open()
+            Using cmd As New SqliteCommand(System.IO.File.ReadAllText(Path.Combine(RepoRoot(), "db", "pms12.sql")) & vbLf & rows, con)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>The connection string the accounting system hands over, for a database file.</summary>
+    Public Function ConnectionFor(dbFile As String) As String
+        Return "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbFile & ";Persist Security Info=False"
+    End Function
+
+    ''' <summary>Runs AlneLor.exe with the command line as typed (no field may hold a space); kills it after the time limit.</summary>
+    Public Function RunProgram(line As String, Optional seconds As Integer = 60, Optional env As Dictionary(Of String, String) = Nothing) As String
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(ProgramDir, "AlneLor.exe") & """ " & line)
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.RedirectStandardError = True
+        psi.WorkingDirectory = ProgramDir
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        If env IsNot Nothing Then
+            For Each kv In env
+                psi.EnvironmentVariables(kv.Key) = kv.Value
+            Next
+        End If
+        Using p As Process = Process.Start(psi)
+            Dim errTask = p.StandardError.ReadToEndAsync()
+            Dim outTask = p.StandardOutput.ReadToEndAsync()
+            If Not p.WaitForExit(seconds * 1000) Then p.Kill()
+            p.WaitForExit()
+            Return outTask.Result & errTask.Result
+        End Using
+    End Function
+End Module
