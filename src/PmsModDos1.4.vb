@@ -22,7 +22,7 @@ Partial Module PmsModDos1
         Dim rcgt2, gstTax, rcgt3, gstTaxCount, rcgt1, Koi, koi1
         Dim AlignStr, CT, StartPos, ReadStr, X, j, TempStr, Lenid, FindNewLine, FooterLine, FunLoop
         Dim RateCnt, SchDisrateCnt, TDiscountCount, TSchDisrateCnt, DiscountCnt, OtherAdjAcno
-        Dim CommanS
+        Dim CommanS, tstyle
         Dim TextLen As Short
         Dim FL As Short
         Dim PrintStr As String

@@ -51,7 +51,7 @@ Partial Friend Class PrintDialog
         ' Opening an ADO recordset that is already open raises an error, so it is closed first.
         ' Activated fires every time the form regains focus, so this re-read happens each time.
         If Mytable328.State = 1 Then Mytable328.Close()
-        Mytable328.Open("select * from parameter", G_Con, 3)
+        Mytable328.Open("select * from parameter", GlobalConnection, 3)
 
         printDetination_ = Mytable328.Fields("defaultprintdestination").Value
 

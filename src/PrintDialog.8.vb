@@ -70,6 +70,11 @@ Partial Friend Class PrintDialog
         Dim V_Header, V_FractalHChar, V_AddChar, V_TotalWidth, V_FixLineLen, V_LineLen, V_ColWidth
         Dim V_FixLine, V_RXStFix, V_RXEndFix, V_RYStFix, V_RYEndFix, V_RowStart, V_RowEnd, V_ColStart, V_ColEnd, V_ColFix, V_RowCol
         Dim V_ColNo, V_Val, cntr, V_Arcnt, V_LineSpace, V_Clmn, V_Row, V_BlankLine As Integer
+        Dim V_PrintText, V_PrtT20, V_HeadText, V_Sw, V_ContFlag, V_PageLimit, V_TotalPage, V_TotalPageNo, V_ToPageCheck, V_PageNo, v_PageNoStartFrom As Object
+        Dim V_MagentaStr, V_ExtraRedStr, V_ExtraRedSw, V_ColorCyan, V_BlueFlag, V_TextRed, V_TextCol, V_AllRow, V_ColCnt, V_C20, V_Col20 As Object
+        Dim v_Print1, v_Print2, v_Print3, v_Print20, v_rhszLine, v_rhszLine1, V_RHead, V_RHead1, V_RHeadFont, V_RHLine1, V_RHLine2, V_DLine As Object
+        Dim V_Val1, V_Val2, V_Val3, V_Val11, V_LVal, V_TdVal, V_StrLen, V_LenHead, V_LenHeadR, V_SpaceChar, V_FistChr, V_Achar, V_LineSpacing As Object
+        Dim RightC, LeftC, V_RightC, V_LeftC, tbl, tbl2 As Object
 
         V_Header = 0
         V_FractalHChar = 0

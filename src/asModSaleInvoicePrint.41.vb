@@ -16,7 +16,7 @@ Partial Module asModSaleInvoicePrint
         ' earlier values. A bad field, a Null conversion or a failed SQL call does not stop the
         ' method or reach the caller.
         On Error Resume Next
-        Dim LessPer, LessAmt, TotalTaxamt, ExcisePercent, OnAmt, ExciseAmt, taxableAmt, Taxamt1 As Double
+        Dim LessPer, LessAmt, TotalTaxamt, ExcisePercent, OnAmt, ExciseAmt, taxableAmt, Taxamt1, taxOnAmt As Double
         Dim SaleAmt, TaxAmt As Double
         Dim SaleaccDetail As String
         Dim TaxaccDetail As Object

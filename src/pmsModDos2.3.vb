@@ -34,6 +34,9 @@ Partial Module pmsModDos2
         Dim Myrs6 As New ADODB.Recordset
         Dim rsinvprintQu As New ADODB.Recordset
         Dim extraHead() As String, extraAmt1() As Double, extraAmt2() As Double
+        Dim nl25, r23, v30, hdrlines, colcount, rptr44, k1, w30, noi1, footlines, i31, j1, swapstr, vba1, page2pos, SalevatKey, SalevatKey1, SalevatKey3 As Object
+        Dim mainrate, traderate1, vsrate, Vlm, frquantity, Str3, strstatus, strsubhead1, vz1, PCO, coun, pcodeno, compname, pn1, pn2, packstr1, companyname, batchstr1 As Object
+        Dim mrp1, rte1, expdt, vz10, rv1, Mypcode1, Mypcode2, invdt, x113, netamt23, Tqty, qtystr11, batchprintlen, invd, strval1 As Object
         i31 = 0
         ReDim extraHead(0 To i31), extraAmt1(0 To i31), extraAmt2(0 To i31)       'Extra
         ' nl25 starts from the lines the caller has already used on the current page, so page

@@ -112,9 +112,8 @@ Namespace ADODB
                     Case TypeCode.Int16 : Return DataTypeEnum.adSmallInt
                     Case TypeCode.Byte : Return DataTypeEnum.adUnsignedTinyInt
                     Case TypeCode.Int32, TypeCode.Int64 : Return DataTypeEnum.adInteger
-                    Case TypeCode.String : Return DataTypeEnum.adVarWChar
                 End Select
-                Return DataTypeEnum.adLongVarBinary
+                Return If(col.DataType Is GetType(Byte()), DataTypeEnum.adLongVarBinary, DataTypeEnum.adVarWChar)
             End Get
         End Property
 
@@ -229,7 +228,7 @@ Namespace ADODB
             End Get
         End Property
 
-        ''' <summary>Runs Source (SQL text or a Command) on ActiveConnection (a Connection or a connection string); with no source, opens the appended fields in memory.</summary>
+        ''' <summary>Runs Source (SQL text, a table name or a Command) on ActiveConnection (a Connection or a connection string); with no source, opens the appended fields in memory.</summary>
         Public Sub Open(Optional ByVal Source As Object = Nothing, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, Optional ByVal Options As Integer = -1)
             If isOpen Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
             Dim values As IEnumerable = Nothing
@@ -246,6 +245,7 @@ Namespace ADODB
                 End If
                 db = CType(ActiveConnection, Connection).Db
                 Dim sql As String = CStr(Source)
+                If Regex.IsMatch(sql, "^\s*\[?\w+\]?\s*$") Then sql = "select * from " & sql
                 Me.source = Nothing
                 Dim m As Match = Regex.Match(sql, "^\s*select\s+(?!distinct\b|top\b)[\s\S]*?\sfrom\s+\[?(\w+)\]?\s*(?:where\b[\s\S]*|order\s+by\b[\s\S]*)?$", RegexOptions.IgnoreCase)
                 If m.Success AndAlso Not Regex.IsMatch(sql, "\b(join|group\s+by|union)\b", RegexOptions.IgnoreCase) Then
@@ -295,7 +295,7 @@ Namespace ADODB
         Public ReadOnly Property RecordCount As Integer
             Get
                 If Not isOpen Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")
-                Return rows.Where(Function(r) r.RowState <> DataRowState.Deleted).Count()
+                Return rows.Where(Function(r) Not Gone(r)).Count()
             End Get
         End Property
 
@@ -313,12 +313,16 @@ Namespace ADODB
 
         ''' <summary>Moving away from a changed row saves it first, as ADO does; rows deleted are dropped from the cursor.</summary>
         Private Sub Leave()
-            If pos >= 0 AndAlso pos < rows.Count AndAlso rows(pos).RowState <> DataRowState.Unchanged AndAlso rows(pos).RowState <> DataRowState.Deleted Then Save(rows(pos))
+            If pos >= 0 AndAlso pos < rows.Count AndAlso rows(pos).RowState <> DataRowState.Unchanged AndAlso Not Gone(rows(pos)) Then Save(rows(pos))
         End Sub
+
+        Private Shared Function Gone(ByVal r As DataRow) As Boolean
+            Return r.RowState = DataRowState.Deleted OrElse r.RowState = DataRowState.Detached
+        End Function
 
         Private Sub Purge()
             Dim cur As DataRow = If(pos >= 0 AndAlso pos < rows.Count, rows(pos), Nothing)
-            rows.RemoveAll(Function(r) r.RowState = DataRowState.Deleted)
+            rows.RemoveAll(AddressOf Gone)
             pos = If(cur Is Nothing, pos, rows.IndexOf(cur))
         End Sub
 
@@ -333,7 +337,7 @@ Namespace ADODB
         Public Sub MoveNext()
             If pos >= rows.Count Then Throw New InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.")
             Leave()
-            If rows(pos).RowState = DataRowState.Deleted Then rows.RemoveAt(pos) Else pos += 1
+            If Gone(rows(pos)) Then rows.RemoveAt(pos) Else pos += 1
         End Sub
 
         Public Property Filter As Object

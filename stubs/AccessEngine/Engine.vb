@@ -23,11 +23,13 @@ Namespace AccessEngine
             Return cn
         End Function
 
-        ''' <summary>Translates the Access SQL the program uses and SQLite lacks: TOP n, Delete * From, Left(), #m-d-yyyy# dates, + beside quoted text.
+        ''' <summary>Translates the Access SQL the program uses and SQLite lacks: TOP n, UPDATE t INNER JOIN, Val(x) = 'n', Delete * From, Left(), #m-d-yyyy# dates, + beside quoted text.
         ''' Val, UCase, Left, Len, Nz and CStr are SQL functions (below); IIf, Trim, InStr, True/False SQLite has.</summary>
         Public Function Translate(ByVal sql As String) As String
             Dim top As Match = Regex.Match(sql, "^(\s*select\s+)top\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If top.Success Then sql = top.Groups(1).Value & sql.Substring(top.Length) & " LIMIT " & top.Groups(2).Value
+            sql = Regex.Replace(sql, "^\s*update\s+(\w+)\s+inner\s+join\s+([\s\S]+?)\s+on\s+([^()]+?)\s+set\s+\1\.(\w+)\s*=\s*([\s\S]+?)\s+where\s+([\s\S]*)$", "UPDATE $1 SET $4 = $5 FROM $2 WHERE ($3) AND ($6)", RegexOptions.IgnoreCase)
+            sql = Regex.Replace(sql, "(\bval\s*\([^()]*\)\s*(?:=|<>)\s*)'(-?[\d.]+)'", "$1$2", RegexOptions.IgnoreCase)
             Dim parts As String() = Regex.Split(sql, "('(?:[^']|'')*')")
             For i As Integer = 0 To parts.Length - 1 Step 2
                 Dim p As String = Regex.Replace(parts(i), "^(\s*delete)\s+\*(\s+from\b)", "$1$2", RegexOptions.IgnoreCase)
@@ -58,7 +60,7 @@ Namespace AccessEngine
             Return v
         End Function
 
-        ''' <summary>Runs a query into a new table; each column keeps its declared type name in Caption's place (ExtendedProperties "decl").</summary>
+        ''' <summary>Runs a query into a new table (Nothing for a statement that returns no rows); a column takes its values' type and keeps its declared type name as ExtendedProperties "decl".</summary>
         Public Function Load(ByVal cmd As SqliteCommand) As DataTable
             Dim t As New DataTable()
             Using rd As SqliteDataReader = cmd.ExecuteReader()
@@ -70,13 +72,11 @@ Namespace AccessEngine
                     rows.Add(vals)
                 End While
                 For i As Integer = 0 To rd.FieldCount - 1
-                    Dim ty As Type = rd.GetFieldType(i)
-                    For Each vals As Object() In rows
-                        If Not IsDBNull(vals(i)) Then ty = vals(i).GetType() : Exit For
-                    Next
+                    Dim k As Integer = i, tys As List(Of Type) = rows.Where(Function(v) Not IsDBNull(v(k))).Select(Function(v) v(k).GetType()).Distinct().ToList()
+                    Dim ty As Type = If(tys.Count = 1, tys(0), If(tys.Count = 0, rd.GetFieldType(i), If(tys.All(Function(x) x.IsPrimitive OrElse x Is GetType(Decimal)), GetType(Double), GetType(Object))))
                     Dim name As String = rd.GetName(i), n As Integer = 1
                     While t.Columns.Contains(name) : name = rd.GetName(i) & n : n += 1 : End While
-                    t.Columns.Add(name, If(ty Is GetType(Object), GetType(String), ty)).ExtendedProperties("decl") = rd.GetDataTypeName(i)
+                    t.Columns.Add(name, If(ty Is GetType(Object) AndAlso tys.Count = 0, GetType(String), ty)).ExtendedProperties("decl") = rd.GetDataTypeName(i)
                 Next
                 For Each vals As Object() In rows
                     t.Rows.Add(vals)
@@ -90,7 +90,9 @@ Namespace AccessEngine
     ' The Access functions the program's SQL calls, as SQLite functions.
     <SqliteFunction(Name:="val", Arguments:=1, FuncType:=FunctionType.Scalar)> Public Class ValFn : Inherits SqliteFunction
         Public Overrides Function Invoke(ByVal a As Object()) As Object
-            Return If(IsDBNull(a(0)), a(0), Conversion.Val(CStr(a(0))))
+            If IsDBNull(a(0)) Then Return a(0)
+            Dim v As Double = Conversion.Val(CStr(a(0)))
+            Return If(v = Math.Floor(v) AndAlso Math.Abs(v) < 1.0E+15, CObj(CLng(v)), v)
         End Function
     End Class
     <SqliteFunction(Name:="ucase", Arguments:=1, FuncType:=FunctionType.Scalar)> Public Class UCaseFn : Inherits SqliteFunction

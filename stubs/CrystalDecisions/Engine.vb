@@ -64,7 +64,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
 
         Public Sub Load(filename As String)
             If Not File.Exists(filename) Then Throw New FileNotFoundException("Load report failed.", filename)
-            mFile = filename : Name = Path.GetFileName(filename)
+            mFile = filename : Name = Path.GetFileName(filename.Replace("\"c, "/"c))
             Database.Tables.List.Clear() : Subreports.List.Clear()
             Dim target As ReportDocument = Me
             For Each l In File.ReadAllLines(filename).Select(Function(s) s.Trim()).Where(Function(s) s <> "")
@@ -105,7 +105,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         ''' <summary>What the program handed to the report: file, title, text objects, each table's rows.</summary>
         Friend Function Listing() As String
             Dim sb As New StringBuilder
-            sb.AppendLine("Report " & Path.GetFileName(mFile))
+            sb.AppendLine("Report " & Name)
             If SummaryInfo.ReportTitle <> "" Then sb.AppendLine("Title: " & SummaryInfo.ReportTitle)
             AppendBody(sb, "")
             Return sb.ToString()

@@ -18,17 +18,17 @@ Namespace AxMSHierarchicalFlexGridLib
         Inherits Control
         Implements System.ComponentModel.ISupportInitialize
 
-        Protected Class Cell
+        Private Class Cell
             Public Text As String = ""
             Public BackColor As Color = Color.Empty
             Public ForeColor As Color = Color.Empty
         End Class
 
-        Protected m_Cells As New List(Of List(Of Cell))   ' rows of cells
-        Protected m_Widths As New List(Of Integer)        ' twips, -1 = default
-        Protected m_Aligns As New List(Of Short)
+        Private m_Cells As New List(Of List(Of Cell))   ' rows of cells
+        Private m_Widths As New List(Of Integer)        ' twips, -1 = default
+        Private m_Aligns As New List(Of Short)
         Private m_Cols As Integer
-        Private m_Row, m_Col, m_RowSel, m_ColSel As Integer
+        Private m_Row, m_Col As Integer
         Private m_DataSource As Object
 
         Public Sub New()
@@ -76,7 +76,7 @@ Namespace AxMSHierarchicalFlexGridLib
                 Return m_Row
             End Get
             Set(ByVal value As Integer)
-                m_Row = value : m_RowSel = value
+                m_Row = value : RowSel = value
             End Set
         End Property
 
@@ -85,27 +85,12 @@ Namespace AxMSHierarchicalFlexGridLib
                 Return m_Col
             End Get
             Set(ByVal value As Integer)
-                m_Col = value : m_ColSel = value
+                m_Col = value : ColSel = value
             End Set
         End Property
 
         Public Property RowSel As Integer
-            Get
-                Return m_RowSel
-            End Get
-            Set(ByVal value As Integer)
-                m_RowSel = value
-            End Set
-        End Property
-
         Public Property ColSel As Integer
-            Get
-                Return m_ColSel
-            End Get
-            Set(ByVal value As Integer)
-                m_ColSel = value
-            End Set
-        End Property
 
         Public Property TextMatrix(ByVal Row As Integer, ByVal Col As Integer) As String
             Get

@@ -4,7 +4,7 @@ Imports Mono.Data.Sqlite
 ''' <summary>Shared by the tests: a database made from db/pms12.sql, and the program run as a child process.</summary>
 Public Module TestSupport
     ''' <summary>The folder of the built program (the test project copies AlneLor.exe beside itself).</summary>
-    Public ReadOnly ProgramDir As String = AppDomain.CurrentDomain.BaseDirectory
+    Public ReadOnly ProgramDir As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location)
 
     ''' <summary>The repository's root, found upwards from the test's folder by db/pms12.sql.</summary>
     Public Function RepoRoot() As String
