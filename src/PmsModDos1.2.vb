@@ -351,6 +351,9 @@ Partial Module PmsModDos1
                                 ' are passed to the footer.
                                 PRS1 = PRS1 + SafeDosFieldDouble(Mytable6, "discount1Amt", 0.0)
                                 PRS2 = PRS2 + SafeDosFieldDouble(Mytable6, "discount2Amt", 0.0)
+                                KQty = KQty + SafeDosFieldDouble(Mytable6, "quantity", 0.0)
+                                KFree = KFree + SafeDosFieldDouble(Mytable6, "freequantity", 0.0)
+                                If SafeDosFieldDouble(Mytable6, "noofcase", 0.0) <> 0 Then TotSCases = TotSCases + (SafeDosFieldDouble(Mytable6, "quantity", 0.0) + SafeDosFieldDouble(Mytable6, "freequantity", 0.0)) / SafeDosFieldDouble(Mytable6, "noofcase", 0.0)
 
                                 Dim NPno As Object = Mytable6.Fields("pno1").Value
                                 ' Each name falls back to the one before it: product_nm, then
@@ -1468,7 +1471,7 @@ SPrint:
                             For FillLp = 1 To Mytable900.Fields("pagelength").Value - (D1 + Mytable900.Fields("footersize").Value + 1)
                                 Call PrintStyle()
                                 If Mytable900.Fields("hline").Value = False Then
-                                    Print(1, " ")
+                                    PrintLine(1, " ")
                                 Else
                                     If Mytable900.Fields("hlinestyle").Value = 1 Then
                                         For i = 1 To UMRet

@@ -1541,7 +1541,7 @@ Line1:
 
                         If Mytable900.Fields("hline").Value = False Then
 
-                            Print(1, " ")
+                            PrintLine(1, " ")
 
                         Else
 
