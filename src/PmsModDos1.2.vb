@@ -1254,7 +1254,7 @@ SPrint:
                                                 Else
                                                     Print(1, TAB(Page2Ln + ProdColHeader(i)), "|" & SItemString(Line11))
                                                 End If
-                                                NII = ProdColHeader(Page2Ln + i) + Len(SItemString(Line11)) + 1
+                                                NII = Page2Ln + ProdColHeader(i) + Len(SItemString(Line11)) + 1
                                                 Exit For
 
                                             End If
@@ -1503,7 +1503,7 @@ SPrint:
                                                 For Line11 = 1 To RDetail
                                                     If (ProdColHeader(i) = SPrintCol(Line11)) Then
                                                         Print(1, TAB(Page2Ln + ProdColHeader(i)), "|")
-                                                        NII = ProdColHeader(i) + Len(SItemString(Line11)) + 1
+                                                        NII = Page2Ln + ProdColHeader(i) + Len(SItemString(Line11)) + 1
                                                         Exit For
 
                                                     End If

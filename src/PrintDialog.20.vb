@@ -290,7 +290,9 @@ Err_Renamed:
             If DefaultPrintDestination = 6 Then
                 Rdbtnwindows.Checked = True
             Else
-                Rdbtndos.Checked = True
+                ' Rdbtndos and Option6 were checked by InitializeComponent, before Tag was set, so
+                ' their handlers loaded no formats for this entry type.
+                Rdbtndos.Checked = True : PrintDialogLoad(Me) : RG_LoadDefRec_No_Series()
             End If
         End If
 

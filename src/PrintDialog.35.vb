@@ -23,7 +23,7 @@ Partial Friend Class PrintDialog
         End Select
         ' A printconf.txt left by an earlier job would end the wait at once.
         If File.Exists(Application.StartupPath & "\printconf.txt") Then File.Delete(Application.StartupPath & "\printconf.txt")
-        Shell("""" & Application.ExecutablePath & """ " & String.Join("|PMS|", {"DOSP_PREVIEW@" & Tag & "@" & Text5.Text & "@" & Combo1.Text & "@" & Val(Text4.Text) & "@" & Mtable & "@" & Mtable & "detail@\print.txt@",
+        Shell("""" & Reflection.Assembly.GetExecutingAssembly().Location & """ " & String.Join("|PMS|", {"DOSP_PREVIEW@" & Tag & "@" & Text5.Text & "@" & Combo1.Text & "@" & Val(Text4.Text) & "@" & Mtable & "@" & Mtable & "detail@\print.txt@",
               "", "", "", "", "", "", "", "", LoginOperator, asModSaleInvoicePrint.ConnectionString, "", PrinterNamejk}), AppWinStyle.Hide)
         Return "\print.txt"
     End Function

@@ -252,8 +252,8 @@ L0:
         Report.FileName = Report_Name
 
         ' The layout must hold the grid data and company tables at these two positions.
-        GrdDataTable = Report.Database.Tables(1)
-        CompanyTable = Report.Database.Tables(2)
+        GrdDataTable = Report.Database.Tables(0)
+        CompanyTable = Report.Database.Tables(1)
 
         rd.Open("Select * From GridData", Connection, ADODB.CursorTypeEnum.adOpenStatic)
         RDCO.Open("Select * From  Company", Connection, ADODB.CursorTypeEnum.adOpenStatic)

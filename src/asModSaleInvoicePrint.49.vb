@@ -105,7 +105,7 @@ Partial Module asModSaleInvoicePrint
             " FROM ((((" & P_Dtable & " LEFT JOIN (" & SK_SaleVariety("OutDetailVariety", Marks, 1101) & ") AS AA ON (" & P_Dtable & ".invno = AA.invno) AND (" & P_Dtable & ".pno1 = AA.pno1) AND (" & P_Dtable & ".batchno = AA.batchno) AND (" & P_Dtable & ".productPos = AA.productPos))" &
             " LEFT JOIN taxplan ON " & P_Dtable & ".taxper = taxplan.taxname) LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode)" &
             " LEFT JOIN temp4 ON (" & P_Dtable & ".invno = temp4.InvNo) AND (" & P_Dtable & ".pno1 = temp4.double2) AND (" & P_Dtable & ".batchno = temp4.string4) AND (" & P_Dtable & ".RecPos = temp4.double3)" &
-            " WHERE " & P_Dtable & ".invno IN (" & Marks & ") AND IIF(taxplan.orderby Is Null,1,taxplan.orderby) = 1 ORDER BY " & P_Dtable & ".RecPos"
+            " WHERE " & P_Dtable & ".invno IN (" & Marks & ") AND IIF(taxplan.orderby Is Null,1,taxplan.orderby) = 1 ORDER BY " & P_Dtable & ".invno," & P_Dtable & ".RecPos"
         ' Returns against these invoices (Creditno) with the InDetailVariety quantities of entry type 1102.
         Dim StrRet As String = "SELECT Salesreturndetail.*,taxplan.[percent] AS Taxpercent,taxplan.printname AS TaxPrintname,party.pname AS Taxaccountname,party_1.pname AS Postingaccountname" & VCols &
             " FROM (((Salesreturndetail LEFT JOIN (" & SK_SaleVariety("InDetailVariety", Marks, 1102) & ") AS AA ON (Salesreturndetail.Creditno = AA.invno) AND (Salesreturndetail.pno1 = AA.pno1) AND (Salesreturndetail.batchno = AA.batchno) AND (Salesreturndetail.productPos = AA.productPos))" &

@@ -58,8 +58,6 @@ Partial Module pmsModDos2
         Dim MP As Short
         Dim col As Short
 
-        Dim MDrAmt As Double
-        Dim MCrAmt As Double
         Dim Rupees As Double
         Dim StkQty As New FixedLengthString(9)
         Dim ChequeAmount As New FixedLengthString(11)
@@ -488,7 +486,7 @@ Back:
 Hare:
                     If Mytable900.Fields("pagewithoutheader").Value = 0 Then
                         RRc = FooterDosGeneralCustom(SP, TT, TSA, Fy, _
-                                          MTEx, SRef, ACRef, Val(q), MDrAmt, MCrAmt, mymoneytable, 0, 0, "MONEY")
+                                          MTEx, SRef, ACRef, Val(q), totdramount, totcramount, mymoneytable, 0, 0, "MONEY")
                         xPosition = xPosition + RRc
                     End If
                     ' Continuation goes back to Back only when a footer is printed per page.

@@ -427,6 +427,7 @@ Line1:
                         ' A "#" goes before the product name when stock holds more than one
                         ' distinct MRP with quantity above zero.
                         If Mytable900.Fields("multimrp").Value = True Then
+                            If rs3.State = 1 Then rs3.Close()
                             rs3.Open("select  distinct stock.mrp from stock where pno1 = " & LTrim(Str(rs41.Fields("pno1").Value)) & " and quantity > 0 ", GlobalConnection, 3, -1)
                             If rs3.RecordCount > 1 Then
                                 TempStar = "#"
@@ -999,7 +1000,7 @@ Line1:
 
                         If rst9.RecordCount > 0 Then
 
-                            If IsDBNull(rst9.Fields("printname").Value) = False Or rst9.Fields("printname").Value <> "" Then
+                            If IsDBNull(rst9.Fields("printname").Value) = False AndAlso rst9.Fields("printname").Value <> "" Then
                                 TaxLabel = LTrim(RTrim(rst9.Fields("printname").Value))
                             Else
                                 TaxLabel = LTrim(RTrim(rs41.Fields("taxper").Value))
@@ -1230,7 +1231,7 @@ Line1:
 
                             ElseIf Len(LTrim(RTrim(rs41.Fields("batchtoprint").Value))) > 0 Then
 
-                                BSAV(PTax) = Mid(LTrim(RTrim(rs41.Fields("batchtoprint").Value)), TempBatchString)
+                                BSAV(PTax) = Mid(LTrim(RTrim(rs41.Fields("batchtoprint").Value)), 1, Mytable900.Fields("BatchToPrintNameSize").Value)
                             Else
                                 BSAV(PTax) = " "
                             End If
@@ -1584,7 +1585,7 @@ Line1:
 
                                             If BPOS(ColIdx) = BOSAV(S3) Then
                                                 Print(1, TAB(Page2Pos + BPOS(ColIdx)), "|")
-                                                EndPos = BPOS(ColIdx) + Len(BSAV(S3)) + 1
+                                                EndPos = Page2Pos + BPOS(ColIdx) + Len(BSAV(S3)) + 1
                                                 Exit For
                                             End If
                                         Next S3

@@ -1111,7 +1111,7 @@ NoPriRecProduct: 'In Addition Label For Goto
                     For LineCnt = 1 To PageLeft Step 1
                         Call PrintStyle()
                         If Mytable900.Fields("hline").Value = (False) Then
-                            Print(1, " ")
+                            PrintLine(1, " ")
                         Else
                             ' Filler rows repeat the vertical bars at the last row's column
                             ' positions, so the bars run unbroken down to the totals.

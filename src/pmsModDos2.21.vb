@@ -217,6 +217,12 @@ Partial Module pmsModDos2
                 Next
 
                 tmpPno = rs.Fields("invno").Value
+                If Mytable3.State = 1 Then Mytable3.Close()
+                Dim PartyCmd As New ADODB.Command
+                PartyCmd.ActiveConnection = GlobalConnection
+                PartyCmd.CommandText = "select * from party where pcode=?"
+                PartyCmd.Parameters.Append(PartyCmd.CreateParameter("p1", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 4, rs.Fields("pcode").Value))
+                Mytable3.Open(PartyCmd, , 3)
 
                 If UCase(Mtable) = "RELEASE" Or UCase(Mtable) = "SURPLUS" Then
                     VarietySql = "SELECT invno, pno1, batchno, productPos,EntType" &
@@ -1101,7 +1107,7 @@ PrintProduct:
                                         Else
                                             Print(1, TAB(AgainPrintPosition + ColumnHeadPrintp(Ilp)), "|" + ColumnHead(Jlp))
                                         End If
-                                        tmprow = ColumnHeadPrintp(AgainPrintPosition + Ilp) + Len(ColumnHead(Jlp)) + 1
+                                        tmprow = AgainPrintPosition + ColumnHeadPrintp(Ilp) + Len(ColumnHead(Jlp)) + 1
                                         Exit For
                                     End If
                                 Next Jlp
@@ -1219,7 +1225,7 @@ PrintProduct:
                         For I = 1 To (Mytable900.Fields("pagelength").Value - (PrintLines + Mytable900.Fields("footersize").Value + 1))
                             PrintStyle()
                             If Mytable900.Fields("hline").Value = False Then
-                                Print(1, " ")
+                                PrintLine(1, " ")
                             ElseIf Mytable900.Fields("hlinestyle").Value = 1 Then
                                 For Ilp = 1 To ColMaxValue
                                     For Jlp = 1 To CurCol
@@ -1244,7 +1250,7 @@ PrintProduct:
                                         For Jlp = 1 To CurCol
                                             If ColumnHeadPrintp(Ilp) = ColumnHeadPrint(Jlp) Then
                                                 Print(1, TAB(AgainPrintPosition + ColumnHeadPrintp(Ilp)), "|")
-                                                tmprow = ColumnHeadPrintp(Ilp) + Len(ColumnHead(Jlp)) + 1
+                                                tmprow = AgainPrintPosition + ColumnHeadPrintp(Ilp) + Len(ColumnHead(Jlp)) + 1
                                                 Exit For
                                             End If
                                         Next Jlp
@@ -1309,7 +1315,7 @@ PrintProduct:
                     End If
                     If Mytable900.Fields("nettotal").Value = True Then
                         Mi = 0
-                        Mi = Math.Round(Val(CStr(CTot)), 0)
+                        Mi = Math.Round(Val(CStr(TotalGrossAmt)), 0)
                         ZQty.Value = RSet(Format(Val(Mi), "######0.00"), Len(ZQty.Value))
                         MyColPrintPosition = MyColPrintPosition + 1
                         MyPrintPosition(MyColPrintPosition) = Mytable900.Fields("netsaleamountcol").Value
@@ -1373,10 +1379,6 @@ PageEnd:
                         End If
                     End If
                     If Mytable900.Fields("pagewithoutheader").Value = 0 Or mymadbl.EOF = True Then
-                        If (TempFooterSize = 0 And mymadbl.EOF) Then
-                            PrintLines = 0
-                            PrintLines = PrintLines + TempFooterSize
-                        End If
                         If Mytable900.Fields("pageend").Value = 0 Then
                             MyTempFooterLine = InsertSpace(Mytable900.Fields("pagelength").Value - (PrintLines + Mytable900.Fields("footersize").Value), ColumnHeadPrintp, ColumnHeadPrint, ColumnHead, ColMaxValue, CurCol)
                             PrintLines = PrintLines + MyTempFooterLine

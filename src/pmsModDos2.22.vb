@@ -41,7 +41,7 @@ Partial Module pmsModDos2
             ' A null or empty header leaves j at 0, so the temp file stays empty and only the two
             ' rules print.
             If IsDBNull(MyTable.Fields("header").Value) = False Then
-                If Len(MyTable.Fields("header").Value) > 0 Then j = MyTable.Fields("header").Value.FieldSize
+                If Len(MyTable.Fields("header").Value) > 0 Then j = Len(MyTable.Fields("header").Value)
             End If
 
             l = 0
@@ -63,12 +63,12 @@ Partial Module pmsModDos2
                 Next
                 If i > 0 Then
                     PrintFlag = ZI - l
-                    BoxLine = MyTable.Fields("header").Value.GetChunk(l - 1, PrintFlag) + "~"
+                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, PrintFlag - 1) + "~"
                     l = l + 1
                     l = l + PrintFlag
                 Else
                     PrintFlag = 70
-                    BoxLine = MyTable.Fields("header").Value.GetChunk(l, PrintFlag)
+                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, PrintFlag)
                     l = l + Len(BoxLine)
                 End If
                 PrintLine(3, BoxLine)
@@ -94,11 +94,11 @@ Partial Module pmsModDos2
             End While
             FileClose(3)
             PrintLine(1, New String("-", 80))
-            Print(1, TAB(1), "Name :" & Mytable3.Fields("pname").Value)
+            Print(1, TAB(1), "Name :" & MyTable.Fields("pname").Value)
             i = MyTable.Fields("city").Value
             Print(1, TAB(52), "S.Cir. No.:" & MyTable.Fields("sno").Value)
 
-            PrintLine(1, " Date :" & Format(MyTable.Fields("date").Value, "dd/mm/yyyy"))
+            PrintLine(1, " Date :" & Format(MyTable.Fields("date").Value, "dd/MM/yyyy"))
 
             PrintLine(1, TAB(1), "City :" & i, TAB(86))
             PrintLine(1, New String("-", 80))
@@ -117,7 +117,7 @@ Partial Module pmsModDos2
                     Print(1, TAB(1), SrNo)
                     Print(1, TAB(5), Mid(LTrim(RTrim(Mytable2.Fields("prd").Value)), 1, 20))
                     Print(1, TAB(26), LTrim(RTrim(Str(Mytable2.Fields("pack1").Value))) & " x " & LTrim(RTrim(Str(Mytable2.Fields("pack2").Value))))
-                    Print(1, TAB(36), Mid(LTrim(RTrim(Mytable3.Fields("pname").Value)), 1, 10))
+                    Print(1, TAB(36), Mid(LTrim(RTrim(Mytable2.Fields("pname").Value)), 1, 10))
                     ' The offer is shown as quantity plus free goods, for example "10+1".
                     prdpack = LTrim(Str(Mytable2.Fields("quantity").Value)) & "+" & LTrim(Str(Mytable2.Fields("free").Value))
                     Print(1, TAB(47), prdpack)
@@ -156,12 +156,12 @@ Partial Module pmsModDos2
                 Next
                 If i > 0 Then
                     PrintFlag = ZI - l
-                    BoxLine = MyTable.Fields("footer").Value.GetChunk(l - 1, PrintFlag) + "~"
+                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, PrintFlag - 1) + "~"
                     l = l + 1
                     l = l + PrintFlag
                 Else
                     PrintFlag = 70
-                    BoxLine = MyTable.Fields("footer").Value.GetChunk(l, PrintFlag)
+                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, PrintFlag)
                     l = l + Len(BoxLine)
                 End If
                 PrintLine(3, BoxLine)

@@ -176,7 +176,7 @@ Partial Module pmsModDos2
         Print(1, Chr(27) & Chr(15))
         Dim StartLine As Short
         StartLine = 0
-        Dim db As Object
+        Dim db As Object = New DAO.Database(ConnectionString)
         Dim mq As DAO.Recordset
         Dim pageno As Short
         Dim PP1 As FixedLengthString

@@ -47,7 +47,7 @@ Partial Module pmsModDos2
         Dim P As Integer = InStr(K, "->")
         Dim F As String = Mid(d1, P + 2)
         aa = ParameterValueNextFour(d1, d4, MyTempSale)
-        If P > 0 And CStr(aa) = d1 Then
+        If P > 0 And (aa & "") = d1 Then
             If Left(K, 8) = "INWORDS(" Then
                 kk = Val(ParaMeterValue(Mid(d1, 9, Len(d1) - 9), d4, MyTempSale))
                 RupeesInWords(Int(kk), q4)

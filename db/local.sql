@@ -1,0 +1,1 @@
+CREATE TABLE LocalInfo (FilePath TEXT);
