@@ -197,7 +197,7 @@ Partial Module asModSaleInvoicePrint
         RsInvDetail.Open("Select * From Sizedata Where recordof = '" & TmpMasterTable & "' And Rno in (" & P_Invno & ") Order By Pno1,Batchno,Autono", Cn, 3, 2)
         Myslno = 0
         Do While Not RsInvDetail.EOF
-            Rs_Party.Open("Select * From " & P_Dtable & " Where Creditno = '" & P_Invno & "' Order By Pno1,Batchno,AutoInc", Cn, 3, -1)
+            Rs_Party.Open("Select * From " & P_Dtable & " Where Creditno in (" & P_Invno & ") Order By Pno1,Batchno,AutoInc", Cn, 3, -1)
             GetPos = 0
             Do While Not Rs_Party.EOF
                 If Val(GetPos) = Val(Myslno) Then

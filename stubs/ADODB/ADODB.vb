@@ -5,16 +5,16 @@ Imports Mono.Data.Sqlite
 
 Namespace ADODB
     Public Enum CursorTypeEnum
-        adOpenUnspecified = -1 : adOpenForwardOnly = 0 : adOpenKeyset = 1 : adOpenDynamic = 2 : adOpenStatic = 3
+        adOpenUnspecified = -1 : adOpenDynamic = 2 : adOpenStatic = 3
     End Enum
     Public Enum LockTypeEnum
-        adLockUnspecified = -1 : adLockReadOnly = 1 : adLockPessimistic = 2 : adLockOptimistic = 3 : adLockBatchOptimistic = 4
+        adLockUnspecified = -1 : adLockPessimistic = 2 : adLockOptimistic = 3 : adLockBatchOptimistic = 4
     End Enum
     Public Enum ObjectStateEnum
-        adStateClosed = 0 : adStateOpen = 1
+        adStateOpen = 1
     End Enum
     Public Enum AffectEnum
-        adAffectCurrent = 1 : adAffectGroup = 2 : adAffectAll = 3
+        adAffectCurrent = 1 : adAffectAll = 3
     End Enum
     Public Enum CursorLocationEnum
         adUseServer = 2 : adUseClient = 3

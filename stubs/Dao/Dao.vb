@@ -4,7 +4,7 @@ Imports Mono.Data.Sqlite
 
 Namespace Microsoft.Office.Interop.Access.Dao
     Public Enum RecordsetTypeEnum
-        dbOpenTable = 1 : dbOpenDynaset = 2
+        dbOpenDynaset = 2
     End Enum
 
     Public Class Database

@@ -6,15 +6,6 @@ Public Module TestSupport
     ''' <summary>The folder of the built program (the test project copies AlneLor.exe beside itself).</summary>
     Public ReadOnly ProgramDir As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location)
 
-    ''' <summary>The repository's root, found upwards from the test's folder by db/pms12.sql.</summary>
-    Public Function RepoRoot() As String
-        Dim d As String = ProgramDir
-        Do Until File.Exists(Path.Combine(d, "db", "pms12.sql"))
-            d = Path.GetDirectoryName(d.TrimEnd("/"c))
-        Loop
-        Return d
-    End Function
-
     ''' <summary>A new folder holding pms12.accdb made from db/pms12.sql, then <paramref name="rows"/> run on it.</summary>
     Public Function NewDatabase(rows As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "alnelor-" & Guid.NewGuid().ToString("N"))
@@ -22,7 +13,7 @@ Public Module TestSupport
         Dim file As String = Path.Combine(dir, "pms12.accdb")
         Using con As New SqliteConnection("Data Source=" & file)
             con.Open()
-            Using cmd As New SqliteCommand(System.IO.File.ReadAllText(Path.Combine(RepoRoot(), "db", "pms12.sql")) & vbLf & rows, con)
+            Using cmd As New SqliteCommand(System.IO.File.ReadAllText(Path.Combine(ProgramDir, "db", "pms12.sql")) & vbLf & rows, con)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
