@@ -121,7 +121,7 @@ Partial Module asModSaleInvoicePrint
         ' A report whose first table has a PaymentQrCode field gets the header rows with a UPI
         ' payment QR image each, made before the binding reads the header recordset.
         Dim QrRs As ADODB.Recordset = Nothing
-        If True OrElse SaleReportFileHasPaymentQrCode(WArea & "\" & P_RptName) Then QrRs = CreateSalePaymentQrData(SalesAdoRs(0), ConnectionString)
+        If SaleReportFileHasPaymentQrCode(WArea & "\" & P_RptName) Then QrRs = CreateSalePaymentQrData(SalesAdoRs(0), ConnectionString)
 
         RPt.FileName = WArea & "\" & P_RptName
         For tcnt = 0 To RPt.Database.Tables.Count - 1

@@ -471,7 +471,7 @@ Partial Module asModSaleInvoicePrint
 
                             For i = 1 To N_Bodies
 
-                                SK_CreditInvoicePreview(pData, recno, "Credit", "Creditdetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
+                                SK_CreditInvoicePreview(pData, (arrTmp(j)), "Credit", "Creditdetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
                             Next
                         Next
                     Else

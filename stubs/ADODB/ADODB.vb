@@ -151,7 +151,6 @@ Namespace ADODB
     End Class
 
     Public Class Fields
-        Implements IEnumerable
         Private ReadOnly rs As Recordset
 
         Friend Sub New(ByVal rs As Recordset)
@@ -193,14 +192,6 @@ Namespace ADODB
             c.ExtendedProperties("type") = Type
             c.ExtendedProperties("size") = DefinedSize
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim l As New List(Of Field)
-            For Each c As DataColumn In rs.Table.Columns
-                l.Add(New Field(rs, c))
-            Next
-            Return l.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>Rows held in memory; AddNew/Update/UpdateBatch/Delete write to the one table the SQL selects from.</summary>
@@ -340,19 +331,13 @@ Namespace ADODB
             If Gone(rows(pos)) Then rows.RemoveAt(pos) Else pos += 1
         End Sub
 
-        Public Property Filter As Object
-            Get
-                Return flt
-            End Get
+        Public WriteOnly Property Filter As Object
             Set(ByVal v As Object)
                 Leave() : flt = v : Reload()
             End Set
         End Property
 
-        Public Property Sort As String
-            Get
-                Return srt
-            End Get
+        Public WriteOnly Property Sort As String
             Set(ByVal v As String)
                 Leave() : srt = v : Reload()
             End Set
