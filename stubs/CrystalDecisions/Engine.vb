@@ -1,4 +1,4 @@
-' Stands in for Crystal Reports' CrystalDecisions.CrystalReports.Engine: a report file is a text placeholder (a line per table, "subreport NAME" starts a subreport); output is a listing of the data handed over.
+' Stands in for Crystal Reports' CrystalDecisions.CrystalReports.Engine: a report file is a text placeholder (a line per table, "NAME: FIELD, ..." naming its fields, "subreport NAME" starts a subreport); output is a listing of the data handed over.
 Imports System.Drawing
 Imports System.IO
 Imports System.Text
@@ -72,7 +72,10 @@ Namespace CrystalDecisions.CrystalReports.Engine
                     target = New ReportDocument With {.Name = l.Substring(10).Trim()}
                     Subreports.List.Add(target)
                 Else
-                    target.Database.Tables.List.Add(New Table With {.Name = l})
+                    ' "NAME: FIELD, FIELD" also names the fields the report was designed with.
+                    Dim p() As String = l.Split(":"c), t As New Table With {.Name = p(0).Trim()}
+                    If p.Length > 1 Then t.Fields.List.AddRange(p(1).Split(","c).Select(Function(x) New DatabaseFieldDefinition With {.Name = x.Trim(), .TableName = t.Name}))
+                    target.Database.Tables.List.Add(t)
                 End If
             Next
         End Sub
