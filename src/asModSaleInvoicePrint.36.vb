@@ -269,7 +269,7 @@ Partial Module asModSaleInvoicePrint
                     .Sk_CViewer.Zoom(100)
                     .ShowDialog()
                 Case Else
-                    PrntString = "JRN-" & Vno
+                    PrntString = "JRN-" & TmpInvno
                     PrintStr = Sk_ExportCrystalReport(CrUse, P_Type, PrntString, 1)
                     If LTrim(RTrim(PrintStr)) <> "" Then
                         ShellExecute(Report.Handle.ToInt32, "Open", PrintStr, vbNullString, vbNullString, SW_SHOWMAXIMIZED)

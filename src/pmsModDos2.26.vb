@@ -31,7 +31,8 @@ Partial Module pmsModDos2
     End Function
 
     ' The one flow of both entries above. The detail rows are read under the sale names (quantity,
-    ' freequantity, rate, amount, discount, taxper) that the shared cell helpers read.
+    ' freequantity, rate, amount, discount, taxper) that the shared cell helpers read; these come
+    ' first, so that they win over detail columns of the same name.
     Private Sub DocPrintDosGeneral4444Half(ByVal Inv_No As String, ByRef RecPrintName As String, ByRef Ncopy As Short, ByVal Mtable As String, ByVal Dtable As String, ByRef PFile As String, ByVal IsCredit As Boolean)
         ' A failing statement is skipped, so a missing field leaves its cell blank.
         On Error Resume Next
@@ -111,7 +112,7 @@ Partial Module pmsModDos2
                     If IsCredit Then RG_PrepareTaxCalProductWise(LTrim(Str(DocNo)), TaxMode) Else RG_PrepareTaxCalProductWise("'" & Replace(DocNo, "'", "''") & "'", TaxMode)
                 End If
                 If IsCredit Then t = "rate1 as rate,quantityfree as freequantity,taxtype as taxper" Else t = "qtybilled as quantity,qtyfree as freequantity,purchaserate as rate,total as amount,discountamount as discount"
-                OpenDosByValues(rsD, "select " & Dtable & ".*," & t & ",product.pname as product_nm,product.ProductPrintName as prdprintname,product.pno,product.flat,product.mfg,product.groupname,product.pack1,product.pack2,product.noofcase,product.prodpack,product.weight,product.rack,product.composition,unit.unitname,unit.subhead1,unit.subhead2,party.pname as Company,stock.mfgdate as stockmfgdate,stock.instrate,stock.traderate,stock.netrate,temp4.string1,temp4.string2,temp4.string3,temp4.double1,temp4.string5,temp4.string6 from ((((" & _
+                OpenDosByValues(rsD, "select " & t & "," & Dtable & ".*,product.pname as product_nm,product.ProductPrintName as prdprintname,product.pno,product.flat,product.mfg,product.groupname,product.pack1,product.pack2,product.noofcase,product.prodpack,product.weight,product.rack,product.composition,unit.unitname,unit.subhead1,unit.subhead2,party.pname as Company,stock.mfgdate as stockmfgdate,stock.instrate,stock.traderate,stock.netrate,temp4.string1,temp4.string2,temp4.string3,temp4.double1,temp4.string5,temp4.string6 from ((((" & _
                     Dtable & " left join temp4 on (" & Dtable & "." & KeyFld & "=temp4.InvNo) and (" & Dtable & ".pno1=temp4.double2) and (" & Dtable & ".batchno=temp4.string4) and (" & Dtable & ".autoinc=temp4.double3)) left join stock on (" & Dtable & ".batchno=stock.batchno) and (" & Dtable & ".pno1=stock.pno1)) left join product on " & _
                     Dtable & ".pno1=product.pno1) left join unit on product.unit=unit.unitno) left join party on product.company=party.pcode where " & Dtable & "." & KeyFld & "=? order by " & Dtable & ".autoinc", DocNo)
 

@@ -122,7 +122,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 sb.AppendLine(indent & "Table " & t.Name & If(t.Rows Is Nothing, " (no data)", " (" & t.Rows.Count & " rows)"))
                 If t.Rows Is Nothing Then Continue For
                 For r = 0 To t.Rows.Count - 1
-                    sb.AppendLine(indent & "  " & (r + 1) & ": " & String.Join("; ", t.Fields.List.Select(Function(f, c) f.Name & " = " & Convert.ToString(t.Rows(r)(c)))))
+                    sb.AppendLine(indent & "  " & (r + 1) & ": " & String.Join("; ", t.Fields.List.Select(Function(f, c) f.Name & " = " & If(TypeOf t.Rows(r)(c) Is Byte(), Convert.ToBase64String(t.Rows(r)(c)), Convert.ToString(t.Rows(r)(c))))))
                 Next
             Next
             For Each s In Subreports.List
