@@ -701,34 +701,34 @@ SReplace:
                                         ' text is not blank.
                                         If (Mytable900.Fields("disalprint").Value = False) Then
                                             If (Mytable6.Fields("discountper").Value <> 0) Then
-                                                Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                             Else
                                                 If (Mytable900.Fields("flatrate").Value = True) Then
                                                     If (RFlatRate = 1) Then
                                                         If (Len(LTrim(RTrim(Mytable900.Fields("flatrateprint").Value))) > 0) Then
                                                             Disper.Value = RSet(RTrim(Mytable900.Fields("flatrateprint").Value), Len(Disper.Value))
                                                         Else
-                                                            Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                            Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                         End If
 
                                                     ElseIf (RFlatRate = 2) Then
                                                         If (Len(LTrim(RTrim(Mytable900.Fields("netdiscvalue").Value))) > 0) Then
                                                             Disper.Value = RSet(RTrim(Mytable900.Fields("netdiscvalue").Value), Len(Disper.Value))
                                                         Else
-                                                            Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                            Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                         End If
                                                     Else
                                                         If (Len(LTrim(RTrim(Mytable900.Fields("netdiscvalue").Value))) > 0) Then
                                                             Disper.Value = RSet(RTrim(Mytable900.Fields("netdiscvalue").Value), Len(Disper.Value))
                                                         Else
-                                                            Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                            Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                         End If
                                                     End If
 
                                                 ElseIf (Len(LTrim(RTrim(Mytable900.Fields("netdiscvalue").Value))) > 0) Then
                                                     Disper.Value = RSet(RTrim(Mytable900.Fields("netdiscvalue").Value), Len(Disper.Value))
                                                 Else
-                                                    Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                    Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                 End If
 
                                             End If
@@ -741,37 +741,37 @@ SReplace:
                                             ' the branch above, with the row's flat flag also
                                             ' checked.
                                             If (Mytable6.Fields("discountper").Value > 0) Then
-                                                Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "-#0.00"), Len(Disper.Value))
+                                                Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "-#0.00"), Len(Disper.Value))
 
                                             ElseIf (Mytable6.Fields("discountper").Value < 0) Then
-                                                Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value * -1))), "+#0.00"), Len(Disper.Value))
+                                                Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value * -1, "+#0.00"), Len(Disper.Value))
 
                                             ElseIf (Mytable900.Fields("flatrate").Value = True) Then
                                                 If (RFlatRate = 1) Then
                                                     If (Len(LTrim(RTrim(Mytable900.Fields("flatrateprint").Value))) > 0) Then
                                                         Disper.Value = RSet(RTrim(Mytable900.Fields("flatrateprint").Value), Len(Disper.Value))
                                                     Else
-                                                        Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                        Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                     End If
 
                                                 ElseIf (RFlatRate = 2) Then
                                                     If (Len(LTrim(RTrim(Mytable900.Fields("netdiscvalue").Value))) > 0) Then
                                                         Disper.Value = RSet(RTrim(Mytable900.Fields("netdiscvalue").Value), Len(Disper.Value))
                                                     Else
-                                                        Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                        Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                     End If
                                                 Else
                                                     If (RFlat = True) Then
                                                         If (Len(LTrim(RTrim(Mytable900.Fields("flatrateprint").Value))) > 0) Then
                                                             Disper.Value = RSet(RTrim(Mytable900.Fields("flatrateprint").Value), Len(Disper.Value))
                                                         Else
-                                                            Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                            Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                         End If
                                                     Else
                                                         If (Len(LTrim(RTrim(Mytable900.Fields("netdiscvalue").Value))) > 0) Then
                                                             Disper.Value = RSet(RTrim(Mytable900.Fields("netdiscvalue").Value), Len(Disper.Value))
                                                         Else
-                                                            Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                            Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
                                                         End If
                                                     End If
 
@@ -783,7 +783,7 @@ SReplace:
 
                                             Else
 
-                                                Disper.Value = RSet(Format(LTrim(RTrim(Str(Mytable6.Fields("discountper").Value))), "##0.00"), Len(Disper.Value))
+                                                Disper.Value = RSet(Format(Mytable6.Fields("discountper").Value, "##0.00"), Len(Disper.Value))
 
                                             End If
                                         End If

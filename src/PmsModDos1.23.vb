@@ -279,7 +279,7 @@ Partial Module PmsModDos1
                         packk = LTrim(RTrim(Str(pack))) & "x" & LTrim(RTrim(Str(PackShort))) & Mid(st, 1, 3)
                     End If
                 End If
-                Qty_Renamed.Value = RSet(Format(LTrim(RTrim(Str(Amount))), "######0.00"), Len(Qty_Renamed.Value))
+                Qty_Renamed.Value = RSet(Format(Amount, "######0.00"), Len(Qty_Renamed.Value))
                 ' Str puts a leading space before positive numbers, hence the trims.
                 qty = LTrim(RTrim(Str(RS.Fields("quantity").Value)))
                 tq = tq + RS.Fields("quantity").Value
@@ -303,7 +303,7 @@ Partial Module PmsModDos1
                 Tstr.Value = RSet(LTrim(RTrim(RS.Fields("scheme").Value)), Len(Tstr.Value))
                 Print(1, TAB(66), Tstr.Value)
                 Packng.Value = " "
-                Packng.Value = RSet(Format(LTrim(RTrim(RS.Fields("discountper").Value)), "#######0.00"), Len(Packng.Value))
+                Packng.Value = RSet(Format(RS.Fields("discountper").Value, "#######0.00"), Len(Packng.Value))
                 Print(1, TAB(74), Packng.Value)
                 Packng.Value = " "
                 taxtype = LTrim(RTrim(RS.Fields("taxtype").Value))
@@ -324,11 +324,11 @@ Partial Module PmsModDos1
 
                 Tstr.Value = RSet(taxtypeprint, Len(Tstr.Value))
                 Print(1, TAB(82), Tstr.Value)
-                Temt.Value = RSet(Format(LTrim(RTrim(RS.Fields("amount").Value)), "#######0.00"), Len(Temt.Value))
+                Temt.Value = RSet(Format(RS.Fields("amount").Value, "#######0.00"), Len(Temt.Value))
                 Print(1, TAB(90), Temt.Value)
                 ' The sum of the printed amounts, shown only on the closing total line.
                 gtamt = gtamt + RS.Fields("amount").Value
-                Tstr.Value = RSet(Format(LTrim(RTrim(RS.Fields("mrp").Value)), "####0.00"), Len(Tstr.Value))
+                Tstr.Value = RSet(Format(RS.Fields("mrp").Value, "####0.00"), Len(Tstr.Value))
                 ' The row line stays open here. Either the Invoice Rate line or the next row's
                 ' TAB(4) moves printing down.
                 Print(1, TAB(100), Tstr.Value)

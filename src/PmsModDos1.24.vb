@@ -440,7 +440,7 @@ Partial Module PmsModDos1
                 If DistPrintPara.Fields("mrp").Value = True Then
                     ' MRP goes into the 7-wide quantity buffer. RSet keeps only the leftmost 7
                     ' characters, so a longer formatted price loses its trailing digits.
-                    quantity.Value = RSet(Format(LTrim(RTrim(Str(Mrp))), "######0.00"), Len(quantity.Value))
+                    quantity.Value = RSet(Format(Mrp, "######0.00"), Len(quantity.Value))
                     Retamt = Retamt + 1
                     shortHeaderColPos(Retamt) = DistPrintPara.Fields("mrpcol").Value
                     shortHeaderColHead(Retamt) = quantity.Value
@@ -468,7 +468,7 @@ Partial Module PmsModDos1
                     shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(batch, 1, MyChrnoAd), MyChrnoAd)
                 End If
 
-                rate.Value = RSet(Format(LTrim(RTrim(Str(Mrp))), "######0.00"), Len(rate.Value))
+                rate.Value = RSet(Format(Mrp, "######0.00"), Len(rate.Value))
                 QtyStr = LTrim(RTrim(Str(Mycommand.Fields("quantity").Value)))
                 Qty = Qty + Mycommand.Fields("quantity").Value
 
@@ -692,10 +692,10 @@ Partial Module PmsModDos1
                 End If
                 '''custom
                 If Mycommand.Fields("discountper").Value > 0 Then
-                    disc.Value = RSet(Format(LTrim(RTrim(Str(Mycommand.Fields("discountper").Value))), "#0.00"), Len(disc.Value))
+                    disc.Value = RSet(Format(Mycommand.Fields("discountper").Value, "#0.00"), Len(disc.Value))
 
                 ElseIf Mycommand.Fields("discountper").Value < 0 Then
-                    disc.Value = RSet(Format(LTrim(RTrim(Str(Mycommand.Fields("discountper").Value))), "#0.00"), Len(disc.Value))
+                    disc.Value = RSet(Format(Mycommand.Fields("discountper").Value, "#0.00"), Len(disc.Value))
 
                 End If
                 Retamt = Retamt + 1
@@ -751,7 +751,7 @@ Partial Module PmsModDos1
 
                 ' Amounts use the 9-wide samount buffer; longer formatted values are cut to their
                 ' leftmost 9 characters.
-                samount.Value = RSet(Format(LTrim(RTrim(Str(Mycommand.Fields("amount").Value))), "########0.00"), Len(samount.Value))
+                samount.Value = RSet(Format(Mycommand.Fields("amount").Value, "########0.00"), Len(samount.Value))
                 If DistPrintPara.Fields("amountrate").Value = True Then
                     Retamt = Retamt + 1
                     shortHeaderColPos(Retamt) = DistPrintPara.Fields("amountratecol").Value
@@ -761,13 +761,13 @@ Partial Module PmsModDos1
                 Snetamount = Snetamount + Mycommand.Fields("amount").Value
 
                 quantity.Value = ""
-                quantity.Value = RSet(Format(LTrim(RTrim(Str(Mycommand.Fields("netrate").Value))), "########0.00"), Len(quantity.Value))
+                quantity.Value = RSet(Format(Mycommand.Fields("netrate").Value, "########0.00"), Len(quantity.Value))
                 If DistPrintPara.Fields("netsalerate").Value = True Then
                     Retamt = Retamt + 1
                     shortHeaderColPos(Retamt) = DistPrintPara.Fields("netsaleratecol").Value
                     shortHeaderColHead(Retamt) = quantity.Value
                 End If
-                samount.Value = RSet(Format(LTrim(RTrim(Str(Mycommand.Fields("netamount").Value))), "########0.00"), Len(samount.Value))
+                samount.Value = RSet(Format(Mycommand.Fields("netamount").Value, "########0.00"), Len(samount.Value))
                 If DistPrintPara.Fields("netsaleamount").Value = True Then
                     Retamt = Retamt + 1
                     shortHeaderColPos(Retamt) = DistPrintPara.Fields("netsaleamountcol").Value

@@ -257,7 +257,7 @@ Partial Module pmsModDos2
                         multipack = LTrim(RTrim(Str(Pack1))) & "x" & LTrim(RTrim(Str(Pack2))) & Mid(unittypeselect, 1, 3)
                     End If
                 End If
-                Qty.Value = RSet(Format(LTrim(RTrim(Str(MRP))), "######0.00"), Len(Qty.Value))
+                Qty.Value = RSet(Format(MRP, "######0.00"), Len(Qty.Value))
                 ' With free goods the quantity prints as "12+2". Qty keeps only the leftmost 5
                 ' characters, so "100+10" prints as "100+1".
                 quantity = LTrim(RTrim(Str(mytable99.Fields("quantity").Value)))
@@ -299,12 +299,12 @@ Partial Module pmsModDos2
                 ' LSet left-aligns the tax text in 7 characters.
                 Spaceinfo.Value = LSet(tempstring, Len(Spaceinfo.Value))
                 Print(1, TAB(82), Spaceinfo.Value)
-                confPrinted.Value = RSet(Format(LTrim(RTrim(mytable99.Fields("amount").Value)), "#######0.00"), Len(confPrinted.Value))
+                confPrinted.Value = RSet(Format(mytable99.Fields("amount").Value, "#######0.00"), Len(confPrinted.Value))
                 Print(1, TAB(90), confPrinted.Value)
                 ' annexheaders holds the running sum of line amounts, printed as the section
                 ' total.
                 annexheaders = annexheaders + mytable99.Fields("amount").Value
-                Spaceinfo.Value = RSet(Format(LTrim(RTrim(mytable99.Fields("mrp").Value)), "####0.00"), Len(Spaceinfo.Value))
+                Spaceinfo.Value = RSet(Format(mytable99.Fields("mrp").Value, "####0.00"), Len(Spaceinfo.Value))
                 Print(1, TAB(100), Spaceinfo.Value)
                 ' The invoice rate goes on a second line only when rate2 is positive. That line is
                 ' counted and break-checked separately from the item line.

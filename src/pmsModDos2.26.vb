@@ -32,11 +32,13 @@ Partial Module pmsModDos2
 
     ' The one flow of both entries above. The detail rows are read under the sale names (quantity,
     ' freequantity, rate, amount, discount, taxper) that the shared cell helpers read; these come
-    ' first, so that they win over detail columns of the same name.
+    ' first, so that they win over detail columns of the same name, and the stock dates come
+    ' last, so that they stand in only for dates the detail row lacks.
     Private Sub DocPrintDosGeneral4444Half(ByVal Inv_No As String, ByRef RecPrintName As String, ByRef Ncopy As Short, ByVal Mtable As String, ByVal Dtable As String, ByRef PFile As String, ByVal IsCredit As Boolean)
         ' A failing statement is skipped, so a missing field leaves its cell blank.
         On Error Resume Next
-        Dim i, j, t, k, NII, Off, RDetail, UMRet, TotCol, SNo, D1, DocNo, TaxMode, KeyFld, DateFld, Pglength As Object
+        Dim i, j, t, k, NII, Off, RDetail, UMRet, TotCol, SNo, D1, DocNo, TaxMode, Pglength As Object
+        Dim KeyFld, DateFld, Cols As String
         Dim PC As Short
         Dim PrnC As Short
         Dim TotQty, TotFree, TotCases, TotNet, TotPageLen, RowAmt As Double
@@ -111,8 +113,8 @@ Partial Module pmsModDos2
                 If Mytable900.Fields("ProductOrder").Value <> 3 Then
                     If IsCredit Then RG_PrepareTaxCalProductWise(LTrim(Str(DocNo)), TaxMode) Else RG_PrepareTaxCalProductWise("'" & Replace(DocNo, "'", "''") & "'", TaxMode)
                 End If
-                If IsCredit Then t = "rate1 as rate,quantityfree as freequantity,taxtype as taxper" Else t = "qtybilled as quantity,qtyfree as freequantity,purchaserate as rate,total as amount,discountamount as discount"
-                OpenDosByValues(rsD, "select " & t & "," & Dtable & ".*,product.pname as product_nm,product.ProductPrintName as prdprintname,product.pno,product.flat,product.mfg,product.groupname,product.pack1,product.pack2,product.noofcase,product.prodpack,product.weight,product.rack,product.composition,unit.unitname,unit.subhead1,unit.subhead2,party.pname as Company,stock.mfgdate as stockmfgdate,stock.instrate,stock.traderate,stock.netrate,temp4.string1,temp4.string2,temp4.string3,temp4.double1,temp4.string5,temp4.string6 from ((((" & _
+                If IsCredit Then Cols = "#.rate1 as rate,#.quantityfree as freequantity,#.taxtype as taxper" Else Cols = "#.qtybilled as quantity,#.qtyfree as freequantity,#.purchaserate as rate,#.total as amount,#.discountamount as discount"
+                OpenDosByValues(rsD, "select " & Replace(Cols, "#", Dtable) & "," & Dtable & ".*,product.pname as product_nm,product.ProductPrintName as prdprintname,product.pno,product.flat,product.mfg,product.groupname,product.pack1,product.pack2,product.noofcase,product.prodpack,product.weight,product.rack,product.composition,unit.unitname,unit.subhead1,unit.subhead2,party.pname as Company,stock.mfgdate,stock.expdate,stock.instrate,stock.traderate,stock.netrate,temp4.string1,temp4.string2,temp4.string3,temp4.double1,temp4.string5,temp4.string6 from ((((" & _
                     Dtable & " left join temp4 on (" & Dtable & "." & KeyFld & "=temp4.InvNo) and (" & Dtable & ".pno1=temp4.double2) and (" & Dtable & ".batchno=temp4.string4) and (" & Dtable & ".autoinc=temp4.double3)) left join stock on (" & Dtable & ".batchno=stock.batchno) and (" & Dtable & ".pno1=stock.pno1)) left join product on " & _
                     Dtable & ".pno1=product.pno1) left join unit on product.unit=unit.unitno) left join party on product.company=party.pcode where " & Dtable & "." & KeyFld & "=? order by " & Dtable & ".autoinc", DocNo)
 
@@ -219,10 +221,10 @@ Partial Module pmsModDos2
                             SPrintCol(RDetail) = Mytable900.Fields("expdatecol").Value
                             SItemString(RDetail) = Format(CDate(RG_ReturnExpDate(rsD)), t)
                         End If
-                        If Mytable900.Fields("mfgdate").Value = True And IsDate(SafeDosFieldValue(rsD, "mfgdate", SafeDosFieldValue(rsD, "stockmfgdate"))) Then
+                        If Mytable900.Fields("mfgdate").Value = True And IsDate(SafeDosFieldValue(rsD, "mfgdate")) Then
                             RDetail = RDetail + 1
                             SPrintCol(RDetail) = Mytable900.Fields("mfgdatecol").Value
-                            SItemString(RDetail) = Format(CDate(SafeDosFieldValue(rsD, "mfgdate", SafeDosFieldValue(rsD, "stockmfgdate"))), t)
+                            SItemString(RDetail) = Format(CDate(rsD.Fields("mfgdate").Value), t)
                         End If
                         ' A credit note line shows its status in the short column, as in the return
                         ' sections.
@@ -299,6 +301,7 @@ Partial Module pmsModDos2
                             SItemString(RDetail) = ItemAlignSize(t, Mytable900.Fields("ProductCodeprintsize").Value, Mytable900.Fields("ProductCodealign").Value)
                         End If
                         ' The extra columns of Mytable901 apply when its record name is the layout's.
+                        ' Each is "flag" or "flag=key" where the cell helper's key differs.
                         If Mytable901.RecordCount > 0 Then
                             If UCase(Trim(Mytable901.Fields("recordname").Value)) = UCase(Trim(Mytable900.Fields("recordname").Value)) Then
                                 For Each k In Split("DiscountRsqty,totqty,excise,TradeDisAmt,DisForNet,FreeAmt,InstRate,TRateAmount,RplQty,Godown,RACK,Weight,ProdComp,MarginAmt,dispertot=mdissum,Composition=Prdcomposition,TotMarginAmt=TotalMarginAmt,exptoprint,Prodgroup=GROUPNAME,SALESMAN,UNITNAME,PIECEQTY,SGST_TAXPER,IGST_TAXPER,CGST_TAXPER,TAXABLE_AMT,PRODUCT_HSN,SGST_TAX,IGST_TAX,CGST_TAX,CESS_TAXPER,CESS_TAX,SPECIFICCESS_PER,SPECIFICCESS_TAX,DIS3_PER,DIS4_PER,DIS3_AMT,DIS4_AMT,CASERATE", ",")
@@ -310,7 +313,7 @@ Partial Module pmsModDos2
                                 If Mytable901.Fields("MrpTotalSTYLE").Value = 2 Then
                                     If Mytable901.Fields("mrptotal").Value = True Then Call Invoice4444ProductAdd(rsD, SPrintCol, SItemString, RDetail, "mrptotal", "")
                                 ElseIf Mytable901.Fields("MrpTotal").Value = True Then
-                                    MFTotal1.Value = RSet(Format(TaxCalOnAmtProduct(RRate, SafeDosFieldDouble(rsD, "mrp"), SafeDosFieldDouble(rsD, "quantity"), SafeDosFieldDouble(rsD, "freequantity"), SafeDosFieldDouble(rsD, "discountper"), SafeDosFieldString(rsD, "taxper")), "#####0.00"), Len(MFTotal1.Value))
+                                    MFTotal1.Value = RSet(Format(TaxCalOnAmtProduct(SafeDosFieldDouble(rsD, "rate"), SafeDosFieldDouble(rsD, "mrp"), SafeDosFieldDouble(rsD, "quantity"), SafeDosFieldDouble(rsD, "freequantity"), SafeDosFieldDouble(rsD, "discountper"), SafeDosFieldString(rsD, "taxper")), "#####0.00"), Len(MFTotal1.Value))
                                     RDetail = RDetail + 1
                                     SPrintCol(RDetail) = Mytable901.Fields("MrpTotalcol").Value
                                     SItemString(RDetail) = MFTotal1.Value

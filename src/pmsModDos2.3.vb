@@ -352,7 +352,7 @@ abc:
                 If Myrs6.Fields("mrp").Value = True Then
                     ' The MRP is right-aligned in the 7-character qtystr. RSet cuts longer text to
                     ' 7 characters.
-                    qtystr.Value = RSet(Format(LTrim(RTrim(Str(mrp1))), "######0.00"), Len(qtystr.Value))
+                    qtystr.Value = RSet(Format(mrp1, "######0.00"), Len(qtystr.Value))
 
                     k1 = k1 + 1
                     item(k1) = Myrs6.Fields("mrpcol").Value
@@ -383,7 +383,7 @@ abc:
                     itemstr(k1) = AlignLeft(strval1, batchlength)
                 End If
 
-                qtystr1.Value = RSet(Format(LTrim(RTrim(Str(mrp1))), "######0.00"), Len(qtystr1.Value))
+                qtystr1.Value = RSet(Format(mrp1, "######0.00"), Len(qtystr1.Value))
 
                 qtystr11 = LTrim(RTrim(Str(rsinvprintQu.Fields("quantity").Value)))
                 Tqty = Tqty + rsinvprintQu.Fields("quantity").Value
@@ -580,7 +580,7 @@ abc:
                 End If
                 ' The discount cell is added for every row, whatever the profile says. It is
                 ' formatted with two decimals and right-aligned in 6 characters.
-                mrpstr.Value = RSet(Format(LTrim(RTrim(Str(rsinvprintQu.Fields("discountper").Value))), "#0.00"), Len(mrpstr.Value))
+                mrpstr.Value = RSet(Format(rsinvprintQu.Fields("discountper").Value, "#0.00"), Len(mrpstr.Value))
                 k1 = k1 + 1
                 item(k1) = Myrs6.Fields("discountratecol").Value
                 itemstr(k1) = mrpstr.Value
@@ -632,7 +632,7 @@ abc:
                     itemstr(k1) = vz10
                 End If
 
-                vsdate.Value = RSet(Format(LTrim(RTrim(Str(rsinvprintQu.Fields("amount").Value))), "########0.00"), Len(vsdate.Value))
+                vsdate.Value = RSet(Format(rsinvprintQu.Fields("amount").Value, "########0.00"), Len(vsdate.Value))
 
                 If Myrs6.Fields("amountrate").Value = True Then
 
@@ -646,7 +646,7 @@ abc:
                 x113 = x113 + rsinvprintQu.Fields("amount").Value
 
                 qtystr.Value = ""
-                qtystr.Value = RSet(Format(LTrim(RTrim(Str(rsinvprintQu.Fields("netrate").Value))), "########0.00"), Len(qtystr.Value))
+                qtystr.Value = RSet(Format(rsinvprintQu.Fields("netrate").Value, "########0.00"), Len(qtystr.Value))
                 If Myrs6.Fields("netsalerate").Value = True Then
 
                     k1 = k1 + 1
@@ -654,7 +654,7 @@ abc:
                     itemstr(k1) = qtystr.Value
                 End If
 
-                vsdate.Value = RSet(Format(LTrim(RTrim(Str(rsinvprintQu.Fields("netamount").Value))), "########0.00"), Len(vsdate.Value))
+                vsdate.Value = RSet(Format(rsinvprintQu.Fields("netamount").Value, "########0.00"), Len(vsdate.Value))
                 If Myrs6.Fields("netsaleamount").Value = True Then
 
                     k1 = k1 + 1
