@@ -95,7 +95,7 @@ Partial Friend Class PrintDialog
 
         ' Txfile is appended straight to both folder paths, so it must begin with a path
         ' separator.
-        System.IO.File.Move(WAreaAppPath & Txfile, FilePath & Txfile)
+        My.Computer.FileSystem.MoveFile(WAreaAppPath & Txfile, FilePath & Txfile, True)
         PFRM.CommonDialog1.ShowDialog()
 
         K_Change_Text_File(WAreaAppPath & "\OPERATION\PRINTING" & Txfile)

@@ -51,7 +51,7 @@ Partial Friend Class PrintDialog
         Mytable328.Open("select * from parameter", GlobalConnection, 3, -1)
         If Mytable328.Fields("CustomHeadReport").Value = False Then rCompHead = CompanyHeadDosGeneralReportNew(1) Else rCompHead = ""
         If MenuDisp = 100 Or MenuDisp = 1000 Or MenuDisp = 10000 Or MenuDisp = 20000 Then
-            rStr = SK_PrintTextPages(frm.PTempFormforPrint, PgSize, FtSize, rItalicOnStr, rDefHead, rInvCustDet, rCompHead, frm.lblTitle.Text, 72, strLnSpacing, rDrftFtStr, rLQFtStr, rGstTot, 0, asOrigi, asDuplc, Chr(27) & "G", Chr(27) & "H", Val(frm.Label14.Text), Val(frm.Label15.Text))
+            rStr = SK_PrintTextPages(frm.PTempFormforPrint, PgSize, FtSize, rItalicOnStr, rDefHead, rInvCustDet, rCompHead, lblTitle.Text.Replace("&&", "&"), 72, strLnSpacing, rDrftFtStr, rLQFtStr, rGstTot, 0, asOrigi, asDuplc, Chr(27) & "G", Chr(27) & "H", Val(frm.Label14.Text), Val(frm.Label15.Text))
         End If
         FilPath = WAreaAppPath & "\OPERATION"
         If Not Directory.Exists(FilPath) Then Directory.CreateDirectory(FilPath)

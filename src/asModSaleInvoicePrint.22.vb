@@ -303,14 +303,14 @@ Partial Module asModSaleInvoicePrint
         XCRpt.PrintOptions.PrinterName = PrinterNamejk
 
         ' P_Type 0 shows the preview. Any other value is passed on as the export type, and the
-        ' file is named from the normalized list, for example SORDER-12,7.
+        ' file is named from the normalized list, for example PORDER-12,7.
         If P_Type = 0 Then
             RepF.Sk_CViewer.ReportSource = XCRpt
             RepF.Sk_CViewer.Zoom(100)
             RepF.ShowDialog()
 
         Else
-            kPrintStr = "SORDER-" & P_Invno
+            kPrintStr = P_Invtype & "-" & P_Invno
             PayStr = Sk_ExportCrystalReport(XCRpt, P_Type, kPrintStr, 1)
             If LTrim(RTrim(PayStr)) <> "" Then
                 ' 3 is the Win32 show command for a maximized window.

@@ -245,7 +245,7 @@ Partial Module asModSaleInvoicePrint
             '===================================================
         Else
 
-            ImportFilename = "VHR" & "-" & ExportInvno
+            ImportFilename = "VHR" & "-" & P_Vno
             Dim P_Path As String
             P_Path = Sk_ExportCrystalReport(Rptvoucher, P_Type, ImportFilename, 1)
             ' A blank path skips opening the exported file.

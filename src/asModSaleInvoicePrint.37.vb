@@ -110,7 +110,7 @@ Partial Module asModSaleInvoicePrint
             Else
                 Dim ExportFile As String
                 Dim ExportPath As String
-                ExportFile = "HOLD-" & P_Invno
+                ExportFile = P_MTable & "-" & P_Invno
                 ExportPath = Sk_ExportCrystalReport(r, P_Type, ExportFile, 1)
                 If LTrim(RTrim(ExportPath)) <> "" Then
                     ShellExecute(.Handle.ToInt32, "Open", ExportPath, vbNullString, vbNullString, 3)

@@ -331,7 +331,7 @@ Partial Module asModSaleInvoicePrint
                             recno = arrTmp(j)
 
                             For i = 1 To N_Bodies
-                                SK_SampleInvoicePreview(pData, recno, "Sample", "Sampledetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
+                                SK_SampleInvoicePreview(pData, (arrTmp(j)), "Sample", "Sampledetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
 
                             Next
 
@@ -386,7 +386,7 @@ Partial Module asModSaleInvoicePrint
                             recno = arrTmp(j)
 
                             For i = 1 To N_Bodies
-                                SK_PurchaseInvPreview(pData, recno, "Purchase", "Purchasedetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt)
+                                SK_PurchaseInvPreview(pData, (arrTmp(j)), "Purchase", "Purchasedetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt)
 
                             Next
 
@@ -420,7 +420,7 @@ Partial Module asModSaleInvoicePrint
 
                             For i = 1 To N_Bodies
 
-                                SK_ChallanInvPreview(pData, recno, "challan", "challandetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
+                                SK_ChallanInvPreview(pData, (arrTmp(j)), "challan", "challandetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
 
                             Next
 
@@ -495,7 +495,7 @@ Partial Module asModSaleInvoicePrint
 
                             For i = 1 To N_Bodies
 
-                                SK_TransferInInvPreview(pData, recno, "Transferin", "Transferindetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt)
+                                SK_TransferInInvPreview(pData, (arrTmp(j)), "Transferin", "Transferindetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt)
 
                             Next
                         Next

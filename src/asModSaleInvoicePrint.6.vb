@@ -342,8 +342,7 @@ Partial Module asModSaleInvoicePrint
                 .ShowDialog()
                 .Close()
             Else
-                ' Non-zero P_Type prints one copy straight to the printer, with no export.
-                rptApp.PrintToPrinter(1, False, 0, 0)
+                Sk_ExportCrystalReport(rptApp, P_Type, "MJRL-" & P_Mno, 1)
             End If
 
             rstSaleInvoice.Close()
