@@ -23,12 +23,12 @@ Namespace Scripting
         Public Function OpenTextFile(ByVal FileName As String, Optional ByVal IOMode As Integer = 1, Optional ByVal Create As Boolean = False) As TextStream
             If IOMode = 1 Then Return New TextStream(New StreamReader(FileName, Text.Encoding.Default))
             If Not Create AndAlso Not File.Exists(FileName) Then Throw New FileNotFoundException("File not found", FileName)
-            Return New TextStream(New StreamWriter(FileName, IOMode = 8, Text.Encoding.Default))
+            Return New TextStream(New StreamWriter(FileName, IOMode = 8, New Text.UTF8Encoding(False)))
         End Function
 
         Public Function CreateTextFile(ByVal FileName As String, Optional ByVal Overwrite As Boolean = True) As TextStream
             If Not Overwrite AndAlso File.Exists(FileName) Then Throw New IOException("File already exists")
-            Return New TextStream(New StreamWriter(FileName, False, Text.Encoding.Default))
+            Return New TextStream(New StreamWriter(FileName, False, New Text.UTF8Encoding(False)))
         End Function
     End Class
 
