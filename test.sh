@@ -3,10 +3,12 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build AlneLor.sln -nologo -v q
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+bin=tests/AlneLor.Tests/bin/Debug/net48
+# The runner runs from beside AlneLor.exe, so that the program's own folder (Application.StartupPath) is that one.
+cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$bin/"
 out=$(mktemp)
 set +e
-MONO_IOMAP=all xvfb-run -a mono "$runner" tests/AlneLor.Tests/bin/Debug/net48/AlneLor.Tests.dll -parallel none -noappdomain 2>&1 | tee "$out"
+(cd "$bin" && MONO_IOMAP=all xvfb-run -a mono xunit.console.exe AlneLor.Tests.dll -parallel none -noappdomain) 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}
 set -e
 line=$(grep -E "Total: [0-9]+" "$out" | tail -1)

@@ -285,7 +285,7 @@ Partial Module pmsModDos2
             Case "RPLQTY"
                 Stem = "rplqty" : T = LTrim(Str(Rp))
             Case "GODOWN"
-                Stem = "Godown" : T = SafeDosFieldString(rs, "godown") : Al = "L"
+                Stem = "Godown" : T = SafeDosFieldString(rs, "godownname") : Al = "L"
             Case "RACK"
                 Stem = "Rack" : T = SafeDosFieldString(rs, "rack") : Al = "L"
             Case "WEIGHT"

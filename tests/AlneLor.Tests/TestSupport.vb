@@ -25,7 +25,7 @@ Public Module TestSupport
         Return "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbFile & ";Persist Security Info=False"
     End Function
 
-    ''' <summary>Runs AlneLor.exe with the command line as typed (no field may hold a space); kills it after the time limit.</summary>
+    ''' <summary>Runs AlneLor.exe with the command line split at spaces as a shell would (a backslash escapes, so write \\ for \); kills it after the time limit.</summary>
     Public Function RunProgram(line As String, Optional seconds As Integer = 60, Optional env As Dictionary(Of String, String) = Nothing) As String
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(ProgramDir, "AlneLor.exe") & """ " & line)
         psi.UseShellExecute = False
