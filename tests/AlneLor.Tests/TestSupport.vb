@@ -46,4 +46,19 @@ Public Module TestSupport
             Return outTask.Result & errTask.Result
         End Using
     End Function
+
+    ''' <summary>Runs a DOSP_PREVIEW line through Sub Main on a new database and returns the print file without the printer's control codes.</summary>
+    Public Function DosPrint(rows As String, ptype As String, docs As String, mtable As String, dtable As String, Optional copies As Integer = 1) As String
+        Dim name As String = "dos-" & Guid.NewGuid().ToString("N") & ".txt"
+        ' CompanySchemePrint always writes print.txt.
+        Dim file As String = Path.Combine(ProgramDir, If(ptype = "SCHEMECIRCULAR", "print.txt", name))
+        IO.File.Delete(file)
+        Dim T As String = "|PMS|"
+        ' "\\" reaches the program as the "\" its print file name begins with.
+        RunProgram("DOSP_PREVIEW@" & String.Join("@", ptype, docs, "DOS", copies, mtable, dtable, "\\" & name) & "@" & T &
+            String.Join(T, "x", "x", "x", "x", "x", "x", "x", "x", "admin", ConnectionFor(NewDatabase(rows)), "/tmp", "PRN"), 30)
+        Dim s As String = IO.File.ReadAllText(file)
+        IO.File.Delete(file)
+        Return Text.RegularExpressions.Regex.Replace(s, "\x1B[!\-][\s\S]|\x1B|[\x00-\x09\x0B\x0C\x0E-\x1F]", "")
+    End Function
 End Module
