@@ -27,6 +27,7 @@ Partial Friend Class PrintDialog
             Do While rs1.EOF = False
                 Dim rvx As Object
                 rvx = rs1.Fields("sno").Value
+                If rs.State = 1 Then rs.Close()
                 rs.Open("select reportdetail.* from reportdetail where sno = " & LTrim(Str(rvx)), GlobalConnection, 3, -1)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()

@@ -238,10 +238,10 @@ Namespace ADODB
                 Dim sql As String = CStr(Source)
                 If Regex.IsMatch(sql, "^\s*\[?\w+\]?\s*$") Then sql = "select * from " & sql
                 Me.source = Nothing
-                Dim m As Match = Regex.Match(sql, "^\s*select\s+(?!distinct\b|top\b)[\s\S]*?\sfrom\s+\[?(\w+)\]?\s*(?:where\b[\s\S]*|order\s+by\b[\s\S]*)?$", RegexOptions.IgnoreCase)
+                Dim m As Match = Regex.Match(sql, "^\s*select\s+(?!distinct\b)[\s\S]*?\sfrom\s+\[?(\w+)\]?\s*(?:where\b[\s\S]*|order\s+by\b[\s\S]*)?$", RegexOptions.IgnoreCase)
                 If m.Success AndAlso Not Regex.IsMatch(sql, "\b(join|group\s+by|union)\b", RegexOptions.IgnoreCase) Then
                     Try
-                        Table = AccessEngine.Load(AccessEngine.Command(db, Regex.Replace(sql, "^\s*select\s", "SELECT [" & m.Groups(1).Value & "].rowid AS pms_rowid, ", RegexOptions.IgnoreCase), values))
+                        Table = AccessEngine.Load(AccessEngine.Command(db, Regex.Replace(sql, "^\s*select\s+(top\s+\d+\s+)?", "SELECT $1[" & m.Groups(1).Value & "].rowid AS pms_rowid, ", RegexOptions.IgnoreCase), values))
                         Me.source = m.Groups(1).Value
                         For Each r As DataRow In Table.Rows
                             If Not IsDBNull(r(0)) Then rowids(r) = CLng(r(0))
