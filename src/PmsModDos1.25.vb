@@ -28,7 +28,7 @@ Partial Module PmsModDos1
         Dim f As FixedLengthString = New FixedLengthString(13)
         Dim RS1, RD1 As New ADODB.Recordset
         Dim RecNo, J1, K1, K2, J6, J2, J3, J4, J5, J7, J8, J9, J10 As Object
-        Dim DbSizeMas As Object
+        Dim DbSizeMas As Object = New Microsoft.Office.Interop.Access.Dao.Database(ConnectionString)
 
         J10 = 0
         J9 = 0
