@@ -38,12 +38,12 @@ Public Class WindowsPrintTests
     End Function
 
     ''' <summary>The start's command line printing record(s) <paramref name="recno"/> of format <paramref name="format"/> to <paramref name="device"/>; what the program wrote to its output.</summary>
-    Private Shared Function Print(dbFile As String, format As String, recno As String, device As String, Optional copies As String = "1") As String
+    Friend Shared Function Print(dbFile As String, format As String, recno As String, device As String, Optional copies As String = "1") As String
         Return RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", copies, device, "", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
     End Function
 
     ''' <summary>Clicks the menu window's item (its line names D:\…\pms12.accdb, found through PMS_DATA_DIR); the listing of the viewer it opens, which is closed. No other window may open.</summary>
-    Private Shared Function Menu(dbFile As String, item As Func(Of MDIParent1, ToolStripMenuItem)) As String
+    Friend Shared Function Menu(dbFile As String, item As Func(Of MDIParent1, ToolStripMenuItem)) As String
         Dim listing As String = Nothing, others As New List(Of String)
         Environment.SetEnvironmentVariable("PMS_DATA_DIR", Path.GetDirectoryName(dbFile))
         Dim t As New Thread(Sub()
@@ -73,7 +73,7 @@ Public Class WindowsPrintTests
     End Function
 
     ''' <summary>The rows of table <paramref name="table"/> in a listing, each as "column = value" texts.</summary>
-    Private Shared Function Rows(listing As String, table As String) As List(Of String())
+    Friend Shared Function Rows(listing As String, table As String) As List(Of String())
         Dim m As Match = Regex.Match(listing, "^Table " & table & " \(\d+ rows\)\r?\n((?:  \d+: .*\r?\n?)*)", RegexOptions.Multiline)
         Assert.True(m.Success, "no table " & table)
         Return m.Groups(1).Value.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Substring(l.IndexOf(": ") + 2).Split({"; "}, StringSplitOptions.None)).ToList()
