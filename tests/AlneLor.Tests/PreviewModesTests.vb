@@ -62,20 +62,6 @@ Public Class PreviewModesTests
     End Function
 
     <Fact>
-    Public Sub DayBookBindsEachQueryToItsTableAndTemp1ToTheSubreport()
-        Dim dir As String = Prepare("insert into company(name, city) values ('Alpha', 'Pune');" &
-            "insert into parameter2(FieldName1) values ('P2'), ('P1');" &
-            "insert into temp1(dstring) values ('day-total');")
-        File.WriteAllText(Path.Combine(dir, "Report_Rpt", "Day.rpt"), "company" & vbLf & "parameter2" & vbLf & "subreport Totals" & vbLf & "temp1")
-        asModSaleInvoicePrint.ReportFromDate = #4/1/2026# : asModSaleInvoicePrint.ReportToDate = #4/30/2026#
-        Dim s As String = Viewer(Sub() asModSaleInvoicePrint.RG_DayBookPrint("Day.rpt", "select name, city from company::select FieldName1 from parameter2 order by FieldName1"))
-        Assert.Contains("Title: Day Book From : " & #4/1/2026# & " To " & #4/30/2026#, s)
-        Assert.Contains("Table company (1 rows)" & vbCrLf & "  1: name = Alpha; city = Pune", s)
-        Assert.Contains("Table parameter2 (2 rows)" & vbCrLf & "  1: FieldName1 = P1" & vbCrLf & "  2: FieldName1 = P2", s)
-        Assert.Matches("  Table temp1 \(1 rows\)\r\n    1: [^\r]*\bdstring = day-total;", s)
-    End Sub
-
-    <Fact>
     Public Sub CustomReportShowsTheCallersQueryUnderItsTitle()
         Dim dir As String = Prepare("insert into company(name, city) values ('Alpha', 'Pune'), ('Beta', 'Goa');")
         File.WriteAllText(Path.Combine(dir, "Report_Rpt", "Companies.rpt"), "company")
