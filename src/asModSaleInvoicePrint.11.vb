@@ -89,6 +89,14 @@ Partial Module asModSaleInvoicePrint
             Tax = 0
             TaxD = ""
             While RS_temp4.EOF = False
+                cnt = cnt + 1
+                Mno = RS_temp4.Fields("mno").Value
+                If Mno <> flagsno Then
+
+                    If cnt > 1 Then
+                        conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
+                    End If
+                End If
                 tax1 = RS_temp4.Fields("OnAmount").Value
                 Tax = RS_temp4.Fields("TaxAmount").Value
                 unitopname = RS_temp4.Fields("product").Value
@@ -104,14 +112,6 @@ Partial Module asModSaleInvoicePrint
                     stsgst = tax1 & "|PMS|" & Tax & "|PMS|" & RS_temp4.Fields("TaxPercent").Value & "|PMS|" & RS_temp4.Fields("pname").Value & "|PMS|" & RS_temp4.Fields("StructureName").Value
                 End If
 
-                cnt = cnt + 1
-                Mno = RS_temp4.Fields("mno").Value
-                If Mno <> flagsno Then
-
-                    If cnt > 1 Then
-                        conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
-                    End If
-                End If
 
                 flagsno = RS_temp4.Fields("mno").Value
                 RS_temp4.MoveNext()

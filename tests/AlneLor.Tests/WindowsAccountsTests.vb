@@ -1,0 +1,96 @@
+Imports AlneLor
+
+''' <summary>Windows printing (WindowsPrintingCustom) of the voucher, reverse-charge voucher and multi journal: from the start's command line and from the menu window.</summary>
+Public Class WindowsAccountsTests
+    ''' <summary>Cipla 102 paid in cash 301; CGST 201 and SGST 202 (6% / 2.5% in plan GST5); vouchers 1 (600, settling purchase 7) and 2 (112), each with two lines and its advance tax;
+    ''' reverse-charge vouchers 35 (2 x 300 freight, 1 x 400 loading) and 36 (250 and 150); multi journals M-1 (224 Dr against two Cr lines) and M-2.
+    ''' Each format prints a placeholder report of its tables in ProgramDir; <paramref name="inProcess"/> names the reports relative to the runner's folder (WArea in the test process).</summary>
+    Private Shared Function Database(Optional inProcess As Boolean = False) As String
+        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
+        Dim formats = {({"G_VOUCHER_WIN_V7", "5102", "WaVoucher.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster"}),
+                       ({"G_Voucher_RCM_V7", "5502", "WaVoucherRcm.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster,voucherrevchargedetail,ProductServe,Product"}),
+                       ({"G_MJOURNAL_WIN_V7", "5302", "WaMJournal.rpt", "Mjournal,Mjournaldetail,Vchtype,Party,Company,Pcopymaster"})}
+        For Each f In formats
+            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
+            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
+        Next
+        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
+            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+            "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (103, 'Sun Agencies'), (201, 'CGST Account'), (202, 'SGST Account'), (301, 'Cash');" &
+            "insert into taxplanstructure(AccountNo, gsttype, StructureName) values ('201', 1, 'CGST'), ('202', 2, 'SGST');" &
+            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values " &
+            "('GST5', 201, 201, 2.5, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 2.5%'), ('GST5', 202, 202, 2.5, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 2.5%');" &
+            "insert into product(pno1, pname, prodpack) values (21, 'Freight', '9965'), (22, 'Loading', '9967'); insert into StateMaster(StateCode, StateName) values ('27', 'Maharashtra');" &
+            "insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2'); insert into Vchtype(sno) values (1); insert into ProductServe(sno) values (1);" &
+            "insert into voucher(mno, mdate, narration, AutoInc, ProductCode, StateOfSupply) values ('1', '2026-04-07', 'Paid to Cipla', 1, '21', '27'), ('2', '2026-04-08', 'Freight paid', 2, '21', '27')," &
+            "('35', '2026-04-07', 'Freight on purchases', 3, '', ''), ('36', '2026-04-09', 'Loading charges', 4, '', '');" &
+            "insert into Voucherdetail(mno, mdate, acctype, pcode, cramount, dramount) values ('1', '2026-04-07', 'Dr', 102, 0, 600), ('1', '2026-04-07', 'Cr', 301, 600, 0), ('2', '2026-04-08', 'Dr', 102, 0, 112), ('2', '2026-04-08', 'Cr', 301, 112, 0)," &
+            "('35', '2026-04-07', 'Dr', 102, 0, 1050), ('35', '2026-04-07', 'Cr', 301, 1050, 0), ('36', '2026-04-09', 'Dr', 102, 0, 420), ('36', '2026-04-09', 'Cr', 301, 420, 0);" &
+            "insert into advancetax(mno, invtype, AccountNo, OnAmount, TaxAmount, TaxPercent) values ('1', 'VHR', '201', 500, 30, 6), ('1', 'VHR', '202', 500, 30, 6), ('2', 'VHR', '201', 100, 6, 6), ('2', 'VHR', '202', 100, 6, 6)," &
+            "('M-1', 'MJRL', '201', 200, 12, 6), ('M-1', 'MJRL', '202', 200, 12, 6), ('M-2', 'MJRL', '201', 40, 2.4, 6), ('M-2', 'MJRL', '202', 40, 2.4, 6);" &
+            "insert into Purchase(sno, Sdate, invno, Invdate, pcode, Gross) values ('7', '2026-04-02', 'CD-77', '2026-04-01', 102, 1000); insert into adjustvalue(fromno, tono, type, amount, Totype) values ('7', '1', 7, 600, '');" &
+            "insert into voucherrevchargedetail(sno, invtype, pno1, batchno, productPos, quantity, freequantity, purchaserate, total, Taxplan, discountamount, discountper, mrp) values " &
+            "('35', 'VHR', 21, 'F1', 1, 2, 0, 300, 600, 'GST5', 0, 0, 0), ('35', 'VHR', 22, 'L1', 2, 1, 0, 400, 400, 'GST5', 0, 0, 0), ('36', 'VHR', 21, 'F2', 1, 1, 0, 250, 250, 'GST5', 0, 0, 0)," &
+            "('36', 'VHR', 22, 'L2', 2, 1, 0, 150, 150, 'GST5', 0, 0, 0), ('35', 'PUR', 21, 'F9', 3, 9, 0, 9, 81, 'GST5', 0, 0, 0);" &
+            "insert into Mjournal(mno, mdate, narration, AutoInc, ProductCode, StateOfSupply) values ('M-1', '2026-04-10', 'Rate difference April', 1, '22', '27'), ('M-2', '2026-04-11', 'Discount settled', 2, '22', '27');" &
+            "insert into Mjournaldetail(mno, acctype, pcode, cramount, dramount) values ('M-1', 'Dr', 101, 0, 224), ('M-1', 'Cr', 102, 124, 0), ('M-1', 'Cr', 103, 100, 0), ('M-2', 'Dr', 102, 0, 50), ('M-2', 'Cr', 101, 50, 0);")
+    End Function
+
+    ''' <summary>The start's command line exporting <paramref name="recno"/> of <paramref name="format"/> as text; the listing in <paramref name="export"/>.</summary>
+    Private Shared Function Text(dbFile As String, format As String, recno As String, export As String) As String
+        Dim file As String = Path.Combine(ProgramDir, export)
+        IO.File.Delete(file)
+        WindowsPrintTests.Print(dbFile, format, recno, "TXT")
+        Return IO.File.ReadAllText(file)
+    End Function
+
+    ''' <summary>The values of column <paramref name="name"/> in the rows of table <paramref name="table"/>.</summary>
+    Private Shared Function Column(listing As String, table As String, name As String) As IEnumerable(Of String)
+        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) r.Single(Function(c) c.StartsWith(name & " = ")).Substring(name.Length + 3))
+    End Function
+
+    <Fact>
+    Public Sub VouchersTextExportGivesEachVoucherItsOwnAdjustmentAndAdvanceTax()
+        Dim s As String = Text(Database(), "G_VOUCHER_WIN_V7", "1,2", "VHR-1,2.txt")
+        Assert.Equal({"1", "2"}, Column(s, "Voucher", "mno"))
+        Assert.Equal({"CD-77", ""}, Column(s, "Voucher", "AdjBillno"))
+        Assert.Equal({"600", ""}, Column(s, "Voucher", "AdjAmt"))
+        Assert.Equal({"0", ""}, Column(s, "Voucher", "AdjBalance"))
+        ' Each voucher's own CGST and SGST lines (the first voucher's were once given to the second, which came out twice).
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|CGST Account|PMS|CGST", "100|PMS|6|PMS|6|PMS|CGST Account|PMS|CGST"}, Column(s, "Voucher", "string2"))
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|SGST Account|PMS|SGST", "100|PMS|6|PMS|6|PMS|SGST Account|PMS|SGST"}, Column(s, "Voucher", "string3"))
+        Assert.Equal({"600", "0", "112", "0"}, Column(s, "Voucherdetail", "dramount"))
+        Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+    End Sub
+
+    <Fact>
+    Public Sub ReverseChargeVouchersTextExportHasTheirDebitLinesAndTaxPerService()
+        Dim s As String = Text(Database(), "G_Voucher_RCM_V7", "35,36", "VCH-'35','36'.txt")
+        Assert.Equal({"35", "36"}, Column(s, "Voucher", "mno"))
+        Assert.Equal({"35/Dr/1050", "36/Dr/420"}, Column(s, "Voucherdetail", "mno").Zip(Column(s, "Voucherdetail", "acctype"), Function(a, b) a & "/" & b).Zip(Column(s, "Voucherdetail", "dramount"), Function(a, b) a & "/" & b))
+        ' 2.5% CGST and 2.5% SGST on each service line of the two vouchers; the purchase line of voucher 35 is left out.
+        Assert.Equal({"F1", "L1", "F2", "L2"}, Column(s, "voucherrevchargedetail", "batchno"))
+        Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5", "250|PMS|6.25|PMS|2.5", "150|PMS|3.75|PMS|2.5"}, Column(s, "voucherrevchargedetail", "string2"))
+        Assert.Equal(Column(s, "voucherrevchargedetail", "string2"), Column(s, "voucherrevchargedetail", "string3"))
+    End Sub
+
+    <Fact>
+    Public Sub MultiJournalTextExportHasItsLinesAndAdvanceTax()
+        Dim s As String = Text(Database(), "G_MJOURNAL_WIN_V7", "M-1", "MJRL-M-1.txt")
+        Dim journal As String() = WindowsPrintTests.Rows(s, "Mjournal").Single()
+        Assert.Contains("mno = M-1", journal) : Assert.Contains("string4 = Loading", journal) : Assert.Contains("HSNCODE = 9967", journal)
+        Assert.Contains("string2 = 200|PMS|12|PMS|6|PMS|CGST Account|PMS|CGST", journal) : Assert.Contains("string3 = 200|PMS|12|PMS|6|PMS|SGST Account|PMS|SGST", journal)
+        Assert.Equal({"101/0/224", "102/124/0", "103/100/0"}, WindowsPrintTests.Rows(s, "Mjournaldetail").Select(Function(r) String.Join("/", {"pcode", "cramount", "dramount"}.Select(Function(c) r.Single(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))))
+    End Sub
+
+    <Fact>
+    Public Sub VoucherRcmAndMjournalMenuItemsPreviewTheirRecords()
+        Dim dbFile As String = Database(True)
+        Dim s As String = WindowsPrintTests.Menu(dbFile, Function(m) m.VoucherEntryToolStripMenuItem)
+        Assert.Equal({"1"}, Column(s, "Voucher", "mno")) : Assert.Equal({"CD-77"}, Column(s, "Voucher", "AdjBillno"))
+        s = WindowsPrintTests.Menu(dbFile, Function(m) m.VourcherRcmToolStripMenuItem)
+        Assert.Equal({"35"}, Column(s, "Voucher", "mno")) : Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5"}, Column(s, "voucherrevchargedetail", "string2"))
+        s = WindowsPrintTests.Menu(dbFile, Function(m) m.MjournalEntryToolStripMenuItem)
+        Assert.Equal({"M-1"}, Column(s, "Mjournal", "mno")) : Assert.Equal(3, WindowsPrintTests.Rows(s, "Mjournaldetail").Count)
+    End Sub
+End Class
