@@ -4,7 +4,7 @@ CREATE TABLE area (areaname TEXT, areano INTEGER, stateno INTEGER);
 CREATE TABLE asm (asmname TEXT, asmno INTEGER, rsmno INTEGER);
 CREATE TABLE bankcopy (sno TEXT);
 CREATE TABLE bankcopydetail (sno TEXT);
-CREATE TABLE BillAdjustment (Collectedby INTEGER, salespersonno INTEGER, sno TEXT);
+CREATE TABLE BillAdjustment (Collectedby INTEGER, pcode INTEGER, salespersonno INTEGER, sno TEXT);
 CREATE TABLE BillSeries (InterDosRecordName TEXT, InterWinRecordName TEXT, PrintRecordName TEXT, PrintRecordNameWin TEXT, SeriesName TEXT, SeriesSize INTEGER);
 CREATE TABLE breakage (Gross DOUBLE, Invdate DATETIME, invno TEXT, noitem DOUBLE, pcode INTEGER);
 CREATE TABLE breakagedetail (amount DOUBLE, batchno TEXT, batchtoprint TEXT, discountper DOUBLE, freequantity DOUBLE, fromgno INTEGER, invno TEXT, mrp DOUBLE, orgrate DOUBLE, pno1 INTEGER, productPos INTEGER, quantity DOUBLE, rate DOUBLE, repqty DOUBLE, taxper TEXT, togno INTEGER);

@@ -95,6 +95,7 @@ Partial Module asModSaleInvoicePrint
 
                     If cnt > 1 Then
                         conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
+                        stpaper = "" : stcgst = "" : stsgst = ""
                     End If
                 End If
                 tax1 = RS_temp4.Fields("OnAmount").Value
@@ -118,7 +119,7 @@ Partial Module asModSaleInvoicePrint
 
             End While
 
-            If cnt > 1 Then
+            If cnt > 0 Then
                 conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
             End If
             Exit Sub

@@ -1,23 +1,33 @@
+Imports System.Windows.Forms
 Imports AlneLor
 
-''' <summary>Windows printing (WindowsPrintingCustom) of the voucher, reverse-charge voucher and multi journal: from the start's command line and from the menu window.</summary>
+''' <summary>Windows printing (WindowsPrintingCustom) of the voucher, reverse-charge voucher, multi journal, bill collection, commission, claim, barcode labels, prescription and purchase scheme circular:
+''' from the start's command line and from the menu window.</summary>
 Public Class WindowsAccountsTests
-    ''' <summary>Cipla 102 paid in cash 301; CGST 201 and SGST 202 (6% / 2.5% in plan GST5); vouchers 1 (600, settling purchase 7) and 2 (112), each with two lines and its advance tax;
-    ''' reverse-charge vouchers 35 (2 x 300 freight, 1 x 400 loading) and 36 (250 and 150); multi journals M-1 (224 Dr against two Cr lines) and M-2.
+    ''' <summary>Cipla 102 paid in cash 301; CGST 201, SGST 202 (2.5% each in plan GST5), IGST 203; vouchers 1 (600 with 6% CGST and SGST, settling purchase 7) and 2 (112 with 12% IGST), two lines each;
+    ''' reverse-charge vouchers 35 (2 x 300 freight, 1 x 400 loading) and 36 (250 and 150); multi journals M-1 (224 Dr with 12% IGST, two Cr lines) and M-2; bill collections, commissions and claims 1 and 2 (two lines each) and 3;
+    ''' barcode labels 11 and 12; prescription P1 (two diagnoses, two medicines, fee paid by money receipt 9) and P2; scheme circulars 1 and 2 (two products each) and 3.
     ''' Each format prints a placeholder report of its tables in ProgramDir; <paramref name="inProcess"/> names the reports relative to the runner's folder (WArea in the test process).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
         Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
         Dim formats = {({"G_VOUCHER_WIN_V7", "5102", "WaVoucher.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster"}),
                        ({"G_Voucher_RCM_V7", "5502", "WaVoucherRcm.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster,voucherrevchargedetail,ProductServe,Product"}),
-                       ({"G_MJOURNAL_WIN_V7", "5302", "WaMJournal.rpt", "Mjournal,Mjournaldetail,Vchtype,Party,Company,Pcopymaster"})}
+                       ({"G_MJOURNAL_WIN_V7", "5302", "WaMJournal.rpt", "Mjournal,Mjournaldetail,Vchtype,Party,Company,Pcopymaster"}),
+                       ({"G_BILLCOLL", "1802", "WaBillColl.rpt", "BillAdjustment,Party,Salesman,Party17,Party16,Party11,Company,District,Collector,Money"}),
+                       ({"G_COMMISSION", "6102", "WaCommission.rpt", "Commission,Commissiondetail,Group,Party,Product,Company,Pcopymaster,Party2,Party3,Party4,Doctor"}),
+                       ({"G_CLAIM", "6202", "WaClaim.rpt", "Claim,Claimdetail,Purchase,Purchasedetail,Party,Product,Company,Pcopymaster,Transferin,Transferindetail"}),
+                       ({"G_BARCODE", "9002", "WaBarcode.rpt", "temp333,Company"}),
+                       ({"G_PRESCRIPTION", "6302", "WaPrescription.rpt", "doctorprescription,Doctor,Patient,Company,Temp4,medicineRecommended,Product,Dosage"}),
+                       ({"G_SCHEMECIRCULAR", "6402", "WaScheme.rpt", "companyscheme,companyschemedetail,Party,Product,Company,Pcopymaster"})}
         For Each f In formats
             File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
             If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
         Next
         Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
             String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
-            "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (103, 'Sun Agencies'), (201, 'CGST Account'), (202, 'SGST Account'), (301, 'Cash');" &
-            "insert into taxplanstructure(AccountNo, gsttype, StructureName) values ('201', 1, 'CGST'), ('202', 2, 'SGST');" &
+            "insert into party(pcode, pname, accounttype) values (101, 'Ravi Medicals', 1), (102, 'Cipla Distributors', 1), (103, 'Sun Agencies', 1), (201, 'CGST Account', 5), (202, 'SGST Account', 5), (203, 'IGST Account', 5), (301, 'Cash', 2)," &
+            "(401, 'Ramesh Salesman', 17), (402, 'Suresh Collector', 16), (403, 'State Bank', 11);" &
+            "insert into taxplanstructure(AccountNo, gsttype, StructureName) values ('201', 1, 'CGST'), ('202', 2, 'SGST'), ('203', 0, 'IGST');" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values " &
             "('GST5', 201, 201, 2.5, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 2.5%'), ('GST5', 202, 202, 2.5, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 2.5%');" &
             "insert into product(pno1, pname, prodpack) values (21, 'Freight', '9965'), (22, 'Loading', '9967'); insert into StateMaster(StateCode, StateName) values ('27', 'Maharashtra');" &
@@ -26,14 +36,23 @@ Public Class WindowsAccountsTests
             "('35', '2026-04-07', 'Freight on purchases', 3, '', ''), ('36', '2026-04-09', 'Loading charges', 4, '', '');" &
             "insert into Voucherdetail(mno, mdate, acctype, pcode, cramount, dramount) values ('1', '2026-04-07', 'Dr', 102, 0, 600), ('1', '2026-04-07', 'Cr', 301, 600, 0), ('2', '2026-04-08', 'Dr', 102, 0, 112), ('2', '2026-04-08', 'Cr', 301, 112, 0)," &
             "('35', '2026-04-07', 'Dr', 102, 0, 1050), ('35', '2026-04-07', 'Cr', 301, 1050, 0), ('36', '2026-04-09', 'Dr', 102, 0, 420), ('36', '2026-04-09', 'Cr', 301, 420, 0);" &
-            "insert into advancetax(mno, invtype, AccountNo, OnAmount, TaxAmount, TaxPercent) values ('1', 'VHR', '201', 500, 30, 6), ('1', 'VHR', '202', 500, 30, 6), ('2', 'VHR', '201', 100, 6, 6), ('2', 'VHR', '202', 100, 6, 6)," &
-            "('M-1', 'MJRL', '201', 200, 12, 6), ('M-1', 'MJRL', '202', 200, 12, 6), ('M-2', 'MJRL', '201', 40, 2.4, 6), ('M-2', 'MJRL', '202', 40, 2.4, 6);" &
+            "insert into advancetax(mno, invtype, AccountNo, OnAmount, TaxAmount, TaxPercent) values ('1', 'VHR', '201', 500, 30, 6), ('1', 'VHR', '202', 500, 30, 6), ('2', 'VHR', '203', 100, 12, 12)," &
+            "('M-1', 'MJRL', '203', 200, 24, 12), ('M-2', 'MJRL', '201', 40, 2.4, 6), ('M-2', 'MJRL', '202', 40, 2.4, 6);" &
             "insert into Purchase(sno, Sdate, invno, Invdate, pcode, Gross) values ('7', '2026-04-02', 'CD-77', '2026-04-01', 102, 1000); insert into adjustvalue(fromno, tono, type, amount, Totype) values ('7', '1', 7, 600, '');" &
             "insert into voucherrevchargedetail(sno, invtype, pno1, batchno, productPos, quantity, freequantity, purchaserate, total, Taxplan, discountamount, discountper, mrp) values " &
             "('35', 'VHR', 21, 'F1', 1, 2, 0, 300, 600, 'GST5', 0, 0, 0), ('35', 'VHR', 22, 'L1', 2, 1, 0, 400, 400, 'GST5', 0, 0, 0), ('36', 'VHR', 21, 'F2', 1, 1, 0, 250, 250, 'GST5', 0, 0, 0)," &
             "('36', 'VHR', 22, 'L2', 2, 1, 0, 150, 150, 'GST5', 0, 0, 0), ('35', 'PUR', 21, 'F9', 3, 9, 0, 9, 81, 'GST5', 0, 0, 0);" &
             "insert into Mjournal(mno, mdate, narration, AutoInc, ProductCode, StateOfSupply) values ('M-1', '2026-04-10', 'Rate difference April', 1, '22', '27'), ('M-2', '2026-04-11', 'Discount settled', 2, '22', '27');" &
-            "insert into Mjournaldetail(mno, acctype, pcode, cramount, dramount) values ('M-1', 'Dr', 101, 0, 224), ('M-1', 'Cr', 102, 124, 0), ('M-1', 'Cr', 103, 100, 0), ('M-2', 'Dr', 102, 0, 50), ('M-2', 'Cr', 101, 50, 0);")
+            "insert into Mjournaldetail(mno, acctype, pcode, cramount, dramount) values ('M-1', 'Dr', 101, 0, 224), ('M-1', 'Cr', 102, 124, 0), ('M-1', 'Cr', 103, 100, 0), ('M-2', 'Dr', 102, 0, 50), ('M-2', 'Cr', 101, 50, 0);" &
+            "insert into BillAdjustment(sno, pcode, salespersonno, Collectedby) values ('1', 101, 401, 402), ('1', 102, 401, 402), ('2', 103, 401, 402), ('2', 101, 401, 402), ('3', 102, 401, 402);" &
+            "insert into district(districtno, districtname) values (1, 'Pune'); insert into [group](groupname) values ('Tablets'); insert into Doctor(sno) values (1); insert into patient(sno) values (1); insert into Dosage(sno) values (1);" &
+            "insert into Commission(sno) values ('1'), ('2'), ('3'); insert into Commissiondetail(sno) values ('1'), ('1'), ('2'), ('2'), ('3');" &
+            "insert into Claim(Claimno) values (1), (2), (3); insert into Claimdetail(Claimno) values (1), (1), (2), (2), (3); insert into temp333(sno) values (11), (12);" &
+            "insert into doctorprescription(sno) values ('P1'), ('P2'); insert into medicineRecommended(sno) values ('P1'), ('P1'), ('P2');" &
+            "insert into prescriptionDiagnosisDetail(sno, diagnosisName, diagnosisValue) values ('P1', 'Temperature', 101), ('P1', 'Pulse', 88), ('P2', 'Sugar', 140);" &
+            "insert into money(mno, mdate, narration) values ('9', '2026-04-14', 'Consultation fee'); insert into adjustvalue(fromno, tono, type, amount, Totype) values ('9', 'P1', 0, 300, 'Prescription');" &
+            "insert into companyscheme(sno, date, pcode, header) values ('1', '2026-04-01', 102, 'April scheme'), ('2', '2026-05-01', 102, 'May scheme'), ('3', '2026-06-01', 102, 'June scheme');" &
+            "insert into companyschemedetail(sno, pno1, quantity, free) values ('1', 21, 10, 1), ('1', 22, 20, 3), ('2', 21, 5, 1), ('2', 22, 50, 10), ('3', 21, 1, 1);")
     End Function
 
     ''' <summary>The start's command line exporting <paramref name="recno"/> of <paramref name="format"/> as text; the listing in <paramref name="export"/>.</summary>
@@ -56,9 +75,10 @@ Public Class WindowsAccountsTests
         Assert.Equal({"CD-77", ""}, Column(s, "Voucher", "AdjBillno"))
         Assert.Equal({"600", ""}, Column(s, "Voucher", "AdjAmt"))
         Assert.Equal({"0", ""}, Column(s, "Voucher", "AdjBalance"))
-        ' Each voucher's own CGST and SGST lines (the first voucher's were once given to the second, which came out twice).
-        Assert.Equal({"500|PMS|30|PMS|6|PMS|CGST Account|PMS|CGST", "100|PMS|6|PMS|6|PMS|CGST Account|PMS|CGST"}, Column(s, "Voucher", "string2"))
-        Assert.Equal({"500|PMS|30|PMS|6|PMS|SGST Account|PMS|SGST", "100|PMS|6|PMS|6|PMS|SGST Account|PMS|SGST"}, Column(s, "Voucher", "string3"))
+        ' Each voucher's own tax lines: the first voucher's were once given to the second (which came out twice), and then kept on the second beside its IGST.
+        Assert.Equal({"", "100|PMS|12|PMS|12|PMS|IGST Account|PMS|IGST"}, Column(s, "Voucher", "string1"))
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|CGST Account|PMS|CGST", ""}, Column(s, "Voucher", "string2"))
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|SGST Account|PMS|SGST", ""}, Column(s, "Voucher", "string3"))
         Assert.Equal({"600", "0", "112", "0"}, Column(s, "Voucherdetail", "dramount"))
         Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
     End Sub
@@ -75,11 +95,12 @@ Public Class WindowsAccountsTests
     End Sub
 
     <Fact>
-    Public Sub MultiJournalTextExportHasItsLinesAndAdvanceTax()
+    Public Sub MultiJournalTextExportHasItsLinesAndItsOneAdvanceTaxLine()
         Dim s As String = Text(Database(), "G_MJOURNAL_WIN_V7", "M-1", "MJRL-M-1.txt")
         Dim journal As String() = WindowsPrintTests.Rows(s, "Mjournal").Single()
         Assert.Contains("mno = M-1", journal) : Assert.Contains("string4 = Loading", journal) : Assert.Contains("HSNCODE = 9967", journal)
-        Assert.Contains("string2 = 200|PMS|12|PMS|6|PMS|CGST Account|PMS|CGST", journal) : Assert.Contains("string3 = 200|PMS|12|PMS|6|PMS|SGST Account|PMS|SGST", journal)
+        ' A journal with a single advance tax line once got no tax row at all.
+        Assert.Contains("string1 = 200|PMS|24|PMS|12|PMS|IGST Account|PMS|IGST", journal) : Assert.Contains("string2 = ", journal)
         Assert.Equal({"101/0/224", "102/124/0", "103/100/0"}, WindowsPrintTests.Rows(s, "Mjournaldetail").Select(Function(r) String.Join("/", {"pcode", "cramount", "dramount"}.Select(Function(c) r.Single(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))))
     End Sub
 
@@ -92,5 +113,61 @@ Public Class WindowsAccountsTests
         Assert.Equal({"35"}, Column(s, "Voucher", "mno")) : Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5"}, Column(s, "voucherrevchargedetail", "string2"))
         s = WindowsPrintTests.Menu(dbFile, Function(m) m.MjournalEntryToolStripMenuItem)
         Assert.Equal({"M-1"}, Column(s, "Mjournal", "mno")) : Assert.Equal(3, WindowsPrintTests.Rows(s, "Mjournaldetail").Count)
+    End Sub
+
+    <Fact>
+    Public Sub BillCollectionsTextExportHasTheirLinesPartiesSalesmanAndCollector()
+        Dim s As String = Text(Database(), "G_BILLCOLL", "1,2", "BILLCOLLECTION-1,2.txt")
+        Assert.Equal({"1/101", "1/102", "2/103", "2/101"}, Column(s, "BillAdjustment", "sno").Zip(Column(s, "BillAdjustment", "pcode"), Function(a, b) a & "/" & b))
+        Assert.Equal({"Ravi Medicals", "Cipla Distributors", "Sun Agencies"}, Column(s, "Party", "pname"))
+        Assert.Equal({"Ramesh Salesman"}, Column(s, "Salesman", "pname")) : Assert.Equal({"Suresh Collector"}, Column(s, "Collector", "pname"))
+        Assert.Equal({"Ramesh Salesman"}, Column(s, "Party17", "pname")) : Assert.Equal({"Suresh Collector"}, Column(s, "Party16", "pname")) : Assert.Equal({"State Bank"}, Column(s, "Party11", "pname"))
+    End Sub
+
+    <Fact>
+    Public Sub CommissionsTextExportHasTheirLines()
+        Dim s As String = Text(Database(), "G_COMMISSION", "1,2", "COMMISSION-1,2.txt")
+        Assert.Equal({"1", "2"}, Column(s, "Commission", "sno"))
+        Assert.Equal({"1", "1", "2", "2"}, Column(s, "Commissiondetail", "sno"))
+        Assert.Equal({"Tablets"}, Column(s, "Group", "groupname")) : Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+    End Sub
+
+    <Fact>
+    Public Sub ClaimsTextExportHasTheirLines()
+        Dim s As String = Text(Database(), "G_CLAIM", "1,2", "CLAIM-1,2.txt")
+        Assert.Equal({"1", "2"}, Column(s, "Claim", "Claimno"))
+        Assert.Equal({"1", "1", "2", "2"}, Column(s, "Claimdetail", "Claimno"))
+        Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+    End Sub
+
+    <Fact>
+    Public Sub SchemeCircularsTextExportHasTheirProducts()
+        Dim s As String = Text(Database(), "G_SCHEMECIRCULAR", "1,2", "SCHEMECIRCULAR-1,2.txt")
+        Assert.Equal({"April scheme", "May scheme"}, Column(s, "companyscheme", "header"))
+        Assert.Equal({"1/21/10/1", "1/22/20/3", "2/21/5/1", "2/22/50/10"}, WindowsPrintTests.Rows(s, "companyschemedetail").Select(Function(r) String.Join("/", {"sno", "pno1", "quantity", "free"}.Select(Function(c) r.Single(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))))
+    End Sub
+
+    <Fact>
+    Public Sub PrescriptionTextExportHasItsDiagnosesMedicinesAndFee()
+        Dim s As String = Text(Database(), "G_PRESCRIPTION", "P1", "Pres-P1.txt")
+        Dim p As String() = WindowsPrintTests.Rows(s, "doctorprescription").Single()
+        Assert.Contains("sno = P1", p) : Assert.Contains("MNo = 9", p) : Assert.Contains("MAmt = 300", p)
+        ' The diagnoses one a line, in the one row written to Temp4.
+        Dim t As String() = WindowsPrintTests.Rows(s, "Temp4").Single()
+        Assert.Contains("TempField = Temperature" & vbCr & "Pulse", t) : Assert.Contains("TempField1 = 101" & vbCr & "88", t)
+        Assert.Equal({"P1", "P1"}, Column(s, "medicineRecommended", "sno"))
+    End Sub
+
+    <Fact>
+    Public Sub BarcodeFormatPreviewsTheLabelsWhateverTheDevice()
+        ' The labels are only ever previewed, so the line goes through the menu window's Main_menu, whose viewer is read and closed.
+        Dim dbFile As String = Database(True)
+        Dim s As String = WindowsPrintTests.Menu(dbFile, Function(m)
+                                                             Dim item As New ToolStripMenuItem
+                                                             AddHandler item.Click, Sub() asModSaleInvoicePrint.Main_menu(String.Join("|PMS|", "G_BARCODE", "G_BARCODE", "1", "0", "0", "1", "TXT", "", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
+                                                             Return item
+                                                         End Function)
+        Assert.Equal({"11", "12"}, Column(s, "temp333", "sno"))
+        Assert.Equal({"Alne Pharma"}, Column(s, "Company", "name"))
     End Sub
 End Class
