@@ -259,7 +259,7 @@ Partial Module asModSaleInvoicePrint
                 Crp.ShowDialog()
                 Crp.Close()
             Else
-                StrClose = "LrDisPatch" & "-" & P_Invno
+                StrClose = "VoucherClearDate" & "-" & P_Invno
                 StrSql = Sk_ExportCrystalReport(CR, P_Type, StrClose, 1)
                 If LTrim(RTrim(StrSql)) <> "" Then
                     ShellExecute(Crp.Handle.ToInt32, "Open", StrSql, vbNullString, vbNullString, 3)

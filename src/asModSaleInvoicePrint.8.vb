@@ -265,8 +265,7 @@ Partial Module asModSaleInvoicePrint
             frmreport1.ShowDialog()
             frmreport1.Close()
         Else
-            ' The export file name uses the same "LrDisPatch" prefix as the dispatch report.
-            CriReportname = "LrDisPatch" & "-" & P_Invno
+            CriReportname = "PartyInventory" & "-" & P_Invno
             RSTemp = Sk_ExportCrystalReport(ReportCD, P_Type, CriReportname, 1)
             If LTrim(RTrim(RSTemp)) <> "" Then
                 ShellExecute(frmReport.Handle.ToInt32, "Open", RSTemp, Nothing, Nothing, 3)
@@ -420,7 +419,7 @@ Partial Module asModSaleInvoicePrint
             frmreport1.ShowDialog()
             frmreport1.Close()
         Else
-            CriReportname = "LrDisPatch" & "-" & P_Invno
+            CriReportname = "RentalBilling" & "-" & P_Invno
             RSTemp = Sk_ExportCrystalReport(ReportCD, P_Type, CriReportname, 1)
             If LTrim(RTrim(RSTemp)) <> "" Then
                 ShellExecute(frmReport.Handle.ToInt32, "Open", RSTemp, Nothing, Nothing, 3)

@@ -1,0 +1,66 @@
+''' <summary>Windows printing (WindowsPrintingCustom) of the EMI, commitment, LR dispatch, party inventory, letter to bank, rental billing, voucher clear date and loan prints from the start's command line.</summary>
+Public Class WindowsLoanRentalTests
+    ''' <summary>Parties 101 and 102, copies 1 and 2 in Pcopymaster; records 1 and 2 of each kind with two lines each; sale S1 and transfer out T1 in inventory 1's transit;
+    ''' a Cr and a Dr line in money 1 and in voucher 1. Each format prints a placeholder report of the tables its function binds, in ProgramDir.</summary>
+    Private Shared Function Database() As String
+        Dim formats = {({"W_EMI", "6502", "WlEmi.rpt", "emi,emidetail,party,company,Pcopymaster,journal,journaldetail,party,party,party"}),
+                       ({"W_COMMTT", "6602", "WlCommtt.rpt", "commtt,commttdetail,party,district,msr,company,Pcopymaster,Sale,transferout,openingbalance"}),
+                       ({"W_LR", "6702", "WlLr.rpt", "LR,LRdetail,party,district,company,Pcopymaster,SaleTout,transferout,openingbalance"}),
+                       ({"W_INV", "6802", "WlInv.rpt", "Inventory,Inventorydetail,TransitSale,TransitTout,Party,district,Product,Company,Pcopymaster"}),
+                       ({"W_BANK", "6902", "WlBank.rpt", "bankcopy,bankcopydetail,Party,PartyDetail,sale,transferout,Company,Pcopymaster"}),
+                       ({"W_RENT", "7002", "WlRent.rpt", "PropertyBill,PropertyBillProductDetails,PropertyBillDetails,PropertyMaster,PropertyBlockMaster,PropertyFlatTypeMaster,Product,stock,sale,saledetail,Company,Pcopymaster,Party,Party"}),
+                       ({"W_CLEAR", "7102", "WlClear.rpt", "Clear,Cleardetail,party,money,voucher,journal,moneydetail,voucherdetail,journaldetail,company,Pcopymaster"}),
+                       ({"W_ALLOT", "7202", "WlAllot.rpt", "LoanAllotment,Party,district,Party,company,Pcopymaster"}),
+                       ({"W_RAISE", "7302", "WlRaise.rpt", "LoanInterest,LoanInterestDetail,LoanAllotment,Party,district,journal,journaldetail,company,Pcopymaster"}),
+                       ({"W_CLUB", "7402", "WlClub.rpt", "LoanInterestClub,LoanInterestClubDetail,LoanInterest,LoanInterestDetail,LoanAllotment,Party,district,Party,company,Pcopymaster"}),
+                       ({"W_CLOSER", "7502", "WlCloser.rpt", "LoanAllotment,LoanCloser,Party,district,company,Pcopymaster,Party"})}
+        For Each f In formats
+            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
+        Next
+        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
+            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+            "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'); insert into company(name) values ('Alne Pharma');" &
+            "insert into Pcopymaster(Pcopyno, printcopy) values ('1', 1), ('2', 1); insert into district(districtno, districtname) values (1, 'Pune');" &
+            "insert into emi(emino) values (1), (2); insert into emidetail(emino) values (1), (1), (2), (2);" &
+            "insert into commtt(CommttNo) values (1), (2); insert into commttdetail(CommttNo) values (1), (1), (2), (2);" &
+            "insert into LR(sno) values ('1'), ('2'); insert into LRdetail(sno) values ('1'), ('1'), ('2'), ('2');" &
+            "insert into sale(invno, pcode) values ('S1', 101), ('S2', 102); insert into transferout(invno, pcode) values ('T1', 102);" &
+            "insert into Inventory(Inventoryno) values (1), (2); insert into Inventorydetail(Inventoryno) values (1), (1), (2), (2);" &
+            "insert into inventorydetailtransitsale(Inventoryno, transitinvno) values (1, 'S1'), (2, 'S2'); insert into inventorydetailtransittout(Inventoryno, transitinvno) values (1, 'T1');" &
+            "insert into bankcopy(sno) values ('1'), ('2'); insert into bankcopydetail(sno) values ('1'), ('1'), ('2'), ('2');" &
+            "insert into PropertyBill(sno) values ('1'), ('2'); insert into PropertyBillProductDetails(sno) values ('1'), ('1'), ('2'); insert into PropertyBillDetails(sno) values ('1'), ('2'), ('2');" &
+            "insert into Clear(sno) values ('1'), ('2'); insert into Cleardetail(sno) values ('1'), ('1'), ('2'), ('2');" &
+            "insert into money(mno, narration) values ('1', 'Cash received'); insert into moneydetail(mno, acctype, pcode, cramount) values ('1', 'Cr', 101, 500), ('1', 'Dr', 102, 0);" &
+            "insert into voucher(mno, narration) values ('1', 'Rent paid'); insert into Voucherdetail(mno, acctype, pcode, dramount) values ('1', 'Dr', 102, 300), ('1', 'Cr', 101, 0);" &
+            "insert into LoanAllotment(LoanID) values (1), (2); insert into LoanCloser(CloseID) values (1), (2);" &
+            "insert into LoanInterest(srno) values ('1'), ('2'); insert into LoanInterestDetail(srno) values ('1'), ('1'), ('2'), ('2');" &
+            "insert into LoanInterestClub(srno) values ('1'), ('2'); insert into LoanInterestClubDetail(srno) values ('1'), ('1'), ('2'), ('2');")
+    End Function
+
+    ''' <summary>Prints record(s) <paramref name="recno"/> of <paramref name="format"/> to TXT from the command line (field 16 <paramref name="oneByOne"/>); the listing in the export named <paramref name="file"/>.</summary>
+    Private Shared Function Export(format As String, recno As String, file As String, Optional copies As String = "1", Optional oneByOne As String = "") As String
+        Dim name As String = Path.Combine(ProgramDir, file)
+        IO.File.Delete(name)
+        RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", copies, "TXT", "", "x", "admin", ConnectionFor(Database()), "/tmp", "PRN", "", "", "", oneByOne))
+        Return IO.File.ReadAllText(name)
+    End Function
+
+    ''' <summary>The values of column <paramref name="column"/> in the rows of table <paramref name="table"/>.</summary>
+    Private Shared Function Values(listing As String, table As String, column As String) As IEnumerable(Of String)
+        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) r.Single(Function(c) c.StartsWith(column & " = ")).Substring(column.Length + 3))
+    End Function
+
+    <Fact>
+    Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
+        Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
+        File.Delete(lr)
+        Dim db As String = Database()
+        WindowsPrintTests.Print(db, "W_LR", "1", "TXT")
+        For Each f In {({"W_INV", "PartyInventory-1.txt", "Inventory"}), ({"W_RENT", "RentalBilling-1.txt", "PropertyBill"}), ({"W_CLEAR", "VoucherClearDate-1.txt", "Clear"})}
+            File.Delete(Path.Combine(ProgramDir, f(1)))
+            WindowsPrintTests.Print(db, f(0), "1", "TXT")
+            Assert.Single(WindowsPrintTests.Rows(File.ReadAllText(Path.Combine(ProgramDir, f(1))), f(2)))
+        Next
+        Assert.Equal({"1"}, Values(File.ReadAllText(lr), "LR", "sno"))
+    End Sub
+End Class
