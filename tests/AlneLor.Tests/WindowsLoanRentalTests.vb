@@ -51,6 +51,13 @@ Public Class WindowsLoanRentalTests
     End Function
 
     <Fact>
+    Public Sub EmiTextExportListsTheEmiAndItsLines()
+        Dim s As String = Export("W_EMI", "2", "EMI-2.txt")
+        Assert.Equal({"2"}, Values(s, "emi", "emino")) : Assert.Equal({"2", "2"}, Values(s, "emidetail", "emino"))
+        Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
