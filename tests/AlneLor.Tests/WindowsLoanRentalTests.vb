@@ -58,6 +58,12 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub CommitmentTextExportListsBothCommitmentsAndTheirLines()
+        Dim s As String = Export("W_COMMTT", "1,2", "CommitmentInfo-1,2.txt")
+        Assert.Equal({"1", "2"}, Values(s, "commtt", "CommttNo")) : Assert.Equal({"1", "1", "2", "2"}, Values(s, "commttdetail", "CommttNo"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
