@@ -64,6 +64,16 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LrDispatchOneByOneExportsEachDispatchInItsOwnFile()
+        Dim second As String = Path.Combine(ProgramDir, "LrDisPatch-2.txt")
+        File.Delete(second)
+        Dim s As String = Export("W_LR", "1,2", "LrDisPatch-1.txt", oneByOne:="1")
+        Assert.Equal({"1"}, Values(s, "LR", "sno")) : Assert.Equal({"1", "1"}, Values(s, "LRdetail", "sno"))
+        Assert.Equal({"Sale/S1", "Sale/S2", "transferout/T1"}, Values(s, "SaleTout", "EntryType").Zip(Values(s, "SaleTout", "invno"), Function(t, n) t & "/" & n))
+        Assert.Equal({"2", "2"}, Values(File.ReadAllText(second), "LRdetail", "sno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
