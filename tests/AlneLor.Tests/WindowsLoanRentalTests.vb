@@ -74,6 +74,13 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub PartyInventoryTextExportListsTheInventoryAndItsTransitInvoices()
+        Dim s As String = Export("W_INV", "1", "PartyInventory-1.txt")
+        Assert.Equal({"1"}, Values(s, "Inventory", "Inventoryno")) : Assert.Equal({"1", "1"}, Values(s, "Inventorydetail", "Inventoryno"))
+        Assert.Equal({"S1"}, Values(s, "TransitSale", "invno")) : Assert.Equal({"T1"}, Values(s, "TransitTout", "invno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
