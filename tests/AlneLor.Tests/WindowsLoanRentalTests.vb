@@ -81,6 +81,12 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LetterToBankTextExportListsTheLetterAndItsLines()
+        Dim s As String = Export("W_BANK", "2", "LetterToBank-2.txt")
+        Assert.Equal({"2"}, Values(s, "bankcopy", "sno")) : Assert.Equal({"2", "2"}, Values(s, "bankcopydetail", "sno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
