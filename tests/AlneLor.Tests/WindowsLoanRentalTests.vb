@@ -87,6 +87,13 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub RentalBillTextExportListsTheBillAndItsLines()
+        Dim s As String = Export("W_RENT", "2", "RentalBilling-2.txt")
+        Assert.Equal({"2"}, Values(s, "PropertyBill", "sno")) : Assert.Equal({"2"}, Values(s, "PropertyBillProductDetails", "sno"))
+        Assert.Equal({"2", "2"}, Values(s, "PropertyBillDetails", "sno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
