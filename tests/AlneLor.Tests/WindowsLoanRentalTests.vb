@@ -94,6 +94,13 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub VoucherClearDateTextExportListsTheClearingAndTheCrAndDrLinesWithTheirParties()
+        Dim s As String = Export("W_CLEAR", "1", "VoucherClearDate-1.txt")
+        Assert.Equal({"1"}, Values(s, "Clear", "sno")) : Assert.Equal({"1", "1"}, Values(s, "Cleardetail", "sno"))
+        Assert.Equal({"Ravi Medicals"}, Values(s, "moneydetail", "pname")) : Assert.Equal({"Cipla Distributors"}, Values(s, "voucherdetail", "pname"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
