@@ -101,6 +101,11 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LoanAllotmentTextExportListsTheLoan()
+        Assert.Equal({"2"}, Values(Export("W_ALLOT", "2", "LoanAllotment-2.txt"), "LoanAllotment", "LoanID"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
