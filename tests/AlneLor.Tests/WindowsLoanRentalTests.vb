@@ -106,6 +106,12 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LoanInterestRaiseTextExportListsBothRaisesAndTheirLines()
+        Dim s As String = Export("W_RAISE", "1,2", "LoanInterestRaise-1,2.txt")
+        Assert.Equal({"1", "2"}, Values(s, "LoanInterest", "srno")) : Assert.Equal({"1", "1", "2", "2"}, Values(s, "LoanInterestDetail", "srno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
