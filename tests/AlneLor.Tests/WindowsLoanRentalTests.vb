@@ -112,6 +112,12 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LoanInterestClubTextExportListsTheClubAndItsLines()
+        Dim s As String = Export("W_CLUB", "2", "LoanClub-2.txt")
+        Assert.Equal({"2"}, Values(s, "LoanInterestClub", "srno")) : Assert.Equal({"2", "2"}, Values(s, "LoanInterestClubDetail", "srno"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
