@@ -118,6 +118,12 @@ Public Class WindowsLoanRentalTests
     End Sub
 
     <Fact>
+    Public Sub LoanCloserTextExportListsTheLoanAndItsClosing()
+        Dim s As String = Export("W_CLOSER", "2", "LoanCloser-2.txt")
+        Assert.Equal({"2"}, Values(s, "LoanAllotment", "LoanID")) : Assert.Equal({"2"}, Values(s, "LoanCloser", "CloseID"))
+    End Sub
+
+    <Fact>
     Public Sub InventoryRentalAndClearDateExportsDoNotOverwriteTheLrDispatchExport()
         Dim lr As String = Path.Combine(ProgramDir, "LrDisPatch-1.txt")
         File.Delete(lr)
