@@ -202,10 +202,10 @@ Partial Module asModSaleInvoicePrint
 
             Cndb.Open(ConnectionString)
 
-            ' Clear, Cleardetail and party are all filtered on the same sno taken from P_Invno.
+            ' Clear and Cleardetail are filtered on the same sno taken from P_Invno.
             DM = "SELECT * FROM Clear Where sno = (" & Val(P_Invno) & ")"
             D = "SELECT * FROM Cleardetail Where sno = (" & Val(P_Invno) & ")"
-            D1 = "SELECT * FROM party Where sno = (" & Val(P_Invno) & ")"
+            D1 = "SELECT * FROM party"
             D2 = "SELECT * FROM money"
             D3 = "SELECT * FROM voucher"
             D4 = "SELECT * FROM journal"

@@ -136,4 +136,9 @@ Public Class WindowsLoanRentalTests
         Next
         Assert.Equal({"1"}, Values(File.ReadAllText(lr), "LR", "sno"))
     End Sub
+
+    <Fact>
+    Public Sub VoucherClearDateListsThePartyMaster()
+        Assert.Equal({"Ravi Medicals", "Cipla Distributors"}, Values(Export("W_CLEAR", "1", "VoucherClearDate-1.txt"), "party", "pname"))
+    End Sub
 End Class
