@@ -65,7 +65,7 @@ Partial Module asModSaleInvoicePrint
             D1 = "Select * From district"
             D2 = "Select * From Party"
             D3 = "SELECT * FROM company"
-            D6 = "SELECT * FROM Pcopymaster"
+            D6 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & seqstr & ")"
 
             ' The queries are joined with "::" and split apart again. No query text may contain
             ' "::", or it would be cut into extra pieces and shift every recordset after it.
@@ -213,7 +213,7 @@ Partial Module asModSaleInvoicePrint
             D6 = "select voucherdetail.*, party.pname from voucherdetail left join party on voucherdetail.pcode=party.pcode where voucherdetail.acctype='Dr'"
             D7 = "SELECT * FROM journaldetail"
             D8 = "SELECT * FROM company"
-            D9 = "SELECT * FROM Pcopymaster"
+            D9 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & seqstr & ")"
 
             ' Eleven recordsets are built in this order: Clear, Cleardetail, party, money,
             ' voucher, journal, the Cr moneydetail join, the Dr voucherdetail join, journaldetail,

@@ -86,7 +86,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query6 = "Select * From Party"
         Sk_Query5 = "Select * From district"
         Sk_Query10 = "SELECT * FROM company"
-        Sk_Query4 = "SELECT * FROM Pcopymaster"
+        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
         Sk_Query13 = "Select * From Party"
 
 
@@ -257,7 +257,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query5 = "Select * From district"
         Sk_Query10 = "Select * From Party"
         Sk_Query4 = "SELECT * FROM company"
-        Sk_Query3 = "SELECT * FROM Pcopymaster"
+        Sk_Query3 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
         ' These ten recordsets are bound to the template tables by position. Party appears twice,
         ' at positions six and eight.
         Sk_Query = Sk_Query14 & "::" & Sk_Query15 & "::" & Sk_Query7 & "::" & Sk_Query1 & "::" & Sk_Query9 & "::" & Sk_Query13 & "::" & Sk_Query5 & "::" & Sk_Query10 & "::" & Sk_Query4 & "::" & Sk_Query3
@@ -410,7 +410,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query12 = "SELECT * FROM journal"
         Sk_Query11 = "SELECT * FROM journaldetail"
         Sk_Query10 = "SELECT * FROM company"
-        Sk_Query4 = "SELECT * FROM Pcopymaster"
+        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
         ' These nine recordsets are bound to the template tables by position. Reordering them
         ' changes which data each table shows.
         Sk_Query = Sk_Query14 & "::" & Sk_Query15 & "::" & Sk_Query8 & "::" & Sk_Query6 & "::" & Sk_Query5 & "::" & _

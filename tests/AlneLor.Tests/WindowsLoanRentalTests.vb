@@ -141,4 +141,11 @@ Public Class WindowsLoanRentalTests
     Public Sub VoucherClearDateListsThePartyMaster()
         Assert.Equal({"Ravi Medicals", "Cipla Distributors"}, Values(Export("W_CLEAR", "1", "VoucherClearDate-1.txt"), "party", "pname"))
     End Sub
+
+    <Fact>
+    Public Sub LoanAndClearDatePrintsHoldOnlyTheCopiesAskedFor()
+        For Each f In {({"W_CLEAR", "VoucherClearDate-1.txt"}), ({"W_ALLOT", "LoanAllotment-1.txt"}), ({"W_RAISE", "LoanInterestRaise-1.txt"}), ({"W_CLUB", "LoanClub-1.txt"}), ({"W_CLOSER", "LoanCloser-1.txt"})}
+            Assert.Equal({"1"}, Values(Export(f(0), "1", f(1)), "Pcopymaster", "Pcopyno"))
+        Next
+    End Sub
 End Class
