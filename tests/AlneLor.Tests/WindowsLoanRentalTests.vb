@@ -38,10 +38,10 @@ Public Class WindowsLoanRentalTests
     End Function
 
     ''' <summary>Prints record(s) <paramref name="recno"/> of <paramref name="format"/> to TXT from the command line (field 16 <paramref name="oneByOne"/>); the listing in the export named <paramref name="file"/>.</summary>
-    Private Shared Function Export(format As String, recno As String, file As String, Optional copies As String = "1", Optional oneByOne As String = "") As String
+    Private Shared Function Export(format As String, recno As String, file As String, Optional oneByOne As String = "") As String
         Dim name As String = Path.Combine(ProgramDir, file)
         IO.File.Delete(name)
-        RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", copies, "TXT", "", "x", "admin", ConnectionFor(Database()), "/tmp", "PRN", "", "", "", oneByOne))
+        RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", "1", "TXT", "", "x", "admin", ConnectionFor(Database()), "/tmp", "PRN", "", "", "", oneByOne))
         Return IO.File.ReadAllText(name)
     End Function
 
