@@ -65,7 +65,7 @@ Partial Module asModSaleInvoicePrint
             D1 = "Select * From district"
             D2 = "Select * From Party"
             D3 = "SELECT * FROM company"
-            D6 = "SELECT * FROM Pcopymaster"
+            D6 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & seqstr & ")"
 
             ' The queries are joined with "::" and split apart again. No query text may contain
             ' "::", or it would be cut into extra pieces and shift every recordset after it.
@@ -202,10 +202,10 @@ Partial Module asModSaleInvoicePrint
 
             Cndb.Open(ConnectionString)
 
-            ' Clear, Cleardetail and party are all filtered on the same sno taken from P_Invno.
+            ' Clear and Cleardetail are filtered on the same sno taken from P_Invno.
             DM = "SELECT * FROM Clear Where sno = (" & Val(P_Invno) & ")"
             D = "SELECT * FROM Cleardetail Where sno = (" & Val(P_Invno) & ")"
-            D1 = "SELECT * FROM party Where sno = (" & Val(P_Invno) & ")"
+            D1 = "SELECT * FROM party"
             D2 = "SELECT * FROM money"
             D3 = "SELECT * FROM voucher"
             D4 = "SELECT * FROM journal"
@@ -213,7 +213,7 @@ Partial Module asModSaleInvoicePrint
             D6 = "select voucherdetail.*, party.pname from voucherdetail left join party on voucherdetail.pcode=party.pcode where voucherdetail.acctype='Dr'"
             D7 = "SELECT * FROM journaldetail"
             D8 = "SELECT * FROM company"
-            D9 = "SELECT * FROM Pcopymaster"
+            D9 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & seqstr & ")"
 
             ' Eleven recordsets are built in this order: Clear, Cleardetail, party, money,
             ' voucher, journal, the Cr moneydetail join, the Dr voucherdetail join, journaldetail,
@@ -259,7 +259,7 @@ Partial Module asModSaleInvoicePrint
                 Crp.ShowDialog()
                 Crp.Close()
             Else
-                StrClose = "LrDisPatch" & "-" & P_Invno
+                StrClose = "VoucherClearDate" & "-" & P_Invno
                 StrSql = Sk_ExportCrystalReport(CR, P_Type, StrClose, 1)
                 If LTrim(RTrim(StrSql)) <> "" Then
                     ShellExecute(Crp.Handle.ToInt32, "Open", StrSql, vbNullString, vbNullString, 3)
