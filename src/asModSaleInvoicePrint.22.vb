@@ -204,21 +204,20 @@ Partial Module asModSaleInvoicePrint
            "FROM (SELECT  invno, pno1, batchno, productPos,EntType, [1] AS A, [2] AS A1, [3] AS A2, [4] AS A3, [5] AS A4, [6] AS A5, [7] AS A6, [8] AS A7, [9] AS A8, [10] AS A9, [11] AS A10,[12] AS A11, [13] AS A12, [14] AS A13, [15] AS A14, " & _
            "0 AS B, 0 AS B1, 0 AS B2, 0 AS B3, 0 AS B4, 0 AS B5, 0 AS B6, 0 AS B7, 0 AS B8, 0 AS B9, 0 AS B10,0 AS B11, 0 AS B12, 0 AS B13, 0 AS B14, " & _
            "0 AS C, 0 AS C1, 0 AS C2, 0 AS C3, 0 AS C4, 0 AS C5, 0 AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 AS C11, 0 AS C12, 0 AS C13, 0 AS C14 " & _
-           "From InDetailVariety WHERE IIF(InDetailVariety.QFR IS NULL,'Q',InDetailVariety.QFR) = ('Q') AND (invno IN (Val(" & P_Invno & ")))" & _
+           "From InDetailVariety WHERE IIF(InDetailVariety.QFR IS NULL,'Q',InDetailVariety.QFR) = ('Q') AND (Val(invno) IN (" & P_Invno & "))" & _
            "Union All " & _
            "SELECT invno, pno1, batchno, productPos,EntType, 0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, 0 AS A6, 0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, 0 AS A12,0 AS A13, 0 AS A14, " & _
            "[1] AS B, [2] AS B1, [3] AS B2, [4] AS B3, [5] AS B4, [6] AS B5, [7] AS B6, [8] AS B7, [9] AS B8, [10] AS B9, [11] AS B10, [12] AS B11, [13] AS B12, [14] AS B13, [15] AS B14, " & _
            "0 AS C, 0 AS C1, 0 AS C2, 0 AS C3, 0 AS C4, 0 AS C5, 0 AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 AS C11,0 AS C12, 0 AS C13, 0 AS C14 " & _
-           "FROM InDetailVariety InDetailVariety_2 WHERE (QFR = 'F') AND (invno IN (Val(" & P_Invno & "))) " & _
+           "FROM InDetailVariety InDetailVariety_2 WHERE (QFR = 'F') AND (Val(invno) IN (" & P_Invno & ")) " & _
            "Union All " & _
            "SELECT invno, pno1, batchno, productPos,EntType, 0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, 0 AS A6, 0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, 0 AS A12,0 AS A13, 0 AS A14, " & _
            "0 AS B, 0 AS B1, 0 AS B2, 0 AS B3, 0 AS B4, 0 AS B5, 0 AS B6, 0 AS B7, 0 AS B8, 0 AS B9, 0 AS B10, 0 AS B11, 0 AS B12, 0 AS B13,0 AS B14, " & _
            "[1] AS C, [2] AS C1, [3] AS C2, [4] AS C3, [5] AS C4, [6] AS C5, [7] AS C6, [8] AS C7, [9] AS C8, [10] AS C9, [11] AS C10, [12] AS C11, [13] AS C12,[14] AS C13, [15] AS C14 " & _
-           "FROM InDetailVariety InDetailVariety_1 WHERE (QFR = 'R') AND (invno IN (Val(" & P_Invno & ")))) " & _
+           "FROM InDetailVariety InDetailVariety_1 WHERE (QFR = 'R') AND (Val(invno) IN (" & P_Invno & "))) " & _
            "derivedtbl_1 GROUP BY invno, pno1, batchno, productPos,EntType"
 
-        ' Val stops at the first comma, so only the first order in the list gets detail rows here.
-        ' For example, "12,7" gives Sno = 12. The temp4 join names CompanyOrderdetail directly, so
+        ' Every order in the list gets its detail rows. The temp4 join names CompanyOrderdetail directly, so
         ' P_Dtable must be that table for the query to resolve.
         strSQL2 = "SELECT " & P_Dtable & ".*, taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname, party.pname AS Taxaccountname, " & _
            " party_1.pname AS Postingaccountname ,temp4.string1, temp4.string2, temp4.string3, temp4.double1,temp4.string5 ,temp4.string6, " & _
@@ -229,7 +228,7 @@ Partial Module asModSaleInvoicePrint
            "FROM ((((" & P_Dtable & " LEFT JOIN (" & tStrr & ") AS AA ON (" & P_Dtable & ".productPos=AA.productPos)  AND (" & P_Dtable & ".batchno=AA.batchno) AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Sno=Val(AA.INVNO))) LEFT JOIN taxplan ON " & P_Dtable & ".taxper = taxplan.taxname) LEFT JOIN party ON taxplan.account = party.pcode) " & _
            " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) LEFT JOIN temp4 ON (CompanyOrderdetail.sno = val(temp4.InvNo))  AND (CompanyOrderdetail.pno1 = temp4.double2) " & _
            " and (CompanyOrderdetail.autoinc = temp4.double3) " & _
-           " Where " & P_Dtable & ".Sno = " & LTrim(Str(Val(P_Invno))) & _
+           " Where " & P_Dtable & ".Sno IN (" & P_Invno & ")" & _
            " And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,2401)=(2401)"
 
         If pRs.State = 1 Then pRs.Close()

@@ -129,4 +129,12 @@ Public Class WindowsPurchaseSideTests
         Assert.Equal({"11/200", "12/300"}, Values(s, "purrevchargedetail", "pno1", "total"))
         Assert.Equal({"42/500.00/60.00"}, Values(s, "temp3", "invno", "AccOnAmt", "AccTax"))
     End Sub
+
+    <Fact>
+    Public Sub CompanyOrderTextExportHasBothOrdersWithTheirLines()
+        Dim s As String = Export("G_Purorder_WIN_V7", "1,2", "PORDER-1,2")
+        Assert.Equal({"PO-1/Ravi Medicals/450/54", "PO-2/Ravi Medicals/250/30"}, Values(s, "companyOrder", "invno", "SalesPerson", "TotalOnTaxAmt", "TotalTaxAmt"))
+        ' The lines of both orders, not only the first order's (a list of numbers went whole into Val()).
+        Assert.Equal({"1/11/10/200|PMS|24|PMS|12", "1/12/5/250|PMS|30|PMS|12", "2/11/5/100|PMS|12|PMS|12", "2/12/3/150|PMS|18|PMS|12"}, Values(s, "CompanyOrderdetail", "sno", "pno1", "quantity", "string1"))
+    End Sub
 End Class
