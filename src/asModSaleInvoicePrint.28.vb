@@ -201,7 +201,7 @@ Partial Module asModSaleInvoicePrint
         ", 0 AS C12" & _
         ", 0 AS C13" & _
         ", 0 AS C14" & _
-        " From OutDetailVariety WHERE IIF(OutDetailVariety.QFR IS NULL,'Q',OutDetailVariety.QFR) = ('Q') AND (invno IN (Val(" & InvList & ")))" & _
+        " From OutDetailVariety WHERE IIF(OutDetailVariety.QFR IS NULL,'Q',OutDetailVariety.QFR) = ('Q') AND (Val(invno) IN (" & InvList & "))" & _
         "Union All " & _
         "SELECT invno, pno1, batchno, productPos,EntType, 0 AS A" & _
         ", 0 AS A1" & _
@@ -247,7 +247,7 @@ Partial Module asModSaleInvoicePrint
         ", 0 AS C11,0 AS C12" & _
         ", 0 AS C13" & _
         ", 0 AS C14 " & _
-        "FROM OutDetailVariety OutDetailVariety_2 WHERE (QFR = 'F') AND (invno IN (Val(" & InvList & ")))" & _
+        "FROM OutDetailVariety OutDetailVariety_2 WHERE (QFR = 'F') AND (Val(invno) IN (" & InvList & "))" & _
         " Union All " & _
         "SELECT invno, pno1, batchno, productPos,EntType, 0 AS A" & _
         ", 0 AS A1" & _
@@ -294,7 +294,7 @@ Partial Module asModSaleInvoicePrint
         ", [13] AS C12," & _
         "[14] AS C13" & _
         ", [15] AS C14 " & _
-        "FROM OutDetailVariety OutDetailVariety_1 WHERE (QFR = 'R') AND (invno IN (Val(" & InvList & "))))" & _
+        "FROM OutDetailVariety OutDetailVariety_1 WHERE (QFR = 'R') AND (Val(invno) IN (" & InvList & ")))" & _
         " derivedtbl_1 GROUP BY invno, pno1, batchno, productPos,EntType"
 
         ' The LEFT JOIN keeps detail rows that have no variety totals. The join keys must stay

@@ -137,4 +137,12 @@ Public Class WindowsPurchaseSideTests
         ' The lines of both orders, not only the first order's (a list of numbers went whole into Val()).
         Assert.Equal({"1/11/10/200|PMS|24|PMS|12", "1/12/5/250|PMS|30|PMS|12", "2/11/5/100|PMS|12|PMS|12", "2/12/3/150|PMS|18|PMS|12"}, Values(s, "CompanyOrderdetail", "sno", "pno1", "quantity", "string1"))
     End Sub
+
+    <Fact>
+    Public Sub ShortageTextExportHasBothShortagesWithTheirLines()
+        Dim s As String = Export("G_SHORTAGE_WIN_V7", "1,2", "SHRT-1,2")
+        Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Shortage", "invno", "pcode", "Gross"))
+        ' The variety subquery put the whole list into Val(), which failed the detail query.
+        Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Shortagedetail", "invno", "pno1", "quantity", "amount"))
+    End Sub
 End Class
