@@ -74,9 +74,9 @@ Partial Module asModSaleInvoicePrint
             Sk_ReportTable6 = Sk_Report.Database.Tables(5)
             Sk_ReportTable7 = Sk_Report.Database.Tables(6)
 
-            ' Val keeps only the leading number, so "12A" becomes 12 and text with no leading
-            ' digits becomes 0.
-            InvNo = CStr(Val(P_Invno))
+            ' Each number of the list passes through Val, so "12A" becomes 12 and text with no
+            ' leading digits becomes 0.
+            InvNo = Sk_NumericInList(P_Invno)
             ' This is a subquery tied to the Product row being updated. It counts that product's
             ' detail lines on this invoice, so only products on the invoice are touched.
             Str = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno = " & "(" & InvNo & ")"
@@ -108,8 +108,8 @@ Partial Module asModSaleInvoicePrint
                 "0 AS B8, 0 AS B9, 0 AS B10,0 AS B11, 0 AS B12, 0 AS B13, 0 AS B14, 0 AS C, 0 AS C1, 0 AS C2, 0 " & _
                 "AS C3, 0 AS C4, 0 AS C5, 0 AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 " & _
                 "AS C11, 0 AS C12, 0 AS C13, 0 AS C14 From InDetailVariety " & _
-                "WHERE IIF(InDetailVariety.QFR IS NULL,'Q',InDetailVariety.QFR) = ('Q') AND (invno IN " & _
-                "(Val(" & InvNo & ")))" & _
+                "WHERE IIF(InDetailVariety.QFR IS NULL,'Q',InDetailVariety.QFR) = ('Q') AND (Val(invno) IN " & _
+                "(" & InvNo & "))" & _
                 "Union All SELECT invno, pno1, batchno, productPos,EntType, 0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, " & _
                 "0 AS A6, 0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, 0 AS A12," & _
                 "0 AS A13, 0 AS A14, [1] AS B, [2] AS B1, [3] AS B2, [4] AS B3, [5] AS B4, [6] AS B5, [7] AS B6, [8] AS B7, " & _
@@ -117,7 +117,7 @@ Partial Module asModSaleInvoicePrint
                 "[15] AS B14, 0 AS C, 0 AS C1, 0 AS C2, 0 AS C3, 0 AS C4, 0 AS C5, 0 " & _
                 "AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 AS C11," & _
                 "0 AS C12, 0 AS C13, 0 AS C14 FROM InDetailVariety InDetailVariety_2 " & _
-                "WHERE (QFR = 'F') AND (invno IN (Val(" & InvNo & "))) " & _
+                "WHERE (QFR = 'F') AND (Val(invno) IN (" & InvNo & ")) " & _
                 "Union All SELECT invno, pno1, batchno, productPos,EntType, 0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, 0 AS A6, " & _
                 "0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, 0 AS A12,0 AS A13, 0 AS A14, " & _
                 "0 AS B, 0 AS B1, 0 AS B2, 0 AS B3, 0 AS B4, 0 AS B5, 0 AS B6, 0 AS B7, 0 AS B8, 0 AS B9, " & _
@@ -125,7 +125,7 @@ Partial Module asModSaleInvoicePrint
                 "[1] AS C, [2] AS C1, [3] AS C2, [4] AS C3, [5] AS C4, [6] AS C5, " & _
                 "[7] AS C6, [8] AS C7, [9] AS C8, [10] AS C9, [11] AS C10, [12] AS C11, " & _
                 "[13] AS C12,[14] AS C13, [15] AS C14 FROM InDetailVariety InDetailVariety_1 " & _
-                "WHERE (QFR = 'R') AND (invno IN (Val(" & InvNo & ")))) derivedtbl_1 " & _
+                "WHERE (QFR = 'R') AND (Val(invno) IN (" & InvNo & "))) derivedtbl_1 " & _
                 "GROUP BY invno, pno1, batchno, productPos,EntType"
 
             ' The LEFT JOIN keeps detail lines that have no variety rows; their UV, FUV and RUV
