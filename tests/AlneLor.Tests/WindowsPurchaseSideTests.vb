@@ -153,4 +153,12 @@ Public Class WindowsPurchaseSideTests
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Surplus", "invno", "pcode", "Gross"))
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Surplusdetail", "invno", "pno1", "quantity", "amount"))
     End Sub
+
+    <Fact>
+    Public Sub BreakageTextExportHasBothBreakagesWithTheirLines()
+        Dim s As String = Export("G_BREAKAGE_WIN_V7", "1,2", "BRK-1,2")
+        Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Breakage", "invno", "pcode", "Gross"))
+        ' The variety subquery put the whole list into Val(), which failed the detail query.
+        Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Breakagedetail", "invno", "pno1", "quantity", "amount"))
+    End Sub
 End Class
