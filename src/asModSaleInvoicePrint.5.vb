@@ -274,6 +274,7 @@ Partial Module asModSaleInvoicePrint
                     End If ' If prcRqd = True Then
 
                 Case 1202 'Pack
+                    If (defaultPrinterset = 2 And PrintToDevice = "PRINTER") Or (PrintToDevice = "PRINTER" And N_Bodies > 1) Then prcRqd = True
                     If prcRqd = True Then
 
                         Dim arrTmp As String() = Split(recno, ",")
@@ -284,7 +285,7 @@ Partial Module asModSaleInvoicePrint
 
                             For i = 1 To N_Bodies
 
-                                SK_PackInvPreview(pData, recno, "PACK", "packdetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
+                                SK_PackInvPreview(pData, (arrTmp(j)), "PACK", "packdetail", RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, forMail)
 
                             Next
                         Next

@@ -1,0 +1,108 @@
+Imports System.Diagnostics
+Imports System.Text.RegularExpressions
+Imports System.Windows.Forms
+Imports AlneLor
+
+''' <summary>Windows printing (WindowsPrintingCustom) of the pack, sale order, sample, quotation, hold, release, transfer out and replacements in and out: from the start's command line and from the menu window.</summary>
+Public Class WindowsSaleSideTests
+    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2),
+    ''' each with its item lines (sizes of pack 2 and transfer 1: 2 of size 1 with an empty QFR, 1 free of size 2); each format prints a placeholder report of its tables in ProgramDir (named relative to the runner's folder when <paramref name="inProcess"/>).</summary>
+    Private Shared Function Database(Optional inProcess As Boolean = False) As String
+        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
+        Dim formats = {({"G_PACK_FGWOL_WN_V7", "1202", "WsPack.rpt", "pack,packdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Packreturndetail,Doctor"}),
+                       ({"G_SALEORDER_WIN_V7", "1302", "WsOrder.rpt", "orderin,orderindetail,Party,Product,Stock,Company,Pcopymaster"}),
+                       ({"G_SAMPLE_WIN_V7", "1402", "WsSample.rpt", "Sample,sampledetail,Party,Product,Stock,Company,Pcopymaster,Msr,District"}),
+                       ({"G_quotation1_WIN_V7", "31002", "WsQuot.rpt", "Quotation,Quotationdetail,Party,Product,Stock,Company,Pcopymaster,Doctor"}),
+                       ({"G_HOLD_WIN_V7", "31102", "WsHold.rpt", "hold,holddetail,Party,Product,Stock,Company,Pcopymaster"}),
+                       ({"G_release_WIN_V7", "31202", "WsRelease.rpt", "release,releasedetail,Party,Product,Stock,Company,Pcopymaster"}),
+                       ({"G_TOUT_FGWOL_WN_V7", "3302", "WsTout.rpt", "Transferout,transferoutdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Toutreturndetail,Doctor"}),
+                       ({"G_Replacein_WIN_V7", "3402", "WsRin.rpt", "replacein,replaceindetail,Party,Product,Stock,Company,Pcopymaster"}),
+                       ({"G_ReplaceOut_WIN_V7", "3502", "WsRout.rpt", "replaceout,replaceoutdetail,Party,Product,Stock,Company,Pcopymaster"})}
+        For Each f In formats
+            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
+            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
+        Next
+        ' An item line: document, position, product, batch, quantity, free, rate 100, mrp, amount, GST12.
+        Dim lines = Function(cols As String, rows As String()) " (" & cols & ", rate, taxper) values " & String.Join(",", rows.Select(Function(r) "(" & r & ", 100, 'GST12')")) & ";"
+        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
+            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+            "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 0, 0), (201, 'GST Output 12', 0, 0), (301, 'Sales GST 12', 0, 0);" &
+            "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
+            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 301, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
+            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into Stock(pno1, batchno, mrp) values (11, 'B11', 150), (12, 'B12', 140);" &
+            "insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
+            "insert into pack(invno, pcode, Invdate, Gross, printcopy) values ('1', 101, '2026-04-10', 336, 0), ('2', 101, '2026-04-11', 224, 0);" &
+            "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into orderin(sno, invno, pcode, date, salespersonno) values ('1', 'SO-1', 101, '2026-04-12', 102), ('2', 'SO-2', 101, '2026-04-13', 102);" &
+            "insert into Orderindetail" & lines("sno, AutoInc, pno1, batchno, quantity, free, mrp, amount", {"'1', 1, 11, 'B11', 3, 0, 150, 300", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 5, 0, 150, 500", "'2', 2, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into Sample(invno, pcode, Invdate, headqtr, printcopy) values ('1', 101, '2026-04-14', '1', 0), ('2', 101, '2026-04-15', '1', 0);" &
+            "insert into sampledetail" & lines("invno, RecPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 4, 0, 150, 400", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 6, 0, 150, 600", "'2', 2, 12, 'B12', 3, 0, 140, 300"}) &
+            "insert into Quotation(invno, pcode, Invdate, Gross) values ('A1', 101, '2026-04-16', 784), ('A2', 101, '2026-04-17', 112);" &
+            "insert into Quotationdetail" & lines("invno, AutoInc, pno1, batchno, quantity, freequantity, mrp, amount", {"'A1', 1, 11, 'B11', 5, 0, 150, 500", "'A1', 2, 12, 'B12', 2, 0, 140, 200", "'A2', 1, 11, 'B11', 1, 0, 150, 100"}) &
+            "insert into hold(invno, pcode, Invdate, Gross) values ('1', 101, '2026-04-18', 700), ('2', 101, '2026-04-19', 300);" &
+            "insert into holddetail" & lines("invno, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 4, 0, 150, 400", "'1', 2, 12, 'B12', 3, 0, 140, 300", "'2', 1, 11, 'B11', 3, 0, 150, 300"}) &
+            "insert into release(invno, pcode, Invdate, Gross) values ('1', 101, '2026-04-20', 500), ('2', 101, '2026-04-21', 200);" &
+            "insert into releasedetail" & lines("invno, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 12, 'B12', 3, 0, 140, 300", "'2', 1, 12, 'B12', 2, 0, 140, 200"}) &
+            "insert into Transferout(invno, pcode, Invdate, Gross, printcopy, type, salespersonno) values ('1', 101, '2026-04-22', 448, 0, 'TOUT', 102), ('2', 101, '2026-04-23', 112, 0, 'TOUT', 102);" &
+            "insert into transferoutdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 1, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into OutDetailVariety(invno, pno1, batchno, productPos, EntType, QFR, [1], [2]) values ('2', 11, 'B11', 1, 1201, '', 2, 0), ('2', 12, 'B12', 2, 1201, 'F', 0, 1), ('1', 11, 'B11', 1, 3301, '', 2, 0);" &
+            "insert into replacein(creditno, pcode, Creditdate, Gross) values ('1', 101, '2026-04-24', 336), ('2', 101, '2026-04-25', 112);" &
+            "insert into replaceindetail(rate1, taxtype, creditno, AutoInc, pno1, batchno, quantity, quantityfree, mrp, amount) values (100, 'GST12', 1, 1, 11, 'B11', 2, 0, 150, 200), (100, 'GST12', 1, 2, 12, 'B12', 1, 0, 140, 100), (100, 'GST12', 2, 1, 12, 'B12', 1, 0, 140, 100);" &
+            "insert into replaceout(invno, pcode, Invdate, Gross) values (1, 101, '2026-04-26', 560), (2, 101, '2026-04-27', 224);" &
+            "insert into replaceoutdetail" & lines("invno, AutoInc, pno1, batchno, quantity, freequantity, mrp, amount", {"1, 1, 11, 'B11', 3, 0, 150, 300", "1, 2, 12, 'B12', 2, 0, 140, 200", "2, 1, 11, 'B11', 2, 0, 150, 200"}))
+    End Function
+
+    ''' <summary>Prints <paramref name="recno"/> of <paramref name="format"/> to a TXT export named <paramref name="export"/> in ProgramDir; its listing.</summary>
+    Private Shared Function TextExport(format As String, recno As String, export As String) As String
+        export = Path.Combine(ProgramDir, export)
+        File.Delete(export)
+        WindowsPrintTests.Print(Database(), format, recno, "TXT")
+        Return File.ReadAllText(export)
+    End Function
+
+    ''' <summary>The value of column <paramref name="column"/> in a row.</summary>
+    Private Shared Function Cell(row As String(), column As String) As String
+        Return row.Single(Function(c) c.StartsWith(column & " = ")).Substring(column.Length + 3)
+    End Function
+
+    ''' <summary>The value of column <paramref name="column"/> in each row.</summary>
+    Private Shared Function Col(rows As List(Of String()), column As String) As String()
+        Return rows.Select(Function(r) Cell(r, column)).ToArray()
+    End Function
+
+    ''' <summary>The viewer's listing of a line (field 2: <paramref name="recno"/>) passed to Main_menu as a menu item would.</summary>
+    Private Shared Function MenuLine(format As String, recno As String) As String
+        Dim line As String = String.Join("|PMS|", format, format, recno, "0", "0", "1", "PREVIEW", "", "PMS1", "Programmer", ConnectionFor("D:\Work\pms12.accdb"), "", "PRN")
+        Return WindowsPrintTests.Menu(Database(True), Function(m) New ToolStripMenuItem("", Nothing, Sub() asModSaleInvoicePrint.Main_menu(line)))
+    End Function
+
+    <Fact>
+    Public Sub PackTextExportHasBothPacksWithTheirTaxTotalsAndItemLines()
+        Dim s As String = TextExport("G_PACK_FGWOL_WN_V7", "1,2", "PACK-'1','2'.txt")
+        Dim pack = WindowsPrintTests.Rows(s, "pack")
+        ' 12% on 2 x 100 and 1 x 100 (the free unit untaxed); on 1 x 100 and 1 x 100.
+        Assert.Equal({"1", "2"}, Col(pack, "invno"))
+        Assert.Equal({"300.00", "200.00"}, Col(pack, "AccOnAmt")) : Assert.Equal({"36.00", "24.00"}, Col(pack, "AccTax"))
+        Assert.Equal({"GST Output 12", "GST Output 12"}, Col(pack, "Accname")) : Assert.Equal({"Pune", "Pune"}, Col(pack, "districtname"))
+        Dim items = WindowsPrintTests.Rows(s, "packdetail")
+        Assert.Equal({"1/11/2", "1/12/1", "2/11/1", "2/12/1"}, items.Select(Function(r) Cell(r, "invno") & "/" & Cell(r, "pno1") & "/" & Cell(r, "quantity")))
+        Assert.Equal({"200|PMS|24|PMS|12", "100|PMS|12|PMS|12", "100|PMS|12|PMS|12", "100|PMS|12|PMS|12"}, Col(items, "string1"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoCopiesOfTwoPacksToThePrinterArePrintedPackByPackEachWithItsLines()
+        Dim out As String = WindowsPrintTests.Print(Database(), "G_PACK_FGWOL_WN_V7", "1,2", "PRINTER", "2")
+        Dim reports = Regex.Split(out, "=== report to printer PRN ===").Skip(1).ToList()
+        Assert.Equal(4, reports.Count)
+        Assert.Equal({"1", "1", "2", "2"}, reports.Select(Function(r) Col(WindowsPrintTests.Rows(r, "pack"), "invno").Single()))
+        Assert.All(reports, Sub(r) Assert.Equal(2, WindowsPrintTests.Rows(r, "packdetail").Count))
+    End Sub
+
+    <Fact>
+    Public Sub SaleChallanMenuItemPreviewsPackOne()
+        Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
+        Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
+        Assert.Contains("invno = 1", pack) : Assert.Contains("AccTax = 36.00", pack) : Assert.Contains("msrname = MSR One", pack)
+        Assert.Equal({"11", "12"}, Col(WindowsPrintTests.Rows(s, "packdetail"), "pno1"))
+    End Sub
+End Class
