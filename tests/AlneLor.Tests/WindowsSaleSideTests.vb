@@ -99,6 +99,17 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub SaleOrderTextExportHasBothOrdersAndAllTheirLines()
+        Dim s As String = TextExport("G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
+        Dim order = WindowsPrintTests.Rows(s, "orderin")
+        Assert.Equal({"SO-1", "SO-2"}, Col(order, "invno"))
+        Assert.Equal({"500.00", "600.00"}, Col(order, "AccOnAmt")) : Assert.Equal({"60.00", "72.00"}, Col(order, "AccTax"))
+        Assert.Equal({"Cipla Distributors", "Cipla Distributors"}, Col(order, "SalesPerson"))
+        Dim items = WindowsPrintTests.Rows(s, "orderindetail")
+        Assert.Equal({"1", "1", "2", "2"}, Col(items, "sno")) : Assert.Equal({"3", "2", "5", "1"}, Col(items, "quantity"))
+    End Sub
+
+    <Fact>
     Public Sub SaleChallanMenuItemPreviewsPackOne()
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
         Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
