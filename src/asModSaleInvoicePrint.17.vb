@@ -111,7 +111,7 @@ Partial Module asModSaleInvoicePrint
         For I3 = LBound(MDTCopyArry) To UBound(MDTCopyArry)
 
             If asModRecordSet.State = 1 Then asModRecordSet.Close()
-            asModRecordSet.Open("select invdate,pcode,printcopy from pack where invno ='" & Replace(MDTCopyArry(I3), "'", "''") & "'", asMModuleConnection, 3, 2)
+            asModRecordSet.Open("select invdate,pcode,printcopy from " & P_MTable & " where invno ='" & Replace(MDTCopyArry(I3), "'", "''") & "'", asMModuleConnection, 3, 2)
 
             ' When the invoice is not in pack, Pcode keeps the value from the previous invoice in
             ' the list.

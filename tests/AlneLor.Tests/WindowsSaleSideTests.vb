@@ -110,6 +110,17 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub SampleTextExportHasBothSamplesEachCountingItsOwnPrint()
+        Dim s As String = TextExport("G_SAMPLE_WIN_V7", "1,2", "SAMP-'1','2'.txt")
+        Dim sample = WindowsPrintTests.Rows(s, "Sample")
+        Assert.Equal({"1", "2"}, Col(sample, "invno"))
+        Assert.Equal({"1", "1"}, Col(sample, "printcopy"))
+        Assert.Equal({"600.00", "900.00"}, Col(sample, "AccOnAmt")) : Assert.Equal({"72.00", "108.00"}, Col(sample, "AccTax"))
+        Assert.Equal({"4", "2", "6", "3"}, Col(WindowsPrintTests.Rows(s, "sampledetail"), "quantity"))
+        Assert.Equal("MSR One", Col(WindowsPrintTests.Rows(s, "Msr"), "msrname").Single())
+    End Sub
+
+    <Fact>
     Public Sub SaleChallanMenuItemPreviewsPackOne()
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
         Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
