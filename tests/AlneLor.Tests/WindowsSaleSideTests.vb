@@ -121,6 +121,26 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub QuotationPdfHasBothQuotationsAndTheirLines()
+        Dim pdf As String = Path.Combine(ProgramDir, "QUOT-'A1','A2'.pdf")
+        File.Delete(pdf)
+        WindowsPrintTests.Print(Database(), "G_quotation1_WIN_V7", "A1,A2", "PDF")
+        Dim text As String
+        Using p As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            text = Regex.Replace(p.StandardOutput.ReadToEnd(), "\s", "")
+        End Using
+        Assert.Matches("TableQuotation\(2rows\)1:.*?invno=A1;.*?Accname=GSTOutput12;AccOnAmt=700.00;AccTax=84.00;.*?2:.*?invno=A2;.*?AccOnAmt=100.00;AccTax=12.00;", text)
+        Assert.Matches("TableQuotationdetail\(3rows\)1:.*?invno=A1;.*?;quantity=5;.*?2:.*?invno=A1;.*?;quantity=2;.*?3:.*?invno=A2;.*?;quantity=1;.*?TableParty", text)
+    End Sub
+
+    <Fact>
+    Public Sub HoldTextExportHasTheHoldAndItsLines()
+        Dim s As String = TextExport("G_HOLD_WIN_V7", "1", "HOLD-1.txt")
+        Assert.Contains("Gross = 700", WindowsPrintTests.Rows(s, "hold").Single())
+        Assert.Equal({"4", "3"}, Col(WindowsPrintTests.Rows(s, "holddetail"), "quantity"))
+    End Sub
+
+    <Fact>
     Public Sub SaleChallanMenuItemPreviewsPackOne()
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
         Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
