@@ -141,6 +141,13 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub ReleaseTextExportHasBothReleasesAndAllTheirLines()
+        Dim s As String = TextExport("G_release_WIN_V7", "1,2", "REL-1,2.txt")
+        Assert.Equal({"500", "200"}, Col(WindowsPrintTests.Rows(s, "release"), "Gross"))
+        Assert.Equal({"1/2", "1/3", "2/2"}, WindowsPrintTests.Rows(s, "releasedetail").Select(Function(r) Cell(r, "invno") & "/" & Cell(r, "quantity")))
+    End Sub
+
+    <Fact>
     Public Sub SaleChallanMenuItemPreviewsPackOne()
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
         Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
