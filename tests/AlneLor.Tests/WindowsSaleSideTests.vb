@@ -148,6 +148,16 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub TransferOutTextExportHasBothTransfersTheirSalesmanTotalsAndLines()
+        Dim s As String = TextExport("G_TOUT_FGWOL_WN_V7", "1,2", "TOUT-'1','2'.txt")
+        Dim tout = WindowsPrintTests.Rows(s, "Transferout")
+        Assert.Equal({"1", "2"}, Col(tout, "invno"))
+        Assert.Equal({"400.00", "100.00"}, Col(tout, "AccOnAmt")) : Assert.Equal({"48.00", "12.00"}, Col(tout, "AccTax"))
+        Assert.Equal({"Cipla Distributors", "Cipla Distributors"}, Col(tout, "SalesMan")) : Assert.Equal({"0.00 Dr.", "0.00 Dr."}, Col(tout, "Curbal"))
+        Assert.Equal({"200|PMS|24|PMS|12", "200|PMS|24|PMS|12", "100|PMS|12|PMS|12"}, Col(WindowsPrintTests.Rows(s, "transferoutdetail"), "string1"))
+    End Sub
+
+    <Fact>
     Public Sub SaleChallanMenuItemPreviewsPackOne()
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.SaleChallanToolStripMenuItem)
         Dim pack As String() = WindowsPrintTests.Rows(s, "pack").Single()
