@@ -203,7 +203,7 @@ Partial Module asModSaleInvoicePrint
         "0 AS B11, 0 AS B12, 0 AS B13, 0 AS B14, " & _
         "0 AS C, 0 AS C1, 0 AS C2, 0 AS C3, 0 AS C4, 0 AS C5, 0 AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 AS C11, " & _
         "0 AS C12, 0 AS C13, 0 AS C14 From OutDetailVariety " & _
-        "WHERE IIF(OutDetailVariety.QFR IS NULL Or '','Q',OutDetailVariety.QFR) = ('Q') AND (invno IN (" & P_Invno & ") and enttype=1201)" & _
+        "WHERE IIF(OutDetailVariety.QFR IS NULL Or OutDetailVariety.QFR = '','Q',OutDetailVariety.QFR) = ('Q') AND (invno IN (" & P_Invno & ") and enttype=1201)" & _
         "Union All " & _
         "SELECT invno, pno1, batchno, productPos,ENTTYPE, " & _
         "0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, 0 AS A6, 0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, " & _

@@ -99,6 +99,14 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
+    Public Sub PackAndTransferOutCountASizeRowWithAnEmptyQfrAsQuantity()
+        Dim pack As String() = WindowsPrintTests.Rows(TextExport("G_PACK_FGWOL_WN_V7", "2", "PACK-'2'.txt"), "packdetail")(0)
+        Assert.Equal("2/0", Cell(pack, "UV1") & "/" & Cell(pack, "FUV1"))
+        Dim tout As String() = WindowsPrintTests.Rows(TextExport("G_TOUT_FGWOL_WN_V7", "1", "TOUT-'1'.txt"), "transferoutdetail")(0)
+        Assert.Equal("2/0", Cell(tout, "UV1") & "/" & Cell(tout, "FUV1"))
+    End Sub
+
+    <Fact>
     Public Sub SaleOrderTextExportHasBothOrdersAndAllTheirLines()
         Dim s As String = TextExport("G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
         Dim order = WindowsPrintTests.Rows(s, "orderin")
