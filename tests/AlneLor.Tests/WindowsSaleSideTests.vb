@@ -172,4 +172,22 @@ Public Class WindowsSaleSideTests
         Assert.Contains("invno = 1", pack) : Assert.Contains("AccTax = 36.00", pack) : Assert.Contains("msrname = MSR One", pack)
         Assert.Equal({"11", "12"}, Col(WindowsPrintTests.Rows(s, "packdetail"), "pno1"))
     End Sub
+
+    <Fact>
+    Public Sub ReplaceInAndOutMenuItemsPreviewTheirDocumentAndLines()
+        Dim rin As String = WindowsPrintTests.Menu(Database(True), Function(m) m.ReplaceInToolStripMenuItem)
+        Dim head As String() = WindowsPrintTests.Rows(rin, "replacein").Single()
+        Assert.Contains("creditno = 1", head) : Assert.Contains("AccOnAmt = 300.00", head) : Assert.Contains("AccTax = 36.00", head)
+        Assert.Equal({"11", "12"}, Col(WindowsPrintTests.Rows(rin, "replaceindetail"), "pno1"))
+        Dim rout As String = WindowsPrintTests.Menu(Database(True), Function(m) m.ReplaceOutToolStripMenuItem)
+        Dim outHead As String() = WindowsPrintTests.Rows(rout, "replaceout").Single()
+        Assert.Contains("Gross = 560", outHead) : Assert.Contains("AccOnAmt = 500.00", outHead) : Assert.Contains("AccTax = 60.00", outHead)
+        Assert.Equal({"11", "12"}, Col(WindowsPrintTests.Rows(rout, "replaceoutdetail"), "pno1"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoReplacementsInOneLineShowBothWithAllTheirLines()
+        Assert.Equal({"1", "1", "2"}, Col(WindowsPrintTests.Rows(MenuLine("G_Replacein_WIN_V7", "1,2"), "replaceindetail"), "creditno"))
+        Assert.Equal({"1", "1", "2"}, Col(WindowsPrintTests.Rows(MenuLine("G_ReplaceOut_WIN_V7", "1,2"), "replaceoutdetail"), "invno"))
+    End Sub
 End Class
