@@ -113,8 +113,8 @@ Partial Module asModSaleInvoicePrint
             If asModRecordSet.State = 1 Then asModRecordSet.Close()
             asModRecordSet.Open("select invdate,pcode,printcopy from " & P_MTable & " where invno ='" & Replace(MDTCopyArry(I3), "'", "''") & "'", asMModuleConnection, 3, 2)
 
-            ' When the invoice is not in pack, Pcode keeps the value from the previous invoice in
-            ' the list.
+            ' When the invoice is not in the master table, Pcode keeps the value from the previous
+            ' invoice in the list.
             If asModRecordSet.RecordCount > 0 Then
                 Pcode = asModRecordSet.Fields("pcode").Value
                 mPrintDate = asModRecordSet.Fields("invdate").Value
