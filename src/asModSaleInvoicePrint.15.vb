@@ -235,7 +235,7 @@ Partial Module asModSaleInvoicePrint
         " AND (packdetail.batchno=AA.batchno) AND (packdetail.pno1=AA.pno1) AND (packdetail.INVNO=AA.INVNO)) LEFT JOIN taxplan ON " & P_Dtable & ".taxper = taxplan.taxname) " & _
         " LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount " & _
         " = party_1.pcode ) LEFT JOIN temp4 ON (packdetail.invno = temp4.InvNo) AND (packdetail.pno1 = temp4.double2) AND (packdetail.batchno = temp4.string4) " & _
-        " and (packdetail.recpos = temp4.double3) Where " & P_Dtable & ".invno IN( " & P_Invno & ") And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1)"
+        " and (packdetail.recpos = temp4.double3) Where " & P_Dtable & ".invno IN( " & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)"
 
         'Master Qry
         ProdSizeData1 = "Select * From Party"

@@ -5,7 +5,7 @@ Imports AlneLor
 
 ''' <summary>Windows printing (WindowsPrintingCustom) of the pack, sale order, sample, quotation, hold, release, transfer out and replacements in and out: from the start's command line and from the menu window.</summary>
 Public Class WindowsSaleSideTests
-    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2),
+    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2; pack and transfer 3 on GST5),
     ''' each with its item lines (sizes of pack 2 and transfer 1: 2 of size 1 with an empty QFR, 1 free of size 2); each format prints a placeholder report of its tables in ProgramDir (named relative to the runner's folder when <paramref name="inProcess"/>).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
         Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
@@ -22,17 +22,18 @@ Public Class WindowsSaleSideTests
             File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
             If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
         Next
-        ' An item line: document, position, product, batch, quantity, free, rate 100, mrp, amount, GST12.
-        Dim lines = Function(cols As String, rows As String()) " (" & cols & ", rate, taxper) values " & String.Join(",", rows.Select(Function(r) "(" & r & ", 100, 'GST12')")) & ";"
+        ' An item line: document, position, product, batch, quantity, free, rate 100, mrp, amount, GST12 (GST5 for document 3).
+        Dim lines = Function(cols As String, rows As String()) " (" & cols & ", rate, taxper) values " & String.Join(",", rows.Select(Function(r) "(" & r & ", 100, " & If(r.StartsWith("'3'"), "'GST5'", "'GST12'") & ")")) & ";"
         Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
             String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
-            "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 0, 0), (201, 'GST Output 12', 0, 0), (301, 'Sales GST 12', 0, 0);" &
+            "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 0, 0), (201, 'GST Output 12', 0, 0), (301, 'Sales GST 12', 0, 0), (203, 'CGST Out', 0, 0), (204, 'SGST Out', 0, 0);" &
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
-            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 301, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
+            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 301, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%')," &
+            "('GST5', 203, 301, 2.5, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 2.5%'), ('GST5', 204, 301, 2.5, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 2.5%');" &
             "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into Stock(pno1, batchno, mrp) values (11, 'B11', 150), (12, 'B12', 140);" &
             "insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
-            "insert into pack(invno, pcode, Invdate, Gross, printcopy) values ('1', 101, '2026-04-10', 336, 0), ('2', 101, '2026-04-11', 224, 0);" &
-            "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into pack(invno, pcode, Invdate, Gross, printcopy) values ('1', 101, '2026-04-10', 336, 0), ('2', 101, '2026-04-11', 224, 0), ('3', 101, '2026-04-12', 210, 0);" &
+            "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100", "'3', 1, 1, 11, 'B11', 1, 0, 150, 100", "'3', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
             "insert into orderin(sno, invno, pcode, date, salespersonno) values ('1', 'SO-1', 101, '2026-04-12', 102), ('2', 'SO-2', 101, '2026-04-13', 102);" &
             "insert into Orderindetail" & lines("sno, AutoInc, pno1, batchno, quantity, free, mrp, amount", {"'1', 1, 11, 'B11', 3, 0, 150, 300", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 5, 0, 150, 500", "'2', 2, 12, 'B12', 1, 0, 140, 100"}) &
             "insert into Sample(invno, pcode, Invdate, headqtr, printcopy) values ('1', 101, '2026-04-14', '1', 0), ('2', 101, '2026-04-15', '1', 0);" &
@@ -43,8 +44,8 @@ Public Class WindowsSaleSideTests
             "insert into holddetail" & lines("invno, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 4, 0, 150, 400", "'1', 2, 12, 'B12', 3, 0, 140, 300", "'2', 1, 11, 'B11', 3, 0, 150, 300"}) &
             "insert into release(invno, pcode, Invdate, Gross) values ('1', 101, '2026-04-20', 500), ('2', 101, '2026-04-21', 200);" &
             "insert into releasedetail" & lines("invno, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 12, 'B12', 3, 0, 140, 300", "'2', 1, 12, 'B12', 2, 0, 140, 200"}) &
-            "insert into Transferout(invno, pcode, Invdate, Gross, printcopy, type, salespersonno) values ('1', 101, '2026-04-22', 448, 0, 'TOUT', 102), ('2', 101, '2026-04-23', 112, 0, 'TOUT', 102);" &
-            "insert into transferoutdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 1, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into Transferout(invno, pcode, Invdate, Gross, printcopy, type, salespersonno) values ('1', 101, '2026-04-22', 448, 0, 'TOUT', 102), ('2', 101, '2026-04-23', 112, 0, 'TOUT', 102), ('3', 101, '2026-04-24', 210, 0, 'TOUT', 102);" &
+            "insert into transferoutdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 1, 12, 'B12', 1, 0, 140, 100", "'3', 1, 1, 11, 'B11', 1, 0, 150, 100", "'3', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
             "insert into OutDetailVariety(invno, pno1, batchno, productPos, EntType, QFR, [1], [2]) values ('2', 11, 'B11', 1, 1201, '', 2, 0), ('2', 12, 'B12', 2, 1201, 'F', 0, 1), ('1', 11, 'B11', 1, 3301, '', 2, 0);" &
             "insert into replacein(creditno, pcode, Creditdate, Gross) values ('1', 101, '2026-04-24', 336), ('2', 101, '2026-04-25', 112);" &
             "insert into replaceindetail(rate1, taxtype, creditno, AutoInc, pno1, batchno, quantity, quantityfree, mrp, amount) values (100, 'GST12', 1, 1, 11, 'B11', 2, 0, 150, 200), (100, 'GST12', 1, 2, 12, 'B12', 1, 0, 140, 100), (100, 'GST12', 2, 1, 12, 'B12', 1, 0, 140, 100);" &
@@ -104,6 +105,14 @@ Public Class WindowsSaleSideTests
         Assert.Equal("2/0", Cell(pack, "UV1") & "/" & Cell(pack, "FUV1"))
         Dim tout As String() = WindowsPrintTests.Rows(TextExport("G_TOUT_FGWOL_WN_V7", "1", "TOUT-'1'.txt"), "transferoutdetail")(0)
         Assert.Equal("2/0", Cell(tout, "UV1") & "/" & Cell(tout, "FUV1"))
+    End Sub
+
+    <Fact>
+    Public Sub PackAndTransferOutListEachItemOnceUnderATwoPartTaxPlan()
+        Dim pack = WindowsPrintTests.Rows(TextExport("G_PACK_FGWOL_WN_V7", "3", "PACK-'3'.txt"), "packdetail")
+        Assert.Equal({"11/CGST 2.5%", "12/CGST 2.5%"}, pack.Select(Function(r) Cell(r, "pno1") & "/" & Cell(r, "TaxPrintname")))
+        Dim tout = WindowsPrintTests.Rows(TextExport("G_TOUT_FGWOL_WN_V7", "3", "TOUT-'3'.txt"), "transferoutdetail")
+        Assert.Equal({"11/CGST 2.5%", "12/CGST 2.5%"}, tout.Select(Function(r) Cell(r, "pno1") & "/" & Cell(r, "TaxPrintname")))
     End Sub
 
     <Fact>
