@@ -272,7 +272,7 @@ Partial Module asModSaleInvoicePrint
                 "[1] AS A, [2] AS A1, [3] AS A2, [4] AS A3, [5] AS A4, [6] AS A5, [7] AS A6, [8] AS A7, [9] AS A8, [10] AS A9, [11] AS A10,[12] AS A11, [13] AS A12, [14] AS A13, [15] AS A14, " & _
                 "0 AS B, 0 AS B1, 0 AS B2, 0 AS B3, 0 AS B4, 0 AS B5, 0 AS B6, 0 AS B7, 0 AS B8, 0 AS B9, 0 AS B10,0 AS B11, 0 AS B12, 0 AS B13, 0 AS B14, " & _
                 "0 AS C, 0 AS C1, 0 AS C2, 0 AS C3, 0 AS C4, 0 AS C5, 0 AS C6, 0 AS C7, 0 AS C8, 0 AS C9, 0 AS C10, 0 AS C11, 0 AS C12, 0 AS C13, 0 AS C14 " & _
-                "From OutDetailVariety WHERE IIF(OutDetailVariety.QFR IS NULL Or '','Q',OutDetailVariety.QFR) = ('Q') AND (invno IN (" & P_Invno & "))Union All " & _
+                "From OutDetailVariety WHERE IIF(OutDetailVariety.QFR IS NULL Or OutDetailVariety.QFR = '','Q',OutDetailVariety.QFR) = ('Q') AND (invno IN (" & P_Invno & "))Union All " & _
                 "SELECT invno, pno1, batchno, productPos,ENTTYPE, " & _
                 "0 AS A, 0 AS A1, 0 AS A2, 0 AS A3, 0 AS A4, 0 AS A5, 0 AS A6, 0 AS A7, 0 AS A8, 0 AS A9, 0 AS A10, 0 AS A11, 0 AS A12,0 AS A13, 0 AS A14, " & _
                 "[1] AS B, [2] AS B1, [3] AS B2, [4] AS B3, [5] AS B4, [6] AS B5, [7] AS B6, [8] AS B7, [9] AS B8, [10] AS B9, [11] AS B10, [12] AS B11, [13] AS B12, [14] AS B13, [15] AS B14, " & _
@@ -298,7 +298,7 @@ Partial Module asModSaleInvoicePrint
                   " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) " & _
                   " LEFT JOIN temp4 ON (transferoutdetail.invno = temp4.InvNo) AND " & _
                   " (transferoutdetail.pno1 = temp4.double2) AND (transferoutdetail.batchno = temp4.string4) and (transferoutdetail.RecPos = temp4.double3)) " & _
-                  " Where " & P_Dtable & ".invno in (" & P_Invno & ") And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1)  AND IIF(AA.EntType<>NULL,AA.EntType,3301)=(3301)"
+                  " Where " & P_Dtable & ".invno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)  AND IIF(AA.EntType<>NULL,AA.EntType,3301)=(3301)"
         Strsql2 = "Select * From Party"
         SqlStr = "Select * From Product"
         strsql9 = "Select * From Stock"
@@ -343,7 +343,7 @@ Partial Module asModSaleInvoicePrint
                   " AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                   " FROM ((" & SqlStr1 & " LEFT JOIN (" & strsql3 & ") AS AA ON (" & SqlStr1 & ".productPos=AA.productPos) " & _
                   " AND (" & SqlStr1 & ".batchno=AA.batchno) AND (" & SqlStr1 & ".pno1=AA.pno1) AND (" & SqlStr1 & ".Creditno=AA.INVNO)) LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) " & _
-                  " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & SqlStr1 & ".taxtype = taxplan.taxname) Where " & SqlStr1 & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                  " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & SqlStr1 & ".taxtype = taxplan.taxname) Where " & SqlStr1 & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
         strsql6 = "Select * From Doctor"
 
         ' The order of this list is a contract with the .rpt file: table k of the report is bound
