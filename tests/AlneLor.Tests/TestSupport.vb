@@ -61,4 +61,21 @@ Public Module TestSupport
         IO.File.Delete(file)
         Return Text.RegularExpressions.Regex.Replace(s, "\x1B[!\-][\s\S]|\x1B|[\x00-\x09\x0B\x0C\x0E-\x1F]", "")
     End Function
+
+    ''' <summary>A new database of <paramref name="rows"/> and a distributionparameter row for each format (recordname, remarksstyle, report file, its tables comma-separated), whose report is a placeholder
+    ''' of those tables in ProgramDir. In the test process WArea is the folder of the runner (My.Application's), so <paramref name="inProcess"/> names the reports relative to it.</summary>
+    Public Function FormatsDatabase(formats As String()(), inProcess As Boolean, rows As String) As String
+        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
+        For Each f In formats
+            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
+            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
+        Next
+        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
+            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" & rows)
+    End Function
+
+    ''' <summary>For each row of table <paramref name="table"/> in a report listing, the values of <paramref name="columns"/> joined by "/".</summary>
+    Public Function Values(listing As String, table As String, ParamArray columns As String()) As String()
+        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) String.Join("/", columns.Select(Function(c) r.First(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))).ToArray()
+    End Function
 End Module

@@ -9,7 +9,6 @@ Public Class WindowsAccountsTests
     ''' barcode labels 11 and 12; prescription P1 (two diagnoses, two medicines, fee paid by money receipt 9) and P2; scheme circulars 1 and 2 (two products each) and 3.
     ''' Each format prints a placeholder report of its tables in ProgramDir; <paramref name="inProcess"/> names the reports relative to the runner's folder (WArea in the test process).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
-        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
         Dim formats = {({"G_VOUCHER_WIN_V7", "5102", "WaVoucher.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster"}),
                        ({"G_Voucher_RCM_V7", "5502", "WaVoucherRcm.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster,voucherrevchargedetail,ProductServe,Product"}),
                        ({"G_MJOURNAL_WIN_V7", "5302", "WaMJournal.rpt", "Mjournal,Mjournaldetail,Vchtype,Party,Company,Pcopymaster"}),
@@ -19,12 +18,7 @@ Public Class WindowsAccountsTests
                        ({"G_BARCODE", "9002", "WaBarcode.rpt", "temp333,Company"}),
                        ({"G_PRESCRIPTION", "6302", "WaPrescription.rpt", "doctorprescription,Doctor,Patient,Company,Temp4,medicineRecommended,Product,Dosage"}),
                        ({"G_SCHEMECIRCULAR", "6402", "WaScheme.rpt", "companyscheme,companyschemedetail,Party,Product,Company,Pcopymaster"})}
-        For Each f In formats
-            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
-            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
-        Next
-        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
-            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+        Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname, accounttype) values (101, 'Ravi Medicals', 1), (102, 'Cipla Distributors', 1), (103, 'Sun Agencies', 1), (201, 'CGST Account', 5), (202, 'SGST Account', 5), (203, 'IGST Account', 5), (301, 'Cash', 2)," &
             "(401, 'Ramesh Salesman', 17), (402, 'Suresh Collector', 16), (403, 'State Bank', 11);" &
             "insert into taxplanstructure(AccountNo, gsttype, StructureName) values ('201', 1, 'CGST'), ('202', 2, 'SGST'), ('203', 0, 'IGST');" &
@@ -63,35 +57,31 @@ Public Class WindowsAccountsTests
         Return IO.File.ReadAllText(file)
     End Function
 
-    ''' <summary>The values of column <paramref name="name"/> in the rows of table <paramref name="table"/>.</summary>
-    Private Shared Function Column(listing As String, table As String, name As String) As IEnumerable(Of String)
-        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) r.Single(Function(c) c.StartsWith(name & " = ")).Substring(name.Length + 3))
-    End Function
 
     <Fact>
     Public Sub VouchersTextExportGivesEachVoucherItsOwnAdjustmentAndAdvanceTax()
         Dim s As String = Text(Database(), "G_VOUCHER_WIN_V7", "1,2", "VHR-1,2.txt")
-        Assert.Equal({"1", "2"}, Column(s, "Voucher", "mno"))
-        Assert.Equal({"CD-77", ""}, Column(s, "Voucher", "AdjBillno"))
-        Assert.Equal({"600", ""}, Column(s, "Voucher", "AdjAmt"))
-        Assert.Equal({"0", ""}, Column(s, "Voucher", "AdjBalance"))
+        Assert.Equal({"1", "2"}, Values(s, "Voucher", "mno"))
+        Assert.Equal({"CD-77", ""}, Values(s, "Voucher", "AdjBillno"))
+        Assert.Equal({"600", ""}, Values(s, "Voucher", "AdjAmt"))
+        Assert.Equal({"0", ""}, Values(s, "Voucher", "AdjBalance"))
         ' Each voucher's own tax lines: the first voucher's were once given to the second (which came out twice), and then kept on the second beside its IGST.
-        Assert.Equal({"", "100|PMS|12|PMS|12|PMS|IGST Account|PMS|IGST"}, Column(s, "Voucher", "string1"))
-        Assert.Equal({"500|PMS|30|PMS|6|PMS|CGST Account|PMS|CGST", ""}, Column(s, "Voucher", "string2"))
-        Assert.Equal({"500|PMS|30|PMS|6|PMS|SGST Account|PMS|SGST", ""}, Column(s, "Voucher", "string3"))
-        Assert.Equal({"600", "0", "112", "0"}, Column(s, "Voucherdetail", "dramount"))
-        Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+        Assert.Equal({"", "100|PMS|12|PMS|12|PMS|IGST Account|PMS|IGST"}, Values(s, "Voucher", "string1"))
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|CGST Account|PMS|CGST", ""}, Values(s, "Voucher", "string2"))
+        Assert.Equal({"500|PMS|30|PMS|6|PMS|SGST Account|PMS|SGST", ""}, Values(s, "Voucher", "string3"))
+        Assert.Equal({"600", "0", "112", "0"}, Values(s, "Voucherdetail", "dramount"))
+        Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
     End Sub
 
     <Fact>
     Public Sub ReverseChargeVouchersTextExportHasTheirDebitLinesAndTaxPerService()
         Dim s As String = Text(Database(), "G_Voucher_RCM_V7", "35,36", "VCH-'35','36'.txt")
-        Assert.Equal({"35", "36"}, Column(s, "Voucher", "mno"))
-        Assert.Equal({"35/Dr/1050", "36/Dr/420"}, Column(s, "Voucherdetail", "mno").Zip(Column(s, "Voucherdetail", "acctype"), Function(a, b) a & "/" & b).Zip(Column(s, "Voucherdetail", "dramount"), Function(a, b) a & "/" & b))
+        Assert.Equal({"35", "36"}, Values(s, "Voucher", "mno"))
+        Assert.Equal({"35/Dr/1050", "36/Dr/420"}, Values(s, "Voucherdetail", "mno").Zip(Values(s, "Voucherdetail", "acctype"), Function(a, b) a & "/" & b).Zip(Values(s, "Voucherdetail", "dramount"), Function(a, b) a & "/" & b))
         ' 2.5% CGST and 2.5% SGST on each service line of the two vouchers; the purchase line of voucher 35 is left out.
-        Assert.Equal({"F1", "L1", "F2", "L2"}, Column(s, "voucherrevchargedetail", "batchno"))
-        Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5", "250|PMS|6.25|PMS|2.5", "150|PMS|3.75|PMS|2.5"}, Column(s, "voucherrevchargedetail", "string2"))
-        Assert.Equal(Column(s, "voucherrevchargedetail", "string2"), Column(s, "voucherrevchargedetail", "string3"))
+        Assert.Equal({"F1", "L1", "F2", "L2"}, Values(s, "voucherrevchargedetail", "batchno"))
+        Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5", "250|PMS|6.25|PMS|2.5", "150|PMS|3.75|PMS|2.5"}, Values(s, "voucherrevchargedetail", "string2"))
+        Assert.Equal(Values(s, "voucherrevchargedetail", "string2"), Values(s, "voucherrevchargedetail", "string3"))
     End Sub
 
     <Fact>
@@ -108,42 +98,42 @@ Public Class WindowsAccountsTests
     Public Sub VoucherRcmAndMjournalMenuItemsPreviewTheirRecords()
         Dim dbFile As String = Database(True)
         Dim s As String = WindowsPrintTests.Menu(dbFile, Function(m) m.VoucherEntryToolStripMenuItem)
-        Assert.Equal({"1"}, Column(s, "Voucher", "mno")) : Assert.Equal({"CD-77"}, Column(s, "Voucher", "AdjBillno"))
+        Assert.Equal({"1"}, Values(s, "Voucher", "mno")) : Assert.Equal({"CD-77"}, Values(s, "Voucher", "AdjBillno"))
         s = WindowsPrintTests.Menu(dbFile, Function(m) m.VourcherRcmToolStripMenuItem)
-        Assert.Equal({"35"}, Column(s, "Voucher", "mno")) : Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5"}, Column(s, "voucherrevchargedetail", "string2"))
+        Assert.Equal({"35"}, Values(s, "Voucher", "mno")) : Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5"}, Values(s, "voucherrevchargedetail", "string2"))
         s = WindowsPrintTests.Menu(dbFile, Function(m) m.MjournalEntryToolStripMenuItem)
-        Assert.Equal({"M-1"}, Column(s, "Mjournal", "mno")) : Assert.Equal(3, WindowsPrintTests.Rows(s, "Mjournaldetail").Count)
+        Assert.Equal({"M-1"}, Values(s, "Mjournal", "mno")) : Assert.Equal(3, WindowsPrintTests.Rows(s, "Mjournaldetail").Count)
     End Sub
 
     <Fact>
     Public Sub BillCollectionsTextExportHasTheirLinesPartiesSalesmanAndCollector()
         Dim s As String = Text(Database(), "G_BILLCOLL", "1,2", "BILLCOLLECTION-1,2.txt")
-        Assert.Equal({"1/101", "1/102", "2/103", "2/101"}, Column(s, "BillAdjustment", "sno").Zip(Column(s, "BillAdjustment", "pcode"), Function(a, b) a & "/" & b))
-        Assert.Equal({"Ravi Medicals", "Cipla Distributors", "Sun Agencies"}, Column(s, "Party", "pname"))
-        Assert.Equal({"Ramesh Salesman"}, Column(s, "Salesman", "pname")) : Assert.Equal({"Suresh Collector"}, Column(s, "Collector", "pname"))
-        Assert.Equal({"Ramesh Salesman"}, Column(s, "Party17", "pname")) : Assert.Equal({"Suresh Collector"}, Column(s, "Party16", "pname")) : Assert.Equal({"State Bank"}, Column(s, "Party11", "pname"))
+        Assert.Equal({"1/101", "1/102", "2/103", "2/101"}, Values(s, "BillAdjustment", "sno").Zip(Values(s, "BillAdjustment", "pcode"), Function(a, b) a & "/" & b))
+        Assert.Equal({"Ravi Medicals", "Cipla Distributors", "Sun Agencies"}, Values(s, "Party", "pname"))
+        Assert.Equal({"Ramesh Salesman"}, Values(s, "Salesman", "pname")) : Assert.Equal({"Suresh Collector"}, Values(s, "Collector", "pname"))
+        Assert.Equal({"Ramesh Salesman"}, Values(s, "Party17", "pname")) : Assert.Equal({"Suresh Collector"}, Values(s, "Party16", "pname")) : Assert.Equal({"State Bank"}, Values(s, "Party11", "pname"))
     End Sub
 
     <Fact>
     Public Sub CommissionsTextExportHasTheirLines()
         Dim s As String = Text(Database(), "G_COMMISSION", "1,2", "COMMISSION-1,2.txt")
-        Assert.Equal({"1", "2"}, Column(s, "Commission", "sno"))
-        Assert.Equal({"1", "1", "2", "2"}, Column(s, "Commissiondetail", "sno"))
-        Assert.Equal({"Tablets"}, Column(s, "Group", "groupname")) : Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+        Assert.Equal({"1", "2"}, Values(s, "Commission", "sno"))
+        Assert.Equal({"1", "1", "2", "2"}, Values(s, "Commissiondetail", "sno"))
+        Assert.Equal({"Tablets"}, Values(s, "Group", "groupname")) : Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
     End Sub
 
     <Fact>
     Public Sub ClaimsTextExportHasTheirLines()
         Dim s As String = Text(Database(), "G_CLAIM", "1,2", "CLAIM-1,2.txt")
-        Assert.Equal({"1", "2"}, Column(s, "Claim", "Claimno"))
-        Assert.Equal({"1", "1", "2", "2"}, Column(s, "Claimdetail", "Claimno"))
-        Assert.Equal({"1"}, Column(s, "Pcopymaster", "Pcopyno"))
+        Assert.Equal({"1", "2"}, Values(s, "Claim", "Claimno"))
+        Assert.Equal({"1", "1", "2", "2"}, Values(s, "Claimdetail", "Claimno"))
+        Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
     End Sub
 
     <Fact>
     Public Sub SchemeCircularsTextExportHasTheirProducts()
         Dim s As String = Text(Database(), "G_SCHEMECIRCULAR", "1,2", "SCHEMECIRCULAR-1,2.txt")
-        Assert.Equal({"April scheme", "May scheme"}, Column(s, "companyscheme", "header"))
+        Assert.Equal({"April scheme", "May scheme"}, Values(s, "companyscheme", "header"))
         Assert.Equal({"1/21/10/1", "1/22/20/3", "2/21/5/1", "2/22/50/10"}, WindowsPrintTests.Rows(s, "companyschemedetail").Select(Function(r) String.Join("/", {"sno", "pno1", "quantity", "free"}.Select(Function(c) r.Single(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))))
     End Sub
 
@@ -155,7 +145,7 @@ Public Class WindowsAccountsTests
         ' The diagnoses one a line, in the one row written to Temp4.
         Dim t As String() = WindowsPrintTests.Rows(s, "Temp4").Single()
         Assert.Contains("TempField = Temperature" & vbCr & "Pulse", t) : Assert.Contains("TempField1 = 101" & vbCr & "88", t)
-        Assert.Equal({"P1", "P1"}, Column(s, "medicineRecommended", "sno"))
+        Assert.Equal({"P1", "P1"}, Values(s, "medicineRecommended", "sno"))
     End Sub
 
     <Fact>
@@ -167,7 +157,7 @@ Public Class WindowsAccountsTests
                                                              AddHandler item.Click, Sub() asModSaleInvoicePrint.Main_menu(String.Join("|PMS|", "G_BARCODE", "G_BARCODE", "1", "0", "0", "1", "TXT", "", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
                                                              Return item
                                                          End Function)
-        Assert.Equal({"11", "12"}, Column(s, "temp333", "sno"))
-        Assert.Equal({"Alne Pharma"}, Column(s, "Company", "name"))
+        Assert.Equal({"11", "12"}, Values(s, "temp333", "sno"))
+        Assert.Equal({"Alne Pharma"}, Values(s, "Company", "name"))
     End Sub
 End Class

@@ -14,11 +14,7 @@ Public Class WindowsLoanRentalTests
                        ({"W_RAISE", "7302", "WlRaise.rpt", "LoanInterest,LoanInterestDetail,LoanAllotment,Party,district,journal,journaldetail,company,Pcopymaster"}),
                        ({"W_CLUB", "7402", "WlClub.rpt", "LoanInterestClub,LoanInterestClubDetail,LoanInterest,LoanInterestDetail,LoanAllotment,Party,district,Party,company,Pcopymaster"}),
                        ({"W_CLOSER", "7502", "WlCloser.rpt", "LoanAllotment,LoanCloser,Party,district,company,Pcopymaster,Party"})}
-        For Each f In formats
-            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
-        Next
-        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
-            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+        Return FormatsDatabase(formats, False,
             "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'); insert into company(name) values ('Alne Pharma');" &
             "insert into Pcopymaster(Pcopyno, printcopy) values ('1', 1), ('2', 1); insert into district(districtno, districtname) values (1, 'Pune');" &
             "insert into emi(emino) values (1), (2); insert into emidetail(emino) values (1), (1), (2), (2);" &
@@ -45,10 +41,6 @@ Public Class WindowsLoanRentalTests
         Return IO.File.ReadAllText(name)
     End Function
 
-    ''' <summary>The values of column <paramref name="column"/> in the rows of table <paramref name="table"/>.</summary>
-    Private Shared Function Values(listing As String, table As String, column As String) As IEnumerable(Of String)
-        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) r.Single(Function(c) c.StartsWith(column & " = ")).Substring(column.Length + 3))
-    End Function
 
     <Fact>
     Public Sub EmiTextExportListsTheEmiAndItsLines()

@@ -10,17 +10,11 @@ Public Class WindowsPrintTests
     ''' purchase 1 (3 x 80 of 11, 4+1 x 80 of 12), money receipt 1 and journal 1 (a Cr and a Dr line each); each format prints a placeholder report of its tables in ProgramDir.
     ''' In the test process WArea is the folder of the runner (My.Application's), so <paramref name="inProcess"/> names the reports relative to it.</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
-        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
         Dim formats = {({"G_CREDIT_WIN_V7", "3102", "WpCredit.rpt", "Credit,creditdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Doctor"}),
                        ({"G_PUR1_WIN_V7", "2102", "WpPurchase.rpt", "Purchase,Purchasedetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Purreturndetail"}),
                        ({"G_MONEY2_WIN_V7", "1502", "WpMoney.rpt", "Money,Moneydetail,District,Party,Company,Pcopymaster"}),
                        ({"G_JOURNAL1_WIN_V7", "5202", "WpJournal.rpt", "Journal,Journaldetail,District,Party,Company,Pcopymaster"})}
-        For Each f In formats
-            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
-            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
-        Next
-        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
-            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+        Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (201, 'GST Output 12'), (301, 'Cash');" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 201, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
             "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into company(name) values ('Alne Pharma');" &

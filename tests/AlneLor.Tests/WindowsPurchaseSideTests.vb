@@ -9,7 +9,6 @@ Public Class WindowsPurchaseSideTests
     ''' product 11 and one of 12 (reverse-charge purchases 42 and 43, the others 1 and 2); each format prints a placeholder report of its tables in ProgramDir.
     ''' In the test process WArea is the folder of the runner (My.Application's), so <paramref name="inProcess"/> names the reports relative to it.</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
-        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
         Dim formats = {({"G_PUR_RCM_V7", "22202", "WpsPurRcm.rpt", "purchase,purrevchargedetail,Party,Product,Stock,Company,Pcopymaster,Unit,temp3"}),
                        ({"G_CHALLAN_WIN_V7", "2202", "WpsChallan.rpt", "challan,challandetail,Party,Product,Stock,Company,Pcopymaster"}),
                        ({"G_Purorder_WIN_V7", "2402", "WpsPorder.rpt", "companyOrder,CompanyOrderdetail,Party,Product,Stock,Company,Pcopymaster"}),
@@ -19,15 +18,10 @@ Public Class WindowsPurchaseSideTests
                        ({"G_BREAKAGE_WIN_V7", "3802", "WpsBreakage.rpt", "Breakage,Breakagedetail,Party,Product,Stock,Company,Pcopymaster"}),
                        ({"G_GODOWNTRF_WIN_V7", "3902", "WpsGodown.rpt", "StockTransfer,Party,Product,Stock,Company,Pcopymaster"}),
                        ({"G_DEBIT4_WIN_V7", "31302", "WpsDebit.rpt", "Debit,Debitdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata"})}
-        For Each f In formats
-            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
-            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
-        Next
         ' Shortage, surplus and breakage: 1 x 30 of 11 and 2 x 20 of 12, then 1 x 30 and 1 x 20.
         Dim stock As String = String.Concat({"shortage", "surplus", "breakage"}.Select(Function(t) "insert into " & t & "(invno, pcode, Invdate, Gross) values ('1', 101, '2026-04-13', 70), ('2', 101, '2026-04-14', 50);" &
             "insert into " & t & "detail(invno, productPos, pno1, batchno, quantity, rate, amount) values ('1', 1, 11, 'B11', 1, 30, 30), ('1', 2, 12, 'B12', 2, 20, 40), ('2', 1, 11, 'B11', 1, 30, 30), ('2', 2, 12, 'B12', 1, 20, 20);"))
-        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
-            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, 0, 0, 0, 0)")) & ";" &
+        Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 1, 1), (201, 'GST Input 12', 0, 0), (202, 'Purchase GST 12', 0, 0);" &
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 202, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
@@ -60,10 +54,6 @@ Public Class WindowsPurchaseSideTests
         Return IO.File.ReadAllText(file)
     End Function
 
-    ''' <summary>For each row of table <paramref name="table"/> in a listing, the values of <paramref name="columns"/> joined by "/".</summary>
-    Private Shared Function Values(listing As String, table As String, ParamArray columns As String()) As String()
-        Return WindowsPrintTests.Rows(listing, table).Select(Function(r) String.Join("/", columns.Select(Function(c) r.First(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))).ToArray()
-    End Function
 
     <Fact>
     Public Sub ReverseChargePurchaseTextExportHasBothInvoicesTheirLinesAndTaxes()

@@ -8,7 +8,6 @@ Public Class WindowsSaleSideTests
     ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2; pack and transfer 3 on GST5),
     ''' each with its item lines (sizes of pack 2 and transfer 1: 2 of size 1 with an empty QFR, 1 free of size 2); each format prints a placeholder report of its tables in ProgramDir (named relative to the runner's folder when <paramref name="inProcess"/>).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
-        Dim wArea As New Uri(AlneLor.My.MyProject.Application.Info.DirectoryPath & "/")
         Dim formats = {({"G_PACK_FGWOL_WN_V7", "1202", "WsPack.rpt", "pack,packdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Packreturndetail,Doctor"}),
                        ({"G_SALEORDER_WIN_V7", "1302", "WsOrder.rpt", "orderin,orderindetail,Party,Product,Stock,Company,Pcopymaster"}),
                        ({"G_SAMPLE_WIN_V7", "1402", "WsSample.rpt", "Sample,sampledetail,Party,Product,Stock,Company,Pcopymaster,Msr,District"}),
@@ -18,14 +17,9 @@ Public Class WindowsSaleSideTests
                        ({"G_TOUT_FGWOL_WN_V7", "3302", "WsTout.rpt", "Transferout,transferoutdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Toutreturndetail,Doctor"}),
                        ({"G_Replacein_WIN_V7", "3402", "WsRin.rpt", "replacein,replaceindetail,Party,Product,Stock,Company,Pcopymaster"}),
                        ({"G_ReplaceOut_WIN_V7", "3502", "WsRout.rpt", "replaceout,replaceoutdetail,Party,Product,Stock,Company,Pcopymaster"})}
-        For Each f In formats
-            File.WriteAllText(Path.Combine(ProgramDir, f(2)), f(3).Replace(",", vbLf))
-            If inProcess Then f(2) = Uri.UnescapeDataString(wArea.MakeRelativeUri(New Uri(Path.Combine(ProgramDir, f(2)))).ToString())
-        Next
         ' An item line: document, position, product, batch, quantity, free, rate 100, mrp, amount, GST12 (GST5 for document 3).
         Dim lines = Function(cols As String, rows As String()) " (" & cols & ", rate, taxper) values " & String.Join(",", rows.Select(Function(r) "(" & r & ", 100, " & If(r.StartsWith("'3'"), "'GST5'", "'GST12'") & ")")) & ";"
-        Return NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10, customfooter, ProductOrder, InWordsPosition, printcreditadj, hlinestyle, extralines) values " &
-            String.Join(",", formats.Select(Function(f) "('" & f(0) & "', " & f(1) & ", '" & f(2) & "', 0, 0, '0', 0, 0, 0)")) & ";" &
+        Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 0, 0), (201, 'GST Output 12', 0, 0), (301, 'Sales GST 12', 0, 0), (203, 'CGST Out', 0, 0), (204, 'SGST Out', 0, 0);" &
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 301, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%')," &
