@@ -78,4 +78,13 @@ Public Module TestSupport
     Public Function Values(listing As String, table As String, ParamArray columns As String()) As String()
         Return WindowsPrintTests.Rows(listing, table).Select(Function(r) String.Join("/", columns.Select(Function(c) r.First(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))).ToArray()
     End Function
+
+    ''' <summary>The start's command line printing record(s) <paramref name="recno"/> of print format <paramref name="format"/> to device TXT (field 16: <paramref name="oneByOne"/>);
+    ''' the listing in the export named <paramref name="export"/>.</summary>
+    Public Function TextExport(dbFile As String, format As String, recno As String, export As String, Optional oneByOne As String = "") As String
+        Dim file As String = Path.Combine(ProgramDir, export)
+        IO.File.Delete(file)
+        RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", "1", "TXT", "", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN", "", "", "", oneByOne))
+        Return IO.File.ReadAllText(file)
+    End Function
 End Module

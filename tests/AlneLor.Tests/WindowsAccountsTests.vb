@@ -49,18 +49,11 @@ Public Class WindowsAccountsTests
             "insert into companyschemedetail(sno, pno1, quantity, free) values ('1', 21, 10, 1), ('1', 22, 20, 3), ('2', 21, 5, 1), ('2', 22, 50, 10), ('3', 21, 1, 1);")
     End Function
 
-    ''' <summary>The start's command line exporting <paramref name="recno"/> of <paramref name="format"/> as text; the listing in <paramref name="export"/>.</summary>
-    Private Shared Function Text(dbFile As String, format As String, recno As String, export As String) As String
-        Dim file As String = Path.Combine(ProgramDir, export)
-        IO.File.Delete(file)
-        WindowsPrintTests.Print(dbFile, format, recno, "TXT")
-        Return IO.File.ReadAllText(file)
-    End Function
 
 
     <Fact>
     Public Sub VouchersTextExportGivesEachVoucherItsOwnAdjustmentAndAdvanceTax()
-        Dim s As String = Text(Database(), "G_VOUCHER_WIN_V7", "1,2", "VHR-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_VOUCHER_WIN_V7", "1,2", "VHR-1,2.txt")
         Assert.Equal({"1", "2"}, Values(s, "Voucher", "mno"))
         Assert.Equal({"CD-77", ""}, Values(s, "Voucher", "AdjBillno"))
         Assert.Equal({"600", ""}, Values(s, "Voucher", "AdjAmt"))
@@ -75,7 +68,7 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub ReverseChargeVouchersTextExportHasTheirDebitLinesAndTaxPerService()
-        Dim s As String = Text(Database(), "G_Voucher_RCM_V7", "35,36", "VCH-'35','36'.txt")
+        Dim s As String = TextExport(Database(), "G_Voucher_RCM_V7", "35,36", "VCH-'35','36'.txt")
         Assert.Equal({"35", "36"}, Values(s, "Voucher", "mno"))
         Assert.Equal({"35/Dr/1050", "36/Dr/420"}, Values(s, "Voucherdetail", "mno").Zip(Values(s, "Voucherdetail", "acctype"), Function(a, b) a & "/" & b).Zip(Values(s, "Voucherdetail", "dramount"), Function(a, b) a & "/" & b))
         ' 2.5% CGST and 2.5% SGST on each service line of the two vouchers; the purchase line of voucher 35 is left out.
@@ -86,7 +79,7 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub MultiJournalTextExportHasItsLinesAndItsOneAdvanceTaxLine()
-        Dim s As String = Text(Database(), "G_MJOURNAL_WIN_V7", "M-1", "MJRL-M-1.txt")
+        Dim s As String = TextExport(Database(), "G_MJOURNAL_WIN_V7", "M-1", "MJRL-M-1.txt")
         Dim journal As String() = WindowsPrintTests.Rows(s, "Mjournal").Single()
         Assert.Contains("mno = M-1", journal) : Assert.Contains("string4 = Loading", journal) : Assert.Contains("HSNCODE = 9967", journal)
         ' A journal with a single advance tax line once got no tax row at all.
@@ -107,7 +100,7 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub BillCollectionsTextExportHasTheirLinesPartiesSalesmanAndCollector()
-        Dim s As String = Text(Database(), "G_BILLCOLL", "1,2", "BILLCOLLECTION-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_BILLCOLL", "1,2", "BILLCOLLECTION-1,2.txt")
         Assert.Equal({"1/101", "1/102", "2/103", "2/101"}, Values(s, "BillAdjustment", "sno").Zip(Values(s, "BillAdjustment", "pcode"), Function(a, b) a & "/" & b))
         Assert.Equal({"Ravi Medicals", "Cipla Distributors", "Sun Agencies"}, Values(s, "Party", "pname"))
         Assert.Equal({"Ramesh Salesman"}, Values(s, "Salesman", "pname")) : Assert.Equal({"Suresh Collector"}, Values(s, "Collector", "pname"))
@@ -116,7 +109,7 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub CommissionsTextExportHasTheirLines()
-        Dim s As String = Text(Database(), "G_COMMISSION", "1,2", "COMMISSION-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_COMMISSION", "1,2", "COMMISSION-1,2.txt")
         Assert.Equal({"1", "2"}, Values(s, "Commission", "sno"))
         Assert.Equal({"1", "1", "2", "2"}, Values(s, "Commissiondetail", "sno"))
         Assert.Equal({"Tablets"}, Values(s, "Group", "groupname")) : Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
@@ -124,7 +117,7 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub ClaimsTextExportHasTheirLines()
-        Dim s As String = Text(Database(), "G_CLAIM", "1,2", "CLAIM-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_CLAIM", "1,2", "CLAIM-1,2.txt")
         Assert.Equal({"1", "2"}, Values(s, "Claim", "Claimno"))
         Assert.Equal({"1", "1", "2", "2"}, Values(s, "Claimdetail", "Claimno"))
         Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
@@ -132,14 +125,14 @@ Public Class WindowsAccountsTests
 
     <Fact>
     Public Sub SchemeCircularsTextExportHasTheirProducts()
-        Dim s As String = Text(Database(), "G_SCHEMECIRCULAR", "1,2", "SCHEMECIRCULAR-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_SCHEMECIRCULAR", "1,2", "SCHEMECIRCULAR-1,2.txt")
         Assert.Equal({"April scheme", "May scheme"}, Values(s, "companyscheme", "header"))
         Assert.Equal({"1/21/10/1", "1/22/20/3", "2/21/5/1", "2/22/50/10"}, WindowsPrintTests.Rows(s, "companyschemedetail").Select(Function(r) String.Join("/", {"sno", "pno1", "quantity", "free"}.Select(Function(c) r.Single(Function(x) x.StartsWith(c & " = ")).Substring(c.Length + 3)))))
     End Sub
 
     <Fact>
     Public Sub PrescriptionTextExportHasItsDiagnosesMedicinesAndFee()
-        Dim s As String = Text(Database(), "G_PRESCRIPTION", "P1", "Pres-P1.txt")
+        Dim s As String = TextExport(Database(), "G_PRESCRIPTION", "P1", "Pres-P1.txt")
         Dim p As String() = WindowsPrintTests.Rows(s, "doctorprescription").Single()
         Assert.Contains("sno = P1", p) : Assert.Contains("MNo = 9", p) : Assert.Contains("MAmt = 300", p)
         ' The diagnoses one a line, in the one row written to Temp4.

@@ -33,25 +33,18 @@ Public Class WindowsLoanRentalTests
             "insert into LoanInterestClub(srno) values ('1'), ('2'); insert into LoanInterestClubDetail(srno) values ('1'), ('1'), ('2'), ('2');")
     End Function
 
-    ''' <summary>Prints record(s) <paramref name="recno"/> of <paramref name="format"/> to TXT from the command line (field 16 <paramref name="oneByOne"/>); the listing in the export named <paramref name="file"/>.</summary>
-    Private Shared Function Export(format As String, recno As String, file As String, Optional oneByOne As String = "") As String
-        Dim name As String = Path.Combine(ProgramDir, file)
-        IO.File.Delete(name)
-        RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", "1", "TXT", "", "x", "admin", ConnectionFor(Database()), "/tmp", "PRN", "", "", "", oneByOne))
-        Return IO.File.ReadAllText(name)
-    End Function
 
 
     <Fact>
     Public Sub EmiTextExportListsTheEmiAndItsLines()
-        Dim s As String = Export("W_EMI", "2", "EMI-2.txt")
+        Dim s As String = TextExport(Database(), "W_EMI", "2", "EMI-2.txt")
         Assert.Equal({"2"}, Values(s, "emi", "emino")) : Assert.Equal({"2", "2"}, Values(s, "emidetail", "emino"))
         Assert.Equal({"1"}, Values(s, "Pcopymaster", "Pcopyno"))
     End Sub
 
     <Fact>
     Public Sub CommitmentTextExportListsBothCommitmentsAndTheirLines()
-        Dim s As String = Export("W_COMMTT", "1,2", "CommitmentInfo-1,2.txt")
+        Dim s As String = TextExport(Database(), "W_COMMTT", "1,2", "CommitmentInfo-1,2.txt")
         Assert.Equal({"1", "2"}, Values(s, "commtt", "CommttNo")) : Assert.Equal({"1", "1", "2", "2"}, Values(s, "commttdetail", "CommttNo"))
     End Sub
 
@@ -59,7 +52,7 @@ Public Class WindowsLoanRentalTests
     Public Sub LrDispatchOneByOneExportsEachDispatchInItsOwnFile()
         Dim second As String = Path.Combine(ProgramDir, "LrDisPatch-2.txt")
         File.Delete(second)
-        Dim s As String = Export("W_LR", "1,2", "LrDisPatch-1.txt", oneByOne:="1")
+        Dim s As String = TextExport(Database(), "W_LR", "1,2", "LrDisPatch-1.txt", oneByOne:="1")
         Assert.Equal({"1"}, Values(s, "LR", "sno")) : Assert.Equal({"1", "1"}, Values(s, "LRdetail", "sno"))
         Assert.Equal({"Sale/S1", "Sale/S2", "transferout/T1"}, Values(s, "SaleTout", "EntryType").Zip(Values(s, "SaleTout", "invno"), Function(t, n) t & "/" & n))
         Assert.Equal({"2", "2"}, Values(File.ReadAllText(second), "LRdetail", "sno"))
@@ -67,51 +60,51 @@ Public Class WindowsLoanRentalTests
 
     <Fact>
     Public Sub PartyInventoryTextExportListsTheInventoryAndItsTransitInvoices()
-        Dim s As String = Export("W_INV", "1", "PartyInventory-1.txt")
+        Dim s As String = TextExport(Database(), "W_INV", "1", "PartyInventory-1.txt")
         Assert.Equal({"1"}, Values(s, "Inventory", "Inventoryno")) : Assert.Equal({"1", "1"}, Values(s, "Inventorydetail", "Inventoryno"))
         Assert.Equal({"S1"}, Values(s, "TransitSale", "invno")) : Assert.Equal({"T1"}, Values(s, "TransitTout", "invno"))
     End Sub
 
     <Fact>
     Public Sub LetterToBankTextExportListsTheLetterAndItsLines()
-        Dim s As String = Export("W_BANK", "2", "LetterToBank-2.txt")
+        Dim s As String = TextExport(Database(), "W_BANK", "2", "LetterToBank-2.txt")
         Assert.Equal({"2"}, Values(s, "bankcopy", "sno")) : Assert.Equal({"2", "2"}, Values(s, "bankcopydetail", "sno"))
     End Sub
 
     <Fact>
     Public Sub RentalBillTextExportListsTheBillAndItsLines()
-        Dim s As String = Export("W_RENT", "2", "RentalBilling-2.txt")
+        Dim s As String = TextExport(Database(), "W_RENT", "2", "RentalBilling-2.txt")
         Assert.Equal({"2"}, Values(s, "PropertyBill", "sno")) : Assert.Equal({"2"}, Values(s, "PropertyBillProductDetails", "sno"))
         Assert.Equal({"2", "2"}, Values(s, "PropertyBillDetails", "sno"))
     End Sub
 
     <Fact>
     Public Sub VoucherClearDateTextExportListsTheClearingAndTheCrAndDrLinesWithTheirParties()
-        Dim s As String = Export("W_CLEAR", "1", "VoucherClearDate-1.txt")
+        Dim s As String = TextExport(Database(), "W_CLEAR", "1", "VoucherClearDate-1.txt")
         Assert.Equal({"1"}, Values(s, "Clear", "sno")) : Assert.Equal({"1", "1"}, Values(s, "Cleardetail", "sno"))
         Assert.Equal({"Ravi Medicals"}, Values(s, "moneydetail", "pname")) : Assert.Equal({"Cipla Distributors"}, Values(s, "voucherdetail", "pname"))
     End Sub
 
     <Fact>
     Public Sub LoanAllotmentTextExportListsTheLoan()
-        Assert.Equal({"2"}, Values(Export("W_ALLOT", "2", "LoanAllotment-2.txt"), "LoanAllotment", "LoanID"))
+        Assert.Equal({"2"}, Values(TextExport(Database(), "W_ALLOT", "2", "LoanAllotment-2.txt"), "LoanAllotment", "LoanID"))
     End Sub
 
     <Fact>
     Public Sub LoanInterestRaiseTextExportListsBothRaisesAndTheirLines()
-        Dim s As String = Export("W_RAISE", "1,2", "LoanInterestRaise-1,2.txt")
+        Dim s As String = TextExport(Database(), "W_RAISE", "1,2", "LoanInterestRaise-1,2.txt")
         Assert.Equal({"1", "2"}, Values(s, "LoanInterest", "srno")) : Assert.Equal({"1", "1", "2", "2"}, Values(s, "LoanInterestDetail", "srno"))
     End Sub
 
     <Fact>
     Public Sub LoanInterestClubTextExportListsTheClubAndItsLines()
-        Dim s As String = Export("W_CLUB", "2", "LoanClub-2.txt")
+        Dim s As String = TextExport(Database(), "W_CLUB", "2", "LoanClub-2.txt")
         Assert.Equal({"2"}, Values(s, "LoanInterestClub", "srno")) : Assert.Equal({"2", "2"}, Values(s, "LoanInterestClubDetail", "srno"))
     End Sub
 
     <Fact>
     Public Sub LoanCloserTextExportListsTheLoanAndItsClosing()
-        Dim s As String = Export("W_CLOSER", "2", "LoanCloser-2.txt")
+        Dim s As String = TextExport(Database(), "W_CLOSER", "2", "LoanCloser-2.txt")
         Assert.Equal({"2"}, Values(s, "LoanAllotment", "LoanID")) : Assert.Equal({"2"}, Values(s, "LoanCloser", "CloseID"))
     End Sub
 
@@ -122,22 +115,20 @@ Public Class WindowsLoanRentalTests
         Dim db As String = Database()
         WindowsPrintTests.Print(db, "W_LR", "1", "TXT")
         For Each f In {({"W_INV", "PartyInventory-1.txt", "Inventory"}), ({"W_RENT", "RentalBilling-1.txt", "PropertyBill"}), ({"W_CLEAR", "VoucherClearDate-1.txt", "Clear"})}
-            File.Delete(Path.Combine(ProgramDir, f(1)))
-            WindowsPrintTests.Print(db, f(0), "1", "TXT")
-            Assert.Single(WindowsPrintTests.Rows(File.ReadAllText(Path.Combine(ProgramDir, f(1))), f(2)))
+            Assert.Single(WindowsPrintTests.Rows(TextExport(db, f(0), "1", f(1)), f(2)))
         Next
         Assert.Equal({"1"}, Values(File.ReadAllText(lr), "LR", "sno"))
     End Sub
 
     <Fact>
     Public Sub VoucherClearDateListsThePartyMaster()
-        Assert.Equal({"Ravi Medicals", "Cipla Distributors"}, Values(Export("W_CLEAR", "1", "VoucherClearDate-1.txt"), "party", "pname"))
+        Assert.Equal({"Ravi Medicals", "Cipla Distributors"}, Values(TextExport(Database(), "W_CLEAR", "1", "VoucherClearDate-1.txt"), "party", "pname"))
     End Sub
 
     <Fact>
     Public Sub LoanAndClearDatePrintsHoldOnlyTheCopiesAskedFor()
         For Each f In {({"W_CLEAR", "VoucherClearDate-1.txt"}), ({"W_ALLOT", "LoanAllotment-1.txt"}), ({"W_RAISE", "LoanInterestRaise-1.txt"}), ({"W_CLUB", "LoanClub-1.txt"}), ({"W_CLOSER", "LoanCloser-1.txt"})}
-            Assert.Equal({"1"}, Values(Export(f(0), "1", f(1)), "Pcopymaster", "Pcopyno"))
+            Assert.Equal({"1"}, Values(TextExport(Database(), f(0), "1", f(1)), "Pcopymaster", "Pcopyno"))
         Next
     End Sub
 End Class

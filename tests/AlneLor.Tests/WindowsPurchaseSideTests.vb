@@ -46,18 +46,11 @@ Public Class WindowsPurchaseSideTests
             "('1', 1, 1, 11, 'B11', 1, 0, 100, 0, 150, 100, 'GST12', 'R', '', 0, 0, 0, 0), ('1', 2, 2, 12, 'B12', 3, 0, 50, 0, 140, 150, 'GST12', 'R', '', 0, 0, 0, 0), ('2', 1, 1, 11, 'B11', 1, 0, 100, 0, 150, 100, 'GST12', 'R', '', 0, 0, 0, 0), ('2', 2, 2, 12, 'B12', 1, 0, 20, 0, 140, 20, 'GST12', 'R', '', 0, 0, 0, 0);")
     End Function
 
-    ''' <summary>Prints records <paramref name="recno"/> of format <paramref name="format"/> to device TXT from the command line; the text export <paramref name="name"/>.txt.</summary>
-    Private Shared Function Export(format As String, recno As String, name As String) As String
-        Dim file As String = Path.Combine(ProgramDir, name & ".txt")
-        IO.File.Delete(file)
-        WindowsPrintTests.Print(Database(), format, recno, "TXT")
-        Return IO.File.ReadAllText(file)
-    End Function
 
 
     <Fact>
     Public Sub ReverseChargePurchaseTextExportHasBothInvoicesTheirLinesAndTaxes()
-        Dim s As String = Export("G_PUR_RCM_V7", "42,43", "PUR-'42','43'")
+        Dim s As String = TextExport(Database(), "G_PUR_RCM_V7", "42,43", "PUR-'42','43'.txt")
         Assert.Equal({"RC-42", "RC-43"}, Values(s, "purchase", "invno"))
         Assert.Equal({"42/11/2", "42/12/3", "43/11/1", "43/12/2"}, Values(s, "purrevchargedetail", "sno", "pno1", "quantity"))
         ' Each line's 12% from temp4, each invoice's tax account totals in temp3.
@@ -67,7 +60,7 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub ChallanTextExportHasBothChallansWithPartyLinesAndTaxTotals()
-        Dim s As String = Export("G_CHALLAN_WIN_V7", "1,2", "CHL-'1','2'")
+        Dim s As String = TextExport(Database(), "G_CHALLAN_WIN_V7", "1,2", "CHL-'1','2'.txt")
         Assert.Equal({"1/102/Pune/560/67.2", "2/102/Pune/640/76.8"}, Values(s, "challan", "sno", "pcode", "districtname", "TotalOnTaxAmt", "TotalTaxAmt"))
         Assert.Equal({"1/11/3", "1/12/4", "2/11/5", "2/12/3"}, Values(s, "challandetail", "sno", "pno1", "qtybilled"))
         Assert.Equal({"240|PMS|28.8|PMS|12", "320|PMS|38.4|PMS|12", "400|PMS|48|PMS|12", "240|PMS|28.8|PMS|12"}, Values(s, "challandetail", "string1"))
@@ -100,14 +93,14 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub GodownTransferTextExportHasBothTransfersLines()
-        Dim s As String = Export("G_GODOWNTRF_WIN_V7", "1,2", "StockTransfer-1,2")
+        Dim s As String = TextExport(Database(), "G_GODOWNTRF_WIN_V7", "1,2", "StockTransfer-1,2.txt")
         Assert.Equal({"1/11/6/1/2", "1/12/2/1/2", "2/11/1/2/1", "2/12/2/2/1"}, Values(s, "StockTransfer", "TransferNo", "pno1", "quantity", "fromgno", "togno"))
         Assert.Equal({"Paracip 500", "Azee 250"}, Values(s, "Product", "pname"))
     End Sub
 
     <Fact>
     Public Sub DebitNoteTextExportHasBothNotesWithTheirLinesAndTaxTotals()
-        Dim s As String = Export("G_DEBIT4_WIN_V7", "1,2", "DBT-'1','2'")
+        Dim s As String = TextExport(Database(), "G_DEBIT4_WIN_V7", "1,2", "DBT-'1','2'.txt")
         Assert.Equal({"1/102/250/30", "2/102/120/14.4"}, Values(s, "Debit", "creditno", "pcode", "TotalOnTaxAmt", "TotalTaxAmt"))
         Assert.Equal({"1/11/100|PMS|12|PMS|12", "1/12/150|PMS|18|PMS|12", "2/11/100|PMS|12|PMS|12", "2/12/20|PMS|2.4|PMS|12"}, Values(s, "Debitdetail", "creditno", "pno1", "string1"))
     End Sub
@@ -122,7 +115,7 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub CompanyOrderTextExportHasBothOrdersWithTheirLines()
-        Dim s As String = Export("G_Purorder_WIN_V7", "1,2", "PORDER-1,2")
+        Dim s As String = TextExport(Database(), "G_Purorder_WIN_V7", "1,2", "PORDER-1,2.txt")
         Assert.Equal({"PO-1/Ravi Medicals/450/54", "PO-2/Ravi Medicals/250/30"}, Values(s, "companyOrder", "invno", "SalesPerson", "TotalOnTaxAmt", "TotalTaxAmt"))
         ' The lines of both orders, not only the first order's (a list of numbers went whole into Val()).
         Assert.Equal({"1/11/10/200|PMS|24|PMS|12", "1/12/5/250|PMS|30|PMS|12", "2/11/5/100|PMS|12|PMS|12", "2/12/3/150|PMS|18|PMS|12"}, Values(s, "CompanyOrderdetail", "sno", "pno1", "quantity", "string1"))
@@ -130,7 +123,7 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub ShortageTextExportHasBothShortagesWithTheirLines()
-        Dim s As String = Export("G_SHORTAGE_WIN_V7", "1,2", "SHRT-1,2")
+        Dim s As String = TextExport(Database(), "G_SHORTAGE_WIN_V7", "1,2", "SHRT-1,2.txt")
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Shortage", "invno", "pcode", "Gross"))
         ' The variety subquery put the whole list into Val(), which failed the detail query.
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Shortagedetail", "invno", "pno1", "quantity", "amount"))
@@ -138,7 +131,7 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub SurplusTextExportHasBothSurplusesWithTheirLines()
-        Dim s As String = Export("G_SURPLUS_WIN_V7", "1,2", "SUR-1,2")
+        Dim s As String = TextExport(Database(), "G_SURPLUS_WIN_V7", "1,2", "SUR-1,2.txt")
         ' Not only the first number of the list.
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Surplus", "invno", "pcode", "Gross"))
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Surplusdetail", "invno", "pno1", "quantity", "amount"))
@@ -146,7 +139,7 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub BreakageTextExportHasBothBreakagesWithTheirLines()
-        Dim s As String = Export("G_BREAKAGE_WIN_V7", "1,2", "BRK-1,2")
+        Dim s As String = TextExport(Database(), "G_BREAKAGE_WIN_V7", "1,2", "BRK-1,2.txt")
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Breakage", "invno", "pcode", "Gross"))
         ' The variety subquery put the whole list into Val(), which failed the detail query.
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Breakagedetail", "invno", "pno1", "quantity", "amount"))

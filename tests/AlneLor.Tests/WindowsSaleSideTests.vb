@@ -47,13 +47,6 @@ Public Class WindowsSaleSideTests
             "insert into replaceoutdetail" & lines("invno, AutoInc, pno1, batchno, quantity, freequantity, mrp, amount", {"1, 1, 11, 'B11', 3, 0, 150, 300", "1, 2, 12, 'B12', 2, 0, 140, 200", "2, 1, 11, 'B11', 2, 0, 150, 200"}))
     End Function
 
-    ''' <summary>Prints <paramref name="recno"/> of <paramref name="format"/> to a TXT export named <paramref name="export"/> in ProgramDir; its listing.</summary>
-    Private Shared Function TextExport(format As String, recno As String, export As String) As String
-        export = Path.Combine(ProgramDir, export)
-        File.Delete(export)
-        WindowsPrintTests.Print(Database(), format, recno, "TXT")
-        Return File.ReadAllText(export)
-    End Function
 
     ''' <summary>The value of column <paramref name="column"/> in a row.</summary>
     Private Shared Function Cell(row As String(), column As String) As String
@@ -73,7 +66,7 @@ Public Class WindowsSaleSideTests
 
     <Fact>
     Public Sub PackTextExportHasBothPacksWithTheirTaxTotalsAndItemLines()
-        Dim s As String = TextExport("G_PACK_FGWOL_WN_V7", "1,2", "PACK-'1','2'.txt")
+        Dim s As String = TextExport(Database(), "G_PACK_FGWOL_WN_V7", "1,2", "PACK-'1','2'.txt")
         Dim pack = WindowsPrintTests.Rows(s, "pack")
         ' 12% on 2 x 100 and 1 x 100 (the free unit untaxed); on 1 x 100 and 1 x 100.
         Assert.Equal({"1", "2"}, Col(pack, "invno"))
@@ -95,23 +88,23 @@ Public Class WindowsSaleSideTests
 
     <Fact>
     Public Sub PackAndTransferOutCountASizeRowWithAnEmptyQfrAsQuantity()
-        Dim pack As String() = WindowsPrintTests.Rows(TextExport("G_PACK_FGWOL_WN_V7", "2", "PACK-'2'.txt"), "packdetail")(0)
+        Dim pack As String() = WindowsPrintTests.Rows(TextExport(Database(), "G_PACK_FGWOL_WN_V7", "2", "PACK-'2'.txt"), "packdetail")(0)
         Assert.Equal("2/0", Cell(pack, "UV1") & "/" & Cell(pack, "FUV1"))
-        Dim tout As String() = WindowsPrintTests.Rows(TextExport("G_TOUT_FGWOL_WN_V7", "1", "TOUT-'1'.txt"), "transferoutdetail")(0)
+        Dim tout As String() = WindowsPrintTests.Rows(TextExport(Database(), "G_TOUT_FGWOL_WN_V7", "1", "TOUT-'1'.txt"), "transferoutdetail")(0)
         Assert.Equal("2/0", Cell(tout, "UV1") & "/" & Cell(tout, "FUV1"))
     End Sub
 
     <Fact>
     Public Sub PackAndTransferOutListEachItemOnceUnderATwoPartTaxPlan()
-        Dim pack = WindowsPrintTests.Rows(TextExport("G_PACK_FGWOL_WN_V7", "3", "PACK-'3'.txt"), "packdetail")
+        Dim pack = WindowsPrintTests.Rows(TextExport(Database(), "G_PACK_FGWOL_WN_V7", "3", "PACK-'3'.txt"), "packdetail")
         Assert.Equal({"11/CGST 2.5%", "12/CGST 2.5%"}, pack.Select(Function(r) Cell(r, "pno1") & "/" & Cell(r, "TaxPrintname")))
-        Dim tout = WindowsPrintTests.Rows(TextExport("G_TOUT_FGWOL_WN_V7", "3", "TOUT-'3'.txt"), "transferoutdetail")
+        Dim tout = WindowsPrintTests.Rows(TextExport(Database(), "G_TOUT_FGWOL_WN_V7", "3", "TOUT-'3'.txt"), "transferoutdetail")
         Assert.Equal({"11/CGST 2.5%", "12/CGST 2.5%"}, tout.Select(Function(r) Cell(r, "pno1") & "/" & Cell(r, "TaxPrintname")))
     End Sub
 
     <Fact>
     Public Sub SaleOrderTextExportHasBothOrdersAndAllTheirLines()
-        Dim s As String = TextExport("G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
         Dim order = WindowsPrintTests.Rows(s, "orderin")
         Assert.Equal({"SO-1", "SO-2"}, Col(order, "invno"))
         Assert.Equal({"500.00", "600.00"}, Col(order, "AccOnAmt")) : Assert.Equal({"60.00", "72.00"}, Col(order, "AccTax"))
@@ -122,7 +115,7 @@ Public Class WindowsSaleSideTests
 
     <Fact>
     Public Sub SampleTextExportHasBothSamplesEachCountingItsOwnPrint()
-        Dim s As String = TextExport("G_SAMPLE_WIN_V7", "1,2", "SAMP-'1','2'.txt")
+        Dim s As String = TextExport(Database(), "G_SAMPLE_WIN_V7", "1,2", "SAMP-'1','2'.txt")
         Dim sample = WindowsPrintTests.Rows(s, "Sample")
         Assert.Equal({"1", "2"}, Col(sample, "invno"))
         Assert.Equal({"1", "1"}, Col(sample, "printcopy"))
@@ -146,21 +139,21 @@ Public Class WindowsSaleSideTests
 
     <Fact>
     Public Sub HoldTextExportHasTheHoldAndItsLines()
-        Dim s As String = TextExport("G_HOLD_WIN_V7", "1", "HOLD-1.txt")
+        Dim s As String = TextExport(Database(), "G_HOLD_WIN_V7", "1", "HOLD-1.txt")
         Assert.Contains("Gross = 700", WindowsPrintTests.Rows(s, "hold").Single())
         Assert.Equal({"4", "3"}, Col(WindowsPrintTests.Rows(s, "holddetail"), "quantity"))
     End Sub
 
     <Fact>
     Public Sub ReleaseTextExportHasBothReleasesAndAllTheirLines()
-        Dim s As String = TextExport("G_release_WIN_V7", "1,2", "REL-1,2.txt")
+        Dim s As String = TextExport(Database(), "G_release_WIN_V7", "1,2", "REL-1,2.txt")
         Assert.Equal({"500", "200"}, Col(WindowsPrintTests.Rows(s, "release"), "Gross"))
         Assert.Equal({"1/2", "1/3", "2/2"}, WindowsPrintTests.Rows(s, "releasedetail").Select(Function(r) Cell(r, "invno") & "/" & Cell(r, "quantity")))
     End Sub
 
     <Fact>
     Public Sub TransferOutTextExportHasBothTransfersTheirSalesmanTotalsAndLines()
-        Dim s As String = TextExport("G_TOUT_FGWOL_WN_V7", "1,2", "TOUT-'1','2'.txt")
+        Dim s As String = TextExport(Database(), "G_TOUT_FGWOL_WN_V7", "1,2", "TOUT-'1','2'.txt")
         Dim tout = WindowsPrintTests.Rows(s, "Transferout")
         Assert.Equal({"1", "2"}, Col(tout, "invno"))
         Assert.Equal({"400.00", "100.00"}, Col(tout, "AccOnAmt")) : Assert.Equal({"48.00", "12.00"}, Col(tout, "AccTax"))
