@@ -6,7 +6,7 @@ Imports AlneLor
 
 ''' <summary>Windows printing (WindowsPrintingCustom) of the credit note, purchase, money receipt and journal: from the start's command line and from the menu window.</summary>
 Public Class WindowsPrintTests
-    ''' <summary>Customer 101, supplier 102, cash 301, tax account 201 of GST12 (12%), products 11 and 12; credit note 3 (2 x 100 of 11, 1 x 100 of 12, with their size rows),
+    ''' <summary>Customer 101, supplier 102, cash 301, GST12 = CGST 6% (account 201) + SGST 6% (202), products 11 and 12; credit note 3 (2 x 100 of 11, 1 x 100 of 12, with their size rows),
     ''' purchase 1 (3 x 80 of 11, 4+1 x 80 of 12), money receipt 1 and journal 1 (a Cr and a Dr line each); each format prints a placeholder report of its tables in ProgramDir.
     ''' In the test process WArea is the folder of the runner (My.Application's), so <paramref name="inProcess"/> names the reports relative to it.</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
@@ -15,8 +15,8 @@ Public Class WindowsPrintTests
                        ({"G_MONEY2_WIN_V7", "1502", "WpMoney.rpt", "Money,Moneydetail,District,Party,Company,Pcopymaster"}),
                        ({"G_JOURNAL1_WIN_V7", "5202", "WpJournal.rpt", "Journal,Journaldetail,District,Party,Company,Pcopymaster"})}
         Return FormatsDatabase(formats, inProcess,
-            "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (201, 'GST Output 12'), (301, 'Cash');" &
-            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 201, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
+            "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (201, 'CGST Output 6'), (202, 'SGST Output 6'), (301, 'Cash');" &
+            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 201, 6, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 6%'), ('GST12', 202, 201, 6, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 6%');" &
             "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into company(name) values ('Alne Pharma');" &
             "insert into Credit(creditno, pcode, Creditdate, Gross) values ('3', 101, '2026-04-10', 336);" &
             "insert into creditdetail(creditno, AutoInc, pno1, batchno, quantity, quantityfree, rate, rate1, rate2, mrp, amount, taxtype, status, scheme, discount, discountper, orgrate) values " &
@@ -83,9 +83,9 @@ Public Class WindowsPrintTests
         Using p As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             text = Regex.Replace(p.StandardOutput.ReadToEnd(), "\s", "")
         End Using
-        ' The note with its tax account's totals: 12% on 2 x 100 and 1 x 100.
-        Assert.Matches("TableCredit\(1rows\)1:.*creditno=3;.*Accname=GSTOutput12;AccOnAmt=300;AccTax=36;TotalOnTaxAmt=300;TotalTaxAmt=36;", text)
-        Assert.Matches("Tablecreditdetail\(2rows\)1:.*?AutoInc=1;.*?pno1=11;.*?Taxpercent=12;TaxPrintname=GST12%;.*?string1=200\|PMS\|24\|PMS\|12;.*?2:.*?AutoInc=2;.*?pno1=12;.*?string1=100\|PMS\|12\|PMS\|12;", text)
+        ' The note with its tax accounts' totals: 6% + 6% on 2 x 100 and 1 x 100; each line once, with the plan's first part.
+        Assert.Matches("TableCredit\(1rows\)1:.*creditno=3;.*Accname=CGSTOutput6SGSTOutput6;AccOnAmt=300300;AccTax=1818;TotalOnTaxAmt=600;TotalTaxAmt=36;", text)
+        Assert.Matches("Tablecreditdetail\(2rows\)1:.*?AutoInc=1;.*?pno1=11;.*?Taxpercent=6;TaxPrintname=CGST6%;.*?string1=200\|PMS\|12\|PMS\|6;.*?2:.*?AutoInc=2;.*?pno1=12;.*?string1=100\|PMS\|6\|PMS\|6;", text)
         ' Each size row is paired with its detail line.
         Assert.Matches("TableSizedata\(2rows\)1:.*?Autono=1;.*?RecPos=1;.*?2:.*?Autono=2;.*?RecPos=2;", text)
     End Sub
@@ -102,9 +102,9 @@ Public Class WindowsPrintTests
     Public Sub PurchaseEntryMenuItemPreviewsThePurchaseWithItsTaxes()
         Dim s As String = Menu(Database(True), Function(m) m.PurchaseEntryToolStripMenuItem)
         Dim purchase As String() = Rows(s, "Purchase").Single()
-        ' 12% on 3 x 80 and 4 x 80; the free unit is not taxed.
+        ' 6% + 6% on 3 x 80 and 4 x 80; the free unit is not taxed.
         Assert.Contains("invno = CD-77", purchase)
-        Assert.Contains("AccOnAmt = 560.00", purchase) : Assert.Contains("AccTax = 67.20", purchase) : Assert.Contains("TotalTaxAmt = 67.2", purchase)
+        Assert.Contains("AccOnAmt = 560.00" & vbCr & "560.00", purchase) : Assert.Contains("AccTax = 33.60" & vbCr & "33.60", purchase) : Assert.Contains("TotalTaxAmt = 67.2", purchase)
         Assert.Equal({"pno1 = 11", "pno1 = 12"}, Rows(s, "Purchasedetail").Select(Function(r) r.Single(Function(c) c.StartsWith("pno1 = "))))
     End Sub
 

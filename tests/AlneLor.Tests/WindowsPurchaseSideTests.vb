@@ -5,7 +5,7 @@ Imports AlneLor
 ''' <summary>Windows printing (WindowsPrintingCustom) of the purchase-side and stock documents: reverse-charge purchase, challan, company order, transfer in,
 ''' shortage, surplus, breakage, godown transfer and debit note, from the start's command line and from the menu window.</summary>
 Public Class WindowsPurchaseSideTests
-    ''' <summary>Customer 101, supplier 102, tax account 201 of GST12 (12%) posted to 202, products 11 and 12, copies 1 and 2; two documents of each kind, each with a line of
+    ''' <summary>Customer 101, supplier 102, GST12 = CGST 6% (account 201) + SGST 6% (203) posted to 202, products 11 and 12, copies 1 and 2; two documents of each kind, each with a line of
     ''' product 11 and one of 12 (reverse-charge purchases 42 and 43, the others 1 and 2); each format prints a placeholder report of its tables in ProgramDir.
     ''' In the test process WArea is the folder of the runner (My.Application's), so <paramref name="inProcess"/> names the reports relative to it.</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
@@ -22,9 +22,9 @@ Public Class WindowsPurchaseSideTests
         Dim stock As String = String.Concat({"shortage", "surplus", "breakage"}.Select(Function(t) "insert into " & t & "(invno, pcode, Invdate, Gross) values ('1', 101, '2026-04-13', 70), ('2', 101, '2026-04-14', 50);" &
             "insert into " & t & "detail(invno, productPos, pno1, batchno, quantity, rate, amount) values ('1', 1, 11, 'B11', 1, 30, 30), ('1', 2, 12, 'B12', 2, 20, 40), ('2', 1, 11, 'B11', 1, 30, 30), ('2', 2, 12, 'B12', 1, 20, 20);"))
         Return FormatsDatabase(formats, inProcess,
-            "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 1, 1), (201, 'GST Input 12', 0, 0), (202, 'Purchase GST 12', 0, 0);" &
+            "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 1, 1), (201, 'CGST Input 6', 0, 0), (202, 'Purchase GST 12', 0, 0), (203, 'SGST Input 6', 0, 0);" &
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
-            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 202, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%');" &
+            "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 202, 6, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 6%'), ('GST12', 203, 202, 6, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 6%');" &
             "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
             "insert into Purchase(sno, invno, pcode, Invdate, Gross) values ('42', 'RC-42', 102, '2026-04-07', 500), ('43', 'RC-43', 102, '2026-04-08', 300);" &
             "insert into purrevchargedetail(sno, invtype, productPos, pno1, batchno, quantity, freequantity, purchaserate, mrp, total, Taxplan, discountamount, discountper) values " &
@@ -53,17 +53,17 @@ Public Class WindowsPurchaseSideTests
         Dim s As String = TextExport(Database(), "G_PUR_RCM_V7", "42,43", "PUR-'42','43'.txt")
         Assert.Equal({"RC-42", "RC-43"}, Values(s, "purchase", "invno"))
         Assert.Equal({"42/11/2", "42/12/3", "43/11/1", "43/12/2"}, Values(s, "purrevchargedetail", "sno", "pno1", "quantity"))
-        ' Each line's 12% from temp4, each invoice's tax account totals in temp3.
-        Assert.Equal({"200|PMS|24|PMS|12", "300|PMS|36|PMS|12", "100|PMS|12|PMS|12", "200|PMS|24|PMS|12"}, Values(s, "purrevchargedetail", "string1"))
-        Assert.Equal({"42/GST Input 12/500/60", "43/GST Input 12/300/36"}, Values(s, "temp3", "invno", "Accname", "TotalOnTaxAmt", "TotalTaxAmt"))
+        ' Each line's first 6% from temp4, each invoice's tax account totals in temp3.
+        Assert.Equal({"200|PMS|12|PMS|6", "300|PMS|18|PMS|6", "100|PMS|6|PMS|6", "200|PMS|12|PMS|6"}, Values(s, "purrevchargedetail", "string1"))
+        Assert.Equal({"42/CGST Input 6" & vbCr & "SGST Input 6/1000/60", "43/CGST Input 6" & vbCr & "SGST Input 6/600/36"}, Values(s, "temp3", "invno", "Accname", "TotalOnTaxAmt", "TotalTaxAmt"))
     End Sub
 
     <Fact>
     Public Sub ChallanTextExportHasBothChallansWithPartyLinesAndTaxTotals()
         Dim s As String = TextExport(Database(), "G_CHALLAN_WIN_V7", "1,2", "CHL-'1','2'.txt")
-        Assert.Equal({"1/102/Pune/560/67.2", "2/102/Pune/640/76.8"}, Values(s, "challan", "sno", "pcode", "districtname", "TotalOnTaxAmt", "TotalTaxAmt"))
+        Assert.Equal({"1/102/Pune/1120/67.2", "2/102/Pune/1280/76.8"}, Values(s, "challan", "sno", "pcode", "districtname", "TotalOnTaxAmt", "TotalTaxAmt"))
         Assert.Equal({"1/11/3", "1/12/4", "2/11/5", "2/12/3"}, Values(s, "challandetail", "sno", "pno1", "qtybilled"))
-        Assert.Equal({"240|PMS|28.8|PMS|12", "320|PMS|38.4|PMS|12", "400|PMS|48|PMS|12", "240|PMS|28.8|PMS|12"}, Values(s, "challandetail", "string1"))
+        Assert.Equal({"240|PMS|14.4|PMS|6", "320|PMS|19.2|PMS|6", "400|PMS|24|PMS|6", "240|PMS|14.4|PMS|6"}, Values(s, "challandetail", "string1"))
         Assert.Contains("Cipla Distributors", Values(s, "Party", "pname"))
     End Sub
 
@@ -76,8 +76,8 @@ Public Class WindowsPurchaseSideTests
         Using p As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & pdf & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             text = Regex.Replace(p.StandardOutput.ReadToEnd(), "\s", "")
         End Using
-        Assert.Matches("TableTransferin\(2rows\)1:.*?invno=TI-1;.*?Accname=GSTInput12;AccOnAmt=700.00;AccTax=84.00;.*?2:.*?invno=TI-2;.*?AccOnAmt=380.00;AccTax=45.60;", text)
-        Assert.Matches("TableTransferindetail\(4rows\)1:.*?pno1=11;.*?sno=1;.*?string1=400\|PMS\|48\|PMS\|12;.*?2:.*?pno1=12;.*?sno=1;.*?3:.*?pno1=11;.*?sno=2;.*?4:.*?pno1=12;.*?sno=2;.*?string1=200\|PMS\|24\|PMS\|12;", text)
+        Assert.Matches("TableTransferin\(2rows\)1:.*?invno=TI-1;.*?Accname=CGSTInput6SGSTInput6;AccOnAmt=700.00700.00;AccTax=42.0042.00;.*?2:.*?invno=TI-2;.*?AccOnAmt=380.00380.00;AccTax=22.8022.80;", text)
+        Assert.Matches("TableTransferindetail\(4rows\)1:.*?pno1=11;.*?sno=1;.*?string1=400\|PMS\|24\|PMS\|6;.*?2:.*?pno1=12;.*?sno=1;.*?3:.*?pno1=11;.*?sno=2;.*?4:.*?pno1=12;.*?sno=2;.*?string1=200\|PMS\|12\|PMS\|6;", text)
     End Sub
 
     <Fact>
@@ -101,8 +101,8 @@ Public Class WindowsPurchaseSideTests
     <Fact>
     Public Sub DebitNoteTextExportHasBothNotesWithTheirLinesAndTaxTotals()
         Dim s As String = TextExport(Database(), "G_DEBIT4_WIN_V7", "1,2", "DBT-'1','2'.txt")
-        Assert.Equal({"1/102/250/30", "2/102/120/14.4"}, Values(s, "Debit", "creditno", "pcode", "TotalOnTaxAmt", "TotalTaxAmt"))
-        Assert.Equal({"1/11/100|PMS|12|PMS|12", "1/12/150|PMS|18|PMS|12", "2/11/100|PMS|12|PMS|12", "2/12/20|PMS|2.4|PMS|12"}, Values(s, "Debitdetail", "creditno", "pno1", "string1"))
+        Assert.Equal({"1/102/500/30", "2/102/240/14.4"}, Values(s, "Debit", "creditno", "pcode", "TotalOnTaxAmt", "TotalTaxAmt"))
+        Assert.Equal({"1/11/100|PMS|6|PMS|6", "1/12/150|PMS|9|PMS|6", "2/11/100|PMS|6|PMS|6", "2/12/20|PMS|1.2|PMS|6"}, Values(s, "Debitdetail", "creditno", "pno1", "string1"))
     End Sub
 
     <Fact>
@@ -110,15 +110,15 @@ Public Class WindowsPurchaseSideTests
         Dim s As String = WindowsPrintTests.Menu(Database(True), Function(m) m.PuchaseRcmToolStripMenuItem)
         Assert.Equal({"RC-42/500"}, Values(s, "purchase", "invno", "Gross"))
         Assert.Equal({"11/200", "12/300"}, Values(s, "purrevchargedetail", "pno1", "total"))
-        Assert.Equal({"42/500.00/60.00"}, Values(s, "temp3", "invno", "AccOnAmt", "AccTax"))
+        Assert.Equal({"42/500.00" & vbCr & "500.00/30.00" & vbCr & "30.00"}, Values(s, "temp3", "invno", "AccOnAmt", "AccTax"))
     End Sub
 
     <Fact>
     Public Sub CompanyOrderTextExportHasBothOrdersWithTheirLines()
         Dim s As String = TextExport(Database(), "G_Purorder_WIN_V7", "1,2", "PORDER-1,2.txt")
-        Assert.Equal({"PO-1/Ravi Medicals/450/54", "PO-2/Ravi Medicals/250/30"}, Values(s, "companyOrder", "invno", "SalesPerson", "TotalOnTaxAmt", "TotalTaxAmt"))
+        Assert.Equal({"PO-1/Ravi Medicals/900/54", "PO-2/Ravi Medicals/500/30"}, Values(s, "companyOrder", "invno", "SalesPerson", "TotalOnTaxAmt", "TotalTaxAmt"))
         ' The lines of both orders, not only the first order's (a list of numbers went whole into Val()).
-        Assert.Equal({"1/11/10/200|PMS|24|PMS|12", "1/12/5/250|PMS|30|PMS|12", "2/11/5/100|PMS|12|PMS|12", "2/12/3/150|PMS|18|PMS|12"}, Values(s, "CompanyOrderdetail", "sno", "pno1", "quantity", "string1"))
+        Assert.Equal({"1/11/10/200|PMS|12|PMS|6", "1/12/5/250|PMS|15|PMS|6", "2/11/5/100|PMS|6|PMS|6", "2/12/3/150|PMS|9|PMS|6"}, Values(s, "CompanyOrderdetail", "sno", "pno1", "quantity", "string1"))
     End Sub
 
     <Fact>
