@@ -71,7 +71,7 @@ CREATE TABLE money (AutoInc INTEGER, cleardate DATETIME, InvTime TEXT, isAdvance
 CREATE TABLE moneydetail (acctype TEXT, cramount DOUBLE, dramount DOUBLE, mdate DATETIME, mno TEXT, padjustment TEXT, pcode INTEGER);
 CREATE TABLE msr (asmno INTEGER, msrname TEXT, msrno INTEGER);
 CREATE TABLE openingbalance (cramount DOUBLE, date DATETIME, dramount DOUBLE, duedate DATETIME, no1 TEXT, paid DOUBLE, pcode INTEGER, type TEXT);
-CREATE TABLE orderin (date DATETIME, invno TEXT, noitem DOUBLE, pcode INTEGER, salespersonno INTEGER, sno TEXT);
+CREATE TABLE orderin (date DATETIME, invno TEXT, noitem DOUBLE, pcode INTEGER, printcopy DOUBLE, salespersonno INTEGER, sno TEXT);
 CREATE TABLE Orderindetail (amount DOUBLE, AutoInc INTEGER, batchno TEXT, batchtoprint TEXT, discount DOUBLE, discountper DOUBLE, discountrs DOUBLE, FactoryNo INTEGER, free DOUBLE, freequantity DOUBLE, mrp DOUBLE, orgrate DOUBLE, pno1 INTEGER, productPos INTEGER, quantity DOUBLE, rate DOUBLE, sno TEXT, tax DOUBLE, taxper TEXT);
 CREATE TABLE OutDetailVariety ([1] DOUBLE, [10] DOUBLE, [11] DOUBLE, [12] DOUBLE, [13] DOUBLE, [14] DOUBLE, [15] DOUBLE, [2] DOUBLE, [3] DOUBLE, [4] DOUBLE, [5] DOUBLE, [6] DOUBLE, [7] DOUBLE, [8] DOUBLE, [9] DOUBLE, batchno TEXT, EntType INTEGER, invno TEXT, pno1 INTEGER, productPos INTEGER, QFR TEXT);
 CREATE TABLE pack (Gross DOUBLE, Invdate DATETIME, invno TEXT, noitem DOUBLE, pcode INTEGER, printcopy DOUBLE, privatemark TEXT, total DOUBLE);

@@ -72,7 +72,7 @@ Partial Module asModSaleInvoicePrint
             If VTable2.State = 1 Then
                 VTable2.Close()
             End If
-            VTable2.Open("select invdate,pcode,printcopy from pack where invno ='" & Invno(vstartinvno) & "'", VTable1, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
+            VTable2.Open("select [date] as invdate,pcode,printcopy from " & P_MTable & " where sno ='" & Invno(vstartinvno) & "'", VTable1, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If VTable2.RecordCount > 0 Then
                 Party = VTable2.Fields("pcode").Value
                 Invdate = VTable2.Fields("invdate").Value

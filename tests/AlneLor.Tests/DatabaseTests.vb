@@ -32,7 +32,7 @@ Public Class DatabaseTests
     End Sub
 
     ''' <summary>The rows <paramref name="sql"/> reads from <paramref name="db"/>, each its values joined with "/".</summary>
-    Private Shared Function Query(db As String, sql As String) As String()
+    Friend Shared Function Query(db As String, sql As String) As String()
         Using con As New SqliteConnection("Data Source=" & db), cmd As New SqliteCommand(sql, con)
             con.Open()
             Using rd = cmd.ExecuteReader()

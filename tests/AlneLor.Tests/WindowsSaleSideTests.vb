@@ -5,7 +5,7 @@ Imports AlneLor
 
 ''' <summary>Windows printing (WindowsPrintingCustom) of the pack, sale order, sample, quotation, hold, release, transfer out and replacements in and out: from the start's command line and from the menu window.</summary>
 Public Class WindowsSaleSideTests
-    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2; pack and transfer 3 on GST5),
+    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2, the sale orders for 102; pack and transfer 3 on GST5),
     ''' each with its item lines (sizes of pack 2 and transfer 1: 2 of size 1 with an empty QFR, 1 free of size 2); each format prints a placeholder report of its tables in ProgramDir (named relative to the runner's folder when <paramref name="inProcess"/>).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
         Dim formats = {({"G_PACK_FGWOL_WN_V7", "1202", "WsPack.rpt", "pack,packdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Packreturndetail,Doctor"}),
@@ -28,7 +28,7 @@ Public Class WindowsSaleSideTests
             "insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
             "insert into pack(invno, pcode, Invdate, Gross, printcopy) values ('1', 101, '2026-04-10', 336, 0), ('2', 101, '2026-04-11', 224, 0), ('3', 101, '2026-04-12', 210, 0);" &
             "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100", "'3', 1, 1, 11, 'B11', 1, 0, 150, 100", "'3', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
-            "insert into orderin(sno, invno, pcode, date, salespersonno) values ('1', 'SO-1', 101, '2026-04-12', 102), ('2', 'SO-2', 101, '2026-04-13', 102);" &
+            "insert into orderin(sno, invno, pcode, date, salespersonno, printcopy) values ('1', 'SO-1', 102, '2026-04-12', 102, 0), ('2', 'SO-2', 102, '2026-04-13', 102, 0);" &
             "insert into Orderindetail" & lines("sno, AutoInc, pno1, batchno, quantity, free, mrp, amount", {"'1', 1, 11, 'B11', 3, 0, 150, 300", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 5, 0, 150, 500", "'2', 2, 12, 'B12', 1, 0, 140, 100"}) &
             "insert into Sample(invno, pcode, Invdate, headqtr, printcopy) values ('1', 101, '2026-04-14', '1', 0), ('2', 101, '2026-04-15', '1', 0);" &
             "insert into sampledetail" & lines("invno, RecPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 4, 0, 150, 400", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 6, 0, 150, 600", "'2', 2, 12, 'B12', 3, 0, 140, 300"}) &
@@ -103,10 +103,14 @@ Public Class WindowsSaleSideTests
     End Sub
 
     <Fact>
-    Public Sub SaleOrderTextExportHasBothOrdersAndAllTheirLines()
-        Dim s As String = TextExport(Database(), "G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
+    Public Sub SaleOrderTextExportHasBothOrdersAndAllTheirLinesEachCountingItsOwnPrint()
+        Dim dbFile As String = Database()
+        Dim s As String = TextExport(dbFile, "G_SALEORDER_WIN_V7", "1,2", "SORDER-1,2.txt")
         Dim order = WindowsPrintTests.Rows(s, "orderin")
-        Assert.Equal({"SO-1", "SO-2"}, Col(order, "invno"))
+        Assert.Equal({"SO-1", "SO-2"}, Col(order, "invno")) : Assert.Equal({"1", "1"}, Col(order, "printcopy"))
+        ' The orders' own party (102) in temp3, not that of the packs of the same numbers (101), whose print count is left alone.
+        Assert.Equal({"1/102", "2/102"}, DatabaseTests.Query(dbFile, "select caseqty, pcode from temp3"))
+        Assert.Equal({"0", "0"}, DatabaseTests.Query(dbFile, "select printcopy from pack where invno in ('1', '2')"))
         Assert.Equal({"500.00", "600.00"}, Col(order, "AccOnAmt")) : Assert.Equal({"60.00", "72.00"}, Col(order, "AccTax"))
         Assert.Equal({"Cipla Distributors", "Cipla Distributors"}, Col(order, "SalesPerson"))
         Dim items = WindowsPrintTests.Rows(s, "orderindetail")
