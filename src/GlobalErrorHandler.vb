@@ -20,6 +20,9 @@ Module GlobalErrorHandler
     ' lock used while writing to the tracker file to avoid interleaved/corrupted lines
     Private ReadOnly trackerSyncRoot As New Object()
 
+    ' Set while LogException appends to the log file on this thread.
+    <ThreadStatic> Private inLogException As Boolean
+
     ' Key berdasarkan Thread.ID+Method/Class untuk mengelak race condition & bertindih
     Private ReadOnly trackerItems As New Dictionary(Of String, Stopwatch)(StringComparer.OrdinalIgnoreCase)
 
@@ -58,6 +61,7 @@ Module GlobalErrorHandler
     End Sub
 
     Public Sub LogException(sender As Object, e As FirstChanceExceptionEventArgs)
+        If inLogException Then Return
         Dim appPath As String = AppDomain.CurrentDomain.BaseDirectory
         Dim exceptionLogFilename As String = Path.Combine(appPath, "ErrorLog.txt")
 
@@ -69,7 +73,7 @@ Module GlobalErrorHandler
 
         Try
             ' Capture and format the stack trace
-            Dim stackTraceObj As New StackTrace(True)
+            Dim stackTraceObj As New StackTrace(e.Exception, True)
             Dim stackFrames = stackTraceObj.GetFrames()
 
             If stackFrames IsNot Nothing Then
@@ -121,8 +125,11 @@ Module GlobalErrorHandler
         End If
 
         Try
+            inLogException = True
             File.AppendAllText(exceptionLogFilename, errorText)
         Catch
+        Finally
+            inLogException = False
         End Try
     End Sub
 
@@ -262,7 +269,10 @@ Module GlobalErrorHandler
                 End Using
             End Using
         Catch ex As Exception
-            File.AppendAllText(logFilename, $"[ERROR WHILE LOGGING PMSWNET] {DateTime.Now}: {ex.Message}: {functionName}: {formName}: {exceptionMessage}" & Environment.NewLine)
+            Try
+                File.AppendAllText(logFilename, $"[ERROR WHILE LOGGING PMSWNET] {DateTime.Now}: {ex.Message}: {functionName}: {formName}: {exceptionMessage}" & Environment.NewLine)
+            Catch
+            End Try
         End Try
 
         Dim jsonEntry As String =
