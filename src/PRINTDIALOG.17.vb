@@ -124,7 +124,7 @@ Partial Friend Class PrintDialog
                     PrintRowMatrix = I - 1
                     PrnString = Val(ColWidthTot) & "-" & Val(PrintRowMatrix)
                     ColWidthTot = I
-                    ItemsTot = 0
+                    ItemsTot = Val(PK)
                     ColmTotwdth = 0
 
                     If strColWidth = "" Then
@@ -167,9 +167,8 @@ Partial Friend Class PrintDialog
                     If GAP <= -1 Then
                         GAP = 1000
                     End If
-                    ' Assigning to the Integer I11 rounds rather than truncates, so 11.6 gives 12
-                    ' here while the split above counted 11.
-                    I11 = GAP / (Fsiz * 14)
+                    ' The width is truncated as in the split above, so 11.6 gives 11 here too.
+                    I11 = Fix(GAP / (Fsiz * 14))
                     I11 = Val(I11)
                     PrintStr = LTrim(RTrim(P_Tgt.get_TextMatrix(0, J)))
                     PrintStrLeng = Len(Trim(PrintStr))
@@ -196,14 +195,14 @@ Partial Friend Class PrintDialog
                     Else
                         strHead = strHead & HdngStr
                     End If
-                    ' ColmList keeps the columns of this range that passed the filter, so each
-                    ' data row uses the same columns as the header.
-                    If ColmList = "" Then
-                        ColmList = J.ToString
-                    Else
-                        ColmList = ColmList & "," & J.ToString
-                    End If
 
+                End If
+                ' ColmList keeps every column of this range, and each data row applies the same
+                ' filter as the header.
+                If ColmList = "" Then
+                    ColmList = J.ToString
+                Else
+                    ColmList = ColmList & "," & J.ToString
                 End If
             Next J
             'Report Printing..
@@ -246,7 +245,7 @@ Partial Friend Class PrintDialog
                         If GAP <= -1 Then
                             GAP = 1000
                         End If
-                        I11 = GAP / (Fsiz * 14)
+                        I11 = Fix(GAP / (Fsiz * 14))
                         I11 = Val(I11)
 
                         P_Tgt.Row = K
@@ -280,7 +279,7 @@ Partial Friend Class PrintDialog
                             Else
                                 P_Tgt.Row = 1
                                 P_Tgt.Col = I3
-                                If (ColMark <> 0 And P_Tgt.CellBackColor = System.Drawing.Color.Red) Or (P_Tgt.get_ColWidth(I3) > 0 And ColMark = 6) Or I3 <= P_Tgt.FixedCols Then
+                                If (ColMark <> 0 And P_Tgt.CellBackColor = System.Drawing.Color.Red) Or (P_Tgt.get_ColWidth(I3) > 0 And ColMark = 6) Or I3 <= P_Tgt.FixedCols - 1 Then
                                     PrintStr = LTrim(RTrim(P_Tgt.get_TextMatrix(K, I3)))
                                     PrintStrLeng = Len(Trim(PrintStr))
 
@@ -350,6 +349,7 @@ Partial Friend Class PrintDialog
                                 ' A magenta cell in a column that does not print goes on a second
                                 ' line below the row, in the slot of the last printed column,
                                 ' ColmLeng wide.
+                                P_Tgt.Row = K
                                 If P_Tgt.CellBackColor = System.Drawing.Color.Magenta Then
                                     If ColMark > 0 Then
                                         TempCellWidth = ColmLeng
@@ -377,6 +377,7 @@ Partial Friend Class PrintDialog
                                         ColmWidthAdd = 5
                                     End If
                                 End If
+                                P_Tgt.Row = 1
                             End If
                             ' Each printed red column adds an I11-wide blank slot to the second
                             ' line so hidden-cell text lines up under the columns. This reads row
@@ -447,6 +448,7 @@ Partial Friend Class PrintDialog
                 GRRs.Update()
             Next K
         Next RangeIdx
+        If GRRs.State = 1 Then GRRs.Close()
         'string Getting
 
         Dim StrSql, StrSql2 As String
@@ -502,6 +504,12 @@ Partial Friend Class PrintDialog
             ' The preview is modal, so the method returns only after it is closed.
             .ShowDialog()
         End With
+        ObjPubRepForm.Dispose()
+        BookReportDocument.Close()
+        BookReportDocument.Dispose()
+        For Icnt = LBound(SSa) To UBound(SSa)
+            If SSa(Icnt).State = 1 Then SSa(Icnt).Close()
+        Next
         Exit Sub
 ErrPart:
         MsgBox(Err.Description)
