@@ -46,7 +46,7 @@ Partial Module PmsModDos1
 
             GrossTotal = 0
             TotalITCValue = 0
-            Do While rsTransferoutDetail.EOF = False
+            Do While rsTransferoutDetail.State = 1 AndAlso rsTransferoutDetail.EOF = False
 
                 ' Reset for each line, so a failed read of orgmrp falls back to mrp and never
                 ' reuses the last line's value.
@@ -88,7 +88,8 @@ Partial Module PmsModDos1
                     rsTax.MoveFirst()
                 End If
 
-                Do While rsTax.EOF = False
+                Do While rsTax.State = 1 AndAlso rsTax.EOF = False
+                    taxamount = 0
 
                     taxsur = rsTax.Fields("taxsur").Value
                     taxon = rsTax.Fields("afterbefore").Value
@@ -217,6 +218,9 @@ Partial Module PmsModDos1
 
             Loop
         End If
+
+        If rsTax.State = 1 Then rsTax.Close()
+        If rsTransferoutDetail.State = 1 Then rsTransferoutDetail.Close()
 
         ' The result is a formatted string with two decimals, not a number.
         TransferoutOnAmtTotalTax = Format(TotalITCValue, "###########0.00")
