@@ -267,6 +267,8 @@ Partial Module PmsModDos1
         End With
         ' The result is a string with at least one integer digit and two decimals, for example
         ' 1234.5 gives "1234.50".
+        If TaxPlanRs.State = ObjectStateEnum.adStateOpen Then TaxPlanRs.Close()
+        If MyTempSale1.State = ObjectStateEnum.adStateOpen Then MyTempSale1.Close()
         TransferoutOnAmtTotalFree = Format(GrandTotal, "###########0.00")
     End Function
 
@@ -294,6 +296,7 @@ Partial Module PmsModDos1
         End With
         Dim returntmpAmt
         ' For example, 56.456 gives "56.46".
+        If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         returntmpAmt = Format(tmpAmt, "######0.00")
         TransferOutMrpTotal = returntmpAmt
         Exit Function
@@ -320,6 +323,7 @@ Partial Module PmsModDos1
             End If
         End With
         Dim returntmpAmt
+        If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         returntmpAmt = Format(tmpAmt, "######0.00")
         TransferOutMrpTotalFree = returntmpAmt
         Exit Function
@@ -346,6 +350,7 @@ Partial Module PmsModDos1
             End If
         End With
         Dim returntmpAmt
+        If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         returntmpAmt = Format(tmpAmt, "######0.00")
         TransferOutMrpTotalWithFree = returntmpAmt
         Exit Function
