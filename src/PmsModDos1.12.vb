@@ -94,7 +94,8 @@ Partial Module PmsModDos1
         ' Detail rows are read in recpos order, and the invoice number is left-trimmed before
         ' matching.
         OpenSaleTaxRecordset(RsTempSaleDetail, "select saledetail.* from saledetail where invno = ? order by recpos", LTrim(InvNumber))
-        ' MyExtraSales is only set to 0 when the invoice has at least one detail row.
+        ' MyExtraSales starts at 0, so an invoice with no detail rows still gives a two-decimal zero.
+        MyExtraSales = 0
         If RsTempSaleDetail.RecordCount > 0 Then
             RsTempSaleDetail.MoveFirst()
             TempInv = 0
@@ -277,6 +278,12 @@ Partial Module PmsModDos1
                 End While
                 RsTempSaleDetail.MoveNext()
             End While
+        End If
+        If RsTaxPlan.State = 1 Then
+            RsTaxPlan.Close()
+        End If
+        If RsTempSaleDetail.State = 1 Then
+            RsTempSaleDetail.Close()
         End If
         ' The pattern gives two decimals and no grouping, so 1234.5 becomes "1234.50".
         SaleOnAmtTotal = Format(MyExtraSales, "###########0.00")
