@@ -93,6 +93,7 @@ Partial Module PmsModDos1
 				Else
 				End If
 				Do While Not msRs.EOF
+					Taxamt = 0
 					taxsur = msRs("taxsur").Value
 					afterbefore = msRs("afterbefore").Value
 					taxonrate = msRs("taxonrate").Value
@@ -219,6 +220,13 @@ Partial Module PmsModDos1
 				Loop
 				Call onRs.MoveNext()
 			End While
+		End If
+
+		If msRs.State = ObjectStateEnum.adStateOpen Then
+			Call msRs.Close()
+		End If
+		If onRs.State = ObjectStateEnum.adStateOpen Then
+			Call onRs.Close()
 		End If
 
 		SaleOnAmtTotalTax = Format(MyTempAmt, "###########0.00")
