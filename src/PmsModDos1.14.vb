@@ -222,6 +222,8 @@ Partial Module PmsModDos1
 		End If
 		' The pattern always shows at least one integer digit and two decimals. For example,
 		' 1234.5 becomes "1234.50".
+		If MyChem.State = 1 Then MyChem.Close()
+		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleOnAmtTotalFree = Format(TotCltr, "###########0.00")
 	End Function
 
@@ -308,6 +310,8 @@ Partial Module PmsModDos1
 				MySaleDetail.MoveNext()
 			Loop
 		End If
+		If MyChem.State = 1 Then MyChem.Close()
+		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleDisTotalFree = Format(SaleDisTotalFree, "###########0.00")
 	End Function
 
