@@ -85,6 +85,7 @@ Partial Module PmsModDos1
                     Myrecordset18.MoveFirst()
                 End If
                 Do While Not Myrecordset18.EOF
+                    myreimb = 0
                     MyTaxSur = Myrecordset18.Fields("taxsur").Value
                     MyBeforeAfter = Myrecordset18.Fields("afterbefore").Value
                     MyTaxOnrate = Myrecordset18.Fields("taxonrate").Value
@@ -222,6 +223,8 @@ Partial Module PmsModDos1
             Loop
 
         End If
+        If Myrecordset18.State = 1 Then Myrecordset18.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         SaleOnAmtTotalTaxFree = Format(myreimbTotal, "###########0.00")
     End Function
 
@@ -308,6 +311,8 @@ Partial Module PmsModDos1
         End If
         ' RSet right-aligns the value in 10 characters for the printed column. For example, 1234.5
         ' becomes "   1234.50". A longer result is cut to 10 characters.
+        If MyTemp.State = 1 Then MyTemp.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         MyAddText.Value = RSet(Format((MLAMt6), "######0.00"), Len(MyAddText.Value))
         SalePrintTRateTotalFree = MyAddText.Value
     End Function
@@ -340,6 +345,8 @@ Partial Module PmsModDos1
             Loop
 
         End If
+        If MyTemp.State = 1 Then MyTemp.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         MyAddText.Value = RSet(Format((MyTRatetot), "######0.00"), Len(MyAddText.Value))
         PackingSlipPrintTRateTotal = MyAddText.Value
     End Function
