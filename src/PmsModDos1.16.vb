@@ -35,6 +35,8 @@ Partial Module PmsModDos1
                 MyTable1.MoveNext()
             Loop
         End If
+        If MyTrate.State = 1 Then MyTrate.Close()
+        If MyTable1.State = 1 Then MyTable1.Close()
         TRateTot.Value = RSet(Format(StockTRate, "######0.00"), Len(TRateTot.Value))
         PackingSlipPrintTRateTotalWithFree = TRateTot.Value
     End Function
@@ -147,12 +149,12 @@ Partial Module PmsModDos1
                     ' Chr(15) is sent to the printer ahead of every adjustment line.
                     Print(1, TAB(1), Chr(15))
                     ExtraAdj += 1
-                    If Mytable4.Fields("drmount").Value > 0 Then
-                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable3.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("dramount").Value, "#######0.00"))
+                    If Mytable4.Fields("dramount").Value > 0 Then
+                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable4.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("dramount").Value, "#######0.00"))
                     Else
                         ' Credit rows print the credit amount with its sign flipped: 250 prints as
                         ' -250.00.
-                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable3.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("cramount").Value * -1, "#######0.00"))
+                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable4.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("cramount").Value * -1, "#######0.00"))
                     End If
                     Mytable4.MoveNext()
                 Loop
@@ -174,10 +176,10 @@ Partial Module PmsModDos1
                 Do While (Mytable4.EOF = False)
                     Print(1, TAB(1), Chr(15))
                     ExtraAdj += 1
-                    If Mytable4.Fields("drmount").Value > 0 Then
-                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable3.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("dramount").Value, "#######0.00"))
+                    If Mytable4.Fields("dramount").Value > 0 Then
+                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable4.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("dramount").Value, "#######0.00"))
                     Else
-                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable3.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("cramount").Value * -1, "#######0.00"))
+                        PrintLine(1, TAB(1), "[#]A/c:" & Mytable4.Fields("pname").Value & " Amount :" & Format(Mytable4.Fields("cramount").Value * -1, "#######0.00"))
                     End If
                     Mytable4.MoveNext()
                 Loop
@@ -265,8 +267,9 @@ Partial Module PmsModDos1
                 ' Str puts a leading space before a positive number, and the trims strip it before
                 ' the number goes into the SQL text.
                 Mytable2.Open("select noofcase from product where pno1 =" & LTrim(RTrim(Str(CaseNo))), asModSaleInvoicePrint.GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                NOC = 0
                 NOC = Mytable2.Fields("noofcase").Value
-                If NOC >= 0 Then
+                If NOC > 0 Then
                     ' When noofcase is positive, the units are counted in whole cases. An exact
                     ' fit gives 24 units / 12 = 2 cases.
                     If ((MyTable1.Fields("quantity").Value + MyTable1.Fields("freequantity").Value + MyTable1.Fields("repqty").Value) / NOC) = Int((MyTable1.Fields("quantity").Value + MyTable1.Fields("freequantity").Value + MyTable1.Fields("repqty").Value) / NOC) Then
