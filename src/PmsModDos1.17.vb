@@ -41,7 +41,7 @@ Partial Module PmsModDos1
 				End If
 				MyRecordSet6.Open("select noofcase from product where pno1 =" & LTrim(RTrim(Str(X))), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
 				y = MyRecordSet6.Fields("noofcase").Value
-				If y >= 0 Then
+				If y > 0 Then
 					' A line's units are quantity plus free quantity plus replacement quantity. If
 					' noofcase divides them exactly, the quotient is the case count. Otherwise Int
 					' drops the part case, so 25 units at 12 per case count as 2.
@@ -60,6 +60,12 @@ Partial Module PmsModDos1
 				MyTotal = MyTotal + Some
 				MyRecordSet5.MoveNext()
 			End While
+		End If
+		If MyRecordSet6.State = 1 Then
+			MyRecordSet6.Close()
+		End If
+		If MyRecordSet5.State = 1 Then
+			MyRecordSet5.Close()
 		End If
 		' Str puts a space in front of a non-negative number, and LTrim removes it.
 		ToutPrintCasesTotal = LTrim(Str(MyTotal))
@@ -165,7 +171,7 @@ Partial Module PmsModDos1
 				MyRecordSet14.MoveNext()
 			End While
 		End If
-		Y = VB.RSet(Format(MyTotal, "######0.00"), Len(Y))
+		Y = Format(MyTotal, "######0.00")
 		X = Y
 		PackingSlipMrpTotalWithFree = X
 	End Function
