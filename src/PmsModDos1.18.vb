@@ -22,7 +22,7 @@ Partial Module PmsModDos1
         tamount = 0
         ' A static cursor is opened so that RecordCount holds the real row count. With no detail
         ' rows the loop is skipped and the total stays 0.
-        If MyTempSales.RecordCount > 0 Then
+        If MyTempSales.State = 1 AndAlso MyTempSales.RecordCount > 0 Then
             MyTempSales.MoveFirst()
             Do Until MyTempSales.EOF
                 ' Free goods are valued at MRP: mrp 12.50 with freequantity 4 adds 50.00.
@@ -33,6 +33,7 @@ Partial Module PmsModDos1
         ' RSet right-aligns into the 10-character width, so 50 becomes "     50.00". Text longer
         ' than 10 characters keeps only its leftmost 10, so 12345678.90 prints as "12345678.9".
         tmptotal.Value = RSet(Format(tamount, "######0.00"), Len(tmptotal.Value))
+        MyTempSales.Close()
         ReplaceOutPrintMrpTotalFree = tmptotal.Value
     End Function
     Function ToutPrintMrpTotalFree(ByRef MyTempSale As ADODB.Recordset)
@@ -55,6 +56,7 @@ Partial Module PmsModDos1
         End If
 
         tmptotal.Value = RSet(Format(tamount, "######0.00"), Len(tmptotal.Value))
+        MyTempSales.Close()
         ToutPrintMrpTotalFree = tmptotal.Value
     End Function
     Function ToutPrintMrpTotal(ByRef MyTempSale As ADODB.Recordset)
@@ -77,6 +79,7 @@ Partial Module PmsModDos1
         End If
 
         tmptotal.Value = RSet(Format(tamount, "######0.00"), Len(tmptotal.Value))
+        MyTempSales.Close()
         ToutPrintMrpTotal = tmptotal.Value
     End Function
     Function ToutPrintMrpTotalWithFree(ByRef MyTempSale As ADODB.Recordset)
@@ -100,6 +103,7 @@ Partial Module PmsModDos1
         tmptotal.Value = RSet(Format(tamount, "######0.00"), Len(tmptotal.Value))
         Dim TMPTOTALAMT As String
         TMPTOTALAMT = tmptotal.Value
+        MyTempSales.Close()
         ToutPrintMrpTotalWithFree = TMPTOTALAMT
     End Function
     Function SalePrintMrpTotal(ByRef MyTempSale As ADODB.Recordset)
@@ -126,6 +130,7 @@ Partial Module PmsModDos1
 
         tmptotal.Value = RSet(Format(tAMOUNT, "######0.00"), Len(tmptotal.Value))
         TMPTOTALAMT = tmptotal.Value
+        MyTempSales.Close()
         SalePrintMrpTotal = TMPTOTALAMT
     End Function
     Function SalePrintMrpTotalWithFree(ByRef MyTempSale As ADODB.Recordset)
@@ -148,6 +153,7 @@ Partial Module PmsModDos1
         End If
         tmptotal.Value = RSet(Format(tamount, "######0.00"), Len(tmptotal.Value))
         TMPTOTALAMT = tmptotal.Value
+        MyTempSales.Close()
         SalePrintMrpTotalWithFree = TMPTOTALAMT
     End Function
     Function SalePrintMrpTotalFree(ByRef MyTempSale As ADODB.Recordset)
@@ -169,6 +175,7 @@ Partial Module PmsModDos1
         ' The width of 10 is given directly instead of through a FixedLengthString, and the
         ' padding is the same.
         TMPTOTALAMT = RSet(Format(tamount, "######0.00"), 10)
+        MyTempSales.Close()
         SalePrintMrpTotalFree = TMPTOTALAMT
     End Function
     Function SalePrintSaleTotalFree(ByRef MyTempSale As ADODB.Recordset)
@@ -189,6 +196,7 @@ Partial Module PmsModDos1
             Loop
         End If
         TMPTOTALAMT = RSet(Format(tamount, "######0.00"), 10)
+        MyTempSales.Close()
         SalePrintSaleTotalFree = TMPTOTALAMT
     End Function
     Function SalePrintGroupAmtWTax(ByRef MyTempSale As ADODB.Recordset)
@@ -226,6 +234,8 @@ Partial Module PmsModDos1
             Loop
         End If
         ' If no entry was added, this returns Nothing, which joins as an empty string.
+        MyRecordset2.Close()
+        MyGroup.Close()
         SalePrintGroupAmtWTax = TMPGROUPTAMT
     End Function
     Function SalePrintCompAmtWTax(ByRef MyTempSale As ADODB.Recordset)
@@ -258,6 +268,8 @@ Partial Module PmsModDos1
                 MyGroup.MoveNext()
             Loop
         End If
+        MyRecordset2.Close()
+        MyGroup.Close()
         SalePrintCompAmtWTax = TMPGROUPTAMT
     End Function
     Function SalePrintGroupAmt(ByRef MyTempSale As ADODB.Recordset)
@@ -286,6 +298,8 @@ Partial Module PmsModDos1
                 MyGroup.MoveNext()
             Loop
         End If
+        MyRecordset2.Close()
+        MyGroup.Close()
         SalePrintGroupAmt = TMPGROUPTAMT
     End Function
 
@@ -315,6 +329,8 @@ Partial Module PmsModDos1
                 MyGroup.MoveNext()
             Loop
         End If
+        MyRecordset2.Close()
+        MyGroup.Close()
         SalePrintCompAmt = TMPGROUPTAMT
     End Function
     Function AlignCentre(ByRef TXT As String, ByRef within As Short)
