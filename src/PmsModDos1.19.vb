@@ -14,6 +14,9 @@ Partial Module PmsModDos1
                 c2 = InStr(c1 + 1, i, "!")
                 If c2 > 0 Then
                     C4 = Mid(i, c1 + 1, c2 - (c1 + 1))
+                Else
+                    C4 = ""
+                    c2 = c1
                 End If
                 If Len(C4) > 0 Then
                     ci1 = InStr(C4, ":")
@@ -48,8 +51,8 @@ Partial Module PmsModDos1
                         ' first operand starts it.
                         s = cc2
                     End If
-                    c1 = c2 + 1
                 End If
+                c1 = c2 + 1
             Else
                 r4 = Mid(i, c1, 1)
                 Select Case r4
@@ -89,7 +92,7 @@ Partial Module PmsModDos1
             r5 = Int(r)
             Call RupeesInWords(Val(r5), r7)
             r6 = r6 + r7 + " and "
-            Call RupeesInWords(r4 * 100, r7)
+            Call RupeesInWords(CLng(r4 * 100), r7)
             r6 = r6 + r7 + "."
         Else
             ' Whole amounts get no " and " part and no closing period.
@@ -112,6 +115,14 @@ Partial Module PmsModDos1
             ' character, with a(1) as the most significant.
             c1 = LTrim(RTrim(Str(c)))
             c2 = Len(c1)
+            If c2 > 9 Then
+                Dim hi
+                hi = Val(Left(c1, c2 - 7))
+                Call RupeesInWords(hi, rps)
+                rps = rps + " Crore"
+                c1 = Right(c1, 7)
+                c2 = 7
+            End If
             r = 1
             Dim r7 As String
             For i = 1 To c2 Step 1
