@@ -52,7 +52,7 @@ Partial Module PmsModDos1
         field_page_width = 4
         ' A positive numeric print size replaces the default width of 4, which is used to cut the
         ' pack name in each row.
-        If (Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value <> "" Or Not IsDBNull(Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value)) Then
+        If (Not IsDBNull(Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value) AndAlso Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value <> "") Then
             If Val(Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value) > 0 Then
                 field_page_width = Mytable901.Fields("PRODUCT_HSN_PRINTSIZE").Value
             End If
@@ -229,6 +229,7 @@ Partial Module PmsModDos1
             c_ProdPack = rs_rate.Fields("prodpack").Value
             rs_rate.MoveNext()
         Loop
+        rs_rate.Close()
 
         ' Prints the last group, which the loop never prints. With no sale lines, this still
         ' prints one row with an empty pack and zero amounts.
