@@ -115,7 +115,7 @@ Partial Module PmsModDos1
         End If
         ' RG_GetSaleRate walks this same recordset forward and can leave it at EOF. Rewinding
         ' makes the loop see every plan row.
-        TaxRs.MoveFirst()
+        If TaxRs.RecordCount > 0 Then TaxRs.MoveFirst()
         Do While Not TaxRs.EOF
             calu = TaxRs.Fields("taxsur").Value
             LessPercent = TaxRs.Fields("afterbefore").Value
@@ -209,6 +209,7 @@ Partial Module PmsModDos1
                         TPercentTin = (TPercentvat - TPercentTin) + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                         A2 = A2 + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                         mtax = mtax - ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
+                        Ttax = ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                     Else
                         TPercentvat = (TPercentvat - TPercentTin) + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                         PTPercentvat = PTPercentvat + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
@@ -220,6 +221,7 @@ Partial Module PmsModDos1
                         TPercentTin = (TPercentvat - TPercentTin) + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                         A2 = A2 + ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                         mtax = mtax - ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
+                        Ttax = ((cal - Disc) * TaxRs.Fields("percent").Value / 100)
                     Else
                         TPercentvat = (TPercentvat - TPercentTin) + ((cal * TaxRs.Fields("percent").Value / 100))
                         PTPercentvat = PTPercentvat + ((cal * TaxRs.Fields("percent").Value / 100))
@@ -266,6 +268,7 @@ Partial Module PmsModDos1
             TaxRs.MoveNext()
             TaxNetAmt = Ttax
         Loop
+        TaxRs.Close()
         ' Stays Nothing when no reimbursable row matched an account.
         TaxCalPrint = Rbag
     End Function
