@@ -93,7 +93,7 @@ Partial Module PmsModDos1
                     "FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno ='" & invnoSql & "'))  AS derivedtbl_1 " & _
                     " GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (toutreturndetail.productPos=AA.productPos) AND (toutreturndetail.batchno=AA.batchno) " & _
                     "AND (toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO))  where toutreturndetail.creditno ='" & LTrim(invnoSql) & "'" & _
-                    " AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                    " AND IIF(AA.EntType IS NULL,3302,AA.EntType)=(3302)"
             Else
                 Selamt = "select salesreturndetail.*,AA.QuantityStrip as QuantityStrip,AA.QuantityTab as QuantityTab,AA.QTYFREESTRIP as QTYFREESTRIP," & _
                    "AA.QTYFREETAB as QTYFREETAB, " & _
@@ -108,7 +108,7 @@ Partial Module PmsModDos1
                    "FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno ='" & invnoSql & "'))  AS derivedtbl_1 " & _
                    " GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (salesreturndetail.productPos=AA.productPos) AND (salesreturndetail.batchno=AA.batchno) " & _
                    "AND (salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO))  where salesreturndetail.creditno ='" & LTrim(invnoSql) & "'" & _
-                   " AND IIF(AA.EntType<>NULL,AA.EntType,1102)=(1102)"
+                   " AND IIF(AA.EntType IS NOT NULL,AA.EntType,1102)=(1102)"
             End If
             ' Cursor type 3 is a static cursor, so RecordCount below holds the real row count.
             RS.Open(Selamt, GlobalConnection, 3, -1)
@@ -120,7 +120,7 @@ Partial Module PmsModDos1
                      " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 from (toutreturndetail LEFT JOIN (" & Qryexp & ") AS AA " & _
                      "ON (toutreturndetail.productPos=AA.productPos)  AND (toutreturndetail.batchno=AA.batchno) AND " & _
                      "(toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO)) where toutreturndetail.creditno ='" & LTrim(invnoSql) & "'" & _
-                     " AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                     " AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
             Else
                 Selamt = "select salesreturndetail.*,AA.UV1 As UV1, AA.UV2 As UV2, AA.UV3 As UV3,AA.UV4 As UV4,AA.UV5 As UV5,AA.UV6 As UV6,AA.UV7 As UV7,AA.UV8 As UV8,AA.UV9 As UV9,AA.UV10 As UV10, " & _
                     " AA.UV11 As UV11,AA.UV12 As UV12,AA.UV13 As UV13,AA.UV14 As UV14,AA.UV15 As UV15,AA.FUV1 As FUV1,AA.FUV2 As FUV2,AA.FUV3 As FUV3,AA.FUV4 As FUV4,AA.FUV5 As FUV5, " & _
@@ -128,7 +128,7 @@ Partial Module PmsModDos1
                     " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 from (salesreturndetail  LEFT JOIN (" & Qryexp & ") AS AA " & _
                     "ON (salesreturndetail.productPos=AA.productPos)  AND (salesreturndetail.batchno=AA.batchno) AND " & _
                     "(salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO)) where salesreturndetail.creditno ='" & LTrim(invnoSql) & "'" & _
-                    " AND IIF(AA.EntType<>NULL,AA.EntType,1102)=(1102)"
+                    " AND IIF(AA.EntType IS NULL,1102,AA.EntType)=(1102)"
             End If
 
             RS.Open(Selamt, GlobalConnection, 3, -1)
@@ -397,6 +397,18 @@ Partial Module PmsModDos1
                 page = page + hR
                 nextpage = nextpage + 1
             End If
+        End If
+        If RS.State = 1 Then
+            RS.Close()
+        End If
+        If RsProduct.State = 1 Then
+            RsProduct.Close()
+        End If
+        If RsUnit.State = 1 Then
+            RsUnit.Close()
+        End If
+        If rsTaxmaster.State = 1 Then
+            rsTaxmaster.Close()
         End If
         ' After a break this is the header height plus the lines printed since then.
         Return page
