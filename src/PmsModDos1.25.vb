@@ -303,7 +303,7 @@ Partial Module PmsModDos1
                             tval(RecNo) = y.Value
                         End If
                     Else
-                        tval(RecNo) = " "
+                        tval(RecNo) = tval(RecNo)
                     End If
                 ' Under quantity mode 2 the free caption gets its own slot at freecol, five
                 ' characters wide, aligned by the quantity alignment code.
@@ -1104,6 +1104,8 @@ Partial Module PmsModDos1
         Next
         ' RecNo counts every slot taken, including any whose caption stayed unset, so callers read
         ' only indexes 1 to this value.
+        RS1.Close()
+        RD1.Close()
         Return RecNo
     End Function
 
