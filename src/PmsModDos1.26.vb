@@ -67,7 +67,12 @@ Partial Module PmsModDos1
 						s = r
 					End If
 
-					i = x + 1
+					If x > 0 Then
+						i = x
+					Else
+						i = Len(xx)
+					End If
+					n = ""
 				End If
 			Else
 				aa = Mid(xx, i, 1)
@@ -83,8 +88,6 @@ Partial Module PmsModDos1
 					Case Else
 						n = n & aa
 				End Select
-
-				i = i + 1
 			End If
 		Next
 
@@ -147,6 +150,7 @@ Partial Module PmsModDos1
             End While
 
         End If
+        Mytable1.Close()
         RG_ToutMrpTotal = Format(i, "######0.00")
     End Function
 
@@ -197,7 +201,7 @@ Partial Module PmsModDos1
 				' Mytable900 must already be on a row; both branches and the final ActualCases
 				' check read it for every call that finds rows.
 				If Mytable900.Fields("casecalculation").Value = False Then
-					If Val(noofcase) >= 0 Then
+					If Val(noofcase) > 0 Then
 						' Units here are quantity + free + replacement. Even multiples add whole
 						' cases only; otherwise the remainder goes to fTotQty. For example, 25
 						' units with noofcase 12 add 2 cases and 1 loose unit.
@@ -212,7 +216,7 @@ Partial Module PmsModDos1
 
 
 					Else
-						T1 = LTrim(RTrim(Str(CDbl(Format((Mytable1.Fields("quantity").Value + Mytable1.Fields("freequantity").Value + Mytable1.Fields("repqty").Value) * (noofcase * -1), "########0.00")))))
+						T1 = T1 + Val(LTrim(RTrim(Str(CDbl(Format((Mytable1.Fields("quantity").Value + Mytable1.Fields("freequantity").Value + Mytable1.Fields("repqty").Value) * (noofcase * -1), "########0.00"))))))
 					End If
 				ElseIf Mytable900.Fields("casecalculation").Value = True Then
 					T3 = Int((Mytable1.Fields("quantity").Value + Mytable1.Fields("freequantity").Value + Mytable1.Fields("repqty").Value) / noofcase)
@@ -234,6 +238,9 @@ Partial Module PmsModDos1
 				End If
 
 			End If
+		End If
+		If Mytable1.State = ObjectStateEnum.adStateOpen Then
+			Mytable1.Close()
 		End If
 
 	End Function
