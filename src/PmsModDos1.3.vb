@@ -18,19 +18,27 @@ Partial Module PmsModDos1
             ' Doubling each quote keeps the invoice number inside the SQL literal (A'1 becomes
             ' A''1). Appending "" turns a Null into an empty string.
             MyRec1.Open("select adjustvalue.* from adjustvalue where fromno ='" & Replace(MyTempSale.Fields("invno").Value & "", "'", "''") & "' and type = 31", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            If MyRec1.RecordCount > 0 Then
+                MyRec1.MoveFirst()
+                While Not MyRec1.EOF
             ' Any totype other than "CreditNote" is looked up as an opening credit balance.
             If MyRec1.Fields("totype").Value = "CreditNote" Then
+                If MyRec.State = 1 Then MyRec.Close()
                 MyRec.Open("select * from credit where creditno='" & Replace(MyRec1.Fields("tono").Value & "", "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
                 NoRec = NoRec + 1
                 ' Chr(15) is sent ahead of each line so the dot-matrix printer prints the long
                 ' line in condensed mode.
                 Print(1, TAB(1), Chr(15))
-                PrintLine(1, "[#]C.Note No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("creditdate").Value, "DD/MM/YY") & " Total:" & Format(Trim(MyRec.Fields("gross").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
+                PrintLine(1, "[#]C.Note No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("creditdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("gross").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
             Else
+                If MyRec.State = 1 Then MyRec.Close()
                 MyRec.Open("select date,cramount from openingbalance where no1='" & Replace(MyRec1.Fields("tono").Value & "", "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
                 NoRec = NoRec + 1
                 Print(1, TAB(1), Chr(15))
                 PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "DD/MM/YY") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
+            End If
+                    MyRec1.MoveNext()
+                End While
             End If
         End If
         If MyTempSale.Fields("padjustment").Value <> 0 Then
@@ -63,6 +71,8 @@ Partial Module PmsModDos1
                 End While
             End If
         End If
+        If MyRec.State = 1 Then MyRec.Close()
+        If MyRec1.State = 1 Then MyRec1.Close()
         Return " "
     End Function
     ''' <summary>
@@ -125,6 +135,8 @@ Partial Module PmsModDos1
                 End While
             End If
         End If
+        If MyRec.State = 1 Then MyRec.Close()
+        If MyRec1.State = 1 Then MyRec1.Close()
         ' The only value ever returned is a single space.
         Return " "
     End Function
