@@ -82,7 +82,6 @@ Partial Module PmsModDos1
             End If
 
         End If
-        If RsAdjP.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdjP.Close()
 
         FunLoop = 1
         pageno = 0
@@ -91,6 +90,8 @@ Partial Module PmsModDos1
         FooterLine = SafeDosFieldString(Mytable900, "footerline", "")
         If Len(FooterLine) = 0 Then
             FooterDosGeneralCustom = " "
+            If RsAdj.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdj.Close()
+            If RsAdjP.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdjP.Close()
             Exit Function
         End If
 
@@ -135,12 +136,12 @@ Partial Module PmsModDos1
             ' next adjustment row until that recordset reaches EOF.
             Do
                 j = 1
+                ' Both counters are cleared once per pass over the line. So the counts
+                ' gathered over the whole line decide at the end whether the line is
+                ' repeated.
+                OtherAdCount = 0
+                ToutOtherAdCount = 0
                 Do While j < Lenid
-                    ' Both counters are cleared at every scan step. So only the counts left
-                    ' after the last scan step of the line decide at 1038 and 1044 whether the
-                    ' line is repeated.
-                    OtherAdCount = 0
-                    ToutOtherAdCount = 0
                     ' A field is read positionally as "name,column,style,lengthAlign~". For
                     ' example, "TOTAL,60,NR,12R~" gives ParaStr "TOTAL", TextLen 60, tstyle
                     ' "NR", FL 12 and AlignStr "R". Each field needs all three commas.
@@ -363,6 +364,7 @@ Partial Module PmsModDos1
                         ElseIf UCase(ParaStr) = "TAXDETAILHEADWITHON&TOT" Then
                             pageno = pageno + 1
                             tottaxtotalamount = 0
+                            DiscountCount = 0
                             J1 = UBound(Arr2)
                             For k = 1 To J1
 
@@ -392,9 +394,9 @@ Partial Module PmsModDos1
                                     TaxExtraAmount = TaxExtraAmount + 1
 
                                     If Mytable900.Fields("SubTotalTax").Value = True Then
-                                        ' DiscountCount is never reset and is shared by every
-                                        ' tax section. Only the first tax printed anywhere in
-                                        ' the footer seeds the running total, either from
+                                        ' DiscountCount is reset at the start of this section.
+                                        ' Only the first tax printed in this section seeds
+                                        ' the running total, either from
                                         ' IntimationPrintName when it is non-zero or from the
                                         ' invoice total.
                                         If DiscountCount = 1 Then
@@ -1021,6 +1023,8 @@ Partial Module PmsModDos1
                                     Else
                                         PTempStr = RsAdjP.Fields("onamountper").Value & "%"
                                     End If
+                                    If SPCT <> "" Then PTempStr = SPCT
+                                Else
                                     PTempStr = " "
                                 End If
                                 ToutOtherAdCount = ToutOtherAdCount + 1
@@ -1050,8 +1054,8 @@ Partial Module PmsModDos1
                         ElseIf UCase(ParaStr) = "SALE->SLEGRUPAMT" Then
                             ' The value is re-wrapped as a comma list, with vbCrLf put before
                             ' an item once the running count would reach 100. Style "NUL" and
-                            ' the full length keep it from being cut. The count restarts at 0
-                            ' after a break. For example, items of 60 and 50 characters give
+                            ' the full length keep it from being cut. After a break the count
+                            ' restarts with the item placed. For example, items of 60 and 50 characters give
                             ' 60, then 110, so a break comes before the second item.
                             tstyle = "NUL"
                             FL = Len(PTempStr)
@@ -1073,7 +1077,7 @@ Partial Module PmsModDos1
                                     End If
                                 Else
                                     NewStr = NewStr & vbCrLf & "," & item
-                                    charCount = 0
+                                    charCount = 1 + StrTemp
                                 End If
                             Next
 
@@ -1235,5 +1239,9 @@ NextPara:
                 FooterDosGeneralCustom = FooterDosGeneralCustom + 1
             Next SpaceLine
         End If
+        If RsAdj.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdj.Close()
+        If RsAdjP.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdjP.Close()
+        If RsGstTa.State = ADODB.ObjectStateEnum.adStateOpen Then RsGstTa.Close()
+        If RsAcNa.State = ADODB.ObjectStateEnum.adStateOpen Then RsAcNa.Close()
     End Function
 End Module
