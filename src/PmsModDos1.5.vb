@@ -28,7 +28,12 @@ Partial Module PmsModDos1
         Do While Count <= Len(Value)
             If Mid(Value, Count, 1) = "!" Then
                 L1 = InStr(Count + 1, Value, "!")
-                If L1 > 0 Then Ttc = Mid(Value, Count + 1, L1 - (Count + 1))
+                If L1 > 0 Then
+                    Ttc = Mid(Value, Count + 1, L1 - (Count + 1))
+                Else
+                    Ttc = ""
+                    L1 = Len(Value)
+                End If
                 If Len(Ttc) > 0 Then
                     Sp = InStr(Ttc, ":")
                     If Sp > 0 Then
@@ -61,12 +66,11 @@ Partial Module PmsModDos1
                         ' an operator; each bracketed operand discards digits gathered so far.
                         tempNew2 = ""
                     Else
-                        ' The first operand seeds the running value with the last lookup result,
-                        ' not with tempNew1.
-                        Value1 = Value2
+                        ' The first operand seeds the running value with tempNew1.
+                        Value1 = tempNew1
                     End If
-                    Count = L1 + 1
                 End If
+                Count = L1 + 1
             Else
                 c1 = Mid(Value, Count, 1)
                 Select Case c1
@@ -155,15 +159,20 @@ Partial Module PmsModDos1
                 Else
                     Instring2 = " "
                 End If
+                TCQty = 0
                 TCQty = Temp3.Fields("noofcase").Value
                 cple1 = pmsModDos2.TextStyle(CStr(Temp1.Fields("pname").Value), d3, Kplen1)
                 ' Paid plus free quantity is turned into whole cases and truncated, e.g. 25 units
                 ' at 12 per case prints 2.
-                cple2 = pmsModDos2.TextStyle((LTrim(RTrim(Str(Int(Temp1.Fields("qt").Value / TCQty)))) + Instring2), d3, Kplen2)
+                cple2 = Space(Kplen2)
+                If IsNumeric(TCQty) AndAlso Val(TCQty) <> 0 Then cple2 = pmsModDos2.TextStyle((LTrim(RTrim(Str(Int(Temp1.Fields("qt").Value / TCQty)))) + Instring2), d3, Kplen2)
                 PrintLine(1, TAB(d2), cple1 & cple2)
                 Temp1.MoveNext()
             End While
         End If
+        If Temp1.State = 1 Then Temp1.Close()
+        If Temp2.State = 1 Then Temp2.Close()
+        If Temp3.State = 1 Then Temp3.Close()
 
     End Function
     Function CreditAdjustmentPrint(ByRef MyTempSale As ADODB.Recordset) As Object
@@ -203,6 +212,8 @@ Partial Module PmsModDos1
                 Temp1.MoveNext()
             End While
         End If
+        If Temp1.State = 1 Then Temp1.Close()
+        If Temp2.State = 1 Then Temp2.Close()
         CreditAdjustmentPrint = " "
     End Function
     Function SaleRplTotal(ByRef MyTempSale As ADODB.Recordset) As Object
