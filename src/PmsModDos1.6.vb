@@ -77,7 +77,7 @@ Partial Module PmsModDos1
 ' The label and the GoTo below loop over the plan rows. If no row matches, EOF is already true and
 ' the line adds nothing.
 Inil:
-                If MyRs.EOF = False Then
+                If MyRs.State = ADODB.ObjectStateEnum.adStateOpen AndAlso MyRs.EOF = False Then
                     MyTaxSur = MyRs.Fields("taxsur").Value
                     MyTaxAfterProfitFlg = MyRs.Fields("afterbefore").Value
                     MyTaxOnMrpAmt = MyRs.Fields("taxonrate").Value
@@ -202,6 +202,12 @@ Inil:
                 End If
                 MyTempSaleDetail.MoveNext()
             Loop
+        End If
+        If MyRs.State = ADODB.ObjectStateEnum.adStateOpen Then
+            MyRs.Close()
+        End If
+        If MyTempSaleDetail.State = ADODB.ObjectStateEnum.adStateOpen Then
+            MyTempSaleDetail.Close()
         End If
         ' For example, 1234.5 becomes "1234.50", with no grouping and at least one digit before
         ' the point.
