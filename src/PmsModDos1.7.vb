@@ -29,7 +29,8 @@ Partial Module PmsModDos1
         ' Apostrophes are doubled so that an invoice number containing a quote stays inside the
         ' SQL literal. The static cursor lets RecordCount report the real row count.
         MyTransferoutTemp.Open("select transferoutdetail.* from transferoutdetail where invno ='" & Replace(LTrim(TempInvoiceNo), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-        If MyTransferoutTemp.RecordCount > 0 Then
+        GrossTotal = 0
+        If MyTransferoutTemp.State = 1 AndAlso MyTransferoutTemp.RecordCount > 0 Then
             MyTransferoutTemp.MoveFirst()
             totfreeqty = 0
             GrossTotal = 0
@@ -65,7 +66,7 @@ Partial Module PmsModDos1
                     MyTaxTemp.MoveFirst()
                 Else
                 End If
-                Do While Not MyTaxTemp.EOF
+                Do While MyTaxTemp.State = 1 AndAlso Not MyTaxTemp.EOF
                     TaxSur = MyTaxTemp.Fields("taxsur").Value
                     AfterBefore = MyTaxTemp.Fields("afterbefore").Value
                     TaxOn = MyTaxTemp.Fields("taxonrate").Value
@@ -199,6 +200,12 @@ Partial Module PmsModDos1
                 Loop
                 MyTransferoutTemp.MoveNext()
             Loop
+        End If
+        If MyTaxTemp.State = 1 Then
+            MyTaxTemp.Close()
+        End If
+        If MyTransferoutTemp.State = 1 Then
+            MyTransferoutTemp.Close()
         End If
         ' Always at least one integer digit and two decimals, with no grouping, e.g. 0.5 gives
         ' "0.50".
