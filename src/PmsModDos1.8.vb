@@ -114,6 +114,7 @@ Partial Module PmsModDos1
 
                 ' With no plan rows for the name, the line adds nothing to the total.
                 Do Until rs3.EOF
+                    spAmtAddAmt = 0
                     myplan = rs3.Fields("taxsur").Value
                     mycreditbank = rs3.Fields("afterbefore").Value
                     dbPercent = rs3.Fields("taxonrate").Value
@@ -264,6 +265,13 @@ Partial Module PmsModDos1
 
                 rs1.MoveNext()
             Loop
+        End If
+
+        If rs3.State = ObjectStateEnum.adStateOpen Then
+            rs3.Close()
+        End If
+        If rs1.State = ObjectStateEnum.adStateOpen Then
+            rs1.Close()
         End If
 
 
