@@ -48,7 +48,7 @@ Partial Module PmsModDos1
                 ' A nonzero original MRP takes precedence over the current MRP for every MRP-based
                 ' plan row.
                 orgmrp = MyRs("orgmrp").Value
-                If orgmrp <> 0 Then
+                If Not IsDBNull(orgmrp) AndAlso orgmrp <> 0 Then
                     MyMRP = orgmrp
                 Else
                     MyMRP = MyRs("mrp").Value
@@ -216,6 +216,12 @@ Partial Module PmsModDos1
                 MyRs.MoveNext()
 
             End While
+        End If
+        If MyRecordSet4.State = 1 Then
+            MyRecordSet4.Close()
+        End If
+        If MyRs.State = 1 Then
+            MyRs.Close()
         End If
         ' The total is returned as text with exactly two decimals.
         TransferoutOnAmtTotal = Format(TotalTaxBefreAmt, "###########0.00")
