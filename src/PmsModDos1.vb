@@ -117,6 +117,7 @@ Partial Module PmsModDos1
             Loop
         End If
 
+        mftable.Close()
     End Function
     Public Function RG_ProductBoldStyle()
         Dim RG_ProductBoldStyle_ As Short = 0
@@ -129,6 +130,7 @@ Partial Module PmsModDos1
                 RG_ProductBoldStyle_ = 1
             End If
         End If
+        RG_Tempparameter.Close()
         RG_ProductBoldStyle = RG_ProductBoldStyle_
     End Function
     Public Function RG_SimpleDiscount()
@@ -141,6 +143,7 @@ Partial Module PmsModDos1
                 RG_SimpleDiscount_ = 1
             End If
         End If
+        RG_Tempparameter.Close()
         RG_SimpleDiscount = RG_SimpleDiscount_
     End Function
     Public Function RG_ReturnExpDate(ByVal MyTempSaledetail As ADODB.Recordset)
@@ -159,7 +162,10 @@ Partial Module PmsModDos1
         If Mytable900.Fields("recordname").Value = RG_parametertype Then
             If Mytable901.Fields("exptoprint").Value = True Then
                 RG_tmpstktab.Open("select stock.expdate as expdate from stock where pno1 = " & LTrim(Str(MyTempSaledetail.Fields("pno1").Value)) & " and batchno = '" & Replace(LTrim(RTrim(MyTempSaledetail.Fields("batchno").Value)), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-                RG_ReturnExpDate_ = RG_tmpstktab.Fields("expdate").Value
+                If Not RG_tmpstktab.EOF Then
+                    RG_ReturnExpDate_ = RG_tmpstktab.Fields("expdate").Value
+                End If
+                RG_tmpstktab.Close()
             Else
                 If IsDate(ExpToPrint) Then
                     RG_ReturnExpDate_ = ExpToPrint
