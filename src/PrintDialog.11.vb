@@ -108,6 +108,7 @@ Partial Friend Class PrintDialog
 
         'Check with all the column properties if not satified then still setColumn=false
         G_CurCrCol = 0
+        G_BaseCol = G_FromCol
         For G_ColPointer = G_FromCol To G_ToCol
             P_Tgt.Row = 1
             P_Tgt.Col = G_ColPointer
@@ -146,7 +147,7 @@ Partial Friend Class PrintDialog
                     G_CurCrRow = G_ColPointer - 1
                     G_Pre = Val(G_BaseCol) & "-" & Val(G_CurCrRow)
                     G_BaseCol = G_ColPointer
-                    G_CurrentWidthChar = 0
+                    G_CurrentWidthChar = G_ColWidthChar
                     G_G_Tmp = 0
                     If G_Header = "" Then
                         G_Header = G_Pre
@@ -189,7 +190,7 @@ Partial Friend Class PrintDialog
                     G_ColWidthTwips = G_AddWidthTwips + P_Tgt.get_ColWidth(G_ColPointer) 'font size
                     If G_ColWidthTwips <= -1 Then G_ColWidthTwips = 1000
                     'Width of column in character length
-                    G_CharWidth = G_ColWidthTwips / (G_Font * 14)
+                    G_CharWidth = Fix(G_ColWidthTwips / (G_Font * 14))
                     G_CharWidth = Fix(Val(G_CharWidth))
                     'Get column header text filled/Removed pading spaces
                     G_ItemStr = LTrim(RTrim(P_Tgt.get_TextMatrix(0, G_ColPointer)))
@@ -275,7 +276,7 @@ Partial Friend Class PrintDialog
                         G_Variable = Val(G_ColSeriesArr(LngI))
                         G_ColWidthTwips = G_AddWidthTwips + P_Tgt.get_ColWidth(G_Variable)
                         If G_ColWidthTwips <= -1 Then G_ColWidthTwips = 1000
-                        G_CharWidth = G_ColWidthTwips / (G_Font * 14)
+                        G_CharWidth = Fix(G_ColWidthTwips / (G_Font * 14))
                         G_CharWidth = Fix(Val(G_CharWidth))
                         P_Tgt.Row = G_ColPointer
                         P_Tgt.Col = G_Variable
@@ -462,6 +463,7 @@ Partial Friend Class PrintDialog
             Next
         Next
 
+        If G_GridStack.State = 1 Then G_GridStack.Close()
         'Prepare data sources of report
         Dim G_Rs() As Recordset
         Dim G_Query1, G_Query2, G_QueryAll As String
@@ -511,6 +513,12 @@ Partial Friend Class PrintDialog
             ' The viewer is modal, so the routine returns only after the preview closes.
             .ShowDialog()
         End With
+        FrmRptView.Dispose()
+        oReport.Close()
+        oReport.Dispose()
+        For G_ColPointer = LBound(G_Rs) To UBound(G_Rs)
+            If G_Rs(G_ColPointer).State = 1 Then G_Rs(G_ColPointer).Close()
+        Next
         Exit Sub
 Hell:
         Resume Next
