@@ -127,7 +127,7 @@ Partial Friend Class PrintDialog
                     jr = RowHeadCount - 1
                     ColRange = Val(StartCol) & "-" & Val(jr)
                     StartCol = RowHeadCount
-                    RowCountsFrmBtm = 0
+                    RowCountsFrmBtm = Val(RowLimit)
                     ColCounter = 0
                     If (ColRanges = "") Then
                         ColRanges = ColRange
@@ -439,6 +439,8 @@ Partial Friend Class PrintDialog
                 DetailsFixed = ""
             Next RowHeadCount
         Next i
+        OleCommand.Close()
+        OleCommand.Dispose()
 
         Dim ADOConn As New ADODB.Connection
         ADOConn.ConnectionString = asModSaleInvoicePrint.ConnectionString
@@ -491,6 +493,13 @@ Partial Friend Class PrintDialog
             ' The preview is shown modally, so this method returns only after it closes.
             .ShowDialog()
         End With
+        frmRep.Dispose()
+        CryRpt.Close()
+        CryRpt.Dispose()
+        For RowHeadCount = LBound(rsRptInfo) To UBound(rsRptInfo)
+            rsRptInfo(RowHeadCount).Close()
+        Next RowHeadCount
+        ADOConn.Close()
     End Sub
 
 #End Region

@@ -15,6 +15,10 @@ Namespace Global.System.Data.OleDb
             Db = Global.AccessEngine.Connect(ConnectionString)
         End Sub
 
+        Public Sub Close()
+            Dispose()
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
             If Db IsNot Nothing Then Db.Dispose()
             Db = Nothing
