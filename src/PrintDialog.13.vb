@@ -111,6 +111,9 @@ Partial Class PrintDialog
         strQuery = "select * from parameter"
         adp = New OleDbDataAdapter(strQuery, conn)
         adp.Fill(dt)
+        adp.Dispose()
+        conn.Close()
+        conn.Dispose()
         ' When CustomHeadReport is set, the heading is empty, so the company heading built here
         ' never prints.
         If dt.Rows(0)("CustomHeadReport") = False Then
