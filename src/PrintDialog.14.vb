@@ -36,6 +36,7 @@ Partial Friend Class PrintDialog
         Sql = "select * from company"
         Da = New OleDbDataAdapter(Sql, OleCon)
         Da.Fill(Dt)
+        OleCon.Dispose()
 
         If PrintSize = 1 Then
             ' The name prints double width, so 40 characters fill the 80 columns.
