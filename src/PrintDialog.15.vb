@@ -66,6 +66,7 @@ Partial Friend Class PrintDialog
             SK_CustHdng = 1
             CustomHdSize = dtDistPara.Rows(0).Item("HeaderSize") ' TAKE IT SEPERATELY THE HEADER SIZE
         End If
+        CmpCon.Close()
         '=====================================================================================================
         'THE IF LOOP IS BECAUSE IF USER HAS PUT TO PRINT ONLY SELECTED ROWS, THEN ROWS FROM SELECTED HEADER ROWS HAS TO BE TAKEN AND THEN ROWS FROM ROWSSEL TILL THE END
         'ELSE IF THE FULL VIEW OF GRID IS TO BE PRINTED, THEN ROWS START FROM 0 HEADER IS FOR NON-ZERO ROWS AND I.E. DONE IN THE ELSE PART
@@ -74,7 +75,7 @@ Partial Friend Class PrintDialog
             SK_Row1 = P_CURROW
             SK_Row2 = P_Rowsel
             SK_Col1 = P_Tgt.CurrentCell.ColumnIndex
-            SK_Col2 = P_Tgt.SelectedColumns.Count
+            SK_Col2 = SK_Col1 + P_Tgt.SelectedColumns.Count - 1
             SK_CustCol = 0
             ' When the current row equals P_Rowsel no range was selected, so rows 1 to the last
             ' are printed.
@@ -82,9 +83,9 @@ Partial Friend Class PrintDialog
                 SK_Row1 = 1
                 SK_Row2 = P_Tgt.Rows.Count - 1
             End If
-            ' SK_Col1 is the current cell's column and SK_Col2 the count of selected columns. When
-            ' they are equal, all columns are used.
-            If Val(SK_Col1) = Val(SK_Col2) Then
+            ' SK_Col1 is the current cell's column and SK_Col2 the last selected column. When one
+            ' column or none is selected, all columns are used.
+            If Val(SK_Col2) <= Val(SK_Col1) Then
                 SK_Col1 = 0
                 SK_Col2 = P_Tgt.Columns.Count - 1
             End If
@@ -118,18 +119,27 @@ Partial Friend Class PrintDialog
         End If
 
         SK_ColStrLen = 0
-        ' Only red-marked columns add to the set width, at pixel width / 10 without rounding. A
+        ' Columns before SK_Col1 get a "DEFAULT" tag so tags can be indexed by column number.
+        SK_Colstart = SK_Col1
+        For i = 0 To SK_Col1 - 1
+            If SK_CalColor = "" Then
+                SK_CalColor = "DEFAULT"
+            Else
+                SK_CalColor = SK_CalColor & ",DEFAULT"
+            End If
+        Next i
+        ' Only red-tagged columns add to the set width, at their print width of pixel width / 10,
+        ' truncated, plus one. When SK_CustCol is 6, every column wider than 0 is tagged red. A
         ' set closes when the sum reaches or passes SK_ColStrWdth. Example: at 132 chars with red
-        ' columns 100 pixels wide (10 chars each), 13 columns make 130 and the 14th would make
-        ' 140. So "0-12" closes and the next set starts at column 13 with 10 chars already
-        ' counted.
+        ' columns 100 pixels wide (11 chars each), 12 columns make 132, so "0-11" closes and the
+        ' next set starts at column 12 with nothing counted.
         For i = SK_Col1 To SK_Col2
-            If P_Tgt.Item(i, 0).Style.BackColor = Color.Red Then
+            If P_Tgt.Item(i, 0).Style.BackColor = Color.Red Or (SK_CustCol = 6 And P_Tgt.Columns(i).Width > 0) Then
                 SK_CalColWidth = P_Tgt.Columns(i).Width
                 If Not (SK_CalColWidth > -1) Then SK_CalColWidth = 100 '-1 MEANS NO VALUE IN TGT DST FLDWIDTH FIELD FOR THAT COL
                 SK_ColLen = SK_CalColWidth / 10
-                SK_CalColwd = SK_ColLen '< in chars >
-                SK_CalColwd = SK_ColLen
+                SK_CalColwd = Int(Val(SK_ColLen)) '< in chars >
+                SK_CalColwd = SK_CalColwd + 1
                 SK_Colstrl = Val(SK_Colstrl) + Val(SK_CalColwd)
                 If Val(SK_Colstrl) = Val(SK_ColStrWdth) Then
                     SK_Colend = i
@@ -191,8 +201,8 @@ Partial Friend Class PrintDialog
                     SK_CalColorPos = "DEFAULT"
                 End If
             End If
-            ' SK_CalColor gets one tag per column, counting from SK_Col1. It is later indexed by
-            ' column number, so tag and column line up only when SK_Col1 is 0.
+            ' SK_CalColor gets one tag per column, counting from column 0, so it is indexed by
+            ' column number.
             If SK_CalColor = "" Then
                 SK_CalColor = SK_CalColorPos
             Else
@@ -202,7 +212,7 @@ Partial Friend Class PrintDialog
         Next i
 
         ' A finished For leaves i one past SK_Col2, so the last set always ends at SK_Col2. With
-        ' no earlier break the result is one set from 0 to SK_Col2.
+        ' no earlier break the result is one set from SK_Col1 to SK_Col2.
         SK_Colend = i - 1
         SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
         SK_Colstrl = 0 : SK_Union = 0
@@ -287,8 +297,10 @@ Partial Friend Class PrintDialog
                     SK_HdrString = SK_HdrString & "|P|M|S|" & SK_RightHeaderString
                     SK_RightHeaderString1 = Mid(P_RHeaderText, Val(CustomHdSize) + 1, Val(CustomHdSize))
                     SK_HdrString = SK_HdrString & "|P|M|S|" & SK_RightHeaderString1
+                    SK_CurLine = Val(SK_CurLine) + 2
                 Else
                     SK_HdrString = SK_HdrString & "|P|M|S|" & P_RHeaderText
+                    SK_CurLine = Val(SK_CurLine) + 1
                 End If
             End If
         Else
@@ -297,7 +309,7 @@ Partial Friend Class PrintDialog
                     SK_RightHeaderLeft = Strings.Left(P_RHeaderText, 80)
                     SK_ArrayCol = Len(SK_RightHeaderLeft)
                     SK_ArrayCol = Len(P_RHeaderText)
-                    For i = SK_ArrayCol To 1
+                    For i = SK_ArrayCol To 1 Step -1
                         SK_Hdrstring1 = Mid(SK_RightHeaderLeft, i, 1)
                         If SK_Hdrstring1 = " " Then
                             SK_Spaces = Strings.Left(P_RHeaderText, i)
@@ -308,7 +320,7 @@ Partial Friend Class PrintDialog
                             SK_InitSpace = Fix(Val(SK_InitSpace))
                             SK_StrSpace = Val(SK_TmpSpaces) - Val(SK_InitSpace)
                             SK_Spaces = Space(Val(SK_InitSpace)) & SK_Spaces
-                            SK_Spaces2 = Strings.Right(P_RHeaderText, SK_lenoftxt - i)
+                            SK_Spaces2 = Strings.Right(P_RHeaderText, Len(P_RHeaderText) - i)
                             SK_Spaces2 = LTrim(RTrim(SK_Spaces2))
                             SK_TmpSpaces = 0 : SK_InitSpace = 0 : SK_StrSpace = 0
                             SK_TmpSpaces = Val(SK_ColStrWdth) - Val(Len(SK_Spaces2))
@@ -316,6 +328,7 @@ Partial Friend Class PrintDialog
                             SK_InitSpace = Fix(Val(SK_InitSpace))
                             SK_StrSpace = Val(SK_TmpSpaces) - Val(SK_InitSpace)
                             SK_Spaces2 = Space(Val(SK_InitSpace)) & SK_Spaces2
+                            Exit For
                         End If
                     Next i
 
@@ -424,6 +437,7 @@ Partial Friend Class PrintDialog
             '---- column headings
             For SK_Row = 0 To SK_EditBaseGridSelRow
                 SK_UnderLine = ""
+                SK_Linestr = ""
                 For i = SK_Col1 To SK_Col2
                     If SK_CustCol = 0 Or SK_ColHeadVal(i) = "RED" Then
                         SK_CalColWidth = P_Tgt.Columns(i).Width
@@ -438,7 +452,7 @@ Partial Friend Class PrintDialog
                         SK_CalColwd = SK_CalColwd + 1
                         SK_CalColVal = Val(SK_CalColwd)
                         SK_CalColVal1 = SK_CalColVal
-                        SK_ColTxt = LTrim(RTrim(P_Tgt.Columns(i).Name))
+                        SK_ColTxt = LTrim(RTrim(If(Val(SK_Row) = 0, P_Tgt.Columns(i).Name, Convert.ToString(P_Tgt.Item(i, SK_Row).Value))))
                         SK_lenoftxt = Len(SK_ColTxt)
                         If SK_UnderLine = "" Then
                             SK_UnderLine = New String("-"c, Val(SK_CalColVal))
@@ -580,7 +594,7 @@ Partial Friend Class PrintDialog
                     SK_CalColVal = SK_CalColVal + 1
                     ' When SK_CustCol is set, only red columns print in the row itself.
                     If SK_CustCol = 0 Or SK_ColHeadVal(SK_Col) = "RED" Then
-                        SK_ColTxt = LTrim(RTrim(P_Tgt.Item(SK_Col, i).Value.ToString))
+                        SK_ColTxt = LTrim(RTrim(Convert.ToString(P_Tgt.Item(SK_Col, i).Value)))
                         SK_lenoftxt = Len(Trim(SK_ColTxt))
                         If Val(P_VLine) > 0 Then SK_CalColVal = SK_CalColVal - 1
                         If P_Tgt.Columns(SK_Col).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
@@ -807,7 +821,7 @@ Partial Friend Class PrintDialog
                         End If
                     End If
                     SK_CalRow = SK_CalRow + Val(P_LineSpacing)
-                    If Val(SK_CalRow) = Val(SK_PageLen) Then
+                    If Val(SK_CalRow) >= Val(SK_PageLen) Then
                         SK_ColHead2 = SK_Colhead3 & "|P|M|S|" & SK_ColHead2
                         If SK_HdrString <> "" Then
                             SK_ColHead2 = SK_HdrString & "|P|M|S|" & SK_ColHead2
