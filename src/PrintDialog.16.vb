@@ -24,6 +24,8 @@ Partial Friend Class PrintDialog
         TearSQLP = "select * from parameter"
         DAP = New OleDbDataAdapter(TearSQLP, CNNP)
         DAP.Fill(DRP)
+        CNNP.Close()
+        If DRP.Rows.Count = 0 Then Exit Sub
 
         ' The column text is converted to Boolean implicitly, so it must read as True/False or as
         ' a number.
@@ -34,7 +36,7 @@ Partial Friend Class PrintDialog
                 Case 0
                     ' Each ESC j pair is one reverse-feed command taking one parameter byte; a
                     ' group of six cases steps through six parameter bytes.
-                    Print(1, ChrW(&H1B) + ChrW(&H6A) + "")
+                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(0))
                 Case 1
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + "$")
                 Case 2
@@ -48,7 +50,7 @@ Partial Friend Class PrintDialog
                 Case 6
                     ' From case 6 on, one full Chr(&HD8) command is added per further group of
                     ' six, since one byte limits a single feed.
-                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "")
+                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(0))
                 Case 7
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "$")
                 Case 8
@@ -60,7 +62,7 @@ Partial Friend Class PrintDialog
                 Case 11
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HB4))
                 Case 12
-                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "")
+                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(0))
                 Case 13
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "$")
                 Case 14
@@ -72,7 +74,7 @@ Partial Friend Class PrintDialog
                 Case 17
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HB4))
                 Case 18
-                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "")
+                    Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(0))
                 Case 19
                     Print(1, ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + Chr(&HD8) + ChrW(&H1B) + ChrW(&H6A) + "$")
                 Case 20
