@@ -88,6 +88,10 @@ Partial Friend Class PrintDialog
 
 		M_FromColNo = P_Tgt.Row
 		M_ToColNo = P_Tgt.RowSel
+		If Val(M_FromColNo) > Val(M_ToColNo) Then
+			M_FromColNo = P_Tgt.RowSel
+			M_ToColNo = P_Tgt.Row
+		End If
 		M_ColNo = P_Tgt.Col
 		M_ColInc = P_Tgt.ColSel
 		OverColPos = 0
@@ -131,6 +135,7 @@ Partial Friend Class PrintDialog
         End If
 
         MOverCharLen = 0
+        FromColNo = M_ColNo
         For CntI = M_ColNo To M_ColInc
             P_Tgt.Row = 1
             P_Tgt.Col = CntI
@@ -165,7 +170,7 @@ Partial Friend Class PrintDialog
                     MOverColPos = CntI - 1
                     M_Data = Val(FromColNo) & "-" & Val(MOverColPos)
                     FromColNo = CntI
-                    m_DataLen = 0
+                    m_DataLen = MOverCharLen
                     m_SpcLen = 0
                     If m_SpcInsert = "" Then
                         m_SpcInsert = M_Data
@@ -182,10 +187,12 @@ Partial Friend Class PrintDialog
         M_Data = Val(FromColNo) & "-" & Val(MOverColPos)
         m_DataLen = 0
         m_SpcLen = 0
-        If m_SpcInsert = "" Then
-            m_SpcInsert = M_Data
-        Else
-            m_SpcInsert = m_SpcInsert & "," & M_Data
+        If Val(FromColNo) <= Val(MOverColPos) Then
+            If m_SpcInsert = "" Then
+                m_SpcInsert = M_Data
+            Else
+                m_SpcInsert = m_SpcInsert & "," & M_Data
+            End If
         End If
 
         ' Each group makes its own pass over all selected rows. One grid row therefore gives one
@@ -232,6 +239,12 @@ Partial Friend Class PrintDialog
                     Else
                         M_OverWriteData = M_OverWriteData & OverwriteCol
                     End If
+                    If StrColList = "" Then
+                        StrColList = CntI.ToString
+                    Else
+                        StrColList = StrColList & "," & CntI.ToString
+                    End If
+                ElseIf P_Tgt.CellBackColor = System.Drawing.Color.Magenta Then
                     If StrColList = "" Then
                         StrColList = CntI.ToString
                     Else
@@ -529,6 +542,13 @@ Partial Friend Class PrintDialog
             ' Modal: control returns only after the preview is closed.
             .ShowDialog()
         End With
+        FrmRpt.Dispose()
+        Report.Close()
+        Report.Dispose()
+        For CntI = LBound(Rs) To UBound(Rs)
+            If Rs(CntI).State = 1 Then Rs(CntI).Close()
+        Next CntI
+        If Rst_Temp.State = 1 Then Rst_Temp.Close()
         Exit Sub
 EER:
         MsgBox(Err.Description)
