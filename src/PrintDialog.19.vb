@@ -121,7 +121,7 @@ Partial Friend Class PrintDialog
                     ColPrintRange = ColIndex - 1
                     ColumnRange = (Val(firstcolused)) & "-" & (Val(ColPrintRange))
                     firstcolused = ColIndex
-                    StrSpacestoFill = 0
+                    StrSpacestoFill = Val(ColUsedSpace)
                     TotalCurPageRows = 0
                     If DistinctColList = "" Then
                         DistinctColList = ColumnRange
@@ -142,7 +142,7 @@ Partial Friend Class PrintDialog
         TotalCurPageRows = 0
         If DistinctColList = "" Then
             DistinctColList = ColumnRange
-        Else
+        ElseIf Val(firstcolused) <= Val(ColPrintRange) Then
             DistinctColList = DistinctColList & "," & ColumnRange
 
         End If
@@ -447,6 +447,13 @@ Partial Friend Class PrintDialog
             ' Shown modally, so the method returns only after the preview closes.
             .ShowDialog()
         End With
+        F.Dispose()
+        REPORT.Close()
+        REPORT.Dispose()
+        For V = LBound(rs) To UBound(rs)
+            If rs(V).State = 1 Then rs(V).Close()
+        Next
+        If P_RS.State = 1 Then P_RS.Close()
         Exit Sub
 Err_Executed:
         MsgBox(Err.Description)
