@@ -165,7 +165,7 @@ Partial Friend Class PrintDialog
 				Text2.Text = "5.5"
 				Text3.Text = "8.5"
 			Case "Executive"
-				Text2.Text = "7.5"
+				Text2.Text = "7.25"
 				Text3.Text = "10.5"
 			Case "A3"
 				Text2.Text = "11.69"
