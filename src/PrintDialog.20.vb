@@ -30,7 +30,7 @@ Partial Friend Class PrintDialog
     ''' </summary>
     Function Sk_FileExists(ByVal P_Filename As Object) As Boolean
         On Error Resume Next
-        Dim FsObject As New Object
+        Dim FsObject As Object = CreateObject("Scripting.FileSystemObject")
         Dim ThisFileExists As Object
         P_Filename = WArea & "\" & P_Filename
         ThisFileExists = FsObject.FileExists(P_Filename)
@@ -94,6 +94,7 @@ Err_Renamed:
             ' A stored 0 is shown as 1. A null or blank value leaves Text4 as it was.
             Text4.Text = IIf(sqlRecordset.Fields("FieldValue1").Value = 0, 1, sqlRecordset.Fields("FieldValue1").Value)
         End If
+        If sqlRecordset.State = 1 Then sqlRecordset.Close()
         KeyPreview = True
         Dim ResPrtNo As New Recordset
 
