@@ -21,6 +21,7 @@ Partial Friend Class PrintDialog
             kk = GetPaperSize(tar)
             If kk = 1 Then
                 Label5.Text = "Print Data on 80 Col. Size"
+                Label16.Text = " "
             ElseIf kk = 2 Then
                 Label5.Text = "Print Data on  136 Col. Size"
                 Label16.Text = "Select Paper Type LEDGER for 136 Col."
@@ -178,13 +179,13 @@ Partial Friend Class PrintDialog
         TName = LTrim(RTrim(HfgTar.FindForm().Text))
         ' Any earlier layout under this caption is removed first, detail rows before their report
         ' row, so a name never keeps two layouts.
-        Rs4.Open("select report.* from report where reportname = '" + Replace(TName, "'", "''") + "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+        Rs4.Open("select report.* from report where reportname = '" + Replace(TName, "'", "''") + "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs4.RecordCount > 0 Then
             Rs4.MoveFirst()
             Do While Rs4.EOF = False
                 Crpno = Rs4.Fields("sno").Value
                 If Rs3.State = 1 Then Rs3.Close()
-                Rs3.Open("select reportdetail.* from reportdetail where sno = " + LTrim(Str(Crpno)), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                Rs3.Open("select reportdetail.* from reportdetail where sno = " + LTrim(Str(Crpno)), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs3.RecordCount > 0 Then
                     Rs3.MoveFirst()
                     Do While Rs3.EOF = False
@@ -220,6 +221,9 @@ Partial Friend Class PrintDialog
                 i = i + 1
             End If
         Next k
+        If Rs2.State = 1 Then Rs2.Close()
+        If Rs3.State = 1 Then Rs3.Close()
+        If Rs4.State = 1 Then Rs4.Close()
     End Function
 
 	Public Function PrintReport2(ByRef tar As Object) As Object
@@ -267,6 +271,8 @@ Partial Friend Class PrintDialog
                 Rs2.MoveNext()
             Loop
         End If
+        If Rs2.State = 1 Then Rs2.Close()
+        If Rs3.State = 1 Then Rs3.Close()
 
 	End Function
 
