@@ -175,6 +175,7 @@ PrnErr:
 
         rsDistPara.Open("select * from distributionparameter where recordname='" & Selpara & "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         If Not rsDistPara.RecordCount > 0 Then
+            rsDistPara.Close()
             Exit Function
         Else
             CompanyHead = rsDistPara.Fields("headline10").Value
@@ -202,9 +203,9 @@ PrnErr:
                 Leng = InStr(CInt(TempAmr1), dosnewform, vbCr, CompareMethod.Binary)
                 If Leng > 0 Then
                     If TempAmr1 = 1 Then
-                        TempArray(HealineCnt) = Mid(LTrim(RTrim(dosnewform)), CInt(TempAmr1), CInt(Leng - (TempAmr1 - 2)))
+                        TempArray(HealineCnt) = Mid(dosnewform, CInt(TempAmr1), CInt(Leng - (TempAmr1 - 2)))
                     Else
-                        TempArray(HealineCnt) = Mid(LTrim(RTrim(dosnewform)), CInt(TempAmr1), CInt(Leng - (TempAmr1 - 2)))
+                        TempArray(HealineCnt) = Mid(dosnewform, CInt(TempAmr1), CInt(Leng - (TempAmr1 - 2)))
                     End If
                     TempAmr1 = Leng + 2
                     HealineCnt = HealineCnt + 1
@@ -213,8 +214,9 @@ PrnErr:
                 End If
             Loop
         End If
+        rsDistPara.Close()
         Dim Numper As Integer
-        For Numper = 1 To CInt(HealineCnt)
+        For Numper = 1 To CInt(HealineCnt) - 1
             HeadLine = TempArray(Numper)
             TempAmr1 = CInt(Len(HeadLine))
             J = 1
