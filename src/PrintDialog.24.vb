@@ -91,6 +91,7 @@ Partial Friend Class PrintDialog
             End If
         End If
         L_ColWidth = 0
+        L_VLineStartPos = L_ColStart
         For L_Col = L_ColStart To L_ColEnd
             P_Tgt.Row = 1
             P_Tgt.Col = L_Col
@@ -193,7 +194,7 @@ Partial Friend Class PrintDialog
         L_VLinePosition1 = 0
         If L_ShowRedCell = "" Then
             L_ShowRedCell = L_ColRange
-        Else
+        ElseIf Val(L_VLineStartPos) <= Val(L_VLinePrintPos) Then
             L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
         End If
         Dim L_HeaderLineCount As Object, L_PageHeader As Object, L_Header As Object, L_PageLength As Object
@@ -236,6 +237,7 @@ Partial Friend Class PrintDialog
         L_DbPrintLineCount = 0
         L_ToPage = P_ToPage
         L_ShowRowColor = Split(L_VRed, ",")
+        Dim L_TagColStart As Object = L_ColStart
         Dim L_Db As Object
         Dim L_ArrShowRow As Object
         Dim L_ShowRow2 As Object
@@ -272,7 +274,7 @@ Partial Friend Class PrintDialog
                 For K = L_ColStart To L_ColEnd
                     ' A MAGENTA tag on any column of the band adds one line per row, but only when
                     ' red or hidden columns were found.
-                    If L_ShowRowColor(K) = "MAGENTA" And L_ChkPaint > 0 Then
+                    If L_ShowRowColor(K - Val(L_TagColStart)) = "MAGENTA" And L_ChkPaint > 0 Then
                         L_SelectedCol = 5 ''Only Selected Column
                     End If
                 Next
