@@ -231,12 +231,12 @@ Partial Friend Class PrintDialog
             Dim sqlPrintDistribution As String = ""
             Dim dtWinPrint As New DataTable
 
-            ' The clause built above always begins with " Where ", so the tilde filter is appended
-            ' with "and". For CHALLAN with the window-only setting this gives "... from
-            ' distributionparameter  Where remarksstyle=2202  and
+            ' The clause built above always begins with " Where ", so its codes are bracketed and
+            ' the tilde filter is appended with "and". For CHALLAN with the window-only setting
+            ' this gives "... from distributionparameter  Where (remarksstyle=2202 ) and
             ' instr(left(headline10,100),'~')=0". MValue is the first 100 characters of
             ' headline10, trimmed.
-            sqlPrintDistribution = "select recordname,ltrim(trim(left(headline10,100))) as MValue from distributionparameter " & lsWhere & " and instr(left(headline10,100),'~')=0"
+            sqlPrintDistribution = "select recordname,ltrim(trim(left(headline10,100))) as MValue from distributionparameter " & Replace(lsWhere, " Where ", " Where (", 1, 1) & ") and instr(left(headline10,100),'~')=0"
             dtWinPrint = pmsFillDataTable(sqlPrintDistribution, ConnectionString)
             ' DataSource is cleared first because Items cannot be changed while a data source is
             ' bound.
