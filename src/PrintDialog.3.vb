@@ -52,6 +52,8 @@ Partial Class PrintDialog
                     GlobalConnection.Execute("update BillSeries set PrintRecordName='" & Replace(Me.Combo1.Text, "'", "''") & "' where SeriesName='" & Replace(defSeriesNo, "'", "''") & "'")
                 End If
             End If
+            If mytableser1.State = 1 Then mytableser1.Close()
+            If mytableparam1.State = 1 Then mytableparam1.Close()
         End If
 Exit Sub
 Err_RG_DefPrintSetting:
@@ -83,9 +85,9 @@ Resume Next
         ' A saved per-form layout takes priority, and the series lookup below is skipped.
         If defno > 0 Then
             defdest = Val(Mytable328.Fields("defaultprintdestination").Value.ToString)
-            ' Here the FiledValue2 layout needs both destination 6 and Option14; the other load
-            ' paths accept either one.
-            If defdest = 6 And Me.Option14.Checked = True Then
+            ' As on the other load paths, either destination 6 or Option14 selects the FiledValue2
+            ' layout.
+            If defdest = 6 Or Me.Option14.Checked = True Then
                 Me.Combo1.Text = dt.Rows(0)("FiledValue2")
                 Me.Combo1.Focus()
                 RG_getRptName()
@@ -198,6 +200,8 @@ Resume Next
                 End If
                 Me.Combo1.Focus()
             End If
+            If mytableser1.State = 1 Then mytableser1.Close()
+            If mytableparam2.State = 1 Then mytableparam2.Close()
         End If
 Exit Sub
 Catch_RG_LoadDefRec_No_Series:
@@ -212,12 +216,19 @@ Resume Next
         Dim tabname As String = ""
         tabname = UCase(Me.Tag)
         ' The old row is deleted before the insert, so each form key keeps a single row.
+        Dim oldWin As String = "NULL", oldDos As String = "NULL"
+        Dim dtlay As New DataTable
+        dtlay = pmsFillDataTable("select FiledValue2,FiledUsedName from parameter2 where UCASE(FieldName1)='" & tabname.Trim & "_DEFPRINT'", ConnectionString)
+        If dtlay.Rows.Count > 0 Then
+            If Not IsDBNull(dtlay.Rows(0)("FiledValue2")) Then oldWin = "'" & Replace(dtlay.Rows(0)("FiledValue2").ToString, "'", "''") & "'"
+            If Not IsDBNull(dtlay.Rows(0)("FiledUsedName")) Then oldDos = "'" & Replace(dtlay.Rows(0)("FiledUsedName").ToString, "'", "''") & "'"
+        End If
         sqllay = "delete * from parameter2 where fieldname1='" & tabname.Trim & "_DEFPRINT'"
         GlobalConnection.Execute(sqllay)
         If Option14.Checked = True Then
-            GlobalConnection.Execute("INSERT INTO parameter2(FieldName1,FiledValue2) VALUES ('" & tabname.Trim & "_DEFPRINT','" & Replace(Me.Combo1.Text, "'", "''") & "')")
+            GlobalConnection.Execute("INSERT INTO parameter2(FieldName1,FiledValue2,FiledUsedName) VALUES ('" & tabname.Trim & "_DEFPRINT','" & Replace(Me.Combo1.Text, "'", "''") & "'," & oldDos & ")")
         Else
-            GlobalConnection.Execute("INSERT INTO parameter2(FieldName1,FiledUsedName) VALUES ('" & tabname.Trim & "_DEFPRINT','" & Replace(Me.Combo1.Text, "'", "''") & "')")
+            GlobalConnection.Execute("INSERT INTO parameter2(FieldName1,FiledUsedName,FiledValue2) VALUES ('" & tabname.Trim & "_DEFPRINT','" & Replace(Me.Combo1.Text, "'", "''") & "'," & oldWin & ")")
         End If
 
 Exit Sub
