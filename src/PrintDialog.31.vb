@@ -64,6 +64,7 @@ NoDeclModeHead:
                 ' Example: a space at 74 gives remark1 = characters 1-73.
                 If lenght > 70 Then
                     pl = InStr(70, remarks, " ")
+                    If pl = 0 Then pl = lenght + 1
                     remark1 = Mid(remarks, 1, pl - 1)
                     remark2 = Mid(remarks, pl + 1, Len(remarks))
                 Else
@@ -257,10 +258,10 @@ NodeclModeNext:
                             Print(1, TAB(rht), txt)
                         End If
                     End If
-                    ' Highlighted cells advance two extra columns to allow for the escape
+                    ' Highlighted cells advance four extra columns to allow for the escape
                     ' characters written into the line, so the next TAB is not already passed.
                     If shw = 1 Then
-                        rht = rht + (wid + 3)
+                        rht = rht + (wid + 5)
                     Else
                         rht = rht + (wid + 1)
 
@@ -295,12 +296,12 @@ NodeclModeNext:
                     fvar = (pcount - pX)
                 Else
 
-                    fvar = pcount
+                    fvar = (pcount - pX) + (pl - 1) * pcount
                 End If
 
-                ' Break when data lines plus blank spacing lines reach a multiple of the page
+                ' Break when data lines plus blank spacing lines reach the running page
                 ' budget. The last row never breaks, so the closing footer is not printed twice.
-                If (((wr + vline) Mod fvar) = 0) And (wr < maxrow) Then
+                If ((wr + vline) >= fvar) And (wr < maxrow) Then
                     Print(1, Chr(18))
 
                     Print(1, TAB(4), New String("-", gr))
@@ -309,14 +310,14 @@ NodeclModeNext:
 
                     If footer Then
                         If note = 1 Then
-                            Print(1, remark1)
-                            Print(1, remark2)
+                            Print(1, TAB(1), remark1)
+                            Print(1, TAB(1), remark2)
 
                         End If
                     End If
 
                     If PageNo Then
-                        Print(1, TAB(gr - 20), "Page : " & pl & TAB(gr - 10) & " Contd...")
+                        Print(1, TAB(gr - 20), "Page : " & pl, TAB(gr - 10), " Contd...")
                     End If
                     ' Four line feeds end the page before the next page's headers.
                     For ctr = 1 To 4
@@ -388,8 +389,8 @@ dontdoanything:
             Print(1, Chr(18))
 
             If footer Then
-                Print(1, remark1)
-                Print(1, remark2)
+                Print(1, TAB(1), remark1)
+                Print(1, TAB(1), remark2)
             End If
 
             If PageNo Then
