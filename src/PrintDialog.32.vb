@@ -227,7 +227,7 @@ Partial Friend Class PrintDialog
                     ' Chr(14) sets double width and Chr(15) sets condensed mode for each title
                     ' row. Chr(18) after the first part cancels condensed mode.
                     Print(1, Tab(1), Chr(14))
-                    Print(1, Chr(15), PrnLenLine & Chr(18))
+                    Print(1, Chr(15) & PrnLenLine & Chr(18))
                     RowCount = RowCount + 1
                     Print(1, Tab(1), Chr(14))
                     Print(1, Chr(15) & Spaces)
@@ -249,7 +249,7 @@ Partial Friend Class PrintDialog
                     PrnCentreLine = Mid(PrnLine, 120)
                     Spaces = AlignCentre(PrnCentreLine, 120)
                     Print(1, Tab(1), Chr(14))
-                    Print(1, Chr(15), PrnLenLine & Chr(18))
+                    Print(1, Chr(15) & PrnLenLine & Chr(18))
                     RowCount = RowCount + 1
                     Print(1, Tab(1), Chr(14))
                     Print(1, Chr(15) & Spaces)
