@@ -33,19 +33,31 @@ Partial Friend Class PrintDialog
 
         Line = fs.OpenTextFile(fname, 1, False)
         fname4 = fs.createTextFile(fname3, True)
+        If Line Is Nothing OrElse fname4 Is Nothing Then
+            If Line IsNot Nothing Then Line.Close()
+            If fname4 IsNot Nothing Then fname4.Close()
+            fs = Nothing
+            Exit Sub
+        End If
 
         Do While Not Line.AtEndOfStream = True
             tline = Line.readline
             tline = K_Check_Invalid_Char1(tline)
+            Err.Clear()
             fname4.writeline(tline)
+            If Err.Number <> 0 Then Exit Do
             tline = ""
         Loop
 
         ' The reader must be closed before the original can be deleted and the temporary file
         ' renamed into its place.
         Line.Close()
-        fs.deletefile(fname, True)
         fname4.Close()
+        If Err.Number <> 0 Then
+            fs = Nothing
+            Exit Sub
+        End If
+        fs.deletefile(fname, True)
         Rename(fname3, fname)
 
         fs = Nothing
@@ -131,17 +143,20 @@ Partial Friend Class PrintDialog
         For K_I = LBound(K_Str_1) To UBound(K_Str_1)
             For K_J = 1 To Len(Spc_Char_Used)
                 Sp_Char = UCase(Mid(Spc_Char_Used, K_J, 2))
-                If UCase(K_Str_1(K_I)) = Sp_Char Then
+                If InSp_Char = 1 Then
+                    InSp_Char = 0
+                ElseIf UCase(K_Str_1(K_I)) = Sp_Char Then
                     InSp_Char = 1
                 Else
-                    Str_Result = Str_Result & Mid(Spc_Char_Used, K_J + InSp_Char, 1)
-                    InSp_Char = 0
+                    Str_Result = Str_Result & Mid(Spc_Char_Used, K_J, 1)
                 End If
             Next K_J
             Spc_Char_Used = Str_Result
             Str_Result = ""
         Next K_I
 
+        rs.Close()
+        rs1.Close()
         K_Check_Invalid_Char1 = Spc_Char_Used
 
     End Function
