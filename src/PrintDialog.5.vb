@@ -11,8 +11,8 @@ Partial Friend Class PrintDialog
     ' Purpose   : print
     '---------------------------------------------------------------------------------------
     Public Function PrintLetterFormatSecond(ByRef s As Object, ByRef pagelen As Object, ByRef TargetLetter As Object, Optional ByVal Form1500 As Form = Nothing) As Object
-        ' Errors are suppressed here, so a missing file or failed seek does not stop the routine
-        ' and the later steps still run.
+        ' Errors are suppressed here, but a failure up to the seek stops the routine before
+        ' print.txt is replaced.
         On Error Resume Next
         'UPGRADE_WARNING: Dim j was changed from As Short to As Object. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0EED7F75-8410-4727-A6D5-6E5ED272311C"'
         Dim cmd, rline, rstr, buffer, j As Object
@@ -48,6 +48,11 @@ Partial Friend Class PrintDialog
         ' whose key matches TargetLetter.
         Mytable1500.Index = "lettermaster2"
         Mytable1500.Seek("=", L)
+        If Err.Number <> 0 Then
+            FileClose(2)
+            MsgBox("Printing could not continue: " & Err.Description)
+            Exit Function
+        End If
         If Not Mytable1500.NoMatch Then
             p = p + HeaderCustom(Mytable1500.Fields("body2").Value, 2)
         Else
@@ -100,6 +105,7 @@ Partial Friend Class PrintDialog
 
         TR = 1
         J = 1
+        mfld = LTrim(RTrim(mfld))
         ' This splits the template into lines at LF, or at CR if there is no LF, and stores them
         ' from index 1. Text after the last break is not stored.
         Do While J <= Len(mfld) - 1
@@ -109,11 +115,11 @@ Partial Friend Class PrintDialog
             End If
             If k > 0 Then
                 If J = 1 Then
-                    columno(TR) = VB.Mid(LTrim(RTrim(mfld)), J, (k - (J - 2)))
+                    columno(TR) = VB.Mid(mfld, J, (k - (J - 1)))
                 Else
-                    columno(TR) = VB.Mid(LTrim(RTrim(mfld)), J, (k - (J - 2)))
+                    columno(TR) = VB.Mid(mfld, J, (k - (J - 1)))
                 End If
-                J = k + 2
+                J = k + 1
                 TR = TR + 1
             Else
                 Exit Do
