@@ -70,6 +70,7 @@ Partial Friend Class PrintDialog
             ' 1 to 73 and [rem] as characters 75 onward.
             If i1 > 70 Then
                 Xl = InStr(70, remarks, " ")
+                If Xl = 0 Then Xl = i1 + 1
                 Remarks1 = Mid(remarks, 1, Xl - 1)
                 [rem] = Mid(remarks, Xl + 1, Len(remarks))
             Else
@@ -232,7 +233,7 @@ Partial Friend Class PrintDialog
                     Else
                         If rs = 1 Then
 
-                            Print(1, TAB(coln), Chr(27) & "G" & Mid((dispsix.Value), Len(dispsix.Value), cwidth) & Chr(27) & "H")
+                            Print(1, TAB(coln), Chr(27) & "G" & RSet(Mid(LTrim(dispsix.Value), 1, cwidth), cwidth) & Chr(27) & "H")
                         Else
                             Print(1, TAB(coln), RSet(Mid(LTrim(dispsix.Value), 1, cwidth), cwidth))
                         End If
@@ -252,9 +253,9 @@ Partial Friend Class PrintDialog
                             End If
                         Else
                             If rs = 1 Then
-                                Print(1, TAB(coln), Chr(27) & "G" & Mid(disptwo.Value, Len(disptwo.Value), cwidth) & Chr(27) & "H")
+                                Print(1, TAB(coln), Chr(27) & "G" & RSet(Mid(LTrim(disptwo.Value), 1, cwidth), cwidth) & Chr(27) & "H")
                             Else
-                                Print(1, TAB(coln), Mid(disptwo.Value, Len(disptwo.Value), cwidth))
+                                Print(1, TAB(coln), RSet(Mid(LTrim(disptwo.Value), 1, cwidth), cwidth))
                             End If
 
                         End If
@@ -272,9 +273,9 @@ Partial Friend Class PrintDialog
                             Else
 
                                 If rs = 1 Then
-                                    Print(1, TAB(coln), Chr(27) & "G" & Mid(dispeight.Value, Len(dispeight.Value), cwidth) & Chr(27) & "H")
+                                    Print(1, TAB(coln), Chr(27) & "G" & RSet(Mid(LTrim(dispeight.Value), 1, cwidth), cwidth) & Chr(27) & "H")
                                 Else
-                                    Print(1, TAB(coln), Mid(dispeight.Value, Len(dispeight.Value), cwidth))
+                                    Print(1, TAB(coln), RSet(Mid(LTrim(dispeight.Value), 1, cwidth), cwidth))
                                 End If
 
                             End If
@@ -283,7 +284,7 @@ Partial Friend Class PrintDialog
                             ' trailing space.
                             disp = Mid(tar1.TextMatrix(lastspace - 1, rv), 1, cwidth) & " "
                             If rs = 1 Then
-                                Print(1, TAB(coln), disp)
+                                Print(1, TAB(coln), Chr(27) & "G" & disp & Chr(27) & "H")
                             Else
                                 Print(1, TAB(coln), disp)
                             End If
@@ -292,9 +293,9 @@ Partial Friend Class PrintDialog
                     End If
                 End If
                 If rs = 1 Then
-                    ' An emphasised cell moves the next column two places further right than a
-                    ' plain cell.
-                    coln = coln + (cwidth + 3)
+                    ' An emphasised cell moves the next column four places further right than a
+                    ' plain cell, for the four escape characters.
+                    coln = coln + (cwidth + 5)
                 Else
                     coln = coln + (cwidth + 1)
                 End If
@@ -336,9 +337,9 @@ Partial Friend Class PrintDialog
                 v = c
             End If
 
-            ' A page break falls when the printed line count is a multiple of v, and never after
-            ' the last row. For example, linespace 2 and v 50 break after every 25 rows.
-            If (((lastspace + s) Mod v) = 0 And lastspace < rec) Then
+            ' A page break falls when the printed line count plus pX is a multiple of c, and never
+            ' after the last row. For example, linespace 2, c 50 and pX 0 break after every 25 rows.
+            If (((lastspace + s + pX) Mod c) = 0 And lastspace < rec) Then
                 PrintLine(1, TAB(4), Chr(18) & New String("-", pcol))
                 coln = 4
                 Print(1, Chr(18))
