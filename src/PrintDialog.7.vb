@@ -28,6 +28,7 @@ Partial Friend Class PrintDialog
         If Not remarklen <= 0 Then
             If remarklen > 70 Then
                 remarklen1 = InStr(70, remarks, " ")
+                If remarklen1 = 0 Then remarklen1 = remarklen + 1
                 remark1 = Mid(remarks, 1, remarklen1 - 1)
                 remark2 = Mid(remarks, remarklen1 + 1, Len(remarks))
             Else
@@ -60,8 +61,8 @@ Partial Friend Class PrintDialog
         Dim strng1 As Object
         FileClose(1)
         If Not (TFlexGrd.Row = TFlexGrd.RowSel) Then
-            row = TFlexGrd.Row
-            rowcount = TFlexGrd.RowSel
+            row = Math.Min(TFlexGrd.Row, TFlexGrd.RowSel)
+            rowcount = Math.Max(TFlexGrd.Row, TFlexGrd.RowSel)
         Else
             GridPrintSelectedReport = 0
             Exit Function
