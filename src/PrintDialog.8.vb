@@ -85,6 +85,7 @@ Partial Friend Class PrintDialog
             tbldistributionparameter.Open("select * from distributionparameter where recordname='" & V_AddChar & "'", GlobalConnection, 3, -1)
             V_Header = 1
             V_FractalHChar = tbldistributionparameter.Fields("HeaderSize").Value
+            tbldistributionparameter.Close()
         End If
 
         '////////////////// Detecting , or - /////////////////
@@ -137,6 +138,9 @@ Partial Friend Class PrintDialog
         End If
         ' Detecting of that row which is contanue in next report
         V_TotalWidth = 0
+        Dim V_SelColStart As Integer
+        V_SelColStart = V_ColStart
+        V_RYEndFix = V_ColStart
         ' This pass sets the column groups and builds V_Col20, one tag per column from V_ColStart
         ' in order. "RED" means the column will be printed in any filter mode, not only for red
         ' cells; "MAGENTA" and "DEFAULT" mean it stays out of the main line.
@@ -148,10 +152,9 @@ Partial Friend Class PrintDialog
                 If V_ColWidth <= -1 Then
                     V_ColWidth = 1000
                 End If
-                ' Widths are in twips, and 135 twips count as one character. Grouping uses the
-                ' unrounded quotient, e.g. the default 1000 gives about 7.4, while printing below
-                ' uses Int(...)+1, so the same column prints 8 characters wide.
-                V_LineLen = V_ColWidth / 135
+                ' Widths are in twips, and 135 twips count as one character. Grouping uses
+                ' Int(...)+1, as printing below does, so the default 1000 counts as 8 characters.
+                V_LineLen = Int(V_ColWidth / 135) + 1
                 V_FixLine = V_LineLen
                 V_TotalWidth = Val(V_TotalWidth) + Val(V_FixLine)
                 ' When the running width lands exactly on the paper width, the group ends at this
@@ -305,10 +308,12 @@ Partial Friend Class PrintDialog
                 If Len(P_RHeaderText) > Val(V_FractalHChar) Then
                     V_RHead = Mid(P_RHeaderText, 1, Val(V_FractalHChar))
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHead
-                    V_RHead1 = Mid(P_RHeaderText, Val(V_FractalHChar), Val(V_FractalHChar))
+                    V_RHead1 = Mid(P_RHeaderText, Val(V_FractalHChar) + 1, Val(V_FractalHChar))
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHead1
+                    V_TotalPageNo = Val(V_TotalPageNo) + 2
                 Else
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & P_RHeaderText
+                    V_TotalPageNo = Val(V_TotalPageNo) + 1
                 End If
             End If
         Else
@@ -317,7 +322,7 @@ Partial Friend Class PrintDialog
                     V_RHead = Strings.Left(P_RHeaderText, 80)
                     V_LenHead = Len(V_RHead)
                     V_LenHead = Len(P_RHeaderText)
-                    For V_Arcnt = V_LenHead To 1
+                    For V_Arcnt = V_LenHead To 1 Step -1
                         V_Achar = Mid(V_RHead, V_Arcnt, 1)
                         If V_Achar = " " Then
                             V_RHLine1 = Strings.Left(P_RHeaderText, V_Arcnt)
@@ -332,7 +337,7 @@ Partial Friend Class PrintDialog
                             V_RHLine1 = Space(Val(V_RightC)) & V_RHLine1
                             'First Line of Right Header
 
-                            V_RHLine2 = Strings.Right(P_RHeaderText, V_LenHeadR - V_Arcnt)
+                            V_RHLine2 = Strings.Right(P_RHeaderText, V_LenHead - V_Arcnt)
                             V_RHLine2 = LTrim(RTrim(V_RHLine2))
                             V_LeftC = 0
                             V_RightC = 0
@@ -343,6 +348,7 @@ Partial Friend Class PrintDialog
                             V_SpaceChar = Val(V_LeftC) - Val(V_RightC)
                             V_RHLine2 = Space(Val(V_RightC)) & V_RHLine2
                             'Second Line of Right Header
+                            Exit For
                         End If
                     Next
                     ' The right-header lines carry a "|~|" prefix that the caption lines do not.
@@ -426,7 +432,8 @@ Partial Friend Class PrintDialog
             V_TextCol = Split(V_AllRow(V_RowNo), "-")
             V_ColStart = Val(V_TextCol(0))
             V_ColEnd = Val(V_TextCol(1))
-            V_Sw = 0 : V_PrintText = "" : V_TotalPage = Val(V_TotalPage) + 1 : V_HeadText = "" : v_Print2 = ""
+            V_Sw = 0 : V_PrintText = "" : V_HeadText = "" : v_Print2 = ""
+            If V_RowNo = LBound(V_AllRow) Then V_TotalPage = Val(V_TotalPage) + 1
             V_DLine = "" : v_Print20 = ""
             '////////////////////////////// New Print Code here Dated 14-07-2008 /////////////////////////////////////////
             If Val(V_ToPageCheck) = 0 Then
@@ -448,10 +455,11 @@ Partial Friend Class PrintDialog
             ' row, followed by a dash line as wide as the printed cells.
             For C1 = 0 To V_ColorCyan
                 V_DLine = ""
+                v_Print2 = ""
                 For V_Clmn = V_ColStart To V_ColEnd
                     P_Tgt.Row = 1
                     P_Tgt.Col = V_Clmn
-                    If V_ColFix = 0 Or V_TextRed(V_Clmn) = "RED" Then 'working for all without condition to solve print problem
+                    If V_ColFix = 0 Or V_TextRed(V_Clmn - V_SelColStart) = "RED" Then 'working for all without condition to solve print problem
                         V_ColWidth = P_Tgt.get_ColWidth(V_Clmn)
                         If V_ColWidth <= -1 Then
                             V_ColWidth = 1000
@@ -614,7 +622,7 @@ Partial Friend Class PrintDialog
                     V_LineLen = V_LineLen + 1
                     ' Same cell layout as the header rows; a column prints when it is tagged "RED"
                     ' or when no filter is active.
-                    If V_ColFix = 0 Or V_TextRed(V_Col) = "RED" Then
+                    If V_ColFix = 0 Or V_TextRed(V_Col - V_SelColStart) = "RED" Then
                         V_TdVal = LTrim(RTrim(P_Tgt.get_TextMatrix(V_Row, V_Col)))
                         V_StrLen = Len(Trim(V_TdVal))
                         If Val(P_VLine) > 0 Then
@@ -659,7 +667,7 @@ Partial Friend Class PrintDialog
                         ' Under a column filter, a magenta-tagged column's text is not placed in
                         ' the row; it goes on an extra line printed directly below the row,
                         ' indented by V_FistChr + 1 spaces.
-                        If V_TextRed(V_Col) = "MAGENTA" Then
+                        If V_TextRed(V_Col - V_SelColStart) = "MAGENTA" Then
                             If V_ColFix > 0 Then
                                 P_Tgt.Col = V_Col
                                 V_Val11 = V_Val2
@@ -855,7 +863,7 @@ Partial Friend Class PrintDialog
                         End If
                     End If
                     V_Sw = V_Sw + Val(P_LineSpacing)
-                    If Val(V_Sw) = Val(V_PageLimit) Then
+                    If Val(V_Sw) >= Val(V_PageLimit) Then
                         V_PrintText = V_HeadText & "|P|M|S|" & V_PrintText
                         '******* Change with Right Header Check**********
                         If V_PrtT20 <> "" Then
@@ -960,6 +968,7 @@ Partial Friend Class PrintDialog
                 End If
                 V_PrintText = ""
                 V_Sw = 0
+                V_TotalPage = Val(V_TotalPage) + 1
             End If
         Next
 
