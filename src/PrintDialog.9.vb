@@ -39,6 +39,7 @@ Partial Friend Class PrintDialog
             RsCustomInfo.Open("select * from distributionparameter where recordname='" & Replace(StrQr, "'", "''") & "'", asModSaleInvoicePrint.GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
             SK_ENV_HEADERON = 1
             SK_ENV_HEADERSIZE = RsCustomInfo.Fields("HeaderSize").Value
+            RsCustomInfo.Close()
         End If
         ' Mode 2 prints the grid's current selection.
         If Val(P_AllColSel) = 2 Then
@@ -91,6 +92,7 @@ Partial Friend Class PrintDialog
         Dim SK_ENV_COLTOTAL, SK_ENV_COLTWIPS, SK_ENV_COLDIV, SK_ENV_COLCHAR, SK_ENV_COLWIDTH As Object
         Dim SK_ENV_CURCOLTXT, SK_ENV_PRECOLTXT As Object
         SK_ENV_COLTOTAL = 0
+        From_Col_G = P_ColStart
         For SubCnt = P_ColStart To P_ColEnd
             P_Tgt.Row = 1
             P_Tgt.Col = SubCnt
@@ -278,7 +280,7 @@ Partial Friend Class PrintDialog
                 If Len(P_RHeaderText) > Val(SK_ENV_HEADERSIZE) Then
                     SK_ENV_NHEADER1 = Mid(P_RHeaderText, 1, Val(SK_ENV_HEADERSIZE))
                     SK_ENV_PFCOMHEADER = SK_ENV_PFCOMHEADER & "|P|M|S|" & SK_ENV_NHEADER1
-                    SK_ENV_NHEADER2 = Mid(P_RHeaderText, Val(SK_ENV_HEADERSIZE), Val(SK_ENV_HEADERSIZE))
+                    SK_ENV_NHEADER2 = Mid(P_RHeaderText, Val(SK_ENV_HEADERSIZE) + 1, Val(SK_ENV_HEADERSIZE))
                     SK_ENV_PFCOMHEADER = SK_ENV_PFCOMHEADER & "|P|M|S|" & SK_ENV_NHEADER2
                 Else
                     SK_ENV_PFCOMHEADER = SK_ENV_PFCOMHEADER & "|P|M|S|" & P_RHeaderText
@@ -287,10 +289,10 @@ Partial Friend Class PrintDialog
         Else
             If Val(P_RHeader) > 0 Then
                 If Len(P_RHeaderText) > Val(P_CharPerLine) Then
-                    SK_ENV_CBRAK1 = Strings.Left(P_RHeaderText, 80)
+                    SK_ENV_CBRAK1 = Strings.Left(P_RHeaderText, Val(P_CharPerLine))
                     SK_ENV_SPLITLEN1 = Len(SK_ENV_CBRAK1)
                     SK_ENV_SPLITLEN1 = Len(P_RHeaderText)
-                    For SubCnt = SK_ENV_SPLITLEN1 To 1
+                    For SubCnt = SK_ENV_SPLITLEN1 To 1 Step -1
                         SK_ENV_CONCHARC = Mid(SK_ENV_CBRAK1, SubCnt, 1)
                         If SK_ENV_CONCHARC = " " Then
                             SK_ENV_FIRSTROWC = Strings.Left(P_RHeaderText, SubCnt)
@@ -303,7 +305,7 @@ Partial Friend Class PrintDialog
                             SK_ENV_HEADFORTXT = Fix(Val(SK_ENV_HEADFORTXT))
                             SK_ENV_CENTERTEXT = Val(SK_ENV_HEADLEFTSPACE) - Val(SK_ENV_HEADFORTXT)
                             SK_ENV_FIRSTROWC = Space(Val(SK_ENV_HEADFORTXT)) & SK_ENV_FIRSTROWC
-                            SK_ENV_SECROWPT = Strings.Right(P_RHeaderText, SK_ENV_TRCELLLEN - SubCnt)
+                            SK_ENV_SECROWPT = Strings.Right(P_RHeaderText, Len(P_RHeaderText) - SubCnt)
                             SK_ENV_SECROWPT = LTrim(RTrim(SK_ENV_SECROWPT))
                             SK_ENV_HEADLEFTSPACE = 0
                             SK_ENV_HEADFORTXT = 0
@@ -313,6 +315,7 @@ Partial Friend Class PrintDialog
                             SK_ENV_HEADFORTXT = Fix(Val(SK_ENV_HEADFORTXT))
                             SK_ENV_CENTERTEXT = Val(SK_ENV_HEADLEFTSPACE) - Val(SK_ENV_HEADFORTXT)
                             SK_ENV_SECROWPT = Space(Val(SK_ENV_HEADFORTXT)) & SK_ENV_SECROWPT
+                            Exit For
                         End If
                     Next SubCnt
                     ' The marker goes before the centring spaces, so the trims below cannot remove
@@ -399,14 +402,14 @@ Partial Friend Class PrintDialog
         SK_ENV_ROWCOUNTGOODADD = 0
         SK_ENV_CONTDROW = 0
         SK_ENV_TOPAGESET = P_ToPage
-        SK_ENV_COLTXTARR = Split(SK_ENV_PRECOLTXT, ",")
+        SK_ENV_COLTXTARR = Split(New String(","c, Val(P_ColStart)) & SK_ENV_PRECOLTXT, ",")
         For SK_ENV_ADDEDCOLNU = LBound(SK_ENV_ADDEDCOL) To UBound(SK_ENV_ADDEDCOL)
             SK_ENV_COLWDSTA = Split(SK_ENV_ADDEDCOL(SK_ENV_ADDEDCOLNU), "-")
             P_ColStart = Val(SK_ENV_COLWDSTA(0))
             P_ColEnd = Val(SK_ENV_COLWDSTA(1))
             SK_ENV_COUNT = 0
             SK_ENV_ADDROWC = ""
-            SK_ENV_ROWCOUNTGOODADD = Val(SK_ENV_ROWCOUNTGOODADD) + 1
+            If Val(SK_ENV_ROWCOUNTGOODADD) = 0 Then SK_ENV_ROWCOUNTGOODADD = 1
             SK_ENV_STRECALCOLFINPR = ""
             SK_ENV_LVLINE = ""
             SK_ENV_PREV_CELLP = ""
@@ -835,10 +838,10 @@ Partial Friend Class PrintDialog
                             SK_ENV_ADDROWC = SK_ENV_ADDROWC & "|P|M|S|" & SK_ENV_VLINEROW
                         End If
                     End If
-                    ' The count jumps by P_LineSpacing here, and a page is closed only when the
-                    ' count equals the body length exactly.
+                    ' The count jumps by P_LineSpacing here, and a page is closed when the
+                    ' count reaches or passes the body length.
                     SK_ENV_COUNT = SK_ENV_COUNT + Val(P_LineSpacing)
-                    If Val(SK_ENV_COUNT) = Val(SK_ENV_TOTROWPAGE) Then
+                    If Val(SK_ENV_COUNT) >= Val(SK_ENV_TOTROWPAGE) Then
                         SK_ENV_ADDROWC = SK_ENV_STRECALCOLFINPR & "|P|M|S|" & SK_ENV_ADDROWC
                         If SK_ENV_PFCOMHEADER <> "" Then
                             SK_ENV_ADDROWC = SK_ENV_PFCOMHEADER & "|P|M|S|" & SK_ENV_ADDROWC
@@ -941,6 +944,7 @@ Partial Friend Class PrintDialog
                 End If
                 SK_ENV_ADDROWC = ""
                 SK_ENV_COUNT = 0
+                SK_ENV_ROWCOUNTGOODADD = Val(SK_ENV_ROWCOUNTGOODADD) + 1
             End If
         Next SK_ENV_ADDEDCOLNU
         ' Adding Stored Column After End
