@@ -90,6 +90,15 @@ Partial Module asModSaleInvoicePrint
             Dim noofrecord As Integer = 0, taxable As Double = 0, tottaxamt As Double = 0, invnostr As String = "", inv As String = "", prodname As String = "", StateName As String = "", PNo1 As Integer = 0, hsn As String = ""
             tmpInvNo = ""
             Do While Not rsdiscTrans.EOF
+                invnostr = rsdiscTrans.Fields("mno").Value
+                If invnostr <> tmpInvNo Then
+                    If noofrecord > 0 Then
+                        cnnclsnew.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(inv, "'", "''") & "','" & Replace(tmpstr, "'", "''") & "','" & Replace(tmpstr1, "'", "''") & "','" & Replace(tmpstr2, "'", "''") & "','" & Replace(prodname, "'", "''") & "','" & Replace(StateName, "'", "''") & "'," & taxable & "," & PNo1 & ",'" & Replace(hsn, "'", "''") & "')")
+                        tmpstr = ""
+                        tmpstr1 = ""
+                        tmpstr2 = ""
+                    End If
+                End If
                 taxable = rsdiscTrans.Fields("OnAmount").Value
                 tottaxamt = rsdiscTrans.Fields("TaxAmount").Value
                 prodname = rsdiscTrans.Fields("product").Value
@@ -106,18 +115,13 @@ Partial Module asModSaleInvoicePrint
                     tmpstr2 = taxable & "|PMS|" & tottaxamt & "|PMS|" & rsdiscTrans.Fields("TaxPercent").Value & "|PMS|" & rsdiscTrans.Fields("pname").Value & "|PMS|" & rsdiscTrans.Fields("StructureName").Value
                 End If
                 noofrecord = noofrecord + 1
-                invnostr = rsdiscTrans.Fields("mno").Value
-                If invnostr <> tmpInvNo Then
-                    If noofrecord > 1 Then
-                        cnnclsnew.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(inv, "'", "''") & "','" & Replace(tmpstr, "'", "''") & "','" & Replace(tmpstr1, "'", "''") & "','" & Replace(tmpstr2, "'", "''") & "','" & Replace(prodname, "'", "''") & "','" & Replace(StateName, "'", "''") & "'," & taxable & "," & PNo1 & ",'" & Replace(hsn, "'", "''") & "')")
-                    End If
-                End If
                 tmpInvNo = rsdiscTrans.Fields("mno").Value
                 rsdiscTrans.MoveNext()
             Loop
-            If noofrecord > 1 Then
+            If noofrecord > 0 Then
                 cnnclsnew.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(inv, "'", "''") & "','" & Replace(tmpstr, "'", "''") & "','" & Replace(tmpstr1, "'", "''") & "','" & Replace(tmpstr2, "'", "''") & "','" & Replace(prodname, "'", "''") & "','" & Replace(StateName, "'", "''") & "'," & taxable & "," & PNo1 & ",'" & Replace(hsn, "'", "''") & "')")
             End If
+            cnnclsnew.Close()
             Exit Sub
         ElseIf Form_no = 8 Then
             strsql = "select invno,batchno,pno1,amount,discount,taxper, quantity,freequantity,rate, discountper,0 as disfornet ,0 as  discountrs, orgmrp,mrp,RecPos from packdetail where invno in (" & invno & ") "
@@ -129,7 +133,7 @@ Partial Module asModSaleInvoicePrint
             strsql = "select invno,batchno,pno1,amount, discount,taxper, quantity, freequantity, rate, discountper,0 as disfornet ,0 as discountrs, orgmrp,mrp, RecPos from sampledetail where invno in (" & invno & ")"
             rsdiscTrans.Open(strsql, cnnclsnew, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         ElseIf Form_no = 11 Then ' order form
-            strsql = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
+            strsql = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free AS freequantity, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as discountrs, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
             rsdiscTrans.Open(strsql, cnnclsnew, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         ElseIf Form_no = 12 Then  ' companyorder form
             strsql = "SELECT  sno AS invno, batchno,pno1, amount, discountamount as discount, taxper,quantity, free as freequantity,rate, discountper, 0 AS disfornet, 0 as orgmrp ,0 as discountrs, 0 as mrp,AutoInc as RecPos FROM companyorderdetail where Sno in (" & invno & ")"
@@ -161,6 +165,7 @@ Partial Module asModSaleInvoicePrint
         Do While Not rsdiscTrans.EOF
             tmpBatchno = ""
             tmptaxamt_t1 = 0
+            twobeloweq = 0
             tmptaxamt_t3 = ""
             tmptaxamt_t4 = ""
             tmptaxamt_t5 = ""
@@ -190,7 +195,7 @@ Partial Module asModSaleInvoicePrint
             If rsACCOUNT.State = ADODB.ObjectStateEnum.adStateOpen Then rsACCOUNT.Close()
             rsACCOUNT.Open("select taxplan.*,taxplanstructure.GSTTYPE from taxplan left join taxplanstructure on taxplan.account=taxplanstructure.AccountNo where taxname ='" & Replace(tmpTaxperc, "'", "''") & "' order by orderby", cnnclsnew, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
 
-            If rsACCOUNT.RecordCount <= 0 Then Exit Sub
+            If rsACCOUNT.RecordCount <= 0 Then rsdiscTrans.MoveNext() : Continue Do
             If rsACCOUNT.RecordCount > 0 Then rsACCOUNT.MoveFirst()
             Do While Not rsACCOUNT.EOF
 
