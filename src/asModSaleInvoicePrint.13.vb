@@ -83,6 +83,13 @@ Partial Module asModSaleInvoicePrint
             Dim TmpSurProduct As String, TmpSurProdHSN As String
             tmpSurCount = 0 : tmpSurNetAmount = 0 : tmpSurTaxAmount = 0 : TmpSurProdHSN = ""
             While Sdrs.EOF = False
+                CurBilNo = Sdrs.Fields("mno").Value
+                If CurBilNo <> AdvTaxInvNo Then
+                    If tmpSurCount > 0 Then
+                        cn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(AdvtaxMno, "'", "''") & "','" & Replace(TaxonNo, "'", "''") & "','" & Replace(GSTSalesPercent1, "'", "''") & "','" & Replace(GSTSalesPercent2, "'", "''") & "','" & Replace(TmpSurProduct, "'", "''") & "','" & Replace(MoneyStateName, "'", "''") & "'," & tmpSurNetAmount & "," & MoneyProdCode & ",'" & Replace(TmpSurProdHSN, "'", "''") & "')")
+                        TaxonNo = "" : GSTSalesPercent1 = "" : GSTSalesPercent2 = ""
+                    End If
+                End If
                 tmpSurNetAmount = Sdrs.Fields("OnAmount").Value
                 tmpSurTaxAmount = Sdrs.Fields("TaxAmount").Value
                 TmpSurProduct = Sdrs.Fields("product").Value
@@ -101,18 +108,13 @@ Partial Module asModSaleInvoicePrint
                     GSTSalesPercent2 = tmpSurNetAmount & "|PMS|" & tmpSurTaxAmount & "|PMS|" & Sdrs.Fields("TaxPercent").Value & "|PMS|" & Sdrs.Fields("pname").Value & "|PMS|" & Sdrs.Fields("StructureName").Value
                 End If
                 tmpSurCount = tmpSurCount + 1
-                CurBilNo = Sdrs.Fields("mno").Value
-                If CurBilNo <> AdvTaxInvNo Then
-                    If tmpSurCount > 1 Then
-                        cn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(AdvtaxMno, "'", "''") & "','" & Replace(TaxonNo, "'", "''") & "','" & Replace(GSTSalesPercent1, "'", "''") & "','" & Replace(GSTSalesPercent2, "'", "''") & "','" & Replace(TmpSurProduct, "'", "''") & "','" & Replace(MoneyStateName, "'", "''") & "'," & tmpSurNetAmount & "," & MoneyProdCode & ",'" & Replace(TmpSurProdHSN, "'", "''") & "')")
-                    End If
-                End If
                 AdvTaxInvNo = Sdrs.Fields("mno").Value
                 Sdrs.MoveNext()
             End While
-            If tmpSurCount > 1 Then
+            If tmpSurCount > 0 Then
                 cn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(AdvtaxMno, "'", "''") & "','" & Replace(TaxonNo, "'", "''") & "','" & Replace(GSTSalesPercent1, "'", "''") & "','" & Replace(GSTSalesPercent2, "'", "''") & "','" & Replace(TmpSurProduct, "'", "''") & "','" & Replace(MoneyStateName, "'", "''") & "'," & tmpSurNetAmount & "," & MoneyProdCode & ",'" & Replace(TmpSurProdHSN, "'", "''") & "')")
             End If
+            cn.Close()
             Exit Sub
         ElseIf Form_no = 8 Then
             SlctCmdStr = "select invno,batchno,pno1,amount,discount,taxper, quantity,freequantity,rate, discountper,0 as disfornet ,0 as  discountrs, orgmrp,mrp,RecPos from packdetail where invno in (" & invno & ") "
@@ -126,7 +128,7 @@ Partial Module asModSaleInvoicePrint
             Sdrs.Open(SlctCmdStr, cn, 3, -1)
         ElseIf Form_no = 11 Then
             'Generate Order in Product Wise entry
-            SlctCmdStr = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
+            SlctCmdStr = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free AS freequantity, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as discountrs, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
             Sdrs.Open(SlctCmdStr, cn, 3, -1)
         ElseIf Form_no = 12 Then
             SlctCmdStr = "SELECT  sno AS invno, batchno,pno1, amount, discountamount as discount, taxper,quantity, free as freequantity,rate, discountper, 0 AS disfornet, 0 as orgmrp ,0 as discountrs, 0 as mrp,AutoInc as RecPos FROM companyorderdetail where Sno in (" & invno & ")"
@@ -152,6 +154,7 @@ Partial Module asModSaleInvoicePrint
 
         While Sdrs.EOF = False
             TaxonNo = "" : GSTSalesPercent1 = "" : GSTSalesPercent2 = "" : GSTSalesPercent4 = "" : GSTSalesPercent40 = ""
+            SurchargeOnTotal = 0 : SurchargeOnCrnt = 0 : tmpTaxSur = 0
             amount = Sdrs.Fields("amount").Value
             discount = Sdrs.Fields("discount").Value
             OnChargeTaxAmount = 0
@@ -171,7 +174,7 @@ Partial Module asModSaleInvoicePrint
             End If
             If Rsst.State = 1 Then Rsst.Close()
             Rsst.Open("select taxplan.*,taxplanstructure.GSTTYPE from taxplan left join taxplanstructure on taxplan.account=taxplanstructure.AccountNo where taxname ='" & Replace(taxon, "'", "''") & "' order by orderby", cn, 3, -1)
-            If Rsst.RecordCount <= 0 Then Exit Sub
+            If Rsst.RecordCount <= 0 Then Sdrs.MoveNext() : Continue While
             If Rsst.RecordCount > 0 Then Rsst.MoveFirst()
             Do While Rsst.EOF = False
                 otherTaxSur = Rsst.Fields("taxsur").Value
