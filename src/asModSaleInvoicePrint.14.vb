@@ -134,10 +134,17 @@ Partial Module asModSaleInvoicePrint
                             ",temp1.dstring3 as Address1,temp1.dstring4 as Fax,temp1.dstring5 as Email,temp1.dstring6 as TinCst,temp1.dstring7 as TinVat,temp1.dstring8 as Transport " & _
                             ",temp1.dstring9 as Bank,temp1.dstring10 as Phone1,temp1.dstring11 as Phone3,temp1.dstring12 as ContactPerson, temp4.string1, temp4.string2, temp4.string3, temp4.double1 ,temp4.string5 ,temp4.string6 " &
                             "FROM ((((" & stringSELECT & " LEFT JOIN taxplan ON " & stringSELECT & ".taxper = taxplan.taxname) LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode)  LEFT JOIN temp1 ON (saledetail.batchno = temp1.dstring13) AND (saledetail.invno = temp1.dstring1) AND (saledetail.pno1 = temp1.dinteger1)) LEFT JOIN temp4 ON (saledetail.invno = temp4.InvNo) AND (saledetail.pno1 = temp4.double2) AND (saledetail.batchno = temp4.string4) and (saledetail.RecPos = temp4.double3) " & _
-                            "Where " & stringSELECT & ".invno IN (" & inv & ") And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1) order by recpos"
+                            "Where " & stringSELECT & ".invno IN (" & inv & ") And IIF(taxplan.orderby IS NOT NULL,taxplan.orderby,1) = (1) order by recpos"
+L2:
+        On Error Resume Next
+        If myTable2.State = 1 Then myTable2.Close()
+        If myTable1.State = 1 Then myTable1.Close()
+        If myTable.State = 1 Then myTable.Close()
+        If MyConn.State = 1 Then MyConn.Close()
         Exit Function
 L1:
         LogErrorjk("RG_ReturnMfgByQuery", Err.Number, ErrorToString(), Erl)
+        If myTable2 Is Nothing OrElse myTable2.State <> 1 Then Resume L2
         Resume Next
     End Function
 End Module
