@@ -287,7 +287,7 @@ Partial Module asModSaleInvoicePrint
                     "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                     "From (sampledetail LEFT JOIN (" & MaMstring & ") AS AA ON (sampledetail.productPos=AA.productPos)  AND (sampledetail.batchno=AA.batchno) AND (sampledetail.pno1=AA.pno1) AND (sampledetail.INVNO=AA.INVNO)) LEFT JOIN temp4 ON (sampledetail.invno = temp4.InvNo) AND (sampledetail.pno1 = temp4.double2) AND (sampledetail.batchno = temp4.string4) " & _
                           " and (sampledetail.RecPos = temp4.double3) Where Ltrim(Rtrim(sampledetail.Invno)) in (" & LTrim(RTrim(P_Invno)) & ")" & _
-                        " AND IIF(AA.EntType<>NULL,AA.EntType,1401)=(1401)"
+                        " AND IIF(AA.EntType IS NOT NULL,AA.EntType,1401)=(1401)"
         mSql = exp1
 
         asModRecordSet1.Open(mSql, asMModuleConnection, 3)  '<----------<<<
@@ -371,6 +371,16 @@ Partial Module asModSaleInvoicePrint
 
             'PDF EXPORT<<<<<<<<<<<<<<<<<<<<<<
             rptdocument1.ExportToDisk(ExportFormatType.PortableDocFormat, CStr(SFname & ".pdf"))
+            asModRecordSet.Close()
+            asModRecordSet1.Close()
+            asModRecordSet2.Close()
+            MRecordset3.Close()
+            MRs_area_Klm.Close()
+            Mrs_company.Close()
+            DG_TYPE.Close()
+            MrMSR.Close()
+            MrDist.Close()
+            asMModuleConnection.Close()
 
         Else
 
