@@ -86,13 +86,14 @@ Partial Module asModSaleInvoicePrint
             StGross = ""
             StAdjAmt = ""
             AdjBalance = ""
+            Curbalamt = 0
             Sk_BillAdjustmentDetail(RanumMno(I), 4, con, StNo, StDate, StGross, StAdjAmt, AdjBalance, Nothing, Nothing)
             If Rs.State = 1 Then Rs.Close()
             Rs.Open("select top 1  mdate,pcode from moneydetail " & _
                     "where mno = '" & Replace(RanumMno(I), "'", "''") & "'" & _
                     " and acctype='Cr'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
-            ' When no Cr detail row exists, Z, LevDate and Curbalamt keep the previous receipt's
-            ' values. For the first receipt, Curbalamt is 0.
+            ' When no Cr detail row exists, Z and LevDate keep the previous receipt's
+            ' values, and Curbalamt is 0.
             If Rs.RecordCount > 0 Then
                 Z = (Rs.Fields("pcode").Value)
                 LevDate = (Rs.Fields("mdate").Value)
@@ -217,6 +218,13 @@ Partial Module asModSaleInvoicePrint
             filename = StrPath + "\MONEY_" + Replace(WHere, "'", "")
             report.ExportToDisk(ExportFormatType.PortableDocFormat, filename & ".pdf")
             SK_MoneyPrintPreview = "MONEY_" + Replace(WHere, "'", "") & ".pdf"
+            Rs.Close()
+            Rs1.Close()
+            Rs2.Close()
+            Rs3.Close()
+            Rs4.Close()
+            Rs5.Close()
+            con.Close()
             GoTo SkipClose
         End If
         ' P_Type 0 shows a modal preview. Any other value is handed to Sk_ExportCrystalReport as
@@ -255,6 +263,8 @@ SkipPrint:
 SkipClose:
         NewForm = Nothing
         Frm.Close()
+        report.Close()
+        report.Dispose()
     End Function
 
 End Module
