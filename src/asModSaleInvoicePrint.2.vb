@@ -195,7 +195,7 @@ Partial Module asModSaleInvoicePrint
 
             ' If any company row has sectorid 5, the project type is PMSR. Otherwise it is PMSW.
             Dbtyp = rsCon1.RecordCount
-            If Dbtyp > 0 Then
+            If Not rsCon1.EOF Then
                 formtd = True
             End If
             rsCon1.Close()
