@@ -262,6 +262,8 @@ Partial Module asModSaleInvoicePrint
             For i = LBound(rsArr) To UBound(rsArr)
                 rsArr(i).Close()
             Next
+            Crystalapp.Close()
+            Crystalapp.Dispose()
             ' If a temporary report exists, it is copied over the template named P_RptName and
             ' then deleted.
             If Sk_FileExists("Sk_TempReport.rpt") Then                                '   Asmod004 -> Code added here to Delete TempReport.rpt(NOV-16-2010)
@@ -409,6 +411,8 @@ Partial Module asModSaleInvoicePrint
             For i = LBound(rsArr) To UBound(rsArr)
                 rsArr(i).Close()
             Next
+            Crystalapp.Close()
+            Crystalapp.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") Then                                '   Asmod004 -> Code added here to Delete TempReport.rpt(NOV-16-2010)
                 MyObj1 = CreateObject("Scripting.FilesystemObject")
                 myCurStr = WArea + "\Sk_TempReport.rpt"
