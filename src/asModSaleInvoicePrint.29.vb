@@ -143,7 +143,7 @@ Partial Module asModSaleInvoicePrint
                 " From (" & P_Dtable & " LEFT JOIN (" & SK_SQLComp & ") AS AA " & _
                 "ON (" & P_Dtable & ".productPos=AA.productPos)  AND (" & P_Dtable & ".batchno=AA.batchno) " & _
                 "AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Invno=Val(AA.INVNO))) Where " & P_Dtable & ".Invno in (" & InvNo & ") " & _
-                "AND IIF(AA.EntType<>NULL,AA.EntType,3701)=(3701)"
+                "AND IIF(AA.EntType IS NULL,3701,AA.EntType)=(3701)"
 
 
             ' Party, Product, Stock and Company are loaded in full, and the template does the
@@ -223,6 +223,7 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             Sk_RsMaster.Close() : Sk_RsDetail.Close() : Sk_RsParty.Close() : Sk_RsProd.Close() : Sk_RsStock.Close() : Sk_rsComp.Close() : Sk_RsPcopyset.Close() : SCnn.Close()
+            Sk_Report.Close() : Sk_Report.Dispose()
             ' When a Sk_TempReport.rpt is present, it is copied over the template in WArea and
             ' then deleted, so the next run loads that copy.
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
