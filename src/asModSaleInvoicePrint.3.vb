@@ -260,6 +260,8 @@ Sub RG_QuotationVanLoadingOnCrystal(ByRef P_RptName As String, ByRef R_Query As 
     s1.Sk_CViewer.Zoom(100)
     s1.ShowDialog()
     s1.Close()
+    rpt.Close()
+    rpt.Dispose()
     For ri = LBound(rs) To UBound(rs)
         rs(ri).Close()
     Next
@@ -317,6 +319,8 @@ Sub RG_VanLoad(ByRef P_RptName As String, ByRef R_Query As String)
     Poi1.Sk_CViewer.Zoom(100)
     Poi1.ShowDialog()
     Poi1.Close()
+    rpt.Close()
+    rpt.Dispose()
 
     For ri = LBound(rs) To UBound(rs)
         rs(ri).Close()
