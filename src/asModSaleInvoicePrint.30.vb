@@ -104,7 +104,7 @@ Partial Module asModSaleInvoicePrint
                 " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " &
                 " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, " &
                 "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 From (" & P_Dtable & " LEFT JOIN (" & SkQry & ") AS AA ON (" &
-                P_Dtable & ".productPos=AA.productPos)  AND (" & P_Dtable & ".batchno=AA.batchno) AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Invno=Val(AA.INVNO))) Where " & P_Dtable & ".Invno in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType<>NULL,AA.EntType,3801)=(3801)"
+                P_Dtable & ".productPos=AA.productPos)  AND (" & P_Dtable & ".batchno=AA.batchno) AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Invno=Val(AA.INVNO))) Where " & P_Dtable & ".Invno in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,3801)=(3801)"
 
         SkRs2.Open(SkQry, SkCnn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
@@ -172,6 +172,9 @@ Partial Module asModSaleInvoicePrint
                 ShellExecute(ReportForm.Handle.ToInt32, "Open", w, vbNullString, vbNullString, 3)
             End If
         End If
+
+        Report.Close()
+        Report.Dispose()
 
         SkRs1.Close()
         SkRs2.Close()
