@@ -238,7 +238,7 @@ Partial Module asModSaleInvoicePrint
                  "  AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15,  AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, " &
                  "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 from (Quotationdetail LEFT JOIN (" & SqlStr & ") AS AA ON (Quotationdetail.productPos=AA.productPos)  AND " &
                  "(Quotationdetail.batchno=AA.batchno) AND (Quotationdetail.pno1=AA.pno1) AND (Quotationdetail.INVNO=AA.INVNO)) LEFT JOIN temp4 ON (Quotationdetail.AutoInc = temp4.double3) AND (Quotationdetail.batchno = temp4.string4) AND (Quotationdetail.pno1 = temp4.double2) and (Quotationdetail.invno = temp4.invno) " &
-                 "Where Ltrim(Rtrim(Quotationdetail.Invno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType<>NULL,AA.EntType,31001)=(31001)"
+                 "Where Ltrim(Rtrim(Quotationdetail.Invno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,31001)=(31001)"
 
             ' Only QUOTATION descriptions are joined, matched by quotation and ProductPos. Lines
             ' print in ProductPos order.
@@ -309,6 +309,16 @@ Partial Module asModSaleInvoicePrint
                 ' Quotes are stripped for the file name, e.g. 'Q1','Q2' gives QUOTATION_Q1,Q2.pdf.
                 SendMailPath = obj & "\QUOTATION_" & Replace(P_Invno, "'", "")
                 Rep.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, SendMailPath & ".pdf")
+
+                Rs.Close()
+                Rs1.Close()
+                Rs2.Close()
+                Rs3.Close()
+                Rs4.Close()
+                Rs5.Close()
+                Rs8.Close()
+                Rs9.Close()
+                Cn.Close()
             Else
                 ' Type 0 opens the viewer as a modal dialog. Other types are exported, and the
                 ' resulting file is opened maximized (show command 3).
@@ -333,6 +343,7 @@ Partial Module asModSaleInvoicePrint
                 Rs4.Close()
                 Rs5.Close()
                 Rs8.Close()
+                Rs9.Close()
                 Cn.Close()
 
                 ' When Sk_TempReport.rpt exists, it is copied over the report file in the work
