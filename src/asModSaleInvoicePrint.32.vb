@@ -147,7 +147,7 @@ Partial Module asModSaleInvoicePrint
              & " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 From (" & P_Dtable &
             " LEFT JOIN (" & StrVariety & ") AS AA ON (" & P_Dtable & ".productPos=AA.productPos) " _
              & " AND (" & P_Dtable & ".batchno=AA.batchno) AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Invno=Val(AA.INVNO)))" _
-             & " Where " & P_Dtable & ".Invno IN (" & InvNo & ") AND IIF(AA.EntType<>NULL,AA.EntType,31101)=(31101)"
+             & " Where " & P_Dtable & ".Invno IN (" & InvNo & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,31101)=(31101)"
         mRs1.Open(StrActualData, Cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
 
@@ -262,6 +262,8 @@ Partial Module asModSaleInvoicePrint
         mRs5.Close()
         mRs7.Close()
         Cn.Close()
+        rpt.Close()
+        rpt.Dispose()
 
 
         ' When a temporary report file exists, it is copied over the named report file in WArea
