@@ -146,6 +146,8 @@ Partial Module asModSaleInvoicePrint
         grs.Close()
         Pcopyrs.Close()
         Conn.Close()
+        Report.Close()
+        Report.Dispose()
         If Sk_FileExists("Sk_TempReport.rpt") Then
             vApp = CreateObject("Scripting.FilesystemObject")
             TMPSource = WArea & "\Sk_TempReport.rpt"
@@ -155,5 +157,6 @@ Partial Module asModSaleInvoicePrint
         End If
         vForm = Nothing
         ReportForm.Close()
+        ReportForm.Dispose()
 	End Function
 End Module
