@@ -129,7 +129,7 @@ Partial Module asModSaleInvoicePrint
                 Adjamt = ""
                 Adjbalance = ""
                 Sk_BillAdjustmentDetail(MArr(I), 5, Tbl_Cn, Adjbillno, Adjbilldate, Adjbillgross, Adjamt, Adjbalance, Nothing, Nothing)
-                Dim TcN_Party_CurrentBalance As Double
+                Dim TcN_Party_CurrentBalance As Double = 0
                 If Tbl_Rs1.State = 1 Then Tbl_Rs1.Close()
                 ' Takes the party of the first credit line of the voucher. When ShowCurBal is 0
                 ' the balance stays 0 and prints as "0.00 Dr.".
@@ -282,6 +282,8 @@ Partial Module asModSaleInvoicePrint
             Tbl_Rs5.Close()
             Tbl_Rs6.Close()
             Tbl_Cn.Close()
+            CrUse.Close()
+            CrUse.Dispose()
 
             ' When Sk_TempReport.rpt is found, it is copied over the report file in WArea and then
             ' deleted.
@@ -295,6 +297,7 @@ Partial Module asModSaleInvoicePrint
 
         End With
         Report.Close()
+        Report.Dispose()
     End Function
 
     ''' <summary>
@@ -366,9 +369,9 @@ Partial Module asModSaleInvoicePrint
         ocrux2subout.Database.Tables(1).SetDataSource(rsProcessing)
         ocrux2subout.Database.Tables(2).SetDataSource(rsProduct)
 
-        ' Report table cntrul gets recordset cntrul - 1, the query order built above.
-        For cntrul = 1 To ocrux2.Database.Tables.Count
-            ocrux2.Database.Tables(cntrul).SetDataSource(rst(cntrul - 1))
+        ' Report table cntrul gets recordset cntrul, the query order built above.
+        For cntrul = 0 To ocrux2.Database.Tables.Count - 1
+            ocrux2.Database.Tables(cntrul).SetDataSource(rst(cntrul))
         Next cntrul
 
         Dim mfrm As Sk_FrmReport
