@@ -123,6 +123,8 @@ Partial Module asModSaleInvoicePrint
             rsCompanyRec.Close()
             rsCopyRec.Close()
             cn.Close()
+            r.Close()
+            r.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 Dim fso As Object
                 Dim TempFile As String
