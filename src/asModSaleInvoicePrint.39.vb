@@ -296,7 +296,7 @@ Partial Module asModSaleInvoicePrint
         ' With no rows the lists are left exactly as they were passed in.
         If P_nadjust > 0 Then
             Do Until P_Rs.EOF = True
-                If P_Rs.Fields("Invno").Value <> "" Then
+                If P_Rs.Fields("Invno").Value.ToString <> "" Then
                     P_BillInvoiceNo = P_Rs.Fields("Invno").Value
                 Else
                     P_BillInvoiceNo = ""
@@ -322,8 +322,9 @@ Partial Module asModSaleInvoicePrint
                 End If
 
                 ' For P_Type 4 the balance is worked from each row's BillAmt rather than from the
-                ' Gross column.
+                ' Gross column, less that row's PaidAmt alone.
                 If P_Type = 4 Then
+                    P_TotPayment = 0
                     If P_Rs.Fields("billamt").Value.ToString <> "" Then
                         P_Gross = Format(P_Rs.Fields("billamt").Value, "########0.00")
                     Else
@@ -337,8 +338,8 @@ Partial Module asModSaleInvoicePrint
                     End If
                 End If
 
-                ' The balance depends on row order. P_TotPayment sums PaidAmt over this row and
-                ' all earlier ones, and each line shows Gross minus that sum. Example: with Gross
+                ' The balance depends on row order. Except for P_Type 4, P_TotPayment sums PaidAmt
+                ' over this row and all earlier ones, and each line shows Gross minus that sum. Example: with Gross
                 ' 1000 and payments of 300 then 200, the balances read 700 then 500.
                 P_TotPayment = Val(P_TotPayment) + Val(P_PaidAmt)
                 P_balance = Val(P_Gross) - Val(P_TotPayment)
@@ -360,9 +361,10 @@ Partial Module asModSaleInvoicePrint
 
 
                 ' These three outputs may arrive as either a Double or a String, and GetType needs
-                ' a value that is not Nothing. As a Double, 0 counts as empty, so a first value of
-                ' 0 is replaced by the next row instead of being kept. After one row the argument
-                ' holds a Double; from the second row on it holds a String.
+                ' a value that is not Nothing. As a Double, 0 counts as empty, so for P_AdjGross and
+                ' P_AdjAmt a first value of 0 is replaced by the next row instead of being kept.
+                ' After one row those two hold a Double and P_AdjBalance holds a String; from the
+                ' second row on all three hold a String.
                 If P_AdjGross.GetType.Name = "Double" Then
                     If P_AdjGross = 0 Then
                         P_AdjGross = P_BillInvoiceAmt
@@ -393,13 +395,13 @@ Partial Module asModSaleInvoicePrint
 
                 If P_AdjBalance.GetType.Name = "Double" Then
                     If P_AdjBalance = 0 Then
-                        P_AdjBalance = P_balance
+                        P_AdjBalance = CStr(P_balance)
                     Else
                         P_AdjBalance = P_AdjBalance & Chr(13) & P_balance
                     End If
                 Else
                     If P_AdjBalance = "" Then
-                        P_AdjBalance = P_balance
+                        P_AdjBalance = CStr(P_balance)
                     Else
                         P_AdjBalance = P_AdjBalance & Chr(13) & P_balance
                     End If
