@@ -50,6 +50,7 @@ Partial Module asModSaleInvoicePrint
             xch = xin(xi)
             P_Filename = Replace(P_Filename, xch, "")
         Next xi
+        Err.Clear()
         If P_Type = 1 Then
 
             ' PrinterNamejk must be set before printing.
@@ -84,7 +85,8 @@ Partial Module asModSaleInvoicePrint
                 EX_File_Name = P_Filename
             End If
         End If
-        ' Returns Nothing for printing, text export or an unknown type.
+        ' Returns Nothing for printing, text export, an unknown type or a failed export.
+        If Err.Number <> 0 Then EX_File_Name = Nothing
         Return EX_File_Name
     End Function
 
@@ -124,9 +126,10 @@ Partial Module asModSaleInvoicePrint
 
         Dim rsTC As ADODB.Recordset = New ADODB.Recordset
         ' A static cursor gives a real RecordCount; a forward-only cursor reports -1.
-        rsTC.Open("SELECT taxname FROM taxplan WHERE taxname = '" & SK_EscapeSqlString(taxName) & "' AND schemewisetaxplan > 0", GlobalConnection, CursorTypeEnum.adOpenStatic)
+        Err.Clear()
+        rsTC.Open("SELECT taxname FROM taxplan WHERE LTrim(RTrim(taxname)) = '" & SK_EscapeSqlString(LTrim(RTrim(taxName))) & "' AND schemewisetaxplan > 0", GlobalConnection, CursorTypeEnum.adOpenStatic)
         Dim hasPlan As Boolean = (rsTC.RecordCount > 0)
-        planCache.Item(taxKey) = hasPlan
+        If Err.Number = 0 Then planCache.Item(taxKey) = hasPlan
         rsTC.Close()
         Return hasPlan
     End Function
