@@ -13,8 +13,8 @@ Partial Module asModSaleInvoicePrint
                                     Optional ByRef reverse_Chg As Short = 0,
                                     Optional ByRef txx As String = "")
         ' Any failing statement is skipped and the next one runs, with variables keeping their
-        ' earlier values. A bad field, a Null conversion or a failed SQL call does not stop the
-        ' method or reach the caller.
+        ' earlier values. A bad field or a Null conversion does not stop the method or reach the
+        ' caller; a failed delete, select or insert is passed on to the caller.
         On Error Resume Next
         Dim LessPer, LessAmt, TotalTaxamt, ExcisePercent, OnAmt, ExciseAmt, taxableAmt, Taxamt1, taxOnAmt As Double
         Dim SaleAmt, TaxAmt As Double
@@ -255,12 +255,18 @@ Partial Module asModSaleInvoicePrint
         ' Existing tax rows for this document and type are removed before the query is even
         ' opened, so running this again replaces rows instead of adding to them. With On Error
         ' Resume Next, the delete stands even when later steps fail.
+        Err.Clear()
         P_Con.Execute("Delete * From Invtaxdetail Where Invno = '" & SafeInvno & "' And Val(Type) = '" & P_Type & "'")
         txx += vbCrLf & "6-1-3: " & Format(Now(), "dd/MM/yyyy hh:mm:ss am/pm")
 
         ' A static cursor gives a real RecordCount and allows MoveFirst after the pre-scan. A
         ' forward-only cursor would break both.
         RecorSet.Open(sortbataches, P_Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        If Err.Number <> 0 Then
+            Dim OpenErr As Exception = Err.GetException()
+            On Error GoTo 0
+            Throw OpenErr
+        End If
         txx += vbCrLf & "6-1-4: " & Format(Now(), "dd/MM/yyyy hh:mm:ss am/pm")
 
         TotalCalOnAmt = 0
@@ -621,6 +627,7 @@ Partial Module asModSaleInvoicePrint
             txx += vbCrLf & "6-1-6: " & Format(Now(), "dd/MM/yyyy hh:mm:ss am/pm")
         End If
         RecorSet.Close()
+        Err.Clear()
         ' One row is written per account key, carrying the summed base and tax. The document
         ' number is upper-cased, the type is written as text and the account as a number.
         For Each AccKey In SaleAcNum.Keys
@@ -633,6 +640,11 @@ Partial Module asModSaleInvoicePrint
                           "TaxAmt) VALUES ('" & UCase(SafeInvno) & "','" & P_Type &
                           "'," & Val(AccKey) & ",'" & SK_EscapeSqlString(TaxaccDetail(0)) & "'," &
                           SK_DoubleToSql(SaleAmt) & "," & SK_DoubleToSql(TaxAmt) & ")")
+            If Err.Number <> 0 Then
+                Dim InsertErr As Exception = Err.GetException()
+                On Error GoTo 0
+                Throw InsertErr
+            End If
         Next
     End Function
 
