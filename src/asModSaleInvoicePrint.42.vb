@@ -50,7 +50,6 @@ Err_Renamed:
                 RS.MoveNext()
             Loop
             If Fnd Then
-                MsgBox("Rate1 = OrgRate")
                 Rate1 = OrgRate
             End If
         End If
