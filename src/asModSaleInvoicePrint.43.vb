@@ -371,7 +371,7 @@ Partial Module asModSaleInvoicePrint
                                       " left join pack on saledetail.packno=pack.invno )" & _
                                      " LEFT JOIN temp4 ON (saledetail.invno = temp4.InvNo) AND (saledetail.pno1 = temp4.double2)  AND (saledetail.batchno = temp4.string4) " & _
                                       " and (saledetail.RecPos = temp4.double3)" & _
-                     " WHERE " & P_Dtable & ".INVNO IN(" & P_Invno & ") And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1) order by recpos"
+                     " WHERE " & P_Dtable & ".INVNO IN(" & P_Invno & ") And IIF(taxplan.orderby IS NOT NULL,taxplan.orderby,1) = (1) order by recpos"
         sk_partyt = "Select * From Party"
         Sk_ProductT = "Select * From Product"
         Sk_StockT = "Select * From Stock"
@@ -416,8 +416,8 @@ Partial Module asModSaleInvoicePrint
                                      " LEFT JOIN((taxplan LEFT JOIN party ON taxplan.account = party.pcode)" & _
                                      " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & Sk_DetT & ".taxtype = taxplan.taxname)" & _
                                      " WHERE " & Sk_DetT & ".Creditno IN(" & P_Invno & ")" & _
-                                      " And IIF(taxplan.orderby<>NULL,taxplan.orderby,1) = (1)" & _
-                                      " AND IIF(AA.EntType<>NULL,AA.EntType,1102)=(1102)"
+                                      " And IIF(taxplan.orderby IS NOT NULL,taxplan.orderby,1) = (1)" & _
+                                      " AND IIF(AA.EntType IS NOT NULL,AA.EntType,1102)=(1102)"
 
         ' The order of these queries is what binds them: recordset n goes to report table n. The
         ' .rpt must therefore list its tables as header, lines, Party, Product, Stock, Company,
@@ -515,12 +515,14 @@ Partial Module asModSaleInvoicePrint
             Using writer As New System.IO.StreamWriter(fName, True)
                 writer.WriteLine(SK_Temp)
             End Using
+            Sk_Report.Close()
         End If
         ' Recordsets are closed only after the report has been shown or exported, since the report
         ' reads from them until then.
         For Sk_Recno = LBound(Sk_ObjectRs) To UBound(Sk_ObjectRs)
             Sk_ObjectRs(Sk_Recno).Close()
         Next
+        Adodbcon.Close()
         ' When Sk_TempReport.rpt exists, the copy in WArea is copied over the report file named by
         ' P_RptName and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then
