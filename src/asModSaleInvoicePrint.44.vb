@@ -46,9 +46,9 @@ Partial Module asModSaleInvoicePrint
         Dim UPDPer As Double
         Dim TaxOnAmtOrg As Double
 
-        ' Any failing statement is skipped and the next one runs. A variable whose read fails
-        ' keeps its value from the previous row. Variables not cleared at the top of the loop keep
-        ' old values this way.
+        ' Any failing statement is skipped and the next one runs. A failed delete is raised to the
+        ' caller; row values are cleared at the top of the loop, so a failed read gives 0 or blank,
+        ' not the previous row's value.
         On Error Resume Next
 
         ' Single quotes are doubled so the document number can sit inside a quoted SQL literal.
@@ -224,7 +224,13 @@ Partial Module asModSaleInvoicePrint
 
         ' Old rows for this document and type are removed first. The loop below adds onto whatever
         ' row already exists for an account, so leftover rows would be counted twice.
+        Err.Clear()
         Rs1.Open("Delete * From Invtaxdetail Where Invno = '" & InvnoSql & "' And Val(Type) = '" & P_Type & "'", P_Con, ADODB.CursorTypeEnum.adOpenDynamic)
+        If Err.Number <> 0 Then
+            Dim delErr As Exception = Err.GetException()
+            On Error GoTo 0
+            Throw delErr
+        End If
 
         ' A static cursor is used so RecordCount gives the real row count.
         rs.Open(sql, P_Con, ADODB.CursorTypeEnum.adOpenStatic)
@@ -235,6 +241,8 @@ Partial Module asModSaleInvoicePrint
         ' tax rows for it.
         If Num > 0 Then
             Do While Not rs.EOF
+                Code = 0 : Bstno = "" : Accname = "" : Accno = ""
+                Qty = 0 : Free = 0 : Rate = 0 : Mrp = 0 : TaxPercent = 0 : LessPerOnAmt = 0
                 DisAmt = 0
                 TaxAmt = 0
                 TotGross = 0
