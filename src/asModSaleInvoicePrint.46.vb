@@ -62,6 +62,13 @@ Partial Module asModSaleInvoicePrint
             Dim prodct As String, mnorec As String, stateRec As String, taxPlnStrt As Integer
             Dim act As String, prevmno As String
             While rst.EOF = False
+                act = rst.Fields("mno").Value
+                If act <> prevmno Then
+                    If noRecds > 0 Then
+                        con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & taxPlnStrt & ")")
+                    End If
+                    ssgst = "" : CSS = "" : ssgst2 = ""
+                End If
                 onAmt = rst.Fields("OnAmount").Value
                 taxAmt = rst.Fields("TaxAmount").Value
                 prodct = rst.Fields("product").Value
@@ -76,19 +83,14 @@ Partial Module asModSaleInvoicePrint
                     ssgst2 = onAmt & "|PMS|" & taxAmt & "|PMS|" & rst.Fields("TaxPercent").Value & "|PMS|" & rst.Fields("pname").Value & "|PMS|" & rst.Fields("StructureName").Value
                 End If
                 noRecds = noRecds + 1
-                act = rst.Fields("mno").Value
-
-                If act <> prevmno Then
-                    If noRecds > 1 Then
-                        con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & taxPlnStrt & ")")
-                    End If
-                End If
                 prevmno = rst.Fields("mno").Value
                 rst.MoveNext()
             End While
-            If noRecds > 1 Then
+            If noRecds > 0 Then
                 con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & taxPlnStrt & ")")
             End If
+            rst.Close()
+            con.Close()
             Exit Sub
         ElseIf Form_no = 8 Then
             discStr = "select invno,batchno,pno1,amount,discount,taxper, quantity,freequantity,rate, discountper,0 as disfornet ,0 as  discountrs, 0 as orgmrp,mrp,RecPos from packdetail where invno in (" & invno & ") "
@@ -117,6 +119,7 @@ Partial Module asModSaleInvoicePrint
         End If
         Do While rst.EOF = False
             ssgst = "" : CSS = "" : ssgst2 = ""
+            taxn2 = 0 : ctaxn = 0 : tret = 0
             dfnet = 0 : foramt = 0 : actcurper = 0 : Tamt = 0
             Tamt = rst.Fields("amount").Value
             Samt = rst.Fields("discount").Value
@@ -212,7 +215,7 @@ Partial Module asModSaleInvoicePrint
                     If dis > 0 Then
                         Samt = Samt - (Samt * dis) / 100
                     End If
-                    lesstaxn = 0 : accode1 = 0
+                    lesstaxn = 0 : accode1 = 0 : stb = ""
                     taxn = taxn1
                     taxb = taxn
                     If Val(rst2.Fields("percent").Value.ToString) <> 0 Then
@@ -296,7 +299,8 @@ Partial Module asModSaleInvoicePrint
                     rst2.MoveNext()
                 Loop
             Else
-                Exit Sub
+                rst.MoveNext()
+                Continue Do
             End If
             pno1 = rst.Fields("pno1").Value
             batchno = rst.Fields("batchno").Value
