@@ -425,10 +425,15 @@ Partial Module asModSaleInvoicePrint
             ' gives TOUT_A1,B2.pdf. An existing file of that name is replaced by the export.
             UserFile = MailDoc & "\TOUT_" & Replace(P_Invno, "'", "")
             Rpt1.ExportToDisk(ExportFormatType.PortableDocFormat, UserFile & ".pdf")
+            For Loopcntr = LBound(RS) To UBound(RS)
+                RS(Loopcntr).Close()
+            Next
+            Och.Close()
+            Rpt1.Close()
 
             ' Only the file name is returned. The folder is always OPERATION\MAILDOC under the
-            ' application directory. This path does not close the recordsets, the connection
-            ' or Rpt1, and P_Invno stays in quoted form.
+            ' application directory. This path closes the recordsets, the connection and
+            ' Rpt1, and P_Invno stays in quoted form.
             SK_TransferoutInvPreview_PMSR = "TOUT_" & Replace(P_Invno, "'", "") & ".pdf"
 
         Else
@@ -447,6 +452,7 @@ Partial Module asModSaleInvoicePrint
                 If LTrim(RTrim(strPrintName)) <> "" Then
                     ShellExecute(ReportForm.Handle.ToInt32, "Open", strPrintName, Nothing, Nothing, 3)
                 End If
+                Rpt1.Close()
             End If
             For Loopcntr = LBound(RS) To UBound(RS)
                 RS(Loopcntr).Close()
