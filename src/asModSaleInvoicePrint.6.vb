@@ -66,18 +66,20 @@ Partial Module asModSaleInvoicePrint
         ' each field belongs together. Two rows "Fever"/"High" and "Cough"/"Dry" give "Fever" CR
         ' "Cough" and "High" CR "Dry".
         Dim tDiagnosisName, tDiagnosisValue As String
+        Dim tFirstRow As Boolean = True
         While RsPrescriptionDiagnosisDetail.EOF = False
-            If tDiagnosisName = "" Then
-                tDiagnosisName = RsPrescriptionDiagnosisDetail.Fields("diagnosisName").Value
+            If tFirstRow Then
+                tDiagnosisName = "" & RsPrescriptionDiagnosisDetail.Fields("diagnosisName").Value
             Else
                 tDiagnosisName = tDiagnosisName & Chr(13) & RsPrescriptionDiagnosisDetail.Fields("diagnosisName").Value
             End If
 
-            If tDiagnosisValue = "" Then
-                tDiagnosisValue = RsPrescriptionDiagnosisDetail.Fields("diagnosisValue").Value
+            If tFirstRow Then
+                tDiagnosisValue = "" & RsPrescriptionDiagnosisDetail.Fields("diagnosisValue").Value
             Else
                 tDiagnosisValue = tDiagnosisValue & Chr(13) & RsPrescriptionDiagnosisDetail.Fields("diagnosisValue").Value
             End If
+            tFirstRow = False
             RsPrescriptionDiagnosisDetail.MoveNext()
         End While
         NewRsTemp = New ADODB.Recordset
@@ -112,7 +114,7 @@ Partial Module asModSaleInvoicePrint
 
         ' The advance number, date and amount are added as constant columns on each prescription
         ' row. They are empty strings when there is no advance.
-        Sqldoctorprescription = "SELECT doctorprescription.*,'" & CMNo & "' as MNo,'" & CMDate & "' as MDate,'" & CMAmt & "' as MAmt FROM doctorprescription WHERE sno='" & Replace(P_Invno, "'", "''") & "'"
+        Sqldoctorprescription = "SELECT doctorprescription.*,'" & Replace(CMNo, "'", "''") & "' as MNo,'" & Replace(CMDate, "'", "''") & "' as MDate,'" & Replace(CMAmt, "'", "''") & "' as MAmt FROM doctorprescription WHERE sno='" & Replace(P_Invno, "'", "''") & "'"
         SqlDoctor = "SELECT * FROM doctor"
         SqlPatient = "SELECT * FROM patient"
         Sqlcompany = "SELECT * FROM company"
@@ -122,11 +124,11 @@ Partial Module asModSaleInvoicePrint
         SqlDosage = "SELECT * FROM Dosage"
 
         ' This order fixes the table binding: doctorprescription, doctor, patient, company, Temp4,
-        ' medicineRecommended, product, Dosage. Split cuts on every colon, so no query text,
-        ' including the spliced advance values, may contain one.
-        sqlString = Sqldoctorprescription & ":" & SqlDoctor & ":" & SqlPatient & ":" & Sqlcompany & ":" & SqlTemp4 & ":" & Sqlmedicinerecommended & ":" & Sqlproduct & ":" & SqlDosage
+        ' medicineRecommended, product, Dosage. Split cuts on every null character, so no query
+        ' text, including the spliced advance values, may contain one.
+        sqlString = Sqldoctorprescription & vbNullChar & SqlDoctor & vbNullChar & SqlPatient & vbNullChar & Sqlcompany & vbNullChar & SqlTemp4 & vbNullChar & Sqlmedicinerecommended & vbNullChar & Sqlproduct & vbNullChar & SqlDosage
 
-        arr = Split(sqlString, Delimiter:=":")
+        arr = Split(sqlString, Delimiter:=vbNullChar)
 
         ReDim objRecordSet(UBound(arr))
         Dim pFileName As String
@@ -143,6 +145,7 @@ Partial Module asModSaleInvoicePrint
             P_RptName = "C13_DoctorPrescription.rpt"
         End If
 
+        objReportDoc.Dispose()
         objReportDoc = Nothing
         objReportDoc = New ReportDocument
 
@@ -195,6 +198,12 @@ Partial Module asModSaleInvoicePrint
         For I = LBound(objRecordSet) To UBound(objRecordSet)
             objRecordSet(I).Close()
         Next I
+        objReportDoc.Close()
+        objReportDoc.Dispose()
+        RsPrescriptionDiagnosisDetail.Close()
+        NewRsTemp.Close()
+        rstCmAdjSaleInv.Close()
+        cnnmoney.Close()
 
         ' When Sk_TempReport.rpt is present, it is copied over the named layout in WArea and then
         ' deleted.
