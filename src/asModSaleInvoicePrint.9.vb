@@ -103,6 +103,7 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
+        CRViewer.Dispose()
         CRViewer = Nothing
         CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -171,6 +172,8 @@ Partial Module asModSaleInvoicePrint
 
         ' The connection is closed only after viewing or exporting, because the report reads from
         ' the recordsets until then.
+        CRViewer.Close()
+        CRViewer.Dispose()
         adoConnection.Close()
 
         ' When Sk_TempReport.rpt exists, it replaces the template P_RptName.
@@ -270,6 +273,7 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
+        CRViewer.Dispose()
         CRViewer = Nothing
         CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -326,6 +330,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
 
+        CRViewer.Close()
+        CRViewer.Dispose()
         adoConnection.Close()
 
         ' The temporary template overwrites P_RptName and is then removed.
@@ -424,6 +430,7 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
+        CRViewer.Dispose()
         CRViewer = Nothing
         CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -479,6 +486,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
 
+        CRViewer.Close()
+        CRViewer.Dispose()
         adoConnection.Close()
 
         ' The temporary template replaces P_RptName and is then deleted.
