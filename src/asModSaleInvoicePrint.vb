@@ -87,7 +87,7 @@ Partial Module asModSaleInvoicePrint
                 .ErrorCorrection = ErrorCorrectionLevel.L
             }
 
-            Using qrBitmap As New Bitmap(qrWriter.Write(paymentUri))
+            Using qrBitmap As Bitmap = qrWriter.Write(paymentUri)
                 Using qrStream As New MemoryStream()
                     qrBitmap.Save(qrStream, ImageFormat.Png)
                     Return qrStream.ToArray()
@@ -171,6 +171,10 @@ Partial Module asModSaleInvoicePrint
                 ' Fields are appended in source order, so a field index in sourceData addresses
                 ' the same field in qrData. The copy loop below relies on this.
                 qrData.Fields.Append(sourceField.Name, sourceField.Type, sourceField.DefinedSize, ADODB.FieldAttributeEnum.adFldUnspecified)
+                If sourceField.Type = ADODB.DataTypeEnum.adNumeric OrElse sourceField.Type = ADODB.DataTypeEnum.adDecimal Then
+                    qrData.Fields(fieldIndex).Precision = sourceField.Precision
+                    qrData.Fields(fieldIndex).NumericScale = sourceField.NumericScale
+                End If
                 If String.Equals(sourceField.Name, "PaymentQrCode", StringComparison.OrdinalIgnoreCase) Then
                     qrColumnIndex = fieldIndex
                 End If
@@ -250,7 +254,7 @@ Partial Module asModSaleInvoicePrint
             Loop
 
             ' The source is rewound so the caller can still bind it as the plain sale data.
-            If Not sourceData.BOF AndAlso Not sourceData.EOF Then
+            If Not (sourceData.BOF AndAlso sourceData.EOF) Then
                 sourceData.MoveFirst()
             End If
 

@@ -126,6 +126,25 @@ Namespace ADODB
             End Get
         End Property
 
+        ''' <summary>Digits and decimals of a numeric field, kept on its column; not used to round.</summary>
+        Public Property Precision As Byte
+            Get
+                Return CByte(If(col.ExtendedProperties("precision"), 0))
+            End Get
+            Set(ByVal v As Byte)
+                col.ExtendedProperties("precision") = v
+            End Set
+        End Property
+
+        Public Property NumericScale As Byte
+            Get
+                Return CByte(If(col.ExtendedProperties("scale"), 0))
+            End Get
+            Set(ByVal v As Byte)
+                col.ExtendedProperties("scale") = v
+            End Set
+        End Property
+
         Public Property Value As Object
             Get
                 Return rs.Current()(col)
