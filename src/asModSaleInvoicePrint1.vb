@@ -96,6 +96,7 @@ Partial Module asModSaleInvoicePrint
             k.DeleteFile(SourceFileName)
         End If
         ff = Nothing
+        Frm4.Dispose()
     End Function
     Public Function RG_ClaimPreview(ByVal P_RptName As String, ByVal P_Invno As String, Optional ByRef P_Type As Integer = Nothing, Optional ByRef P_PrtSetup As Integer = Nothing, Optional ByRef P_Papersize As Integer = Nothing, Optional ByRef P_Height As Integer = Nothing, Optional ByRef P_Width As Integer = Nothing, Optional ByRef P_Orientation As Integer = Nothing, Optional ByRef P_Top As Integer = Nothing, Optional ByRef P_Bottom As Integer = Nothing, Optional ByRef P_Left As Integer = Nothing, Optional ByRef P_Right As Integer = Nothing, Optional ByRef NoofCopies As Short = Nothing, Optional ByRef P_ProdOrder As Short = Nothing)
         '' Convert CommandQuery string to variable and use it as query instead ot pass for spprinting
@@ -186,5 +187,6 @@ Partial Module asModSaleInvoicePrint
         End If
         ff = Nothing
         Frm4.Close()
+        Frm4.Dispose()
     End Function
 End Module
