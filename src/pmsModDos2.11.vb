@@ -71,17 +71,16 @@ here:
             ' Re-entry from GoTo here restarts the scan, so every field on the line is printed
             ' again for the next adjustment row.
             jj = 1
+            ' x and w are reset each time the line is scanned. They stay above zero after the scan
+            ' when any field on the line is an adjustment field, and then the line is repeated for
+            ' the next adjustment row.
+            x = 0
+            w = 0
             ' Everything from jj up to the next "~" is one field of the form
             ' name,start,third,width. For example "SALEMRPTOTAL,40,NR,12R" gives C1 SALEMRPTOTAL,
             ' SttPos "40", Length "NR", Length2 12 and FmtStr "R". Text after the last "~" is
             ' stepped over one character at a time and never printed.
             Do While jj < En
-                ' x and w are reset for every field and for every character scanned after the last
-                ' "~". They stay above zero after this loop only when the line's last field is an
-                ' adjustment field whose "~" is at the line's end or one place before it. Only
-                ' then is the line repeated for the next adjustment row.
-                x = 0
-                w = 0
                 A1 = InStr(jj, prtStr2, "~")
                 If A1 > 0 Then
                     t = Mid(prtStr2, jj, A1 - jj)
@@ -610,6 +609,9 @@ SkipPrint:
         ' With one tax row the count stays at the template line count; with two or more every tax
         ' row is added. So 6 template lines with 3 tax rows return 9, and with 1 tax row return 6.
         ' Discount rows from THREEDISCOUNT are never added here.
+        If MyTempa.State = ADODB.ObjectStateEnum.adStateOpen Then MyTempa.Close()
+        If MyTempa1.State = ADODB.ObjectStateEnum.adStateOpen Then MyTempa1.Close()
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         If taxprest > 1 Then
             FooterDosGeneralCustom_Extra = SN + taxprest
         Else
