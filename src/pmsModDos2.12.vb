@@ -57,6 +57,7 @@ Partial Module pmsModDos2
                 End If
                 If accno = 0 Then
                     TaxCal = 0
+                    Mytable1.Close()
                     Exit Function
                 End If
             End If
@@ -236,5 +237,6 @@ Partial Module pmsModDos2
             ' A plan with no rows gives 0.
             TaxCal = Vtax1
         End If
+        Mytable1.Close()
     End Function
 End Module
