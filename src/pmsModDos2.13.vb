@@ -47,6 +47,7 @@ Partial Module pmsModDos2
 
         ' UCase makes matching case-insensitive, so every Case label must be written in upper case
         ' or it can never match.
+        Try
         Select Case UCase(d1)
             Case Is = "PACKINGSLIP->PARTYECC"
 
@@ -1334,5 +1335,10 @@ Partial Module pmsModDos2
                 ' unchanged; this is the only place d4 is used.
                 ParameterValueNext = ParameterValueNextSecond(d1, d4, MyTempSale)
         End Select
+        Finally
+            If lookup.State = ADODB.ObjectStateEnum.adStateOpen Then lookup.Close()
+            If tlocal.State = ADODB.ObjectStateEnum.adStateOpen Then tlocal.Close()
+            If tlocal3.State = ADODB.ObjectStateEnum.adStateOpen Then tlocal3.Close()
+        End Try
     End Function
 End Module
