@@ -134,10 +134,14 @@ Partial Module pmsModDos2
                 ' literal. This takes the first Dr line. With several Dr lines the database
                 ' returns them in no set order.
                 RecUsed.Open("select  party.pname from mJOURNALdetail inner join party on mJOURNALdetail.pcode=party.pcode where mno ='" + Replace(LTrim(q1), "'", "''") + "' and acctype='Dr'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-                ' With a static cursor RecordCount is exact. When no line matches, MoveFirst is
-                ' skipped and the Fields read below runs at EOF, which ADO reports as an error.
-                If RecUsed.RecordCount > 0 Then RecUsed.MoveFirst()
-                myitem = RecUsed.Fields("pname").Value
+                ' With a static cursor RecordCount is exact. When no line matches, a single space
+                ' is printed.
+                If RecUsed.RecordCount > 0 Then
+                    RecUsed.MoveFirst()
+                    myitem = RecUsed.Fields("pname").Value
+                Else
+                    myitem = " "
+                End If
             Case "MJOURNAL->DRPARTYADDRESS1"
                 Dim q1 As Object
                 q1 = MytableTempDebit.Fields("mno").Value
@@ -228,10 +232,10 @@ Partial Module pmsModDos2
                 q1 = MytableTempDebit.Fields("mno").Value
                 ' Sums cramount over every line of the voucher, Dr and Cr alike. Lines whose
                 ' cramount is NULL are skipped by SUM. A voucher with no lines gives NULL, which
-                ' cannot be stored in the Double kk.
+                ' leaves kk at 0.
                 RecUsed.Open("select  sum(cramount) as cr1 from mJOURNALdetail where mno ='" + Replace(LTrim(q1), "'", "''") + "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                 If RecUsed.RecordCount > 0 Then RecUsed.MoveFirst()
-                kk = RecUsed.Fields("cr1").Value
+                If Not IsDBNull(RecUsed.Fields("cr1").Value) Then kk = RecUsed.Fields("cr1").Value
                 ' Splits off the paise. For 1234.75, q2 is "0.75" and the paise words are built
                 ' from 75. Formatting to two places also absorbs binary noise: 10.1 leaves
                 ' 0.0999…, which formats as "0.10" and gives 10 paise. Int rounds down, so a
@@ -956,10 +960,9 @@ Partial Module pmsModDos2
                 Dim q As String
                 ' Every row of this join carries the same pname, because party.pcode must equal
                 ' the salesperson number in the filter, so the first row is enough. With no
-                ' matching company order or party, the read below runs at EOF. A NULL pname cannot
-                ' be placed in the String q.
+                ' matching company order or party, or with a NULL pname, q is left empty.
                 RecUsed.Open("select  party.pname FROM companyorder INNER JOIN party ON companyorder.salespersonno = party.pcode where companyorder.salespersonno=" & Val(MytableTempCompanyOrder.Fields("salespersonno").Value), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-                q = RecUsed.Fields("pname").Value
+                If RecUsed.RecordCount > 0 AndAlso Not IsDBNull(RecUsed.Fields("pname").Value) Then q = RecUsed.Fields("pname").Value
                 ' An empty name prints as a single space.
                 If Not q = "" Then
                     myitem = LTrim(RTrim(RecUsed.Fields("pname").Value))
@@ -1048,10 +1051,9 @@ Partial Module pmsModDos2
             Case "DEBIT->MSR"
                 Dim q As String
                 ' All rows share the one party, so they carry the same msrname and the first is
-                ' taken. A party with no matching msr row leaves the recordset at EOF for the read
-                ' below.
+                ' taken. A party with no matching msr row leaves q empty.
                 RecUsed.Open("select  msr.msrname FROM (debit INNER JOIN party ON debit.pcode = party.pcode) INNER JOIN msr ON party.msrno = msr.msrno where debit.pcode=" & Val(MytableTempDebitNote.Fields("pcode").Value), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-                q = RecUsed.Fields("msrname").Value
+                If RecUsed.RecordCount > 0 Then q = RecUsed.Fields("msrname").Value
                 If Not q = "" Then
                     myitem = LTrim(RTrim(RecUsed.Fields("msrname").Value))
                 Else
