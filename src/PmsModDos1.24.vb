@@ -193,7 +193,7 @@ Partial Module PmsModDos1
                 " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, 0 AS B, 0 AS B1, [1] AS C, " &
                 "[2] AS C1 FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno ='" & Replace(invno, "'", "''") & "')) " &
                 " AS derivedtbl_1  GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (toutreturndetail.productPos=AA.productPos) AND " &
-                "(toutreturndetail.batchno=AA.batchno) AND (toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO))  where toutreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                "(toutreturndetail.batchno=AA.batchno) AND (toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO))  where toutreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
             Else
                 strSql = "select salesreturndetail.*,AA.QuantityStrip as QuantityStrip,AA.QuantityTab as QuantityTab,AA.QTYFREESTRIP as QTYFREESTRIP,AA.QTYFREETAB as QTYFREETAB, " &
                 " AA.RPLQTYSTRIP as RPLQTYSTRIP,AA.RPLQTYTAB as RPLQTYTAB from (salesreturndetail LEFT JOIN (SELECT invno, pno1, batchno, productPos,ENTTYPE, " &
@@ -210,7 +210,7 @@ Partial Module PmsModDos1
                 " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, 0 AS B, 0 AS B1, [1] AS C, " &
                 "[2] AS C1 FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno ='" & Replace(invno, "'", "''") & "')) " &
                 " AS derivedtbl_1  GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (salesreturndetail.productPos=AA.productPos) AND " &
-                "(salesreturndetail.batchno=AA.batchno) AND (salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO))  where salesreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,1102)=(1102)"
+                "(salesreturndetail.batchno=AA.batchno) AND (salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO))  where salesreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,1102)=(1102)"
             End If
             Mycommand.Open(strSql, GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Else
@@ -219,14 +219,14 @@ Partial Module PmsModDos1
                             " AA.UV11 As UV11,AA.UV12 As UV12,AA.UV13 As UV13,AA.UV14 As UV14,AA.UV15 As UV15,AA.FUV1 As FUV1,AA.FUV2 As FUV2,AA.FUV3 As FUV3,AA.FUV4 As FUV4,AA.FUV5 As FUV5, " &
                             " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " &
                             " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 from (toutreturndetail LEFT JOIN (" &
-                            strQ & ") AS AA ON (toutreturndetail.productPos=AA.productPos)  AND (toutreturndetail.batchno=AA.batchno) AND (toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO)) where toutreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                            strQ & ") AS AA ON (toutreturndetail.productPos=AA.productPos)  AND (toutreturndetail.batchno=AA.batchno) AND (toutreturndetail.pno1=AA.pno1) AND (toutreturndetail.creditno=AA.INVNO)) where toutreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
             Else
                 strSql = "select salesreturndetail.*,AA.UV1 As UV1, AA.UV2 As UV2, AA.UV3 As UV3,AA.UV4 As UV4,AA.UV5 As UV5,AA.UV6 As UV6,AA.UV7 As UV7,AA.UV8 As UV8,AA.UV9 As UV9,AA.UV10 As UV10, " &
                             " AA.UV11 As UV11,AA.UV12 As UV12,AA.UV13 As UV13,AA.UV14 As UV14,AA.UV15 As UV15,AA.FUV1 As FUV1,AA.FUV2 As FUV2,AA.FUV3 As FUV3,AA.FUV4 As FUV4,AA.FUV5 As FUV5, " &
                             " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " &
                             " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 from (salesreturndetail  LEFT JOIN (" &
                             strQ & ") AS AA ON (salesreturndetail.productPos=AA.productPos)  AND (salesreturndetail.batchno=AA.batchno)" &
-                            " AND (salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO)) where salesreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,1102)=(1102)"
+                            " AND (salesreturndetail.pno1=AA.pno1) AND (salesreturndetail.creditno=AA.INVNO)) where salesreturndetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,1102)=(1102)"
             End If
             Mycommand.Open(strSql, GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         End If

@@ -232,7 +232,7 @@ Partial Module asModSaleInvoicePrint
               " AND (orderindetail.sno=Val(AA.INVNO))) LEFT JOIN product ON orderindetail.pno1 = product.pno1) LEFT JOIN unit ON product.unit = unit.unitno) LEFT JOIN temp4 ON" & _
               " (orderindetail.sno = Val(temp4.InvNo)) AND (orderindetail.pno1 = temp4.double2)" & _
               " AND (orderindetail.batchno = temp4.string4) and (orderindetail.autoinc = temp4.double3)" & _
-              " Where Ltrim(Rtrim(orderindetail.sno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType<>NULL,AA.EntType,1301)=(1301)"
+              " Where Ltrim(Rtrim(orderindetail.sno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,1301)=(1301)"
 
         If VTable2.State = 1 Then VTable2.Close()
         VTable2.Open(strsql, VTable1, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)

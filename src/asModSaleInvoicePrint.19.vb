@@ -327,7 +327,7 @@ Partial Module asModSaleInvoicePrint
         " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
         " FROM (" & W_tbl & " LEFT JOIN (" & RG_TaxCalSP_Variety & ") AS AA ON (" & W_tbl & ".productPos=AA.productPos)  AND (" & W_tbl & ".batchno=AA.batchno) AND (" & W_tbl & ".pno1=AA.pno1) AND (" & W_tbl & ".Creditno=AA.INVNO)) LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) " & _
         " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & W_tbl & ".taxtype = taxplan.taxname  " & _
-        " Where " & W_tbl & ".Creditno IN (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,2102)=(2102)"
+        " Where " & W_tbl & ".Creditno IN (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,2102)=(2102)"
 
 
 

@@ -229,7 +229,7 @@ Partial Module asModSaleInvoicePrint
            " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) LEFT JOIN temp4 ON (CompanyOrderdetail.sno = val(temp4.InvNo))  AND (CompanyOrderdetail.pno1 = temp4.double2) " & _
            " and (CompanyOrderdetail.autoinc = temp4.double3) " & _
            " Where " & P_Dtable & ".Sno IN (" & P_Invno & ")" & _
-           " And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,2401)=(2401)"
+           " And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,2401)=(2401)"
 
         If pRs.State = 1 Then pRs.Close()
 

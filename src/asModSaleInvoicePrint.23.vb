@@ -280,7 +280,7 @@ Partial Module asModSaleInvoicePrint
         ' P_Dtable is creditdetail. A missing taxplan counts as orderby 1, and a missing AA
         ' row counts as EntType 3101, so such lines are kept.
         MQuery = MQuery & " LEFT JOIN temp4 ON (creditdetail.Creditno = temp4.InvNo) AND (creditdetail.pno1 = temp4.double2) AND (creditdetail.batchno = temp4.string4) and (creditdetail.autoinc = temp4.double3) " &
-            " Where " & P_Dtable & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3101)=(3101)"
+            " Where " & P_Dtable & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3101)=(3101)"
 
         'Adds the QR code of the e-invoice
         MQuery = "select a.*,b.QrCode from ( " & MQuery & ")as a left join creditEinvoice as b on a.Creditno=b.Creditno"

@@ -175,7 +175,7 @@ Partial Module asModSaleInvoicePrint
  & " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " _
  & " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10," _
  & " AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 FROM ((((" & P_Dtable & " LEFT JOIN (" & varietySql & ") AS AA ON (transferindetail.productPos=AA.productPos)  AND (transferindetail.batchno=AA.batchno) AND (transferindetail.pno1=AA.pno1) AND (transferindetail.sno=AA.INVNO)) LEFT JOIN taxplan ON " & P_Dtable & ".taxper = taxplan.taxname) LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON  taxplan.taxplanaccount = party_1.pcode) LEFT JOIN temp4 ON (transferindetail.sno = temp4.InvNo) AND (transferindetail.pno1 = temp4.double2) AND (transferindetail.batchno = temp4.string4)  and (transferindetail.autoinc = temp4.double3) Where " & P_Dtable & ".Sno in (" & P_Invno & ")" _
- & " And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3201)=(3201)"
+ & " And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3201)=(3201)"
             partySql = "Select * From Party" : productSql = "Select * From Product" : stockSql = "Select * From Stock" : companySql = "Select * From Company"
             copyMasterSql = "Select * From Pcopymaster Where Val(Pcopyno) In (" & copyList & ")"
             sizeDataSql = "Select * From Sizedata Where recordof = '" & recordOf & "'" : unitSql = "Select * From Unit"
@@ -205,7 +205,7 @@ Partial Module asModSaleInvoicePrint
 & " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " _
 & " FROM (" & returnTable & " LEFT JOIN (" & varietySql & ") AS AA ON (" & returnTable & ".productPos=AA.productPos)  AND (" & returnTable & ".batchno=AA.batchno) AND (" & returnTable & ".pno1=AA.pno1) AND (" & returnTable & ".Creditno=AA.INVNO)) LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) " _
 & " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & returnTable & ".taxtype = taxplan.taxname " _
-& " Where " & returnTable & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3202)=(3202)"
+& " Where " & returnTable & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3202)=(3202)"
             ' Report tables are bound by position at 181 and 186, so this order is fixed. Index 0
             ' is master, 1 is detail, then party, product, stock, company, copy master, size data,
             ' unit, and 9 is return detail. No query text may contain "::".

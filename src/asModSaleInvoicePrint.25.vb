@@ -298,7 +298,7 @@ Partial Module asModSaleInvoicePrint
                   " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) " & _
                   " LEFT JOIN temp4 ON (transferoutdetail.invno = temp4.InvNo) AND " & _
                   " (transferoutdetail.pno1 = temp4.double2) AND (transferoutdetail.batchno = temp4.string4) and (transferoutdetail.RecPos = temp4.double3)) " & _
-                  " Where " & P_Dtable & ".invno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)  AND IIF(AA.EntType<>NULL,AA.EntType,3301)=(3301)"
+                  " Where " & P_Dtable & ".invno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)  AND IIF(AA.EntType IS NOT NULL,AA.EntType,3301)=(3301)"
         Strsql2 = "Select * From Party"
         SqlStr = "Select * From Product"
         strsql9 = "Select * From Stock"
@@ -343,7 +343,7 @@ Partial Module asModSaleInvoicePrint
                   " AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                   " FROM ((" & SqlStr1 & " LEFT JOIN (" & strsql3 & ") AS AA ON (" & SqlStr1 & ".productPos=AA.productPos) " & _
                   " AND (" & SqlStr1 & ".batchno=AA.batchno) AND (" & SqlStr1 & ".pno1=AA.pno1) AND (" & SqlStr1 & ".Creditno=AA.INVNO)) LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) " & _
-                  " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & SqlStr1 & ".taxtype = taxplan.taxname) Where " & SqlStr1 & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType<>NULL,AA.EntType,3302)=(3302)"
+                  " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & SqlStr1 & ".taxtype = taxplan.taxname) Where " & SqlStr1 & ".Creditno in (" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
         strsql6 = "Select * From Doctor"
 
         ' The order of this list is a contract with the .rpt file: table k of the report is bound

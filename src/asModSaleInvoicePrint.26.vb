@@ -173,7 +173,7 @@ Partial Module asModSaleInvoicePrint
          "AND (replaceindetail.creditno=Val(AA.INVNO))) " & _
          "LEFT JOIN temp4 ON (replaceindetail.AutoInc = temp4.double3) AND (replaceindetail.batchno = temp4.string4) AND (replaceindetail.pno1 = temp4.double2) and " & _
          " (replaceindetail.creditno = val( temp4.invno))" & _
-         " Where Ltrim(Rtrim(replaceindetail.creditno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType<>NULL,AA.EntType,3401)=(3401)"
+         " Where Ltrim(Rtrim(replaceindetail.creditno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,3401)=(3401)"
 
         strbmaster = "Select * From Party"
         strstock = "Select * From Product"

@@ -173,7 +173,7 @@ Partial Module asModSaleInvoicePrint
             " LEFT JOIN (" & mCSq1 & ") AS AA ON (replaceoutdetail.productPos=AA.productPos)  AND (replaceoutdetail.batchno=AA.batchno)" & _
             " AND (replaceoutdetail.pno1=AA.pno1) AND (replaceoutdetail.invno=Val(AA.INVNO))) LEFT JOIN temp4 ON (replaceoutdetail.AutoInc = temp4.double3) AND (replaceoutdetail.batchno = temp4.string4) AND (replaceoutdetail.pno1 = temp4.double2) and " & _
             " (replaceoutdetail.invno = val( temp4.invno)) " & _
-            "Where Ltrim(Rtrim(replaceoutdetail.invno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType<>NULL,AA.EntType,3501)=(3501)"
+            "Where Ltrim(Rtrim(replaceoutdetail.invno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,3501)=(3501)"
         mRs.Open(mCSq8, mcn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         mCSq9 = "Select * From Party"

@@ -311,7 +311,7 @@ Partial Module asModSaleInvoicePrint
         "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15" & _
         " From (" & P_Dtable & " LEFT JOIN (" & Tmpsql & ") AS AA ON (" & P_Dtable & ".productPos=AA.productPos) " & _
         " AND (" & P_Dtable & ".batchno=AA.batchno) AND (" & P_Dtable & ".pno1=AA.pno1) AND (" & P_Dtable & ".Invno=Val(AA.INVNO))) Where " & P_Dtable & ".Invno in (" & InvList & ")" & _
-        " AND IIF(AA.EntType<>NULL,AA.EntType,3601)=(3601)"
+        " AND IIF(AA.EntType IS NOT NULL,AA.EntType,3601)=(3601)"
 
         ' PNSTR is reused here. The UPDATE statements above return no rows, so it is not left open
         ' by them.

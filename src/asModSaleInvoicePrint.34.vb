@@ -311,7 +311,7 @@ Partial Module asModSaleInvoicePrint
             " LEFT JOIN temp4 ON (debitdetail.Creditno = temp4.InvNo) AND (debitdetail.pno1 = temp4.double2) AND (debitdetail.batchno = temp4.string4) and (debitdetail.autoinc = temp4.double3) " &
             " Where " & P_Dtable & ".Creditno in (" & P_Invno & ")" &
             " And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)" &
-            " AND IIF(AA.EntType<>NULL,AA.EntType,31301)=(31301)"
+            " AND IIF(AA.EntType IS NOT NULL,AA.EntType,31301)=(31301)"
 
         Rs6.Open(sqlstr1, cn, 3, -1)
         Rs4.Open("Select * From Party", cn, 3, -1)

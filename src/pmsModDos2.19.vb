@@ -281,7 +281,7 @@ Partial Module pmsModDos2
                     Dtable & " LEFT JOIN (" & tempDis & ") AS AA ON (" & Dtable & ".productPos=AA.productPos)  AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN temp4 ON (" & _
                     Dtable & ".invno = val(temp4.InvNo)) AND (" & Dtable & ".batchno = temp4.string4) AND (" & Dtable & ".pno1 = temp4.double2) AND (" & Dtable & ".autoinc = temp4.double3))  LEFT JOIN stock ON (" & _
                     Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1))  LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN unit ON product.unit = unit.unitno) LEFT JOIN party ON product.company = party.pcode   where " & _
-                    Dtable & ".invno =" & CurInvNo & "  AND IIF(AA.EntType<>NULL,AA.EntType,3501)=(3501) ORDER BY " & Dtable & ".autoinc"
+                    Dtable & ".invno =" & CurInvNo & "  AND IIF(AA.EntType IS NOT NULL,AA.EntType,3501)=(3501) ORDER BY " & Dtable & ".autoinc"
 
                 rs41.Open(R_In, GlobalConnection, 3, -1)
 

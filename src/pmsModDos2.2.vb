@@ -97,7 +97,7 @@ Partial Module pmsModDos2
                       "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " &
                       " from (TinReturnDetail LEFT JOIN (" & stqrySQL & ") AS AA ON (TinReturnDetail.productPos=AA.productPos)  AND " &
                       "(TinReturnDetail.batchno=AA.batchno) AND (TinReturnDetail.pno1=AA.pno1) AND (TinReturnDetail.Creditno=AA.INVNO)) " &
-                      "where TinReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,3202)=(3202)"
+                      "where TinReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,3202)=(3202)"
             mytable99.Open(strSql, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Else
             ' Same as the TIN query, but it reads PurReturnDetail and compares EntType against
@@ -113,7 +113,7 @@ Partial Module pmsModDos2
                       "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " &
                       " from (PurReturnDetail LEFT JOIN (" & stqrySQL & ") AS AA ON (PurReturnDetail.productPos=AA.productPos)  AND " &
                       "(PurReturnDetail.batchno=AA.batchno) AND (PurReturnDetail.pno1=AA.pno1) AND (PurReturnDetail.Creditno=AA.INVNO)) " &
-                      "where PurReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,2102)=(2102)"
+                      "where PurReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,2102)=(2102)"
             mytable99.Open(strSql, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         End If
         Dim pack90 As Object

@@ -251,7 +251,7 @@ Partial Module pmsModDos2
                             " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " & _
                             " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                             "FROM ((" & Dtable & " LEFT JOIN (" & ProdTable & ") AS AA ON (" & Dtable & ".productPos=AA.productPos)  AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".sno=Val(AA.INVNO))) INNER JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN unit ON product.unit = unit.unitno  where " & _
-                            "" & Dtable & ".sno = " & LTrim(Str(vtot)) & " AND IIF(AA.EntType<>NULL,AA.EntType,1301)=(1301)" 'Added 06-Feb-09
+                            "" & Dtable & ".sno = " & LTrim(Str(vtot)) & " AND IIF(AA.EntType IS NOT NULL,AA.EntType,1301)=(1301)" 'Added 06-Feb-09
                 Else
                     ProductStr = "SELECT " & Dtable & ".*, product.pname, unit.unitname, unit.subhead1, unit.subhead2, product.pack1, product.pack2," & _
                             "product.noofcase, product.mfg, product.pno, " & _
@@ -260,7 +260,7 @@ Partial Module pmsModDos2
                             " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " & _
                             " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                             "FROM ((" & Dtable & " LEFT JOIN (" & ProdTable & ") AS AA ON (" & Dtable & ".productPos=AA.productPos)  AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".sno=Val(AA.INVNO))) INNER JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN unit ON product.unit = unit.unitno  where " & _
-                            "" & Dtable & ".sno = " & LTrim(Str(vtot)) & " AND IIF(AA.EntType<>NULL,AA.EntType,2401)=(2401)" 'Added 06-Feb-09
+                            "" & Dtable & ".sno = " & LTrim(Str(vtot)) & " AND IIF(AA.EntType IS NOT NULL,AA.EntType,2401)=(2401)" 'Added 06-Feb-09
                 End If
 
                 RepoParameter.Open(ProductStr, GlobalConnection, 3)

@@ -313,7 +313,7 @@ Partial Module pmsModDos2
                             " FROM (((" & Dtable & " LEFT JOIN (" & VarietySql & ") AS AA ON (" & Dtable & ".productPos=AA.productPos) " &
                             " AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN stock ON (" & Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1)) " &
                             " LEFT JOIN unit ON product.unit = unit.unitno" &
-                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & " AND IIF(AA.EntType<>NULL,AA.EntType,31201)=(31201)"
+                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & " AND IIF(AA.EntType IS NOT NULL,AA.EntType,31201)=(31201)"
                     ElseIf UCase(Mtable) = "SURPLUS" Then
                         mysql = "SELECT " & Dtable & ".*, product.pname, product.pack1, product.pack2, stock.mfgdate, stock.expdate as exp, " &
                             " stock.instrate, stock.traderate, unit.subhead1, unit.subhead2, unit.unitname, unit.subhead4, unit.subhead5, " &
@@ -327,7 +327,7 @@ Partial Module pmsModDos2
                             " FROM (((" & Dtable & " LEFT JOIN (" & VarietySql & ") AS AA ON (" & Dtable & ".productPos=AA.productPos) " &
                             " AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN stock ON (" & Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1)) " &
                             " LEFT JOIN unit ON product.unit = unit.unitno" &
-                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & " AND IIF(AA.EntType<>NULL,AA.EntType,3701)=(3701)"
+                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & " AND IIF(AA.EntType IS NOT NULL,AA.EntType,3701)=(3701)"
                     ElseIf UCase(Mtable) = "SHORTAGE" Then
                         mysql = "SELECT " & Dtable & ".*, product.pname, product.pack1, product.pack2, stock.mfgdate, stock.expdate as exp, " &
                             " stock.instrate, stock.traderate, unit.subhead1, unit.subhead2, unit.unitname, unit.subhead4, unit.subhead5, " &
@@ -341,7 +341,7 @@ Partial Module pmsModDos2
                             " FROM (((" & Dtable & " LEFT JOIN (" & VarietySql & ") AS AA ON (" & Dtable & ".productPos=AA.productPos) " &
                             " AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN stock ON (" & Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1)) " &
                             " LEFT JOIN unit ON product.unit = unit.unitno" &
-                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType<>NULL,AA.EntType,3601)=(3601)"
+                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType IS NOT NULL,AA.EntType,3601)=(3601)"
                     ElseIf UCase(Mtable) = "BREAKAGE" Then
                         mysql = "SELECT " & Dtable & ".*, product.pname, product.pack1, product.pack2, stock.mfgdate, stock.expdate as exp, " &
                             " stock.instrate, stock.traderate, unit.subhead1, unit.subhead2, unit.unitname, unit.subhead4, unit.subhead5, " &
@@ -355,7 +355,7 @@ Partial Module pmsModDos2
                             " FROM (((" & Dtable & " LEFT JOIN (" & VarietySql & ") AS AA ON (" & Dtable & ".productPos=AA.productPos) " &
                             " AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN stock ON (" & Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1)) " &
                             " LEFT JOIN unit ON product.unit = unit.unitno" &
-                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType<>NULL,AA.EntType,3801)=(3801)"
+                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType IS NOT NULL,AA.EntType,3801)=(3801)"
                     Else
                         mysql = "SELECT " & Dtable & ".*, product.pname, product.pack1, product.pack2, stock.mfgdate, stock.expdate as exp, " &
                             " stock.instrate, stock.traderate, unit.subhead1, unit.subhead2, unit.unitname, unit.subhead4, unit.subhead5, " &
@@ -369,7 +369,7 @@ Partial Module pmsModDos2
                             " FROM (((" & Dtable & " LEFT JOIN (" & VarietySql & ") AS AA ON (" & Dtable & ".productPos=AA.productPos) " &
                             " AND (" & Dtable & ".batchno=AA.batchno) AND (" & Dtable & ".pno1=AA.pno1) AND (" & Dtable & ".invno=Val(AA.INVNO))) LEFT JOIN product ON " & Dtable & ".pno1 = product.pno1) LEFT JOIN stock ON (" & Dtable & ".batchno = stock.batchno) AND (" & Dtable & ".pno1 = stock.pno1)) " &
                             " LEFT JOIN unit ON product.unit = unit.unitno" &
-                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType<>NULL,AA.EntType,31101)=(31101)"
+                            " where " & Dtable & ".invno =" & LTrim(Str(tmpPno)) & "  AND IIF(AA.EntType IS NOT NULL,AA.EntType,31101)=(31101)"
                     End If
                 End If
 

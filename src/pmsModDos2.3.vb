@@ -103,7 +103,7 @@ Partial Module pmsModDos2
                 "  AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10," & _
                 " AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                 " from (TinReturnDetail LEFT JOIN (" & strinna & ") AS AA ON (TinReturnDetail.productPos=AA.productPos)  AND (TinReturnDetail.batchno=AA.batchno) AND (TinReturnDetail.pno1=AA.pno1) AND (TinReturnDetail.Creditno=AA.INVNO))" & _
-                " where TinReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,3202)=(3202)"
+                " where TinReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,3202)=(3202)"
             rsinvprintQu.Open(stringss, GlobalConnection, 3, -1)
         Else
             Dim stringss As String
@@ -113,7 +113,7 @@ Partial Module pmsModDos2
                 "  AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10," & _
                 " AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
                 " from (PurReturnDetail LEFT JOIN (" & strinna & ") AS AA ON (PurReturnDetail.productPos=AA.productPos)  AND (PurReturnDetail.batchno=AA.batchno) AND (PurReturnDetail.pno1=AA.pno1) AND (PurReturnDetail.Creditno=AA.INVNO))" & _
-                " where PurReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType<>NULL,AA.EntType,2102)=(2102)"
+                " where PurReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,2102)=(2102)"
             rsinvprintQu.Open(stringss, GlobalConnection, 3, -1)
         End If
         colcount = 0
