@@ -119,7 +119,7 @@ Partial Module PmsModDos1
 			i = Int(aa)
 			RupeesInWords(i, v)
 			xx = xx & v & " and Paise "
-			i = a * 100
+			i = CLng(a * 100)
 			RupeesInWords(i, v)
 			xx = xx & v & " Only."
 		Else

@@ -218,7 +218,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -239,7 +239,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -413,7 +413,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -433,7 +433,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -577,7 +577,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -596,7 +596,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -753,7 +753,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -947,7 +947,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -1097,7 +1097,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -1279,7 +1279,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)

@@ -251,7 +251,7 @@ Partial Module pmsModDos2
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
                     ' Multiplying the text "0.75" by 100 converts it back to a number, here 75.
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -274,7 +274,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -401,7 +401,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -580,7 +580,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -782,7 +782,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -981,7 +981,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)
@@ -1078,7 +1078,7 @@ Partial Module pmsModDos2
                     q = Int(kk)
                     RupeesInWords(kk, q4)
                     q3 = q3 + q4 + " and Paise "
-                    RupeesInWords(q2 * 100, q4)
+                    RupeesInWords(CLng(q2 * 100), q4)
                     q3 = q3 + q4 + " Only."
                 Else
                     RupeesInWords(kk, q4)

@@ -53,7 +53,7 @@ Partial Module pmsModDos2
                 RupeesInWords(Int(kk), q4)
                 aa = "Rupees " & q4
                 If Format(kk - Int(kk), "0.00") <> "0.00" Then
-                    RupeesInWords(CDbl(Format(kk - Int(kk), "0.00")) * 100, q4)
+                    RupeesInWords(CLng(CDbl(Format(kk - Int(kk), "0.00")) * 100), q4)
                     aa = aa & " and Paise " & q4
                 End If
                 ParameterValueNextThird = aa & " Only."
