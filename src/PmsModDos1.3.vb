@@ -35,7 +35,7 @@ Partial Module PmsModDos1
                 MyRec.Open("select date,cramount from openingbalance where no1='" & Replace(MyRec1.Fields("tono").Value & "", "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
                 NoRec = NoRec + 1
                 Print(1, TAB(1), Chr(15))
-                PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "DD/MM/YY") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
+                PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
             End If
                     MyRec1.MoveNext()
                 End While
@@ -63,7 +63,7 @@ Partial Module PmsModDos1
                             ' Print, unlike PrintLine, adds no line end after the text. The amount
                             ' pattern always shows two decimals and at least one integer digit, so
                             ' 0.5 prints as "0.50".
-                            Print(1, TAB(1), "[#] M.Receipt No.:" & MyRec1.Fields("tono").Value & "  " & "Dt.:" & Format(MyRec.Fields("mdate").Value, "DD/MM/YY") & "  " & "Total :" & Format(MyRec.Fields("cramount").Value, "########0.00") & "  " & "Adj. Amount :" & Format(MyRec1.Fields("amount").Value, "#######0.00"))
+                            Print(1, TAB(1), "[#] M.Receipt No.:" & MyRec1.Fields("tono").Value & "  " & "Dt.:" & Format(MyRec.Fields("mdate").Value, "dd/MM/yy") & "  " & "Total :" & Format(MyRec.Fields("cramount").Value, "########0.00") & "  " & "Adj. Amount :" & Format(MyRec1.Fields("amount").Value, "#######0.00"))
                             MyRec.MoveNext()
                         End While
                     End If
@@ -96,7 +96,7 @@ Partial Module PmsModDos1
                         Print(1, TAB(1), Chr(15))
                         ' ProcessLooper1 counts the adjustment lines written.
                         ProcessLooper1 = ProcessLooper1 + 1
-                        PrintLine(1, "[#]C.Note No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("creditdate").Value, "DD/MM/YY") & " Total:" & Format(Trim(MyRec.Fields("gross").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
+                        PrintLine(1, "[#]C.Note No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("creditdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("gross").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
                     Else
                         If MyRec.State = 1 Then MyRec.Close()
                         MyRec.Open("select * from openingbalance where no1='" & Replace(MyRec1.Fields("tono").Value & "", "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
@@ -107,7 +107,7 @@ Partial Module PmsModDos1
                         If NoRec > 0 Then
                             ProcessLooper1 = ProcessLooper1 + 1
                             Print(1, TAB(1), Chr(15))
-                            PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "DD/MM/YY") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
+                            PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
                         End If
                     End If
                     MyRec1.MoveNext()
@@ -127,7 +127,7 @@ Partial Module PmsModDos1
                         While Not MyRec.EOF
                             Print(1, TAB(1), Chr(15))
                             ProcessLooper1 = ProcessLooper1 + 1
-                            Print(1, TAB(1), "[#] M.Receipt No.:" & MyRec1.Fields("tono").Value & "  " & "Dt.:" & Format(MyRec.Fields("mdate").Value, "DD/MM/YY") & "  " & "Total :" & Format(MyRec.Fields("cramount").Value, "########0.00") & "  " & "Adj. Amount :" & Format(MyRec1.Fields("amount").Value, "#######0.00"))
+                            Print(1, TAB(1), "[#] M.Receipt No.:" & MyRec1.Fields("tono").Value & "  " & "Dt.:" & Format(MyRec.Fields("mdate").Value, "dd/MM/yy") & "  " & "Total :" & Format(MyRec.Fields("cramount").Value, "########0.00") & "  " & "Adj. Amount :" & Format(MyRec1.Fields("amount").Value, "#######0.00"))
                             MyRec.MoveNext()
                         End While
                     End If

@@ -197,17 +197,17 @@ Partial Module PmsModDos1
                     ' Chr(15) is sent before each line. Many text printers take it as the switch
                     ' to condensed print.
                     Print(1, VB.TAB(1), Chr(15))
-                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("invdate").Value, "DD/MM/YY") & " Total:" & Format(Trim(Temp2.Fields("gross").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
+                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("invdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(Temp2.Fields("gross").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
                 ElseIf ttype = "TransferOut" Then
                     OpenByValue(Temp2, "select gross,invdate from transferout where invno=?", Temp1.Fields("tono").Value)
                     RowPos = RowPos + 1
                     Print(1, VB.TAB(1), Chr(15))
-                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("invdate").Value, "DD/MM/YY") & " Total:" & Format(Trim(Temp2.Fields("gross").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
+                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("invdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(Temp2.Fields("gross").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
                 ElseIf ttype = "Opening" Then
                     OpenByValue(Temp2, "select date,dramount from openingbalance where no1=?", Temp1.Fields("tono").Value)
                     RowPos = RowPos + 1
                     Print(1, VB.TAB(1), Chr(15))
-                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("date").Value, "DD/MM/YY") & " Total:" & Format(Trim(Temp2.Fields("dramount").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
+                    PrintLine(1, "[#]Inv. No.:" & Trim(Temp1.Fields("tono").Value) & "  Dt.:" & Format(Temp2.Fields("date").Value, "dd/MM/yy") & " Total:" & Format(Trim(Temp2.Fields("dramount").Value), "########0.00") & " Adj. Amt.:" & Format(Trim(Temp1.Fields("amount").Value), "#######0.00"))
                 End If
                 Temp1.MoveNext()
             End While

@@ -436,7 +436,7 @@ Back:
                                         If IsDBNull(Mytable1000.Fields("suffix").Value) Then Idb = " "
                                         If rssaleInvAdj2.RecordCount > 0 Then
 
-                                            PrintLine(1, TAB(1), "[#]Inv. No.:" & Ida & Trim(rsInvoiceAdj2.Fields("tono").Value) & Idb & " Dt.:" & Format(rssaleInvAdj2.Fields("invdate").Value, "DD/MM/YY") & " Total:" & Format(Trim(rssaleInvAdj2.Fields("gross").Value), "########0.00") & " Adj.Amt :" & Format(Trim(rsInvoiceAdj2.Fields("amount").Value), "#######0.00"))
+                                            PrintLine(1, TAB(1), "[#]Inv. No.:" & Ida & Trim(rsInvoiceAdj2.Fields("tono").Value) & Idb & " Dt.:" & Format(rssaleInvAdj2.Fields("invdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(rssaleInvAdj2.Fields("gross").Value), "########0.00") & " Adj.Amt :" & Format(Trim(rsInvoiceAdj2.Fields("amount").Value), "#######0.00"))
                                             xPosition = xPosition + 1
 
                                         End If
@@ -444,7 +444,7 @@ Back:
                                         If rsInvoiceAdjOPb.State = ADODB.ObjectStateEnum.adStateOpen Then rsInvoiceAdjOPb.Close()
                                         rsInvoiceAdjOPb.Open("select  * from openingbalance where no1='" & rsInvoiceAdj2.Fields("tono").Value & "'", GlobalConnection, 3, -1)
                                         If rsInvoiceAdjOPb.RecordCount > 0 Then
-                                            PrintLine(1, TAB(1), "[#]Inv. No.:" & Trim(rsInvoiceAdj2.Fields("tono").Value) & " Dt.:" & Format(rsInvoiceAdjOPb.Fields("date").Value, "DD/MM/YY") & " Total:" & Format(Trim(rsInvoiceAdjOPb.Fields("dramount").Value), "########0.00") & " Adj.Amt :" & Format(Trim(rsInvoiceAdj2.Fields("amount").Value), "#######0.00"))
+                                            PrintLine(1, TAB(1), "[#]Inv. No.:" & Trim(rsInvoiceAdj2.Fields("tono").Value) & " Dt.:" & Format(rsInvoiceAdjOPb.Fields("date").Value, "dd/MM/yy") & " Total:" & Format(Trim(rsInvoiceAdjOPb.Fields("dramount").Value), "########0.00") & " Adj.Amt :" & Format(Trim(rsInvoiceAdj2.Fields("amount").Value), "#######0.00"))
                                             xPosition = xPosition + 1
 
                                         End If
