@@ -60,7 +60,7 @@ Partial Module PmsModDos1
 				TmpSaleDetail = 0
 				' A nonzero orgmrp takes precedence; zero falls back to mrp.
 				TmpSaleDetail = onRs("orgmrp").Value
-				If TmpSaleDetail <> 0 Then
+				If Not IsDBNull(TmpSaleDetail) AndAlso TmpSaleDetail <> 0 Then
 					TmpMrp = TmpSaleDetail
 				Else
 					TmpMrp = onRs("mrp").Value

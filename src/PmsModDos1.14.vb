@@ -262,7 +262,7 @@ Partial Module PmsModDos1
 			Do While Not MySaleDetail.EOF
 				ORGMRP = 0
 				ORGMRP = MySaleDetail.Fields("orgmrp").Value
-				If ORGMRP <> 0 Then
+				If Not IsDBNull(ORGMRP) AndAlso ORGMRP <> 0 Then
 					MRP = ORGMRP
 				Else
 					MRP = MySaleDetail.Fields("mrp").Value

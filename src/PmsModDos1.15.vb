@@ -50,7 +50,7 @@ Partial Module PmsModDos1
                 ' The original MRP takes priority; the current MRP is used only when orgmrp is
                 ' zero.
                 myorgmrp = Myrec1.Fields("orgmrp").Value
-                If myorgmrp <> 0 Then
+                If Not IsDBNull(myorgmrp) AndAlso myorgmrp <> 0 Then
                     mystr = myorgmrp
                 Else
                     mystr = Myrec1.Fields("mrp").Value
