@@ -40,6 +40,7 @@ Partial Module PmsModDos1
         rsTransferoutDetail.Open("select transferoutdetail.* from transferoutdetail where invno ='" & Replace(LTrim(invno), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic)
 
         ' The static cursor makes RecordCount available here.
+        TotalITCValue = 0
         If rsTransferoutDetail.RecordCount > 0 Then
 
             rsTransferoutDetail.MoveFirst()

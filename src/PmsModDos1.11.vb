@@ -19,6 +19,7 @@ Partial Module PmsModDos1
         Dim DisAmt, ExtraTax, AddOnRate, PresetTax, TaxAmt, GrandTotal, TaxAmtWithreb
         With MyTempSale1
             Dim ReimbursableAmt As Double
+            GrandTotal = 0
             If .RecordCount > 0 Then
                 .MoveFirst()
                 TaxAmtWithreb = 0

@@ -52,6 +52,7 @@ Partial Module PmsModDos1
 		MyInv = MyTempSale("invno").Value
 		' Quotes are doubled so invoice numbers containing an apostrophe still match.
 		Call onRs.Open("select saledetail.* from saledetail where invno ='" & Replace(LTrim(MyInv), "'", "''") & "' order by recpos", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		MyTempAmt = 0
 		If onRs.RecordCount > 0 Then
 			Call onRs.MoveFirst()
 			vTotalTaxAmt = 0

@@ -47,6 +47,7 @@ Partial Module PmsModDos1
 		' Single quotes in the invoice number are doubled so the SQL literal stays closed. Lines
 		' come back in recpos order.
 		MySaleDetail.Open("select saledetail.* from saledetail where invno ='" & LTrim(Replace(InvNo, "'", "''")) & "' order by recpos", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		TotCltr = 0
 		If MySaleDetail.RecordCount > 0 Then
 			MySaleDetail.MoveFirst()
 			LessPer = 0
@@ -255,6 +256,7 @@ Partial Module PmsModDos1
 
 		InvNo = MyTempSale.Fields("invno").Value
 		MySaleDetail.Open("select saledetail.* from saledetail where invno ='" & LTrim(Replace(InvNo, "'", "''")) & "' order by recpos", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		SaleDisTotalFree = 0
 		If MySaleDetail.RecordCount > 0 Then
 			MySaleDetail.MoveFirst()
 			TotalFreeRate = 0

@@ -39,6 +39,7 @@ Partial Module PmsModDos1
         ' would report -1 and the line loop would never run. Single quotes are doubled so an
         ' invoice number containing one still matches.
         Myrec1.Open("select saledetail.* from saledetail where invno ='" & Replace(LTrim(myInvNo), "'", "''") & "'" & " order by recpos", GlobalConnection, 3, -1)
+        myreimbTotal = 0
         If Myrec1.RecordCount > 0 Then
             Myrec1.MoveFirst()
             mylret = 0

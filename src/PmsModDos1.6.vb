@@ -36,6 +36,7 @@ Partial Module PmsModDos1
         Dim MyBillDisc As Object
         Dim TempAfterTaxAdj As Object
         Dim TempAfterTaxAdj2 As Object
+        MyAdgTotal1 = 0
         If MyTempSaleDetail.RecordCount > 0 Then
             MyTempSaleDetail.MoveFirst()
             MyTotalDis = 0

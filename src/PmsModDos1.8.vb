@@ -60,6 +60,7 @@ Partial Module PmsModDos1
         rs1.Open("select transferoutdetail.* from transferoutdetail where invno ='" & Replace(LTrim(myinvno), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         ' The static cursor gives a real RecordCount, so an invoice with no lines skips the loop.
+        mynetamt = 0
         If rs1.RecordCount > 0 Then
             rs1.MoveFirst()
             myprevtaxamt = 0

@@ -38,6 +38,7 @@ Partial Module PmsModDos1
         ' Apostrophes are doubled so an invoice number containing one stays inside the SQL
         ' literal. Leading spaces are trimmed before matching.
         MyRs.Open("select transferoutdetail.* from transferoutdetail where invno ='" & Replace(LTrim(billno), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        TotalTaxBefreAmt = 0
         If MyRs.RecordCount > 0 Then
             MyRs.MoveFirst()
             TotTempTaxVal = 0
