@@ -40,6 +40,7 @@ Partial Module PmsModDos1
 					MyRecordSet6.Close()
 				End If
 				MyRecordSet6.Open("select noofcase from product where pno1 =" & LTrim(RTrim(Str(X))), GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+				y = 0
 				y = MyRecordSet6.Fields("noofcase").Value
 				If y > 0 Then
 					' A line's units are quantity plus free quantity plus replacement quantity. If
