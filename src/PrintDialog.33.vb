@@ -324,7 +324,7 @@ Partial Class PrintDialog
                     ' Print writes to file number 1, so the caller must already have that file
                     ' open to the printer. If it is not open, On Error Resume Next hides the
                     ' failure and no paper is fed.
-                    Print(1, Chr(27) & "j")                 '                          ESC j n-- move forward n/216 inches
+                    Print(1, Chr(27) & "j" & Chr(0))                 '                          ESC j n-- move forward n/216 inches
                 Case 1
                     Print(1, Chr(27) & "j" & "$")           '                          ESC j n-- move forward 36/216 inches
                 Case 2
@@ -336,7 +336,7 @@ Partial Class PrintDialog
                 Case 5
                     Print(1, Chr(27) & "j" & Chr(180))      '                          ESC j n-- move forward 180/216 inches
                 Case 6
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j")       '     ESC j n-- move forward 216/216 inches
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0))       '     ESC j n-- move forward 216/216 inches
 
                 Case 7
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$") '     ESC j n-- move forward 252/216 inches
@@ -349,7 +349,7 @@ Partial Class PrintDialog
                 Case 11
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(180)) 'ESC j n-- move forward 396/216 inches
                 Case 12
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j") 'ESC j n-- move forward 432/216 inches
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0)) 'ESC j n-- move forward 432/216 inches
                 Case 13
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$") ' ESC j n-- move forward 468/216 inches
                 Case 14
@@ -361,7 +361,7 @@ Partial Class PrintDialog
                 Case 17
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(180)) ' ESC j n-- move forward 612/216 inches
                 Case 18
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j") ' ESC j n-- move forward 648/216 inches
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0)) ' ESC j n-- move forward 648/216 inches
                 Case 19
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$") ' ESC j n-- move forward 684/216 inches
                 Case 20

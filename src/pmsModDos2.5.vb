@@ -14,7 +14,7 @@ Partial Module pmsModDos2
             ' to 23 sends nothing.
             Select Case Mytable328.Fields("notearspace").Value
                 Case 0
-                    Print(1, Chr(27) & "j")
+                    Print(1, Chr(27) & "j" & Chr(0))
                 Case 1
                     Print(1, Chr(27) & "j" & "$")
                 Case 2
@@ -26,7 +26,7 @@ Partial Module pmsModDos2
                 Case 5
                     Print(1, Chr(27) & "j" & Chr(180))
                 Case 6
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j")
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0))
                 Case 7
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$")
                 Case 8
@@ -38,7 +38,7 @@ Partial Module pmsModDos2
                 Case 11
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(180))
                 Case 12
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j")
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0))
                 Case 13
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$")
                 Case 14
@@ -50,7 +50,7 @@ Partial Module pmsModDos2
                 Case 17
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(180))
                 Case 18
-                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j")
+                    Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(0))
                 Case 19
                     Print(1, Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & Chr(216) & Chr(27) & "j" & "$")
                 Case 20
