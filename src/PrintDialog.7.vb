@@ -263,7 +263,7 @@ Partial Friend Class PrintDialog
                     End If
                 End If
                 If y = 1 Then
-                    strng1 = strng1 + dig + 3
+                    strng1 = strng1 + dig + 5
                 Else
                     strng1 = strng1 + dig + 1
                 End If
@@ -278,15 +278,15 @@ Partial Friend Class PrintDialog
             If maxln = 1 Then
                 chcklen = j - pX
             Else
-                chcklen = j
+                chcklen = (j - pX) + (maxln - 1) * j
             End If
-            If (row + i) Mod chcklen = 0 And row < maxrows Then
+            If (row + i) >= chcklen And row < maxrows Then
                 Print(1, TAB(4), Chr(18) & New String("-", Val(reportcolcount)))
                 strng1 = 1
                 If Not footer = False Then
                     If note = 1 Then
-                        Print(1, remark1)
-                        Print(1, remark2)
+                        Print(1, TAB(1), remark1)
+                        Print(1, TAB(1), remark2)
                     End If
                 End If
 
@@ -355,8 +355,8 @@ NextRow:
         Print(1, TAB(4), Chr(18) & New String("-", Val(reportcolcount)))
         Print(1, Chr(18))
         If Not footer = False Then
-            Print(1, remark1)
-            Print(1, remark2)
+            Print(1, TAB(1), remark1)
+            Print(1, TAB(1), remark2)
         End If
         If Not PageNo = False Then
             Print(1, TAB(reportcolcount - 10), "Page : " & maxln)
