@@ -50,8 +50,8 @@ Partial Friend Class PrintDialog
         J1 = Val(J2) * 1000 / Val(Fsiz)
         J1 = Fix(Val(J1))
         ' The selection is read before the Row and Col assignments below move the current cell.
-        StrRow = P_Tgt.Row
-        EndRow = P_Tgt.RowSel
+        StrRow = Math.Min(P_Tgt.Row, P_Tgt.RowSel)
+        EndRow = Math.Max(P_Tgt.Row, P_Tgt.RowSel)
         I1 = P_Tgt.Col
         I2 = P_Tgt.ColSel
         ColMark = 0

@@ -53,8 +53,8 @@ Partial Friend Class PrintDialog
         G_PageWidthChar = (Val(G_PageWidthTwips) * 1000) / Val(G_Font)
         G_PageWidthChar = Fix(Val(G_PageWidthChar))
 
-        G_FromColumn = P_Tgt.Row
-        G_ToColumn = P_Tgt.RowSel
+        G_FromColumn = Math.Min(P_Tgt.Row, P_Tgt.RowSel)
+        G_ToColumn = Math.Max(P_Tgt.Row, P_Tgt.RowSel)
 
         G_FromCol = P_Tgt.Col
         G_ToCol = P_Tgt.ColSel

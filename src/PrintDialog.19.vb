@@ -52,8 +52,8 @@ Partial Friend Class PrintDialog
         PrintPgWidthLimit = Fix(Val(PrintPgWidthLimit))
         ' The loops below move Row and Col to read cell colours, so the user's selection must be
         ' captured first.
-        FromRow = P_Tgt.Row 'store existing grid row selected 
-        ToRow = P_Tgt.RowSel 'store existing grid row selected 
+        FromRow = Math.Min(P_Tgt.Row, P_Tgt.RowSel) 'store existing grid row selected 
+        ToRow = Math.Max(P_Tgt.Row, P_Tgt.RowSel) 'store existing grid row selected 
         FromCol = P_Tgt.Col 'store existing grid column selected 
         ToCol = P_Tgt.ColSel 'store existing grid column selected
         BdrPrtFlag = 0
