@@ -122,6 +122,7 @@ Partial Module asModSaleInvoicePrint
             If cnt > 0 Then
                 conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
             End If
+            conn.Close()
             Exit Sub
         ElseIf Form_no = 8 Then
             s = "select invno,batchno,pno1,amount,discount,taxper, quantity,freequantity,rate, discountper,0 as disfornet ,0 as  discountrs, orgmrp,mrp,RecPos from packdetail where invno in (" & invno & ") "
@@ -133,7 +134,7 @@ Partial Module asModSaleInvoicePrint
             s = "select invno,batchno,pno1,amount, discount,taxper, quantity, freequantity, rate, discountper,0 as disfornet ,0 as discountrs, orgmrp,mrp, RecPos from sampledetail where invno in (" & invno & ")"
             RS_temp4.Open(s, conn, 3, -1)
         ElseIf Form_no = 11 Then
-            s = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
+            s = "SELECT Orderindetail.sno AS invno, Orderindetail.batchno, Orderindetail.pno1, Orderindetail.amount, Orderindetail.discount, Orderindetail.taxper, Orderindetail.quantity, Orderindetail.free AS freequantity, Orderindetail.rate, Orderindetail.discountper, 0 AS disfornet, 0 as discountrs, 0 as orgmrp , Orderindetail.mrp,autoinc as RecPos FROM Orderindetail where Sno in (" & invno & ")"
             RS_temp4.Open(s, conn, 3, -1)
         ElseIf Form_no = 12 Then
             s = "SELECT  sno AS invno, batchno,pno1, amount, discountamount as discount, taxper,quantity, free as freequantity,rate, discountper, 0 AS disfornet, 0 as orgmrp ,0 as discountrs, 0 as mrp,AutoInc as RecPos FROM companyorderdetail where Sno in (" & invno & ")"
@@ -377,7 +378,7 @@ Partial Module asModSaleInvoicePrint
 
                 End While
             Else
-                Exit Sub
+                RS_temp4.MoveNext() : Continue While
             End If
             pno1 = RS_temp4.Fields("pno1").Value
             batchno = RS_temp4.Fields("batchno").Value
