@@ -106,6 +106,34 @@ Public Class DatabaseTests
         Assert.Equal({"MRT-M1", "20/05/24", "300", "300", "500"}, {no, dates, gross, paid, balance}.Select(Function(v) Split(CStr(v), vbCr)(1)))
     End Sub
 
+    ''' <summary>For a money receipt (type 4) each bill's balance is its own amount less its own payment, and a first balance of 0 keeps its line.</summary>
+    <Fact>
+    Public Sub ReceiptAdjustmentsBalanceEachBillByItsOwnPayment()
+        Use("insert into sale(invno, Invdate, Gross) values ('S1', '2024-05-01', 500), ('S2', '2024-05-02', 300); insert into moneydetail(mno, mdate, cramount) values ('M1', '2024-05-20', 600);" &
+            "insert into adjustvalue(type, fromno, Tono, Totype, amount) values (15, 'M1', 'S1', 'Distribution', 500), (15, 'M1', 'S2', 'Distribution', 100);")
+        Dim no As Object = "", dates As Object = "", gross As Object = "", paid As Object = "", balance As Object = ""
+        Bounded(Sub() asModSaleInvoicePrint.Sk_BillAdjustmentDetail("M1", 4, asModSaleInvoicePrint.GlobalConnection, no, dates, gross, paid, balance))
+        Assert.Equal({"SALE-S1", "SALE-S2"}, Split(CStr(no), vbCr))
+        Assert.Equal({"0", "200"}, Split(CStr(balance), vbCr))
+    End Sub
+
+    ''' <summary>AMTINWORDS and DstCal end on an unmatched or empty "!" operand, RupeesInWords ends on ten digits, and paise are rounded (1.29 gives Twenty Nine).</summary>
+    <Fact>
+    Public Sub AmountInWordsAndFooterSumsEndAndRound()
+        Dim unmatched As Object = Nothing, paise As Object = Nothing, crores As Object = Nothing, empty As Object = Nothing, trailing As Object = Nothing
+        Bounded(Sub()
+                    unmatched = PmsModDos1.AMTINWORDS("!1.29")
+                    paise = PmsModDos1.AMTINWORDS("!1.29!")
+                    PmsModDos1.RupeesInWords(1000000000, crores)
+                    empty = PmsModDos1.DstCal("!!")
+                    trailing = PmsModDos1.DstCal("!5!*2!")
+                End Sub)
+        Assert.Equal("", unmatched)
+        Assert.Equal(" One and  Twenty Nine.", paise)
+        Assert.Equal(" One Hundred Crore", crores)
+        Assert.Equal({"0.00", "10.00"}, {empty, trailing})
+    End Sub
+
     ''' <summary>The money receipt printed in two copies binds the copy rows that Val(Pcopyno) In ('1','2') picks.</summary>
     <Fact>
     Public Sub MoneyReceiptInTwoCopiesGetsTheFirstTwoCopyRows()
