@@ -6,7 +6,8 @@ Imports AlneLor
 Public Class WindowsAccountsTests
     ''' <summary>Cipla 102 paid in cash 301; CGST 201, SGST 202 (2.5% each in plan GST5), IGST 203; vouchers 1 (600 with 6% CGST and SGST, settling purchase 7) and 2 (112 with 12% IGST), two lines each;
     ''' reverse-charge vouchers 35 (2 x 300 freight, 1 x 400 loading) and 36 (250 and 150); multi journals M-1 (224 Dr with 12% IGST, two Cr lines) and M-2; bill collections, commissions and claims 1 and 2 (two lines each) and 3;
-    ''' barcode labels 11 and 12; prescription P1 (two diagnoses, two medicines, fee paid by money receipt 9) and P2; scheme circulars 1 and 2 (two products each) and 3.
+    ''' barcode labels 11 and 12; prescription P1 (two diagnoses, two medicines, fee paid by money receipt 9) and P2; scheme circulars 1 and 2 (two products each) and 3;
+    ''' Kumar Chemists 104 (opening 1500 Dr); money receipts R1 (from 104) and R2 (no Cr line), journals J1 (Cr 101, Dr 104) and J2 (a Dr line only), their formats showing current balances.
     ''' Each format prints a placeholder report of its tables in ProgramDir; <paramref name="inProcess"/> names the reports relative to the runner's folder (WArea in the test process).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
         Dim formats = {({"G_VOUCHER_WIN_V7", "5102", "WaVoucher.rpt", "Voucher,Voucherdetail,District,Party,Company,Pcopymaster"}),
@@ -17,7 +18,9 @@ Public Class WindowsAccountsTests
                        ({"G_CLAIM", "6202", "WaClaim.rpt", "Claim,Claimdetail,Purchase,Purchasedetail,Party,Product,Company,Pcopymaster,Transferin,Transferindetail"}),
                        ({"G_BARCODE", "9002", "WaBarcode.rpt", "temp333,Company"}),
                        ({"G_PRESCRIPTION", "6302", "WaPrescription.rpt", "doctorprescription,Doctor,Patient,Company,Temp4,medicineRecommended,Product,Dosage"}),
-                       ({"G_SCHEMECIRCULAR", "6402", "WaScheme.rpt", "companyscheme,companyschemedetail,Party,Product,Company,Pcopymaster"})}
+                       ({"G_SCHEMECIRCULAR", "6402", "WaScheme.rpt", "companyscheme,companyschemedetail,Party,Product,Company,Pcopymaster"}),
+                       ({"G_MONEY2_WIN_V7", "1502", "WaMoney.rpt", "Money,Moneydetail,District,Party,Company,Pcopymaster"}),
+                       ({"G_JOURNAL1_WIN_V7", "5202", "WaJournal.rpt", "Journal,Journaldetail,District,Party,Company,Pcopymaster"})}
         Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname, accounttype) values (101, 'Ravi Medicals', 1), (102, 'Cipla Distributors', 1), (103, 'Sun Agencies', 1), (201, 'CGST Account', 5), (202, 'SGST Account', 5), (203, 'IGST Account', 5), (301, 'Cash', 2)," &
             "(401, 'Ramesh Salesman', 17), (402, 'Suresh Collector', 16), (403, 'State Bank', 11);" &
@@ -46,7 +49,12 @@ Public Class WindowsAccountsTests
             "insert into prescriptionDiagnosisDetail(sno, diagnosisName, diagnosisValue) values ('P1', 'Temperature', 101), ('P1', 'Pulse', 88), ('P2', 'Sugar', 140);" &
             "insert into money(mno, mdate, narration) values ('9', '2026-04-14', 'Consultation fee'); insert into adjustvalue(fromno, tono, type, amount, Totype) values ('9', 'P1', 0, 300, 'Prescription');" &
             "insert into companyscheme(sno, date, pcode, header) values ('1', '2026-04-01', 102, 'April scheme'), ('2', '2026-05-01', 102, 'May scheme'), ('3', '2026-06-01', 102, 'June scheme');" &
-            "insert into companyschemedetail(sno, pno1, quantity, free) values ('1', 21, 10, 1), ('1', 22, 20, 3), ('2', 21, 5, 1), ('2', 22, 50, 10), ('3', 21, 1, 1);")
+            "insert into companyschemedetail(sno, pno1, quantity, free) values ('1', 21, 10, 1), ('1', 22, 20, 3), ('2', 21, 5, 1), ('2', 22, 50, 10), ('3', 21, 1, 1);" &
+            "update distributionparameter set InWordsPosition = '2' where remarksstyle in (1502, 5202); insert into party(pcode, pname, accounttype, dropening, cropening) values (104, 'Kumar Chemists', 1, 1500, 0);" &
+            "insert into money(mno, mdate, narration) values ('R1', '2026-04-15', 'Cash received'), ('R2', '2026-04-16', 'Cash deposited');" &
+            "insert into moneydetail(mno, mdate, acctype, pcode, cramount, dramount) values ('R1', '2026-04-15', 'Cr', 104, 500, 0), ('R1', '2026-04-15', 'Dr', 301, 0, 500), ('R2', '2026-04-16', 'Dr', 301, 0, 200);" &
+            "insert into journal(mno, mdate, narration) values ('J1', '2026-04-17', 'Rate difference'), ('J2', '2026-04-18', 'Discount allowed');" &
+            "insert into Journaldetail(mno, mdate, acctype, pcode, cramount, dramount) values ('J1', '2026-04-17', 'Cr', 101, 75, 0), ('J1', '2026-04-17', 'Dr', 104, 0, 75), ('J2', '2026-04-18', 'Dr', 102, 0, 40);")
     End Function
 
 
@@ -96,6 +104,25 @@ Public Class WindowsAccountsTests
         Assert.Equal({"35"}, Values(s, "Voucher", "mno")) : Assert.Equal({"600|PMS|15|PMS|2.5", "400|PMS|10|PMS|2.5"}, Values(s, "voucherrevchargedetail", "string2"))
         s = WindowsPrintTests.Menu(dbFile, Function(m) m.MjournalEntryToolStripMenuItem)
         Assert.Equal({"M-1"}, Values(s, "Mjournal", "mno")) : Assert.Equal(3, WindowsPrintTests.Rows(s, "Mjournaldetail").Count)
+    End Sub
+
+    ''' <summary>Two receipts printed together: the second, with no Cr line, shows no balance rather than the first receipt's party's.</summary>
+    <Fact>
+    Public Sub MoneyReceiptsTextExportGiveAReceiptWithNoCreditLineNoBalance()
+        Dim s As String = TextExport(Database(), "G_MONEY2_WIN_V7", "R1,R2", "MRT-R1,R2.txt")
+        Dim bal As String() = Values(s, "Money", "CurBal")
+        Assert.Equal({"R1", "R2"}, Values(s, "Money", "mno"))
+        ' R1's party 104 has a balance; R2 has no Cr line, so it has none (it once showed R1's).
+        Assert.NotEqual("0.00 Dr.", bal(0)) : Assert.Equal("0.00 Dr.", bal(1))
+    End Sub
+
+    ''' <summary>Two journals printed together: the second, with no Cr line, shows no credit balance rather than the first journal's debit party's.</summary>
+    <Fact>
+    Public Sub JournalsTextExportGiveAJournalWithNoCreditLineNoCreditBalance()
+        Dim s As String = TextExport(Database(), "G_JOURNAL1_WIN_V7", "J1,J2", "JRN-J1,J2.txt")
+        Assert.Equal({"J1", "J2"}, Values(s, "Journal", "mno"))
+        ' J1's Dr party 104 has a balance; J2 has no Cr line, so its credit balance is none (it once showed J1's debit party's).
+        Assert.NotEqual("0.00 Dr.", Values(s, "Journal", "DrCurBal")(0)) : Assert.Equal("0.00 Dr.", Values(s, "Journal", "CurBal")(1))
     End Sub
 
     <Fact>

@@ -5,7 +5,7 @@ Imports AlneLor
 
 ''' <summary>Windows printing (WindowsPrintingCustom) of the pack, sale order, sample, quotation, hold, release, transfer out and replacements in and out: from the start's command line and from the menu window.</summary>
 Public Class WindowsSaleSideTests
-    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2, the sale orders for 102; pack and transfer 3 on GST5),
+    ''' <summary>Customer 101 (MSR One, Pune), salesman 102, tax account 201 of GST12 (12%) posting to 301, GST5 (CGST 2.5% to 203 + SGST 2.5% to 204), products 11 and 12; two documents of each kind (quotations A1 and A2, the rest 1 and 2, the sale orders for 102; pack and transfer 3 on GST5, sale order 3 with a first line on NIL, a tax name with no plan),
     ''' each with its item lines (sizes of pack 2 and transfer 1: 2 of size 1 with an empty QFR, 1 free of size 2); each format prints a placeholder report of its tables in ProgramDir (named relative to the runner's folder when <paramref name="inProcess"/>).</summary>
     Private Shared Function Database(Optional inProcess As Boolean = False) As String
         Dim formats = {({"G_PACK_FGWOL_WN_V7", "1202", "WsPack.rpt", "pack,packdetail,Party,Product,Stock,Company,Pcopymaster,Sizedata,Unit,Packreturndetail,Doctor"}),
@@ -30,6 +30,8 @@ Public Class WindowsSaleSideTests
             "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100", "'3', 1, 1, 11, 'B11', 1, 0, 150, 100", "'3', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
             "insert into orderin(sno, invno, pcode, date, salespersonno, printcopy) values ('1', 'SO-1', 102, '2026-04-12', 102, 0), ('2', 'SO-2', 102, '2026-04-13', 102, 0);" &
             "insert into Orderindetail" & lines("sno, AutoInc, pno1, batchno, quantity, free, mrp, amount", {"'1', 1, 11, 'B11', 3, 0, 150, 300", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 5, 0, 150, 500", "'2', 2, 12, 'B12', 1, 0, 140, 100"}) &
+            "insert into orderin(sno, invno, pcode, date, salespersonno, printcopy) values ('3', 'SO-3', 102, '2026-04-14', 102, 0);" &
+            "insert into Orderindetail(sno, AutoInc, pno1, batchno, quantity, free, mrp, amount, rate, taxper) values ('3', 1, 12, 'B12', 1, 0, 140, 100, 100, 'NIL'), ('3', 2, 11, 'B11', 2, 0, 150, 200, 100, 'GST12');" &
             "insert into Sample(invno, pcode, Invdate, headqtr, printcopy) values ('1', 101, '2026-04-14', '1', 0), ('2', 101, '2026-04-15', '1', 0);" &
             "insert into sampledetail" & lines("invno, RecPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 11, 'B11', 4, 0, 150, 400", "'1', 2, 12, 'B12', 2, 0, 140, 200", "'2', 1, 11, 'B11', 6, 0, 150, 600", "'2', 2, 12, 'B12', 3, 0, 140, 300"}) &
             "insert into Quotation(invno, pcode, Invdate, Gross) values ('A1', 101, '2026-04-16', 784), ('A2', 101, '2026-04-17', 112);" &
@@ -115,6 +117,13 @@ Public Class WindowsSaleSideTests
         Assert.Equal({"Cipla Distributors", "Cipla Distributors"}, Col(order, "SalesPerson"))
         Dim items = WindowsPrintTests.Rows(s, "orderindetail")
         Assert.Equal({"1", "1", "2", "2"}, Col(items, "sno")) : Assert.Equal({"3", "2", "5", "1"}, Col(items, "quantity"))
+    End Sub
+
+    ''' <summary>An order whose first line's tax name has no tax plan still has the tax of its next line.</summary>
+    <Fact>
+    Public Sub SaleOrderLineWithNoTaxPlanLeavesTheNextLineItsTax()
+        Dim items = WindowsPrintTests.Rows(TextExport(Database(), "G_SALEORDER_WIN_V7", "3", "SORDER-3.txt"), "orderindetail")
+        Assert.Equal({"12/", "11/200|PMS|24|PMS|12"}, items.Select(Function(r) Cell(r, "pno1") & "/" & Cell(r, "string1")))
     End Sub
 
     <Fact>
