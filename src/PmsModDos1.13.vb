@@ -52,6 +52,7 @@ Partial Module PmsModDos1
 		MyInv = MyTempSale("invno").Value
 		' Quotes are doubled so invoice numbers containing an apostrophe still match.
 		Call onRs.Open("select saledetail.* from saledetail where invno ='" & Replace(LTrim(MyInv), "'", "''") & "' order by recpos", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		MyTempAmt = 0
 		If onRs.RecordCount > 0 Then
 			Call onRs.MoveFirst()
 			vTotalTaxAmt = 0
@@ -60,7 +61,7 @@ Partial Module PmsModDos1
 				TmpSaleDetail = 0
 				' A nonzero orgmrp takes precedence; zero falls back to mrp.
 				TmpSaleDetail = onRs("orgmrp").Value
-				If TmpSaleDetail <> 0 Then
+				If Not IsDBNull(TmpSaleDetail) AndAlso TmpSaleDetail <> 0 Then
 					TmpMrp = TmpSaleDetail
 				Else
 					TmpMrp = onRs("mrp").Value
@@ -93,6 +94,7 @@ Partial Module PmsModDos1
 				Else
 				End If
 				Do While Not msRs.EOF
+					Taxamt = 0
 					taxsur = msRs("taxsur").Value
 					afterbefore = msRs("afterbefore").Value
 					taxonrate = msRs("taxonrate").Value
@@ -219,6 +221,13 @@ Partial Module PmsModDos1
 				Loop
 				Call onRs.MoveNext()
 			End While
+		End If
+
+		If msRs.State = ObjectStateEnum.adStateOpen Then
+			Call msRs.Close()
+		End If
+		If onRs.State = ObjectStateEnum.adStateOpen Then
+			Call onRs.Close()
 		End If
 
 		SaleOnAmtTotalTax = Format(MyTempAmt, "###########0.00")

@@ -47,6 +47,7 @@ Partial Module PmsModDos1
 		' Single quotes in the invoice number are doubled so the SQL literal stays closed. Lines
 		' come back in recpos order.
 		MySaleDetail.Open("select saledetail.* from saledetail where invno ='" & LTrim(Replace(InvNo, "'", "''")) & "' order by recpos", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		TotCltr = 0
 		If MySaleDetail.RecordCount > 0 Then
 			MySaleDetail.MoveFirst()
 			LessPer = 0
@@ -222,6 +223,8 @@ Partial Module PmsModDos1
 		End If
 		' The pattern always shows at least one integer digit and two decimals. For example,
 		' 1234.5 becomes "1234.50".
+		If MyChem.State = 1 Then MyChem.Close()
+		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleOnAmtTotalFree = Format(TotCltr, "###########0.00")
 	End Function
 
@@ -253,6 +256,7 @@ Partial Module PmsModDos1
 
 		InvNo = MyTempSale.Fields("invno").Value
 		MySaleDetail.Open("select saledetail.* from saledetail where invno ='" & LTrim(Replace(InvNo, "'", "''")) & "' order by recpos", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+		SaleDisTotalFree = 0
 		If MySaleDetail.RecordCount > 0 Then
 			MySaleDetail.MoveFirst()
 			TotalFreeRate = 0
@@ -260,7 +264,7 @@ Partial Module PmsModDos1
 			Do While Not MySaleDetail.EOF
 				ORGMRP = 0
 				ORGMRP = MySaleDetail.Fields("orgmrp").Value
-				If ORGMRP <> 0 Then
+				If Not IsDBNull(ORGMRP) AndAlso ORGMRP <> 0 Then
 					MRP = ORGMRP
 				Else
 					MRP = MySaleDetail.Fields("mrp").Value
@@ -308,6 +312,8 @@ Partial Module PmsModDos1
 				MySaleDetail.MoveNext()
 			Loop
 		End If
+		If MyChem.State = 1 Then MyChem.Close()
+		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleDisTotalFree = Format(SaleDisTotalFree, "###########0.00")
 	End Function
 

@@ -39,6 +39,7 @@ Partial Module PmsModDos1
         ' would report -1 and the line loop would never run. Single quotes are doubled so an
         ' invoice number containing one still matches.
         Myrec1.Open("select saledetail.* from saledetail where invno ='" & Replace(LTrim(myInvNo), "'", "''") & "'" & " order by recpos", GlobalConnection, 3, -1)
+        myreimbTotal = 0
         If Myrec1.RecordCount > 0 Then
             Myrec1.MoveFirst()
             mylret = 0
@@ -50,7 +51,7 @@ Partial Module PmsModDos1
                 ' The original MRP takes priority; the current MRP is used only when orgmrp is
                 ' zero.
                 myorgmrp = Myrec1.Fields("orgmrp").Value
-                If myorgmrp <> 0 Then
+                If Not IsDBNull(myorgmrp) AndAlso myorgmrp <> 0 Then
                     mystr = myorgmrp
                 Else
                     mystr = Myrec1.Fields("mrp").Value
@@ -85,6 +86,7 @@ Partial Module PmsModDos1
                     Myrecordset18.MoveFirst()
                 End If
                 Do While Not Myrecordset18.EOF
+                    myreimb = 0
                     MyTaxSur = Myrecordset18.Fields("taxsur").Value
                     MyBeforeAfter = Myrecordset18.Fields("afterbefore").Value
                     MyTaxOnrate = Myrecordset18.Fields("taxonrate").Value
@@ -222,6 +224,8 @@ Partial Module PmsModDos1
             Loop
 
         End If
+        If Myrecordset18.State = 1 Then Myrecordset18.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         SaleOnAmtTotalTaxFree = Format(myreimbTotal, "###########0.00")
     End Function
 
@@ -308,6 +312,8 @@ Partial Module PmsModDos1
         End If
         ' RSet right-aligns the value in 10 characters for the printed column. For example, 1234.5
         ' becomes "   1234.50". A longer result is cut to 10 characters.
+        If MyTemp.State = 1 Then MyTemp.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         MyAddText.Value = RSet(Format((MLAMt6), "######0.00"), Len(MyAddText.Value))
         SalePrintTRateTotalFree = MyAddText.Value
     End Function
@@ -340,6 +346,8 @@ Partial Module PmsModDos1
             Loop
 
         End If
+        If MyTemp.State = 1 Then MyTemp.Close()
+        If Myrec1.State = 1 Then Myrec1.Close()
         MyAddText.Value = RSet(Format((MyTRatetot), "######0.00"), Len(MyAddText.Value))
         PackingSlipPrintTRateTotal = MyAddText.Value
     End Function

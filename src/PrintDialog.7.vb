@@ -28,6 +28,7 @@ Partial Friend Class PrintDialog
         If Not remarklen <= 0 Then
             If remarklen > 70 Then
                 remarklen1 = InStr(70, remarks, " ")
+                If remarklen1 = 0 Then remarklen1 = remarklen + 1
                 remark1 = Mid(remarks, 1, remarklen1 - 1)
                 remark2 = Mid(remarks, remarklen1 + 1, Len(remarks))
             Else
@@ -60,8 +61,8 @@ Partial Friend Class PrintDialog
         Dim strng1 As Object
         FileClose(1)
         If Not (TFlexGrd.Row = TFlexGrd.RowSel) Then
-            row = TFlexGrd.Row
-            rowcount = TFlexGrd.RowSel
+            row = Math.Min(TFlexGrd.Row, TFlexGrd.RowSel)
+            rowcount = Math.Max(TFlexGrd.Row, TFlexGrd.RowSel)
         Else
             GridPrintSelectedReport = 0
             Exit Function
@@ -262,7 +263,7 @@ Partial Friend Class PrintDialog
                     End If
                 End If
                 If y = 1 Then
-                    strng1 = strng1 + dig + 3
+                    strng1 = strng1 + dig + 5
                 Else
                     strng1 = strng1 + dig + 1
                 End If
@@ -277,15 +278,15 @@ Partial Friend Class PrintDialog
             If maxln = 1 Then
                 chcklen = j - pX
             Else
-                chcklen = j
+                chcklen = (j - pX) + (maxln - 1) * j
             End If
-            If (row + i) Mod chcklen = 0 And row < maxrows Then
+            If (row + i) >= chcklen And row < maxrows Then
                 Print(1, TAB(4), Chr(18) & New String("-", Val(reportcolcount)))
                 strng1 = 1
                 If Not footer = False Then
                     If note = 1 Then
-                        Print(1, remark1)
-                        Print(1, remark2)
+                        Print(1, TAB(1), remark1)
+                        Print(1, TAB(1), remark2)
                     End If
                 End If
 
@@ -354,8 +355,8 @@ NextRow:
         Print(1, TAB(4), Chr(18) & New String("-", Val(reportcolcount)))
         Print(1, Chr(18))
         If Not footer = False Then
-            Print(1, remark1)
-            Print(1, remark2)
+            Print(1, TAB(1), remark1)
+            Print(1, TAB(1), remark2)
         End If
         If Not PageNo = False Then
             Print(1, TAB(reportcolcount - 10), "Page : " & maxln)

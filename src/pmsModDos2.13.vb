@@ -47,6 +47,7 @@ Partial Module pmsModDos2
 
         ' UCase makes matching case-insensitive, so every Case label must be written in upper case
         ' or it can never match.
+        Try
         Select Case UCase(d1)
             Case Is = "PACKINGSLIP->PARTYECC"
 
@@ -217,7 +218,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -238,7 +239,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -412,7 +413,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -432,7 +433,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -576,7 +577,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -595,7 +596,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -752,7 +753,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -946,7 +947,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -1096,7 +1097,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -1278,7 +1279,7 @@ Partial Module pmsModDos2
                     wholePart = Int(amount)
                     RupeesInWords(amount, wordsText)
                     amountText = amountText + wordsText + " and Paise "
-                    RupeesInWords(fraction * 100, wordsText)
+                    RupeesInWords(CLng(fraction * 100), wordsText)
                     amountText = amountText + wordsText + " Only."
                 Else
                     RupeesInWords(amount, wordsText)
@@ -1334,5 +1335,10 @@ Partial Module pmsModDos2
                 ' unchanged; this is the only place d4 is used.
                 ParameterValueNext = ParameterValueNextSecond(d1, d4, MyTempSale)
         End Select
+        Finally
+            If lookup.State = ADODB.ObjectStateEnum.adStateOpen Then lookup.Close()
+            If tlocal.State = ADODB.ObjectStateEnum.adStateOpen Then tlocal.Close()
+            If tlocal3.State = ADODB.ObjectStateEnum.adStateOpen Then tlocal3.Close()
+        End Try
     End Function
 End Module
