@@ -371,16 +371,6 @@ Partial Module asModSaleInvoicePrint
 
             'PDF EXPORT<<<<<<<<<<<<<<<<<<<<<<
             rptdocument1.ExportToDisk(ExportFormatType.PortableDocFormat, CStr(SFname & ".pdf"))
-            asModRecordSet.Close()
-            asModRecordSet1.Close()
-            asModRecordSet2.Close()
-            MRecordset3.Close()
-            MRs_area_Klm.Close()
-            Mrs_company.Close()
-            DG_TYPE.Close()
-            MrMSR.Close()
-            MrDist.Close()
-            asMModuleConnection.Close()
 
         Else
 
@@ -408,16 +398,6 @@ Partial Module asModSaleInvoicePrint
                 End If
 
             End If
-            asModRecordSet.Close()
-            asModRecordSet1.Close()
-            asModRecordSet2.Close()
-            MRecordset3.Close()
-            MRs_area_Klm.Close()
-            Mrs_company.Close()
-            DG_TYPE.Close()
-            MrMSR.Close()
-            MrDist.Close()
-            asMModuleConnection.Close()
 
             ' A leftover Sk_TempReport.rpt is copied over the report named by P_RptName, replacing
             ' it, and then deleted.
@@ -431,7 +411,18 @@ Partial Module asModSaleInvoicePrint
             End If
             MCallform = Nothing
         End If
-        ' This runs in both branches, so the form is closed even when only a PDF was saved.
+        ' These run in both branches, so the recordsets, the connection and the form are closed
+        ' even when only a PDF was saved.
+        asModRecordSet.Close()
+        asModRecordSet1.Close()
+        asModRecordSet2.Close()
+        MRecordset3.Close()
+        MRs_area_Klm.Close()
+        Mrs_company.Close()
+        DG_TYPE.Close()
+        MrMSR.Close()
+        MrDist.Close()
+        asMModuleConnection.Close()
         MCallFormO.Close()
 
 

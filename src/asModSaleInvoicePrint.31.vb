@@ -309,16 +309,6 @@ Partial Module asModSaleInvoicePrint
                 ' Quotes are stripped for the file name, e.g. 'Q1','Q2' gives QUOTATION_Q1,Q2.pdf.
                 SendMailPath = obj & "\QUOTATION_" & Replace(P_Invno, "'", "")
                 Rep.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, SendMailPath & ".pdf")
-
-                Rs.Close()
-                Rs1.Close()
-                Rs2.Close()
-                Rs3.Close()
-                Rs4.Close()
-                Rs5.Close()
-                Rs8.Close()
-                Rs9.Close()
-                Cn.Close()
             Else
                 ' Type 0 opens the viewer as a modal dialog. Other types are exported, and the
                 ' resulting file is opened maximized (show command 3).
@@ -336,16 +326,6 @@ Partial Module asModSaleInvoicePrint
                     End If
                 End If
 
-                Rs.Close()
-                Rs1.Close()
-                Rs2.Close()
-                Rs3.Close()
-                Rs4.Close()
-                Rs5.Close()
-                Rs8.Close()
-                Rs9.Close()
-                Cn.Close()
-
                 ' When Sk_TempReport.rpt exists, it is copied over the report file in the work
                 ' area and then deleted.
                 If Sk_FileExists("Sk_TempReport.rpt") = True Then
@@ -358,6 +338,15 @@ Partial Module asModSaleInvoicePrint
                 End If
 
             End If
+            Rs.Close()
+            Rs1.Close()
+            Rs2.Close()
+            Rs3.Close()
+            Rs4.Close()
+            Rs5.Close()
+            Rs8.Close()
+            Rs9.Close()
+            Cn.Close()
 
         End With
         frm.Close()
