@@ -323,7 +323,7 @@ Partial Module pmsModDos2
             ' lines of 10.50 and 4.50 give 15. With no lines, SUM returns NULL.
             Case "SALE->DIS3AMTTOTAL"
                 rs.Open("select  sum(discount3Amt) as disamt from saledetail where invno ='" & Replace(LTrim(CStr(MyTempSale.Fields("invno").Value)), "'", "''") & "'", GlobalConnection, 3, -1)
-                If Not IsDBNull(rs.Fields("").Value) Then
+                If Not IsDBNull(rs.Fields("disamt").Value) Then
                     aa = rs.Fields("disamt").Value
                 Else
                     ' The fallback is the text "0.00", while the summed value is numeric. Callers
@@ -333,7 +333,7 @@ Partial Module pmsModDos2
             ' Same as the discount3 total, but summing discount4Amt.
             Case "SALE->DIS4AMTTOTAL"
                 rs.Open("select  sum(discount4Amt) as disamt from saledetail where invno ='" & Replace(LTrim(CStr(MyTempSale.Fields("invno").Value)), "'", "''") & "'", GlobalConnection, 3, -1)
-                If Not IsDBNull(rs.Fields("").Value) Then
+                If Not IsDBNull(rs.Fields("disamt").Value) Then
                     aa = rs.Fields("disamt").Value
                 Else
                     aa = "0.00"
@@ -347,6 +347,7 @@ Partial Module pmsModDos2
             Case Else
                 aa = d1
         End Select
+        If rs.State <> ADODB.ObjectStateEnum.adStateClosed Then rs.Close()
         
         ' The result is an Object. Depending on the case it is a trimmed string, a joined string
         ' or a raw field value, so callers must not assume one type.

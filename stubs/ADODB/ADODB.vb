@@ -11,7 +11,7 @@ Namespace ADODB
         adLockUnspecified = -1 : adLockPessimistic = 2 : adLockOptimistic = 3 : adLockBatchOptimistic = 4
     End Enum
     Public Enum ObjectStateEnum
-        adStateOpen = 1
+        adStateClosed = 0 : adStateOpen = 1
     End Enum
     Public Enum AffectEnum
         adAffectCurrent = 1 : adAffectAll = 3
