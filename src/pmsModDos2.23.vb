@@ -105,7 +105,7 @@ Partial Module pmsModDos2
         ' When TXT is already pos characters or longer, N is zero or less and TXT is returned
         ' unchanged.
         AlignJustify = TXT
-        While I < N
+        While I < N And InStr(TXT, " ") > 0
             J = 1
             Do While J <= Len(AlignJustify)
                 s = Mid(AlignJustify, J, 1)
@@ -123,8 +123,6 @@ Partial Module pmsModDos2
                     J = J + 1
                     I = I + 1
                     If I = N Then Exit Do
-                Else
-                    I = I + 1
                 End If
                 J = J + 1
             Loop
