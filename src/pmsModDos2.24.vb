@@ -33,13 +33,14 @@ Module pmsModDos2
         Else
             TempLine = Temp121
         End If
+        TempLine = LTrim(RTrim(TempLine))
         Temp13 = 1
         If Len(TempLine) = 0 Then
             Exit Sub
         End If
         ' Each stored line keeps its CR and the LF after it, e.g. "ab"+CR+LF+"cd" stores
-        ' "ab"+CR+LF (length 3-(1-2)=4) and resumes at position 5; text after the last CR is never
-        ' stored.
+        ' "ab"+CR+LF (length 3-(1-2)=4) and resumes at position 5; text after the last CR is
+        ' stored as the final line.
         Do Until Temp13 > Len(TempLine) - 1
             Temp12 = InStr(CInt(Temp13), CStr(TempLine), Chr(13))
             If Temp12 > 0 Then
@@ -54,10 +55,12 @@ Module pmsModDos2
                 Temp13 = Temp12 + 2
                 Temp11 = Temp11 + 1
             Else
+                MEMORYDATA(Temp11) = Mid(TempLine, Temp13)
+                Temp11 = Temp11 + 1
                 Exit Do
             End If
         Loop
-        For Temp14 = 1 To Temp11
+        For Temp14 = 1 To Temp11 - 1
             FetchingLine = MEMORYDATA(Temp14)
             Temp13 = Len(FetchingLine)
             Temp9 = 1
