@@ -52,6 +52,7 @@ Partial Module pmsModDos2
             End If
 
             X = 1
+            HeaderText = LTrim(RTrim(HeaderText))
             ' Only lines ending in Chr(13) are collected, and text after the last one is dropped.
             ' X = Y + 2 steps over the CR LF pair. With "AB" CR LF "CD" CR LF, the first slice
             ' starts at 1 with length 3 - (1 - 2) = 4, which is "AB" plus its CR LF.
@@ -176,6 +177,7 @@ Partial Module pmsModDos2
         ' Quotes are doubled so the invoice number stays a single SQL literal.
         Mytemp10.Open("Select pcode From Sale Where invno='" & Replace(InP & "", "'", "''") & "'", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         profcode = Mytemp10.Fields("pcode").Value
+        If Mytemp10.State = 1 Then Mytemp10.Close()
         Dim suffix, prefix As Object
         prefix = Mytable1000.Fields("prefix").Value
         suffix = Mytable1000.Fields("suffix").Value
