@@ -208,7 +208,7 @@ Partial Module pmsModDos2
 		Do While icount <= (Len(Tempx) - 1)
 			tl = InStr(icount, Tempx, vbCr)
 			If tl > 0 Then
-				PnAr(M) = Mid(LTrim(RTrim(Tempx)), icount, tl - icount)
+				PnAr(M) = Mid(Tempx, icount, tl - icount)
 				M = M + 1
 				icount = tl + 2
 			Else
@@ -216,5 +216,6 @@ Partial Module pmsModDos2
 				Exit Do
 			End If
 		Loop 
+		If M > 1 And icount <= Len(Tempx) Then PnAr(M) = Mid(Tempx, icount)
 	End Function
 End Module
