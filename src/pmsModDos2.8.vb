@@ -60,7 +60,7 @@ Partial Module pmsModDos2
                         Cent.Value = RSet(Format(Cent.Value, "###0.00"), Len(Cent.Value))
                         Tval2(pt2) = Cent.Value
                     Else
-                        Amt.Value = Ed
+                        Amt.Value = rv2
                         Amt.Value = RSet(Format(Amt.Value, "######0.00"), Len(Amt.Value))
                         Tval2(pt2) = Amt.Value
                     End If
