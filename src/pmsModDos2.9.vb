@@ -33,7 +33,7 @@ Partial Module pmsModDos2
                     rs.MoveNext()
                 End While
             End If
-            If Count1 = 0 Then Exit Function
+            If Count1 = 0 Then rs.Close() : Exit Function
         End If
 
         If rs.RecordCount > 0 Then rs.MoveFirst()
@@ -99,7 +99,7 @@ Partial Module pmsModDos2
 
             Else
                 If rs.Fields("taxsur").Value = 2 Then
-                    a = Tax1
+                    a = Tax4
                 End If
                 ' When afterbefore is 1, tax is charged on the amount after discount; otherwise it
                 ' is charged on the full amount.
@@ -137,6 +137,7 @@ Partial Module pmsModDos2
             End If
             rs.MoveNext()
         End While
+        rs.Close()
         ' The per-account figure is used only when it is positive; otherwise the overall figure is
         ' returned.
         If (Tax7 > 0) And (acname > 0) Then
@@ -167,7 +168,7 @@ Partial Module pmsModDos2
                     rs.MoveNext()
                 End While
             End If
-            If Count1 = 0 Then Exit Function
+            If Count1 = 0 Then rs.Close() : Exit Function
         End If
 
         If rs.RecordCount > 0 Then rs.MoveFirst()
@@ -237,7 +238,7 @@ Partial Module pmsModDos2
 
             Else
                 If rs.Fields("taxsur").Value = 2 Then
-                    a = Tax1
+                    a = Tax4
                 End If
                 If rs.Fields("afterbefore").Value = 1 Then
                     If rs.Fields("taxsur").Value = 3 Then 'surcharge
@@ -272,6 +273,7 @@ Partial Module pmsModDos2
             End If
             rs.MoveNext()
         Next
+        rs.Close()
         If (Tax7 > 0) And (acname > 0) Then
             TaxCalFirst = Tax7
         Else
