@@ -61,7 +61,7 @@ Partial Module pmsModDos2
                         ' The whole-day difference between today and the due date as OLE date
                         ' numbers; a bill due ten days ago gives 10. Zero or negative values leave
                         ' the Days column blank.
-                        DueDays = Today.ToOADate() - .Fields("duedate").Value
+                        DueDays = Today.ToOADate() - CDate(.Fields("duedate").Value).ToOADate()
                         PrintLine(1, TAB(1), "O-Dist-" & LTrim(RTrim(.Fields("no1").Value)))
                         Print(1, TAB(15), Format(.Fields("date").Value, "dd/MM/yy"))
                         Print(1, TAB(25), Format(.Fields("duedate").Value, "dd/MM/yy"))
@@ -81,6 +81,7 @@ Partial Module pmsModDos2
                 End If
 
             End With
+            If R3.State = 1 Then R3.Close()
             If Rs.State = 1 Then Rs.Close()
 
             With Rs
@@ -124,7 +125,7 @@ Partial Module pmsModDos2
                         Print(1, TAB(15), Format(.Fields("invdate").Value, "dd/MM/yy"))
                         Print(1, TAB(25), Format(.Fields("duedate").Value, "dd/MM/yy"))
                         DueDays = 0
-                        DueDays = Today.ToOADate() - .Fields("duedate").Value
+                        DueDays = Today.ToOADate() - CDate(.Fields("duedate").Value).ToOADate()
                         If DueDays > 0 Then Print(1, TAB(35), DueDays)
                         x.Value = RSet(Format(.Fields("gross").Value, "########0.00"), Len(x.Value))
                         Print(1, TAB(43), x.Value)
@@ -140,13 +141,14 @@ Partial Module pmsModDos2
                     Print(1, Chr(15) & Chr(18))
                 End If
             End With
+            If Rs.State = 1 Then Rs.Close()
             ' The totals add opening balances, sales and transfers together.
             If c > 0 Then
                 Print(1, Chr(18) & Chr(15))
                 Print(1, TAB(1), New String("-", 80))
                 Print(1, TAB(4), "Total: ")
                 x.Value = RSet(Format(TextAmount, "########0.00"), Len(x.Value))
-                Print(1, TAB(40), x.Value)
+                Print(1, TAB(43), x.Value)
                 x.Value = RSet(Format(TextPaid, "########0.00"), Len(x.Value))
                 Print(1, TAB(56), x.Value)
                 x.Value = RSet(Format(TextDues, "########0.00"), Len(x.Value))
