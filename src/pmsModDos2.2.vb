@@ -128,7 +128,7 @@ Partial Module pmsModDos2
         Dim i As Object
         ' A static cursor gives a real RecordCount, so this test reliably skips the whole section
         ' when there are no lines.
-        If mytable99.RecordCount > 0 Then
+        If mytable99.State = ADODB.ObjectStateEnum.adStateOpen AndAlso mytable99.RecordCount > 0 Then
             mytable99.MoveFirst()
             annexheaders = 0
             ' Chr(18) cancels condensed print, so this blank separator line is printed at normal
@@ -235,6 +235,7 @@ Partial Module pmsModDos2
                 If mytable9998.State = ADODB.ObjectStateEnum.adStateOpen Then mytable9998.Close()
                 ' subhead1 of the product's unit is the label appended to the packing text.
                 mytable9998.Open("select * from unit where unitno=" & unittype, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                unittypeselect = ""
                 If mytable9998.RecordCount > 0 Then unittypeselect = mytable9998.Fields("subhead1").Value
                 ' The name is cut to 18 characters. Starting at column 4 after the 2-character
                 ' status, it ends at column 23, before Packing at column 25.
@@ -289,6 +290,7 @@ Partial Module pmsModDos2
                 ' A non-blank print name from taxplan is used. A blank one falls back to the
                 ' line's own taxtype.
                 mytable99991.Open("select printname from taxplan where taxname='" & Replace(taxname, "'", "''") & "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                tempstring = taxname
                 If mytable99991.RecordCount > 0 Then
                     If Len(LTrim(RTrim(mytable99991.Fields("printname").Value))) > 0 Then
                         tempstring = LTrim(RTrim(mytable99991.Fields("printname").Value))
@@ -370,6 +372,10 @@ Partial Module pmsModDos2
                 nextpage = nextpage + 1
             End If
         End If
+        If mytable99.State = ADODB.ObjectStateEnum.adStateOpen Then mytable99.Close()
+        If Mytable999.State = ADODB.ObjectStateEnum.adStateOpen Then Mytable999.Close()
+        If mytable9998.State = ADODB.ObjectStateEnum.adStateOpen Then mytable9998.Close()
+        If mytable99991.State = ADODB.ObjectStateEnum.adStateOpen Then mytable99991.Close()
         ' The caller resumes from this line position, which already includes any page breaks taken
         ' in this section.
         RG_PurDetailPrint4444 = ctrcnter
