@@ -296,6 +296,7 @@ Partial Module pmsModDos2
                     ' TmpPrint records this so PageHead does not print them a second time.
                     If CDbl(PrintRecCount) > 1 Then
                         TmpPrint = 1
+                        FileHead = 0
                         Print(1, Chr(10))
                         FileHead = FileHead + 1
                         Print(1, Chr(10))
@@ -309,10 +310,10 @@ Partial Module pmsModDos2
                         End If
                     End If
 ' PageHead is also reached by GoTo for continuation pages that skip the company header. For that
-' reason the header line count is added only on the first page.
+' reason the header line count is added only on pages that print the company header.
 PageHead: 'In Addition Label For Goto
-                    FileHead = 0
-                    If CDbl(PrintRecCount) = 1 Then FileHead = CDbl(FileHead) + CDbl(LineHeader)
+                    If CDbl(TmpPrint) = 0 Then FileHead = 0
+                    If CDbl(PrintRecCount) = 1 Or CDbl(TmpPrint) = 1 Then FileHead = CDbl(FileHead) + CDbl(LineHeader)
                     ' Continuation pages open with the brought-forward total. pagetotal picks its
                     ' column: 1 uses amountratecol, 2 uses netsaleamountcol, 3 uses shortagecol,
                     ' and any other value uses column 60. The label starts 20 columns to the left
@@ -644,6 +645,8 @@ ReportProduct: 'In Addition Label For Goto
                             Else
                                 ProcName = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Product Print Name
                             End If
+                        Else
+                            ProcName = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Product Print Name
                         End If
                         If Mytable900.Fields("taxrate").Value = (True) Then
                             Count1 = Count1 + 1
@@ -1002,11 +1005,11 @@ NoPriRecProduct: 'In Addition Label For Goto
                         TotalDiscountRS = Total
                         PullCase = 0
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Then
-                            ' A page ends when FileHead + footersize + 1 is an exact multiple of
+                            ' A page ends when FileHead + footersize + 1 reaches
                             ' PageTotal. Example: page length 36 and footer 8 end the page when
-                            ' FileHead reaches 27. FileHead goes back to 0 at PageHead, so each
+                            ' FileHead reaches 27. FileHead goes back to 0 on each new page, so each
                             ' page breaks at the same count.
-                            If ((FileHead + Mytable900.Fields("footersize").Value + 1) Mod PageTotal = 0) And PageTotal > 0 Then
+                            If ((FileHead + Mytable900.Fields("footersize").Value + 1) >= PageTotal) And PageTotal > 0 Then
                                 If Mytable900.Fields("pagetotal").Value > 0 Then
                                     If Mytable900.Fields("pagetotal").Value = 1 Then
                                         ColNo = Mytable900.Fields("amountratecol").Value
@@ -1179,11 +1182,16 @@ NoPriRecProduct: 'In Addition Label For Goto
 
                     If Mytable900.Fields("totalfree").Value = (True) Then
 
-                        ' This changes the previous footer entry in place and does not add a new
-                        ' one. With totalqty on, that entry holds the quantity text. Late-bound
-                        ' "+" adds a numeric string to a number, so "  120" + 12 gives 132, and
-                        ' the qty column shows quantity and free together.
-                        TotalFreevar = PHColName(Temppos) + TotalFree
+                        ' With totalqty on, this changes the quantity entry in place, so the qty
+                        ' column shows quantity and free together. With totalqty off, the free
+                        ' total gets its own entry at the qty column.
+                        If Mytable900.Fields("totalqty").Value = (True) Then
+                            TotalFreevar = TotalQty + TotalFree
+                        Else
+                            Temppos = Temppos + 1
+                            PHColPos(Temppos) = Mytable900.Fields("qtycol").Value
+                            TotalFreevar = TotalFree
+                        End If
                         PQty_Renamed.Value = RSet(LTrim(RTrim(Str(TotalFreevar))), Len(PQty_Renamed.Value))
                         If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
                             PQty_Renamed.Value = LSet(LTrim(RTrim(PQty_Renamed.Value)), Len(PQty_Renamed.Value))
@@ -1414,9 +1422,9 @@ PageBottom: 'In Addition Label For Goto  **** For if Page Did not Start with a h
                             If Mytable900.Fields("pagelength").Value > 0 Then
                                 ' With pageend 1, padding before the footer pushes it to the
                                 ' bottom of the page. Example: length 36, 2 lines used and footer
-                                ' 8 gives 36 Mod 10 = 6, which is not 0, so 26 line feeds are
+                                ' 8 leave room on the page, so 26 line feeds are
                                 ' added.
-                                If (Mytable900.Fields("pagelength").Value Mod (Mytable900.Fields("footersize").Value + FileHead)) <> 0 Then
+                                If (Mytable900.Fields("footersize").Value + FileHead) < Mytable900.Fields("pagelength").Value Then
                                     PageLeft = Mytable900.Fields("pagelength").Value - (FileHead + Mytable900.Fields("footersize").Value)
                                     For J = 1 To PageLeft Step 1
                                         Print(1, Chr(10))
@@ -1433,7 +1441,7 @@ PageBottom: 'In Addition Label For Goto  **** For if Page Did not Start with a h
                 ' used adds 6 line feeds, so the next document starts on a new page.
                 If Mytable900.Fields("pageend").Value = 0 Then
                     If Mytable900.Fields("pagelength").Value > 0 Then
-                        If (Mytable900.Fields("pagelength").Value Mod FileHead) <> 0 Then
+                        If FileHead < Mytable900.Fields("pagelength").Value Then
                             PageLeft = Mytable900.Fields("pagelength").Value - FileHead
                             For J = 1 To PageLeft Step 1
                                 Print(1, Chr(10))
@@ -1449,6 +1457,11 @@ PageBottom: 'In Addition Label For Goto  **** For if Page Did not Start with a h
         ' above lands in PFile.
         Call TearOffPrint()
         RepoCompany.Close()
+        If rsPartyFound.State = 1 Then rsPartyFound.Close()
+        If RepoParameter.State = 1 Then RepoParameter.Close()
+        If dbStock.State = 1 Then dbStock.Close()
+        If DbStatic.State = 1 Then DbStatic.Close()
+        If RecGroup.State = 1 Then RecGroup.Close()
 
         FileClose(1)
 
