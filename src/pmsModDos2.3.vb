@@ -51,6 +51,7 @@ Partial Module pmsModDos2
         If Myrs6.RecordCount > 0 Then
             Myrs6.MoveFirst()
         Else
+            Myrs6.Close()
             Exit Function
         End If
 
@@ -250,9 +251,9 @@ abc:
                 End If
                 rs120.Open("select * from unit where unitno=" & coun, GlobalConnection, 3, -1)
                 If rs120.RecordCount > 0 Then
-
-                Else
                     strsubhead1 = rs120.Fields("subhead1").Value
+                Else
+                    strsubhead1 = ""
                 End If
 
 
@@ -405,7 +406,7 @@ abc:
 
                     If rsinvprintQu.Fields("quantityfree").Value <> 0 Then
                         If Myrs6.Fields("qtysize").Value = 13 Then
-                            tqtystr.Value = RSet(LTrim(tqtystr.Value) & "+" & LTrim(RTrim(Str(rsinvprintQu.Fields("quantityfree").Value))), Len(tqtystr.Value))
+                            ratestr.Value = RSet(LTrim(ratestr.Value) & "+" & LTrim(RTrim(Str(rsinvprintQu.Fields("quantityfree").Value))), Len(ratestr.Value))
                         Else
                             ' Example: quantity 10 and free 2 turn "        10" into "      10+2"
                             ' in the 10-character ratestr. Free quantity is only joined on when it
@@ -419,6 +420,7 @@ abc:
                         End If
                     End If
                     If Myrs6.Fields("qtyfreelot").Value = 3 Then
+                        If rsinvprintQu.Fields("scheme").Value <> "" Then rv1 = "[" & LTrim(RTrim(rsinvprintQu.Fields("scheme").Value)) & "]" Else rv1 = " "
                         ratestr.Value = RSet(LTrim(ratestr.Value) & LTrim(RTrim(rv1)), Len(ratestr.Value))
                     End If
                     If UCase(LTrim(RTrim(Myrs6.Fields("qtyalign").Value))) = "L" Then
@@ -431,7 +433,8 @@ abc:
                     ' With qtywithpack set, the unit subhead follows the quantity after one space
                     ' and the text is not padded to a fixed width.
                     vz1 = " " + strsubhead1
-                    If Myrs6.Fields("qtywithpack").Value = False Then
+                    If Myrs6.Fields("qty").Value = False Then
+                    ElseIf Myrs6.Fields("qtywithpack").Value = False Then
                         itemstr(k1) = ratestr.Value
                     Else
                         itemstr(k1) = LTrim(RTrim(ratestr.Value)) + vz1
@@ -501,7 +504,8 @@ abc:
                             Dim strsplit4 As String() = Split(Str4, ",") 'pass the sentence and a delimiter
 
                             Dim strunit1 As String = strsplit4(0)
-                            Dim strunit2 As String = strsplit4(1)
+                            Dim strunit2 As String = ""
+                            If UBound(strsplit4) >= 1 Then strunit2 = strsplit4(1)
 
                             If Myrs6.Fields("qtysize").Value = 13 Then
                                 tqtystr.Value = RSet(LTrim(RTrim(Str(rsinvprintQu.Fields("UV1").Value))), Len(tqtystr.Value))
@@ -528,6 +532,7 @@ abc:
                                 End If
                             End If
                             If Myrs6.Fields("qtysize").Value = 13 Then
+                                If rsinvprintQu.Fields("UV2").Value <> 0 Then tqtystr.Value = RSet(LTrim(tqtystr.Value) & IIf(Myrs6.Fields("qtyfreelot").Value = 7, "/", IIf(Myrs6.Fields("qtyfreelot").Value = 8, strunit1 & ",", "-")) & LTrim(Str(rsinvprintQu.Fields("UV2").Value)) & IIf(Myrs6.Fields("qtyfreelot").Value = 8, strunit2, ""), Len(tqtystr.Value))
                                 itemstr(k1) = tqtystr.Value
                             Else
                                 If UCase(LTrim(RTrim(Myrs6.Fields("qtyalign").Value))) = "L" Then
@@ -773,7 +778,7 @@ abc:
                                 Else
                                     Print(1, TAB(page2pos + arrItem(i)), "|" & itemstr(jcol))
                                 End If
-                                vba1 = arrItem(page2pos + i) + Len(itemstr(jcol)) + 1
+                                vba1 = page2pos + arrItem(i) + Len(itemstr(jcol)) + 1
                                 Exit For
                             End If
                         Next jcol
@@ -809,8 +814,8 @@ abc:
             Loop
 
 
-            ' Totals line: item-count label with the row count, total quantity in the qty column,
-            ' and free total. Each is placed at its own column.
+            ' Totals line: item-count label with the row count and total quantity in the qty column.
+            ' The free total is added to the quantity total, or takes the qty column when that is off.
             noi1 = 0
             If Len(LTrim(RTrim(Myrs6.Fields("noofitemprint").Value))) > 0 Then
                 noi1 = noi1 + 1
@@ -833,7 +838,13 @@ abc:
                 End If
             End If
             If Myrs6.Fields("totalfree").Value = True Then
-                Str3 = itran(noi1) + frquantity
+                If Myrs6.Fields("totalqty").Value = True Then
+                    Str3 = Vlm + frquantity
+                Else
+                    noi1 = noi1 + 1
+                    itrn(noi1) = Myrs6.Fields("qtycol").Value
+                    Str3 = frquantity
+                End If
 
 
                 ratestr.Value = RSet(Str(Str3), Len(ratestr.Value))
@@ -934,8 +945,8 @@ abc:
             End If
             For k = 1 To Myrs6.Fields("footersize").Value - footlines
                 PrintLine(1, TAB(1), Chr(18) & "  ")
-                r23 = r23 + footlines
-                nl25 = nl25 + footlines
+                r23 = r23 + 1
+                nl25 = nl25 + 1
                 If (nl25 + Myrs6.Fields("footersize").Value + 2) >= Myrs6.Fields("pagelength").Value And Myrs6.Fields("pagelength").Value > 0 Then
                     For ipad = 1 To Myrs6.Fields("pagelength").Value - (nl25 + 2)
                         PrintLine(1, TAB(1), Chr(18) & " ")
@@ -954,6 +965,13 @@ abc:
             Next
 Arun:
         End If
+        Myrs6.Close()
+        rsinvprintQu.Close()
+        If rs12.State = 1 Then rs12.Close()
+        If rs120.State = 1 Then rs120.Close()
+        If rsreciept.State = 1 Then rsreciept.Close()
+        If rsUnitName.State = 1 Then rsUnitName.Close()
+        If rsstock.State = 1 Then rsstock.Close()
         ' The result is the line position on the current page after the footer, not the total
         ' printed.
         RG_PurReturn4444Custom = nl25
