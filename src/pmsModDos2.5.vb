@@ -189,6 +189,7 @@ Partial Module pmsModDos2
 
             mytable1112.MoveNext()
         Loop
+        mytable1112.Close()
 
         mstr = mstr + "*"
 
