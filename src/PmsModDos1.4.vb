@@ -87,7 +87,7 @@ Partial Module PmsModDos1
         pageno = 0
         ' With no footer layout nothing is printed, and the result is a single space instead
         ' of a line count.
-        FooterLine = SafeDosFieldString(Mytable900, "footerline", "")
+        FooterLine = LTrim(RTrim(SafeDosFieldString(Mytable900, "footerline", "")))
         If Len(FooterLine) = 0 Then
             FooterDosGeneralCustom = " "
             If RsAdj.State = ADODB.ObjectStateEnum.adStateOpen Then RsAdj.Close()

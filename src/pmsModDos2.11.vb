@@ -43,9 +43,9 @@ Partial Module pmsModDos2
         ii = 1
         Dim footerline
         ' Template lines are split at each vbCr, and text after the last vbCr is never stored.
-        ' Slot 0 of Arrprint stays unused. InStr positions are taken on footerline while Mid reads
-        ' a trimmed copy, so the two agree only when the template has no leading blanks.
-        footerline = MyTemp900.Fields("footerline").Value
+        ' Slot 0 of Arrprint stays unused. The template is trimmed once, so InStr and Mid read the
+        ' same text.
+        footerline = LTrim(RTrim(MyTemp900.Fields("footerline").Value))
         Dim A
         jj = 1
         Do While jj <= Len(footerline) - 1
