@@ -254,7 +254,7 @@ Partial Module PmsModDos1
                 End If
                 RsUnit.Open("select * from unit where unitno=" & unitno, GlobalConnection, 3, -1)
 
-                ' If no unit row is found, st keeps its earlier value.
+                st = ""
                 If RsUnit.RecordCount > 0 Then
                     st = RsUnit.Fields("subhead1").Value
                 End If

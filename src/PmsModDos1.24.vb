@@ -361,8 +361,7 @@ Partial Module PmsModDos1
                 If MyUnit.State = 1 Then MyUnit.Close()
 
                 MyUnit.Open("select * from unit where unitno=" & UnitNo_Renamed, GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-                ' When the unit lookup finds nothing, MyUnitName1 keeps the previous row's unit
-                ' name.
+                MyUnitName1 = ""
                 If MyUnit.RecordCount > 0 Then
                     MyUnitName1 = MyUnit.Fields("subhead1").Value
                 End If
