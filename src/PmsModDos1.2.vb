@@ -797,10 +797,10 @@ SReplace:
                                 Dim TaxPerP As Object = LTrim(RTrim(Mytable6.Fields("taxper").Value))
                                 If (MytableTax.State = 1) Then MytableTax.Close()
                                 ' The tax cell shows the taxplan printname for this taxper. When
-                                ' printname is null, the raw taxper is shown instead. The lookup
-                                ' runs once per row.
+                                ' printname is null or no taxplan row matches, the raw taxper is
+                                ' shown instead. The lookup runs once per row.
                                 MytableTax.Open("select printname from taxplan where taxname='" & Replace(CStr(TaxPerP), "'", "''") & "'", GlobalConnection, 3, -1)
-                                Dim TaxPerPrint As Object
+                                Dim TaxPerPrint As Object = TaxPerP
                                 If Not (IsDBNull(MytableTax.Fields("printname").Value)) Then
                                     TaxPerPrint = LTrim(RTrim(MytableTax.Fields("printname").Value))
                                 Else

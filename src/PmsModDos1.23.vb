@@ -311,8 +311,9 @@ Partial Module PmsModDos1
                     rsTaxmaster.Close()
                 End If
                 ' The tax plan's print name is used when it is non-blank; otherwise the raw tax
-                ' type is used. If no tax plan row is found, the previous row's text is printed.
+                ' type is used, as it is when no tax plan row is found.
                 rsTaxmaster.Open("select printname from taxplan where taxname='" & Replace(taxtype, "'", "''") & "'", GlobalConnection, 3, -1)
+                taxtypeprint = taxtype
 
                 If rsTaxmaster.RecordCount > 0 Then
                     If Len(LTrim(RTrim(rsTaxmaster.Fields("printname").Value))) > 0 Then

@@ -707,8 +707,9 @@ Partial Module PmsModDos1
 
 
                 ' The tax label prefers the tax plan's printname and falls back to the row's
-                ' taxtype. If no tax plan matches, TaxPrint keeps its earlier value.
+                ' taxtype, as it does when no tax plan matches.
                 Mytaxplan.Open("select printname from taxplan where taxname='" & Replace(taxname, "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+                TaxPrint = taxname
                 If Mytaxplan.RecordCount > 0 Then
                     If Len(LTrim(RTrim(Mytaxplan.Fields("printname").Value))) > 0 Then
                         TaxPrint = LTrim(RTrim(Mytaxplan.Fields("printname").Value))

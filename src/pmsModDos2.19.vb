@@ -997,6 +997,7 @@ Line1:
 
                         If rst9.State = 1 Then rst9.Close()
                         rst9.Open("select  printname from taxplan where taxname='" & Replace(TaxKey, "'", "''") & "'", GlobalConnection, 3, -1)
+                        TaxLabel = TaxKey
 
                         If rst9.RecordCount > 0 Then
 

@@ -595,9 +595,9 @@ abc:
                     rsreciept.Close()
                 End If
                 ' The tax text is the taxplan print name when it is not blank, otherwise the row's
-                ' taxtype. When no taxplan row matches, Mypcode2 keeps its value from the previous
-                ' row.
+                ' taxtype, as it is when no taxplan row matches.
                 rsreciept.Open("select printname from taxplan where taxname='" & Replace(Mypcode1, "'", "''") & "'", GlobalConnection, 3, -1)
+                Mypcode2 = Mypcode1
                 If rsreciept.RecordCount > 0 Then
                     If Len(LTrim(RTrim(rsreciept.Fields("printname").Value))) > 0 Then
                         Mypcode2 = LTrim(RTrim(rsreciept.Fields("printname").Value))
