@@ -1567,11 +1567,15 @@ SPrint:
                             End If
                         End If
 
-                        ' The free total adds no cell of its own. It overwrites the last cell with
-                        ' that cell's value plus KFree, so with totalqty on it lands in the
-                        ' quantity column.
+                        ' With totalqty on, the free total is added to the quantity cell; with it
+                        ' off, the free total gets its own cell at the qty column.
                         If (Mytable900.Fields("totalfree").Value = True) Then
                             Dim TFree As Object
+                            If (Mytable900.Fields("totalqty").Value = False) Then
+                                TosTxSum = TosTxSum + 1
+                                SNCPrintCol(TosTxSum) = Mytable900.Fields("qtycol").Value
+                                SNCItemString(TosTxSum) = "0"
+                            End If
                             TFree = SafeDosValueToDouble(SNCItemString(TosTxSum), 0.0) + SafeDosValueToDouble(KFree, 0.0)
                             Qty.Value = RSet(LTrim(RTrim(Str(TFree))), Len(Qty.Value))
                             If (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L") Then

@@ -1664,9 +1664,14 @@ Line1:
                     If Mytable900.Fields("totalfree").Value = True Then
 
                         ' Under Option Strict Off, String + Double converts the text to a
-                        ' number and adds. The free and replaced total is added to the last
-                        ' summary cell and replaces it. With totalqty on, that cell is the
-                        ' quantity total, so 100 plus 12 free prints as 112.
+                        ' number and adds. With totalqty on, the free and replaced total is
+                        ' added to the quantity total, so 100 plus 12 free prints as 112; with
+                        ' it off, the free total gets its own cell at the qty column.
+                        If Mytable900.Fields("totalqty").Value = False Then
+                            NoOfBSAINCRS = NoOfBSAINCRS + 1
+                            Str5(NoOfBSAINCRS) = Mytable900.Fields("qtycol").Value
+                            Str6(NoOfBSAINCRS) = "0"
+                        End If
                         TotFreeQty = Str6(NoOfBSAINCRS) + Free_int
 
                         Rate_In.Value = RSet(LTrim(RTrim(Str(TotFreeQty))), Len(Rate_In.Value))

@@ -1301,6 +1301,12 @@ PrintProduct:
                         End If
                     End If
                     If Mytable900.Fields("totalfree").Value = True Then
+                        ' With totalqty off, the free total gets its own cell at the qty column.
+                        If Mytable900.Fields("totalqty").Value = False Then
+                            MyColPrintPosition = MyColPrintPosition + 1
+                            MyPrintPosition(MyColPrintPosition) = Mytable900.Fields("qtycol").Value
+                            MyPrintValue(MyColPrintPosition) = "0"
+                        End If
                         MyQty = (MyPrintValue(MyColPrintPosition) + CTFreeQty)
                         ZQty.Value = RSet(LTrim(RTrim(Str(MyQty))), Len(ZQty.Value))
                         If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
