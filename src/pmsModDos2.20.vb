@@ -1057,10 +1057,10 @@ NoPriRecProduct: 'In Addition Label For Goto
                                 GoTo PageBottom
                             End If
                         Else 'For if page did not start with header
-                            ' Pages without a header break when FileHead + 3 is a multiple of
+                            ' Pages without a header break when FileHead + 3 reaches
                             ' PageTotal. PullCase is set so the closing step does not print the
                             ' carried total again.
-                            If ((FileHead + 3) Mod PageTotal = 0) And PageTotal > 0 Then
+                            If ((FileHead + 3) >= PageTotal) And PageTotal > 0 Then
                                 If Mytable900.Fields("pagetotal").Value > 0 Then
                                     If Mytable900.Fields("pagetotal").Value = 1 Then
                                         ColNo = Mytable900.Fields("amountratecol").Value
