@@ -501,7 +501,7 @@ Hare:
                 Loop
 
                 If Mytable900.Fields("pagelength").Value > 0 Then
-                    If (Mytable900.Fields("pagelength").Value Mod xPosition) = 0 Then
+                    If (xPosition Mod Mytable900.Fields("pagelength").Value) = 0 Then
 
                     Else
                         ' Blank lines fill the rest of the page. With pagelength 33 and xPosition

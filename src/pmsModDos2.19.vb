@@ -1849,7 +1849,7 @@ LINE2:
                 ' used, 40 Mod 36 = 4, so 32 blank lines follow.
                 If Mytable900.Fields("pagelength").Value > 0 Then
 
-                    If (Mytable900.Fields("pagelength").Value Mod LineCount) = 0 Then
+                    If (LineCount Mod Mytable900.Fields("pagelength").Value) = 0 Then
 
                     Else
 
