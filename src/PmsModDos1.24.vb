@@ -1062,8 +1062,8 @@ Partial Module PmsModDos1
 
                 For x = 1 To DistPrintPara.Fields("footersize").Value - extraline
                     PrintLine(1, TAB(1), "" & Chr(18) & "  ")
-                    halfPageHeadStartLine = halfPageHeadStartLine + extraline
-                    LINECNT = LINECNT + extraline
+                    halfPageHeadStartLine = halfPageHeadStartLine + 1
+                    LINECNT = LINECNT + 1
                     If (LINECNT + DistPrintPara.Fields("footersize").Value + 2 >= DistPrintPara.Fields("pagelength").Value) And DistPrintPara.Fields("pagelength").Value > 0 Then
                         For IntFeed = 1 To DistPrintPara.Fields("pagelength").Value - (LINECNT + 2)
                             PrintLine(1, TAB(1), "" & Chr(18) & " ")
