@@ -576,7 +576,8 @@ Partial Module PmsModDos1
                     ' be set from this row.
                     ss123 = Split(Strpc, ",")
                     UnitName1 = ss123(0)
-                    UnitName2 = ss123(1)
+                    UnitName2 = ""
+                    If UBound(ss123) >= 1 Then UnitName2 = ss123(1)
 
                     ' qtysize 13 selects the 13-wide buffer; otherwise the 7-wide quantity buffer
                     ' is used. RSet keeps only the leftmost characters of a longer text, so
@@ -605,6 +606,7 @@ Partial Module PmsModDos1
                     End If
 
                     If DistPrintPara.Fields("qtysize").Value = 13 Then
+                        If Mycommand.Fields("UV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("UV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                         shortHeaderColHead(Retamt) = qtycolamt.Value
                     Else
                         If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
@@ -638,6 +640,7 @@ Partial Module PmsModDos1
                             End If
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
+                            If Mycommand.Fields("FUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("FUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                             shortHeaderColHead(Retamt) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
@@ -674,6 +677,7 @@ Partial Module PmsModDos1
                             End If
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
+                            If Mycommand.Fields("RUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("RUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                             shortHeaderColHead(Retamt) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then

@@ -748,7 +748,8 @@ Line1:
 
                             Unit1 = TempArr2(0)
 
-                            unit2 = TempArr2(1)
+                            unit2 = ""
+                            If UBound(TempArr2) >= 1 Then unit2 = TempArr2(1)
 
                             ' qtysize 13 selects the wider 13-character buffer for the
                             ' quantity cell. All other sizes use the 7-character buffer.
@@ -778,6 +779,7 @@ Line1:
                             End If
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
+                                If rs41.Fields("UV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
                                 BSAV(PTax) = D_In.Value
                             Else
 
@@ -821,6 +823,7 @@ Line1:
                                 End If
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
+                                    If rs41.Fields("FUV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
                                     BSAV(PTax) = D_In.Value
                                 Else
 

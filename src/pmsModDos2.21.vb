@@ -762,7 +762,8 @@ ProductLine:
                             End If
                             ArrName = Split(ArrPack, ",")
                             unitname = ArrName(0)
-                            unitname1 = ArrName(1)
+                            unitname1 = ""
+                            If UBound(ArrName) >= 1 Then unitname1 = ArrName(1)
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
                                 ZFullRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("UV1").Value))), Len(ZFullRate.Value))
@@ -784,6 +785,7 @@ ProductLine:
                                 End If
                             End If
                             If Mytable900.Fields("qtysize").Value = 13 Then
+                                If mymadbl.Fields("UV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                 ColumnHead(CurCol) = ZFullRate.Value
                             Else
                                 If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -817,6 +819,7 @@ ProductLine:
                                 End If
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
+                                    If mymadbl.Fields("FUV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                     ColumnHead(CurCol) = ZFullRate.Value
                                 Else
                                     If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then

@@ -566,6 +566,7 @@ abc:
                                     End If
                                 End If
                                 If Myrs6.Fields("qtysize").Value = 13 Then
+                                    If rsinvprintQu.Fields("FUV2").Value <> 0 Then tqtystr.Value = RSet(LTrim(tqtystr.Value) & IIf(Myrs6.Fields("qtyfreelot").Value = 7, "/", IIf(Myrs6.Fields("qtyfreelot").Value = 8, strunit1 & ",", "-")) & LTrim(Str(rsinvprintQu.Fields("FUV2").Value)) & IIf(Myrs6.Fields("qtyfreelot").Value = 8, strunit2, ""), Len(tqtystr.Value))
                                     itemstr(k1) = tqtystr.Value
                                 Else
                                     If UCase(LTrim(RTrim(Myrs6.Fields("qtyalign").Value))) = "L" Then
