@@ -485,7 +485,7 @@ Partial Module PmsModDos1
                     Sqty = Sqty + Mycommand.Fields("quantity").Value
                     If Mycommand.Fields("quantityfree").Value <> 0 Then
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
-                            qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(qtycolamt.Value))
+                            quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
                         Else
                             quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
                         End If
@@ -494,6 +494,7 @@ Partial Module PmsModDos1
                         End If
                     End If
                     If DistPrintPara.Fields("qtyfreelot").Value = 3 Then
+                        If Mycommand.Fields("scheme").Value <> "" Then SUncode = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]" Else SUncode = " "
                         quantityfree.Value = RSet(LTrim(quantityfree.Value) & LTrim(RTrim(SUncode)), Len(quantityfree.Value))
                     End If
                     ' qtyalign "L" left-aligns, "C" centres, and any other value, including blank,
@@ -509,7 +510,8 @@ Partial Module PmsModDos1
 
                     ' qtywithpack appends the unit name, e.g. "10+2 Strip"; the trimmed text is
                     ' then no longer padded to the buffer width.
-                    If DistPrintPara.Fields("qtywithpack").Value = False Then
+                    If DistPrintPara.Fields("qty").Value = False Then
+                    ElseIf DistPrintPara.Fields("qtywithpack").Value = False Then
                         shortHeaderColHead(Retamt) = quantityfree.Value
                     Else
                         shortHeaderColHead(Retamt) = LTrim(RTrim(quantityfree.Value)) + Retstr

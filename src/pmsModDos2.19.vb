@@ -664,7 +664,8 @@ Line1:
 
                             PackStr = Str23 + AlignLeft(Mid(Prod34, 1, Mytable900.Fields("packprintsize").Value), Mytable900.Fields("packprintsize").Value)
 
-                            If Mytable900.Fields("qtywithpack").Value = False Then
+                            If Mytable900.Fields("qty").Value = False Then
+                            ElseIf Mytable900.Fields("qtywithpack").Value = False Then
                                 BSAV(PTax) = Rate_In.Value
                             Else
                                 BSAV(PTax) = LTrim(RTrim(Rate_In.Value)) + PackStr

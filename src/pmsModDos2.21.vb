@@ -677,7 +677,8 @@ ProductLine:
                                 ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(Str(mymadbl.Fields("repqty").Value)) + "R", Len(ZQty.Value))
                                 CTFreeQty = CTFreeQty + mymadbl.Fields("repqty").Value
                             End If
-                            If Mytable900.Fields("qtysize").Value = 13 Then
+                            If Mytable900.Fields("qty").Value = False Then
+                            ElseIf Mytable900.Fields("qtysize").Value = 13 Then
                                 ColumnHead(CurCol) = ZFullRate.Value
                             Else
 
