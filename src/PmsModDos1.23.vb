@@ -136,7 +136,7 @@ Partial Module PmsModDos1
         Dim totpage As Object
         totpage = 0
         ' With no return rows nothing is printed, and invoiceline comes back unchanged.
-        If (RS.RecordCount > 0) Then
+        If RS.State = ADODB.ObjectStateEnum.adStateOpen AndAlso RS.RecordCount > 0 Then
             RS.MoveFirst()
             Dim gtamt As Object
             gtamt = 0

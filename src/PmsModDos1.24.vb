@@ -243,7 +243,7 @@ Partial Module PmsModDos1
         Dim Mytraderate As New ADODB.Recordset
         Dim QtyArr(0) As Single, QtyArr1(0) As Single, RateArr(0) As Single
 
-        If Mycommand.RecordCount > 0 Then
+        If Mycommand.State = ADODB.ObjectStateEnum.adStateOpen AndAlso Mycommand.RecordCount > 0 Then
 
             Mycommand.MoveFirst()
 

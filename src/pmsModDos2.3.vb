@@ -127,7 +127,7 @@ Partial Module pmsModDos2
 
         ' With no detail rows nothing is printed and the result is the caller's invoiceline
         ' unchanged.
-        If rsinvprintQu.RecordCount > 0 Then
+        If rsinvprintQu.State = ADODB.ObjectStateEnum.adStateOpen AndAlso rsinvprintQu.RecordCount > 0 Then
             rsinvprintQu.MoveFirst()
             invdt = rsinvprintQu.Fields("creditno").Value
             invd = 0
