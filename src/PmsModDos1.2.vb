@@ -797,10 +797,10 @@ SReplace:
                                 Dim TaxPerP As Object = LTrim(RTrim(Mytable6.Fields("taxper").Value))
                                 If (MytableTax.State = 1) Then MytableTax.Close()
                                 ' The tax cell shows the taxplan printname for this taxper. When
-                                ' printname is null, the raw taxper is shown instead. The lookup
-                                ' runs once per row.
+                                ' printname is null or no taxplan row matches, the raw taxper is
+                                ' shown instead. The lookup runs once per row.
                                 MytableTax.Open("select printname from taxplan where taxname='" & Replace(CStr(TaxPerP), "'", "''") & "'", GlobalConnection, 3, -1)
-                                Dim TaxPerPrint As Object
+                                Dim TaxPerPrint As Object = TaxPerP
                                 If Not (IsDBNull(MytableTax.Fields("printname").Value)) Then
                                     TaxPerPrint = LTrim(RTrim(MytableTax.Fields("printname").Value))
                                 Else
@@ -1567,11 +1567,15 @@ SPrint:
                             End If
                         End If
 
-                        ' The free total adds no cell of its own. It overwrites the last cell with
-                        ' that cell's value plus KFree, so with totalqty on it lands in the
-                        ' quantity column.
+                        ' With totalqty on, the free total is added to the quantity cell; with it
+                        ' off, the free total gets its own cell at the qty column.
                         If (Mytable900.Fields("totalfree").Value = True) Then
                             Dim TFree As Object
+                            If (Mytable900.Fields("totalqty").Value = False) Then
+                                TosTxSum = TosTxSum + 1
+                                SNCPrintCol(TosTxSum) = Mytable900.Fields("qtycol").Value
+                                SNCItemString(TosTxSum) = "0"
+                            End If
                             TFree = SafeDosValueToDouble(SNCItemString(TosTxSum), 0.0) + SafeDosValueToDouble(KFree, 0.0)
                             Qty.Value = RSet(LTrim(RTrim(Str(TFree))), Len(Qty.Value))
                             If (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L") Then

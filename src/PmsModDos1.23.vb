@@ -136,7 +136,7 @@ Partial Module PmsModDos1
         Dim totpage As Object
         totpage = 0
         ' With no return rows nothing is printed, and invoiceline comes back unchanged.
-        If (RS.RecordCount > 0) Then
+        If RS.State = ADODB.ObjectStateEnum.adStateOpen AndAlso RS.RecordCount > 0 Then
             RS.MoveFirst()
             Dim gtamt As Object
             gtamt = 0
@@ -254,7 +254,7 @@ Partial Module PmsModDos1
                 End If
                 RsUnit.Open("select * from unit where unitno=" & unitno, GlobalConnection, 3, -1)
 
-                ' If no unit row is found, st keeps its earlier value.
+                st = ""
                 If RsUnit.RecordCount > 0 Then
                     st = RsUnit.Fields("subhead1").Value
                 End If
@@ -311,8 +311,9 @@ Partial Module PmsModDos1
                     rsTaxmaster.Close()
                 End If
                 ' The tax plan's print name is used when it is non-blank; otherwise the raw tax
-                ' type is used. If no tax plan row is found, the previous row's text is printed.
+                ' type is used, as it is when no tax plan row is found.
                 rsTaxmaster.Open("select printname from taxplan where taxname='" & Replace(taxtype, "'", "''") & "'", GlobalConnection, 3, -1)
+                taxtypeprint = taxtype
 
                 If rsTaxmaster.RecordCount > 0 Then
                     If Len(LTrim(RTrim(rsTaxmaster.Fields("printname").Value))) > 0 Then

@@ -243,7 +243,7 @@ Partial Module PmsModDos1
         Dim Mytraderate As New ADODB.Recordset
         Dim QtyArr(0) As Single, QtyArr1(0) As Single, RateArr(0) As Single
 
-        If Mycommand.RecordCount > 0 Then
+        If Mycommand.State = ADODB.ObjectStateEnum.adStateOpen AndAlso Mycommand.RecordCount > 0 Then
 
             Mycommand.MoveFirst()
 
@@ -361,8 +361,7 @@ Partial Module PmsModDos1
                 If MyUnit.State = 1 Then MyUnit.Close()
 
                 MyUnit.Open("select * from unit where unitno=" & UnitNo_Renamed, GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-                ' When the unit lookup finds nothing, MyUnitName1 keeps the previous row's unit
-                ' name.
+                MyUnitName1 = ""
                 If MyUnit.RecordCount > 0 Then
                     MyUnitName1 = MyUnit.Fields("subhead1").Value
                 End If
@@ -486,7 +485,7 @@ Partial Module PmsModDos1
                     Sqty = Sqty + Mycommand.Fields("quantity").Value
                     If Mycommand.Fields("quantityfree").Value <> 0 Then
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
-                            qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(qtycolamt.Value))
+                            quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
                         Else
                             quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
                         End If
@@ -495,6 +494,7 @@ Partial Module PmsModDos1
                         End If
                     End If
                     If DistPrintPara.Fields("qtyfreelot").Value = 3 Then
+                        If Mycommand.Fields("scheme").Value <> "" Then SUncode = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]" Else SUncode = " "
                         quantityfree.Value = RSet(LTrim(quantityfree.Value) & LTrim(RTrim(SUncode)), Len(quantityfree.Value))
                     End If
                     ' qtyalign "L" left-aligns, "C" centres, and any other value, including blank,
@@ -510,7 +510,8 @@ Partial Module PmsModDos1
 
                     ' qtywithpack appends the unit name, e.g. "10+2 Strip"; the trimmed text is
                     ' then no longer padded to the buffer width.
-                    If DistPrintPara.Fields("qtywithpack").Value = False Then
+                    If DistPrintPara.Fields("qty").Value = False Then
+                    ElseIf DistPrintPara.Fields("qtywithpack").Value = False Then
                         shortHeaderColHead(Retamt) = quantityfree.Value
                     Else
                         shortHeaderColHead(Retamt) = LTrim(RTrim(quantityfree.Value)) + Retstr
@@ -577,7 +578,8 @@ Partial Module PmsModDos1
                     ' be set from this row.
                     ss123 = Split(Strpc, ",")
                     UnitName1 = ss123(0)
-                    UnitName2 = ss123(1)
+                    UnitName2 = ""
+                    If UBound(ss123) >= 1 Then UnitName2 = ss123(1)
 
                     ' qtysize 13 selects the 13-wide buffer; otherwise the 7-wide quantity buffer
                     ' is used. RSet keeps only the leftmost characters of a longer text, so
@@ -606,6 +608,7 @@ Partial Module PmsModDos1
                     End If
 
                     If DistPrintPara.Fields("qtysize").Value = 13 Then
+                        If Mycommand.Fields("UV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("UV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                         shortHeaderColHead(Retamt) = qtycolamt.Value
                     Else
                         If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
@@ -639,6 +642,7 @@ Partial Module PmsModDos1
                             End If
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
+                            If Mycommand.Fields("FUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("FUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                             shortHeaderColHead(Retamt) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
@@ -675,6 +679,7 @@ Partial Module PmsModDos1
                             End If
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
+                            If Mycommand.Fields("RUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("RUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
                             shortHeaderColHead(Retamt) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
@@ -708,8 +713,9 @@ Partial Module PmsModDos1
 
 
                 ' The tax label prefers the tax plan's printname and falls back to the row's
-                ' taxtype. If no tax plan matches, TaxPrint keeps its earlier value.
+                ' taxtype, as it does when no tax plan matches.
                 Mytaxplan.Open("select printname from taxplan where taxname='" & Replace(taxname, "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+                TaxPrint = taxname
                 If Mytaxplan.RecordCount > 0 Then
                     If Len(LTrim(RTrim(Mytaxplan.Fields("printname").Value))) > 0 Then
                         TaxPrint = LTrim(RTrim(Mytaxplan.Fields("printname").Value))
@@ -1062,8 +1068,8 @@ Partial Module PmsModDos1
 
                 For x = 1 To DistPrintPara.Fields("footersize").Value - extraline
                     PrintLine(1, TAB(1), "" & Chr(18) & "  ")
-                    halfPageHeadStartLine = halfPageHeadStartLine + extraline
-                    LINECNT = LINECNT + extraline
+                    halfPageHeadStartLine = halfPageHeadStartLine + 1
+                    LINECNT = LINECNT + 1
                     If (LINECNT + DistPrintPara.Fields("footersize").Value + 2 >= DistPrintPara.Fields("pagelength").Value) And DistPrintPara.Fields("pagelength").Value > 0 Then
                         For IntFeed = 1 To DistPrintPara.Fields("pagelength").Value - (LINECNT + 2)
                             PrintLine(1, TAB(1), "" & Chr(18) & " ")

@@ -664,7 +664,8 @@ Line1:
 
                             PackStr = Str23 + AlignLeft(Mid(Prod34, 1, Mytable900.Fields("packprintsize").Value), Mytable900.Fields("packprintsize").Value)
 
-                            If Mytable900.Fields("qtywithpack").Value = False Then
+                            If Mytable900.Fields("qty").Value = False Then
+                            ElseIf Mytable900.Fields("qtywithpack").Value = False Then
                                 BSAV(PTax) = Rate_In.Value
                             Else
                                 BSAV(PTax) = LTrim(RTrim(Rate_In.Value)) + PackStr
@@ -748,7 +749,8 @@ Line1:
 
                             Unit1 = TempArr2(0)
 
-                            unit2 = TempArr2(1)
+                            unit2 = ""
+                            If UBound(TempArr2) >= 1 Then unit2 = TempArr2(1)
 
                             ' qtysize 13 selects the wider 13-character buffer for the
                             ' quantity cell. All other sizes use the 7-character buffer.
@@ -778,6 +780,7 @@ Line1:
                             End If
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
+                                If rs41.Fields("UV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
                                 BSAV(PTax) = D_In.Value
                             Else
 
@@ -821,6 +824,7 @@ Line1:
                                 End If
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
+                                    If rs41.Fields("FUV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
                                     BSAV(PTax) = D_In.Value
                                 Else
 
@@ -997,6 +1001,7 @@ Line1:
 
                         If rst9.State = 1 Then rst9.Close()
                         rst9.Open("select  printname from taxplan where taxname='" & Replace(TaxKey, "'", "''") & "'", GlobalConnection, 3, -1)
+                        TaxLabel = TaxKey
 
                         If rst9.RecordCount > 0 Then
 
@@ -1663,9 +1668,14 @@ Line1:
                     If Mytable900.Fields("totalfree").Value = True Then
 
                         ' Under Option Strict Off, String + Double converts the text to a
-                        ' number and adds. The free and replaced total is added to the last
-                        ' summary cell and replaces it. With totalqty on, that cell is the
-                        ' quantity total, so 100 plus 12 free prints as 112.
+                        ' number and adds. With totalqty on, the free and replaced total is
+                        ' added to the quantity total, so 100 plus 12 free prints as 112; with
+                        ' it off, the free total gets its own cell at the qty column.
+                        If Mytable900.Fields("totalqty").Value = False Then
+                            NoOfBSAINCRS = NoOfBSAINCRS + 1
+                            Str5(NoOfBSAINCRS) = Mytable900.Fields("qtycol").Value
+                            Str6(NoOfBSAINCRS) = "0"
+                        End If
                         TotFreeQty = Str6(NoOfBSAINCRS) + Free_int
 
                         Rate_In.Value = RSet(LTrim(RTrim(Str(TotFreeQty))), Len(Rate_In.Value))
@@ -1843,7 +1853,7 @@ LINE2:
                 ' used, 40 Mod 36 = 4, so 32 blank lines follow.
                 If Mytable900.Fields("pagelength").Value > 0 Then
 
-                    If (Mytable900.Fields("pagelength").Value Mod LineCount) = 0 Then
+                    If (LineCount Mod Mytable900.Fields("pagelength").Value) = 0 Then
 
                     Else
 

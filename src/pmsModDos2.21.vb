@@ -677,7 +677,8 @@ ProductLine:
                                 ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(Str(mymadbl.Fields("repqty").Value)) + "R", Len(ZQty.Value))
                                 CTFreeQty = CTFreeQty + mymadbl.Fields("repqty").Value
                             End If
-                            If Mytable900.Fields("qtysize").Value = 13 Then
+                            If Mytable900.Fields("qty").Value = False Then
+                            ElseIf Mytable900.Fields("qtysize").Value = 13 Then
                                 ColumnHead(CurCol) = ZFullRate.Value
                             Else
 
@@ -762,7 +763,8 @@ ProductLine:
                             End If
                             ArrName = Split(ArrPack, ",")
                             unitname = ArrName(0)
-                            unitname1 = ArrName(1)
+                            unitname1 = ""
+                            If UBound(ArrName) >= 1 Then unitname1 = ArrName(1)
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
                                 ZFullRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("UV1").Value))), Len(ZFullRate.Value))
@@ -784,6 +786,7 @@ ProductLine:
                                 End If
                             End If
                             If Mytable900.Fields("qtysize").Value = 13 Then
+                                If mymadbl.Fields("UV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                 ColumnHead(CurCol) = ZFullRate.Value
                             Else
                                 If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -817,6 +820,7 @@ ProductLine:
                                 End If
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
+                                    If mymadbl.Fields("FUV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                     ColumnHead(CurCol) = ZFullRate.Value
                                 Else
                                     If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -1301,6 +1305,12 @@ PrintProduct:
                         End If
                     End If
                     If Mytable900.Fields("totalfree").Value = True Then
+                        ' With totalqty off, the free total gets its own cell at the qty column.
+                        If Mytable900.Fields("totalqty").Value = False Then
+                            MyColPrintPosition = MyColPrintPosition + 1
+                            MyPrintPosition(MyColPrintPosition) = Mytable900.Fields("qtycol").Value
+                            MyPrintValue(MyColPrintPosition) = "0"
+                        End If
                         MyQty = (MyPrintValue(MyColPrintPosition) + CTFreeQty)
                         ZQty.Value = RSet(LTrim(RTrim(Str(MyQty))), Len(ZQty.Value))
                         If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
