@@ -484,11 +484,7 @@ Partial Module PmsModDos1
 
                     Sqty = Sqty + Mycommand.Fields("quantity").Value
                     If Mycommand.Fields("quantityfree").Value <> 0 Then
-                        If DistPrintPara.Fields("qtysize").Value = 13 Then
-                            quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
-                        Else
-                            quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
-                        End If
+                        quantityfree.Value = RSet(LTrim(quantityfree.Value) & "+" & LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(quantityfree.Value))
                         If DistPrintPara.Fields("free").Value = True Then
                             Sqtyfree = Sqtyfree + Mycommand.Fields("quantityfree").Value
                         End If

@@ -405,14 +405,10 @@ abc:
                     Vlm = Vlm + rsinvprintQu.Fields("quantity").Value
 
                     If rsinvprintQu.Fields("quantityfree").Value <> 0 Then
-                        If Myrs6.Fields("qtysize").Value = 13 Then
-                            ratestr.Value = RSet(LTrim(ratestr.Value) & "+" & LTrim(RTrim(Str(rsinvprintQu.Fields("quantityfree").Value))), Len(ratestr.Value))
-                        Else
-                            ' Example: quantity 10 and free 2 turn "        10" into "      10+2"
-                            ' in the 10-character ratestr. Free quantity is only joined on when it
-                            ' is not zero.
-                            ratestr.Value = RSet(LTrim(ratestr.Value) & "+" & LTrim(RTrim(Str(rsinvprintQu.Fields("quantityfree").Value))), Len(ratestr.Value))
-                        End If
+                        ' Example: quantity 10 and free 2 turn "        10" into "      10+2"
+                        ' in the 10-character ratestr. Free quantity is only joined on when it
+                        ' is not zero.
+                        ratestr.Value = RSet(LTrim(ratestr.Value) & "+" & LTrim(RTrim(Str(rsinvprintQu.Fields("quantityfree").Value))), Len(ratestr.Value))
                         ' Free quantity is added to frquantity for the totals line only when the
                         ' free column is enabled.
                         If Myrs6.Fields("free").Value = True Then
