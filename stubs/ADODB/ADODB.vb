@@ -50,14 +50,14 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer
             Get
-                Return If(Db Is Nothing, 0, 1)
+                Return If(Db Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
             End Get
         End Property
 
         Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
             Dim rs As New Recordset()
             rs.Open(CommandText, Me)
-            Return If(rs.State = 1, rs, Nothing)
+            Return If(rs.State = ObjectStateEnum.adStateOpen, rs, Nothing)
         End Function
     End Class
 
@@ -298,7 +298,7 @@ Namespace ADODB
 
         Public ReadOnly Property State As Integer
             Get
-                Return If(isOpen, 1, 0)
+                Return If(isOpen, ObjectStateEnum.adStateOpen, ObjectStateEnum.adStateClosed)
             End Get
         End Property
 

@@ -66,7 +66,7 @@ Namespace AxMSHierarchicalFlexGridLib
                     While r.Count < value : r.Add(New Cell) : End While
                 Next
                 While m_Widths.Count > value : m_Widths.RemoveAt(m_Widths.Count - 1) : m_Aligns.RemoveAt(m_Aligns.Count - 1) : End While
-                While m_Widths.Count < value : m_Widths.Add(-1) : m_Aligns.Add(9) : End While
+                While m_Widths.Count < value : m_Widths.Add(-1) : m_Aligns.Add(MSHierarchicalFlexGridLib.AlignmentSettings.flexAlignGeneral) : End While
             End Set
         End Property
 

@@ -56,8 +56,8 @@ Public Class PreviewModesTests
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(wArea, reportFiles(i))))
             File.WriteAllText(Path.Combine(wArea, reportFiles(i)), reportFiles(i + 1).Replace(",", vbLf))
         Next
-        Dim T As String = "|PMS|"
-        Dim line As String = fields & "@" & T & String.Join(T, "", "", "", "", "", "", "", "x", "admin", ConnectionFor(NewDatabase(Rows)), "/tmp", "PRN")
+        Dim sep As String = "|PMS|"
+        Dim line As String = fields & "@" & sep & String.Join(sep, "", "", "", "", "", "", "", "x", "admin", ConnectionFor(NewDatabase(Rows)), "/tmp", "PRN")
         Return Viewer(Sub() asModSaleInvoicePrint.Main_menu(line))
     End Function
 
@@ -77,8 +77,8 @@ Public Class PreviewModesTests
             "(1000, '2026-04-05', 'B/1', 'Sale', 250, 0, 1250), (1000, '2026-04-09', 'R/2', 'Receipt', null, 100, 1150);")
         Dim printTxt As String = Path.Combine(ProgramDir, "print.txt")
         File.Delete(printTxt)
-        Dim T As String = "|PMS|"
-        RunProgram("CUST_PREVIEW@PASSBOOK@30#0#0@7@2026-04-01@2027-03-31@@" & T & String.Join(T, "x", "x", "x", "x", "x", "x", "x", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
+        Dim sep As String = "|PMS|"
+        RunProgram("CUST_PREVIEW@PASSBOOK@30#0#0@7@2026-04-01@2027-03-31@@" & sep & String.Join(sep, "x", "x", "x", "x", "x", "x", "x", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
         Dim s As String = File.ReadAllText(printTxt)
         Assert.Matches("Op\.Balance +1000", s)
         Assert.Matches("B/1 +Sale +250 +0 +1250", s)

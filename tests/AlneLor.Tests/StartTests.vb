@@ -14,8 +14,7 @@ Public Class StartTests
                 Dim until As Date = Now.AddSeconds(60)
                 Do Until shown OrElse p.HasExited OrElse Now > until
                     Threading.Thread.Sleep(500)
-                    Dim x As New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-                    Using w As Process = Process.Start(x)
+                    Using w As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
                         shown = w.StandardOutput.ReadToEnd().Contains("""MDIParent1""")
                     End Using
                 Loop

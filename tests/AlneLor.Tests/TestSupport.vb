@@ -53,10 +53,10 @@ Public Module TestSupport
         ' CompanySchemePrint always writes print.txt.
         Dim file As String = Path.Combine(ProgramDir, If(ptype = "SCHEMECIRCULAR", "print.txt", name))
         IO.File.Delete(file)
-        Dim T As String = "|PMS|"
+        Dim sep As String = "|PMS|"
         ' "\\" reaches the program as the "\" its print file name begins with.
-        RunProgram("DOSP_PREVIEW@" & String.Join("@", ptype, docs, "DOS", copies, mtable, dtable, "\\" & name) & "@" & T &
-            String.Join(T, "x", "x", "x", "x", "x", "x", "x", "x", "admin", ConnectionFor(NewDatabase(rows)), "/tmp", "PRN"), 30)
+        RunProgram("DOSP_PREVIEW@" & String.Join("@", ptype, docs, "DOS", copies, mtable, dtable, "\\" & name) & "@" & sep &
+            String.Join(sep, "x", "x", "x", "x", "x", "x", "x", "x", "admin", ConnectionFor(NewDatabase(rows)), "/tmp", "PRN"), 30)
         Dim s As String = IO.File.ReadAllText(file)
         IO.File.Delete(file)
         Return Text.RegularExpressions.Regex.Replace(s, "\x1B[!\-][\s\S]|\x1B|[\x00-\x09\x0B\x0C\x0E-\x1F]", "")
