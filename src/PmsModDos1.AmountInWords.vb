@@ -116,9 +116,7 @@ Partial Module PmsModDos1
             c1 = LTrim(RTrim(Str(c)))
             c2 = Len(c1)
             If c2 > 9 Then
-                Dim hi
-                hi = Val(Left(c1, c2 - 7))
-                Call RupeesInWords(hi, rps)
+                Call RupeesInWords(Val(Left(c1, c2 - 7)), rps)
                 rps = rps + " Crore"
                 c1 = Right(c1, 7)
                 c2 = 7

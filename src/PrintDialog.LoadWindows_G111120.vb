@@ -201,7 +201,7 @@ Partial Friend Class PrintDialog
             ' sTm always starts with " Where", which is why the extra condition is joined with
             ' "and". Rows whose first 100 characters of headline10 contain a '~' are left out.
             ' MValue is that same text, trimmed.
-            Str1wnHeader = "select recordname,ltrim(trim(left(headline10,100))) as MValue from distributionparameter " & Replace(CStr(sTm), " Where ", " Where (", 1, 1) & ") and instr(left(headline10,100),'~')=0"
+            Str1wnHeader = "select recordname,ltrim(trim(left(headline10,100))) as MValue from distributionparameter " & Replace(sTm, " Where ", " Where (", 1, 1) & ") and instr(left(headline10,100),'~')=0"
             DtSrtwnHeader = pmsFillDataTable(Str1wnHeader, ConnectionString)
             ' The binding must be cleared first, because Items cannot be changed while a
             ' DataSource is set.

@@ -47,8 +47,8 @@ Partial Friend Class PrintDialog
         rGstTot = If(Val(frm.Text2.Text) >= 11, 132, 80)
         asOrigi = If(Val(frm.Text6.Text) > 0, CLng(Val(frm.Text6.Text)), 1)
         asDuplc = If(Val(frm.Text7.Text) > 0 And Val(frm.Text7.Text) <= Val(frm.Label13.Text), CLng(Val(frm.Text7.Text)), 0)
-        If Mytable328.State = 1 Then Mytable328.Close()
-        Mytable328.Open("select * from parameter", GlobalConnection, 3, -1)
+        If Mytable328.State = ObjectStateEnum.adStateOpen Then Mytable328.Close()
+        Mytable328.Open("select * from parameter", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         If Mytable328.Fields("CustomHeadReport").Value = False Then rCompHead = CompanyHeadDosGeneralReportNew(1) Else rCompHead = ""
         If MenuDisp = 100 Or MenuDisp = 1000 Or MenuDisp = 10000 Or MenuDisp = 20000 Then
             rStr = SK_PrintTextPages(frm.PTempFormforPrint, PgSize, FtSize, rItalicOnStr, rDefHead, rInvCustDet, rCompHead, lblTitle.Text.Replace("&&", "&"), 72, strLnSpacing, rDrftFtStr, rLQFtStr, rGstTot, 0, asOrigi, asDuplc, Chr(27) & "G", Chr(27) & "H", Val(frm.Label14.Text), Val(frm.Label15.Text))

@@ -17,7 +17,7 @@ Partial Module asModSaleInvoicePrint
     ''' </summary>
     Public Function SK_SaleInvoicePreview(ByRef P_RptName As String, ByRef P_Invno As String, ByRef P_Invtype As String, ByRef P_MTable As String,
                                           ByRef P_Dtable As String, Optional ByRef P_Type As Integer = 0, Optional ByRef P_PrtSetup As Integer = 0, Optional ByRef P_Papersize As Integer = 0, Optional ByRef P_Height As Integer = 0, Optional ByRef P_Width As Integer = 0, Optional ByRef P_Orientation As Integer = 0, Optional ByRef P_Top As Integer = 0, Optional ByRef P_Bottom As Integer = 0, Optional ByRef P_Left As Integer = 0, Optional ByRef P_Right As Integer = 0, Optional ByRef NoofCopies As Short = 0, Optional ByRef P_ProdOrder As Short = 0, Optional ByRef ShowCurBal As Short = 0, Optional ByRef P_CreditAdj As Boolean = False, Optional ByRef P_HLine As Boolean = False, Optional ByRef P_ExtraLines As Short = 0, Optional ByRef MailInvoice As Short = 0, Optional ByRef PdfFileName As String = "", Optional ByRef PdfFileLocation As String = "") As Object
-        ' As in the sibling jobs, a failing statement is skipped and the print goes on with what
+        ' As in the other SK_…Preview functions, a failing statement is skipped and the print goes on with what
         ' the earlier steps left.
         On Error Resume Next
         Dim SalesInvCon As New ADODB.Connection
@@ -34,8 +34,8 @@ Partial Module asModSaleInvoicePrint
         Dim j, k, tcnt As Integer
 
         If Val(NoofCopies) = 0 Then NoofCopies = 1
-        ' InvList is the quoted list RG_PrepareTaxCalProductWise takes ('A1','B''2'); the new
-        ' queries get one ? per invoice instead (Marks) and the numbers as parameters.
+        ' InvList is the quoted list RG_PrepareTaxCalProductWise takes ('A1','B''2'); the
+        ' queries below get one ? per invoice instead (Marks) and the numbers as parameters.
         For j = 0 To UBound(BillInv)
             If j > 0 Then InvList &= "," : Marks &= ","
             InvList &= "'" & Replace(BillInv(j), "'", "''") & "'"
@@ -77,7 +77,7 @@ Partial Module asModSaleInvoicePrint
                 Pcode = TempRs.Fields("pcode").Value
                 Invdate = TempRs.Fields("invdate").Value
                 SK_SaleOpen("update " & P_MTable & " set printcopy=printcopy+1 where invno=?", SalesInvCon, BillInv(j))
-                If Val(ShowCurBal) > 0 Then Balance = ReturnBalance(Pcode, Date.FromOADate(Invdate.ToOADate() + 1), "")
+                If Val(ShowCurBal) > 0 Then Balance = ReturnBalance(Pcode, Invdate.AddDays(1), "")
             End If
             TempRs.Close()
             If Balance < 0 Then CurBal = Format(-Balance, "######0.00") & " Cr." Else CurBal = Format(Balance, "######0.00") & " Dr."
@@ -185,7 +185,7 @@ Partial Module asModSaleInvoicePrint
                 If oneByOnePrint And P_Type = 5 Then
                     PdfFilesForMerge &= If(PdfFilesForMerge = "", "", ",") & Path.GetFullPath(ExpFile)
                 Else
-                    ShellExecute(ObjF.Handle.ToInt32, "Open", ExpFile, vbNullString, vbNullString, 3)
+                    ShellExecute(ObjF.Handle.ToInt32, "Open", ExpFile, vbNullString, vbNullString, SW_SHOWMAXIMIZED)
                 End If
             End If
         End If

@@ -222,7 +222,7 @@ Partial Module pmsModDos2
                 PartyCmd.ActiveConnection = GlobalConnection
                 PartyCmd.CommandText = "select * from party where pcode=?"
                 PartyCmd.Parameters.Append(PartyCmd.CreateParameter("p1", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 4, rs.Fields("pcode").Value))
-                Mytable3.Open(PartyCmd, , 3)
+                Mytable3.Open(PartyCmd, , ADODB.CursorTypeEnum.adOpenStatic)
 
                 If UCase(Mtable) = "RELEASE" Or UCase(Mtable) = "SURPLUS" Then
                     VarietySql = "SELECT invno, pno1, batchno, productPos,EntType" &

@@ -15,9 +15,9 @@ Partial Module pmsModDos2
             Case "DDASH"
                 ParaMeterValue = New String("="c, d4)
             Case "GDASH"
-                ParaMeterValue = StrDup(CInt(d4), Chr(196))
+                ParaMeterValue = StrDup(d4, Chr(196))
             Case "GDDASH"
-                ParaMeterValue = StrDup(CInt(d4), Chr(205))
+                ParaMeterValue = StrDup(d4, Chr(205))
             Case "SDASH"
                 ParaMeterValue = Left(Replace(Space(d4), " ", "- "), d4)
             Case "SDDASH"
@@ -156,7 +156,7 @@ Partial Module pmsModDos2
         Dim F As Double = SafeDosFieldDouble(rs, "freequantity")
         Dim R As Double = SafeDosFieldDouble(rs, "rate")
         Dim Dp As Double = SafeDosFieldDouble(rs, "discountper")
-        Dim Same As Boolean = Mytable901.RecordCount > 0 AndAlso UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value)))
+        Dim SameLayout As Boolean = Mytable901.RecordCount > 0 AndAlso UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value)))
         Rp = SafeDosFieldDouble(rs, "repqty")
         Stem = ""
         Al = "R"
@@ -224,7 +224,7 @@ Partial Module pmsModDos2
                 ' traderatestyle 2 takes the discount off, 3 adds the tax per unit.
                 T = SafeDosFieldDouble(rs, "traderate")
                 W = 7
-                If Same Then
+                If SameLayout Then
                     St = Mytable901.Fields("traderatestyle").Value
                     W = Mytable901.Fields("tradeRateprintsize").Value
                     Al = Mytable901.Fields("tradeRatealign").Value
@@ -238,7 +238,7 @@ Partial Module pmsModDos2
                 T = R
                 If Mytable900.Fields("actualratescheme").Value <= 0 And SafeDosFieldDouble(rs, "orgrate") <> 0 Then T = SafeDosFieldDouble(rs, "orgrate")
                 W = 7
-                If Same Then
+                If SameLayout Then
                     W = Mytable901.Fields("SaleRateprintsize").Value
                     Al = Mytable901.Fields("SaleRatealign").Value
                     If Mytable901.Fields("saleratestyle").Value = 2 Then T = T - ((R / 100) * Dp)

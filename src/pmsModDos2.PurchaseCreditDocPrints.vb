@@ -41,7 +41,7 @@ Partial Module pmsModDos2
         Dim KeyFld, DateFld, Cols As String
         Dim PC As Short
         Dim PrnC As Short
-        Dim TotQty, TotFree, TotCases, TotNet, TotPageLen, RowAmt As Double
+        Dim TotQty, TotFree, TotCases, TotNet, TotPageLen, RowAmt, QtyTotal As Double
         Dim RRate, RMRP, RQty, RFQty, Z1, Z2, ROrgRate As Double
         Dim RDis As Single
         Dim RTax As String
@@ -81,10 +81,10 @@ Partial Module pmsModDos2
             If UCase(Mtable) = "CHALLAN" Then TaxMode = 9
         End If
 
-        If Mytable1000.State = 1 Then Mytable1000.Close()
-        If Mytable328.State = 1 Then Mytable328.Close()
-        Mytable1000.Open("select * from company", GlobalConnection, 3, -1)
-        Mytable328.Open("select * from parameter", GlobalConnection, 3, -1)
+        If Mytable1000.State = ObjectStateEnum.adStateOpen Then Mytable1000.Close()
+        If Mytable328.State = ObjectStateEnum.adStateOpen Then Mytable328.Close()
+        Mytable1000.Open("select * from company", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        Mytable328.Open("select * from parameter", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         OpenDosByValues(Mytable900, "select * from distributionparameter where recordname=?", RecPrintName)
         OpenDosByValues(Mytable901, "select * from distributionpara where recordname=?", RecPrintName)
         OpenDosByValues(rsM, "select " & Mtable & ".*,party.pname as party_nm from " & Mtable & " left join party on " & Mtable & ".pcode=party.pcode where " & Mtable & "." & KeyFld & " in (" & Mid(Replace(Space(UBound(InvArr) + 1), " ", ",?"), 2) & ") order by " & Mtable & "." & DateFld & "," & Mtable & "." & KeyFld, InvArr)
@@ -92,7 +92,7 @@ Partial Module pmsModDos2
 
         ' The account-group parties receive each document's amounts from TaxCalPrint, as in
         ' InvoicePrintDosGeneral4444Half, and go to the footer.
-        rs.Open("select party.pcode from party left join groupaccount on party.accounttype=groupaccount.groupaccno where groupaccount.groupaccno=20 or groupaccount.groupunder=20 order by party.accountorder, party.pname", GlobalConnection, 3, -1)
+        rs.Open("select party.pcode from party left join groupaccount on party.accounttype=groupaccount.groupaccno where groupaccount.groupaccno=20 or groupaccount.groupunder=20 order by party.accountorder, party.pname", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Dim NoOfAccountGroup As Short = rs.RecordCount
         Dim MfgNameArr(NoOfAccountGroup) As String
         Dim MfgMrpArr(NoOfAccountGroup) As Double
@@ -423,9 +423,9 @@ Partial Module pmsModDos2
                             SNCItemString(TotCol) = DisRs.Value
                         End If
                         If Mytable900.Fields("totalqty").Value = True Or Mytable900.Fields("totalfree").Value = True Then
-                            If Mytable900.Fields("totalqty").Value = True Then RowAmt = TotQty Else RowAmt = 0
-                            If Mytable900.Fields("totalfree").Value = True Then RowAmt = RowAmt + TotFree
-                            Qty.Value = RSet(LTrim(Str(RowAmt)), Len(Qty.Value))
+                            If Mytable900.Fields("totalqty").Value = True Then QtyTotal = TotQty Else QtyTotal = 0
+                            If Mytable900.Fields("totalfree").Value = True Then QtyTotal = QtyTotal + TotFree
+                            Qty.Value = RSet(LTrim(Str(QtyTotal)), Len(Qty.Value))
                             If UCase(Trim(Mytable900.Fields("qtyalign").Value)) = "L" Then Qty.Value = LSet(LTrim(Qty.Value), Len(Qty.Value))
                             If UCase(Trim(Mytable900.Fields("qtyalign").Value)) = "C" Then Qty.Value = AlignCentre(LTrim(Qty.Value), Len(Qty.Value))
                             TotCol = TotCol + 1
@@ -497,7 +497,7 @@ Partial Module pmsModDos2
     Private Sub OpenDosByValues(ByVal Rs As ADODB.Recordset, ByVal Sql As String, ByVal ParamArray Vals() As Object)
         Dim Cmd As New ADODB.Command
         Dim V As Object
-        If Rs.State = 1 Then Rs.Close()
+        If Rs.State = ObjectStateEnum.adStateOpen Then Rs.Close()
         Cmd.ActiveConnection = GlobalConnection
         Cmd.CommandText = Sql
         For Each V In Vals
