@@ -28,10 +28,10 @@ Partial Friend Class PrintDialog
         If G_GridStack.State = 1 Then G_GridStack.Close()
         ' Reopened with pessimistic locking so AddNew and Update can write rows into GridData.
         G_GridStack.Open("Select * From GridData", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
-        Dim G_PageWidthTwips, G_PageWidthChar, G_ColWidthTwips, G_ColWidthChar, G_CurrentWidthChar, G_CurCrCol, G_CurCrRow, G_BaseCol As Object
-        Dim G_FromColumn, G_ToColumn, G_FromCol, G_ToCol, G_Font, G_ColumnOrder, G_ColSeries, G_ColSeriesStr, G_SeriesPointer As Object
+        Dim G_BandWidthChar, G_PageWidthChar, G_ColWidthTwips, G_ColWidthChar, G_CurrentWidthChar, G_CurCrCol, G_BandEndCol, G_BaseCol As Object
+        Dim G_FromRow, G_ToRow, G_FromCol, G_ToCol, G_Font, G_ColumnOrder, G_ColSeries, G_ColSeriesStr, G_SeriesPointer As Object
         Dim G_Header, G_Pre, G_G_Tmp, G_Exist, G_MoreColumn, G_Variable, G_StackStr, G_TmpStr, G_ItemStr, G_PadStr, G_TmpPrn, G_AddSpace As Object
-        Dim G_PostStr, G_GetLastPos, G_GetLastCol, G_LastSpaceItem, G_LastCell, G_BaseColor, G_ReportName As Object
+        Dim G_PostStr, G_GetLastPos, G_GetLastCol, G_LastSpaceItem, G_LastCell, G_PostStrHead, G_ReportName As Object
         Dim G_MergeColStr, G_LineStr As String
         Dim G_ColSeriesArr As String()
         Dim G_CharWidth, G_ExtraChar, G_ColPointer As Integer
@@ -48,13 +48,13 @@ Partial Friend Class PrintDialog
 
         'Default values
         If P_Font = 0 Then G_Font = 8 Else G_Font = P_Font
-        G_PageWidthTwips = 120
-        If P_Orientation = 2 Then G_PageWidthTwips = 210
-        G_PageWidthChar = (Val(G_PageWidthTwips) * 1000) / Val(G_Font)
+        G_BandWidthChar = 120
+        If P_Orientation = 2 Then G_BandWidthChar = 210
+        G_PageWidthChar = (Val(G_BandWidthChar) * 1000) / Val(G_Font)
         G_PageWidthChar = Fix(Val(G_PageWidthChar))
 
-        G_FromColumn = Math.Min(P_Tgt.Row, P_Tgt.RowSel)
-        G_ToColumn = Math.Max(P_Tgt.Row, P_Tgt.RowSel)
+        G_FromRow = Math.Min(P_Tgt.Row, P_Tgt.RowSel)
+        G_ToRow = Math.Max(P_Tgt.Row, P_Tgt.RowSel)
 
         G_FromCol = P_Tgt.Col
         G_ToCol = P_Tgt.ColSel
@@ -67,11 +67,11 @@ Partial Friend Class PrintDialog
         'If selection of rows is all the properties are to be copied accordingly
         'looks if column in any row are selected whose color is red for decesions
         'color of the selected cell of the column is looked in only first row
-        If Val(G_FromColumn) = Val(G_ToColumn) Then
+        If Val(G_FromRow) = Val(G_ToRow) Then
             ' A single-row selection is widened to rows 1 through Rows - 1, which skips the header
-            ' row 0. G_FromColumn and G_ToColumn hold row numbers.
-            G_FromColumn = 1
-            G_ToColumn = P_Tgt.Rows - 1
+            ' row 0.
+            G_FromRow = 1
+            G_ToRow = P_Tgt.Rows - 1
         End If
 
         If Val(G_FromCol) = Val(G_ToCol) Then
@@ -126,12 +126,12 @@ Partial Friend Class PrintDialog
                 G_ColWidthChar = G_ColWidthTwips / (G_Font * 14)
                 G_ColWidthChar = Fix(Val(G_ColWidthChar))
                 G_CurrentWidthChar = Val(G_CurrentWidthChar) + Val(G_ColWidthChar)
-                ' The running width is checked against G_PageWidthTwips, so a band holds at most
+                ' The running width is checked against G_BandWidthChar, so a band holds at most
                 ' 120 characters in portrait or 210 in landscape. An exact fill closes the band
                 ' after this column.
-                If (Val(G_CurrentWidthChar) = Val(G_PageWidthTwips)) Then
-                    G_CurCrRow = G_ColPointer
-                    G_Pre = Val(G_BaseCol) & "-" & Val(G_CurCrRow) 'current range determined before reset
+                If (Val(G_CurrentWidthChar) = Val(G_BandWidthChar)) Then
+                    G_BandEndCol = G_ColPointer
+                    G_Pre = Val(G_BaseCol) & "-" & Val(G_BandEndCol) 'current range determined before reset
                     G_BaseCol = G_ColPointer + 1
                     G_CurrentWidthChar = 0 'reset width
                     G_G_Tmp = 0
@@ -141,11 +141,11 @@ Partial Friend Class PrintDialog
                         G_Header = G_Header & "," & G_Pre
                     End If
                     'Column finish  if matching
-                ElseIf Val(G_CurrentWidthChar) > Val(G_PageWidthTwips) Then
+                ElseIf Val(G_CurrentWidthChar) > Val(G_BandWidthChar) Then
                     ' On overflow the band ends at the previous column, and this column becomes
                     ' the first one of the next band.
-                    G_CurCrRow = G_ColPointer - 1
-                    G_Pre = Val(G_BaseCol) & "-" & Val(G_CurCrRow)
+                    G_BandEndCol = G_ColPointer - 1
+                    G_Pre = Val(G_BaseCol) & "-" & Val(G_BandEndCol)
                     G_BaseCol = G_ColPointer
                     G_CurrentWidthChar = G_ColWidthChar
                     G_G_Tmp = 0
@@ -159,8 +159,8 @@ Partial Friend Class PrintDialog
             G_G_Tmp = G_G_Tmp + 1 'it consits of number of columns
         Next
         'Exceeding width-If column count does exceed page width
-        G_CurCrRow = G_ColPointer - 1
-        G_Pre = Val(G_BaseCol) & "-" & Val(G_CurCrRow)
+        G_BandEndCol = G_ColPointer - 1
+        G_Pre = Val(G_BaseCol) & "-" & Val(G_BandEndCol)
         G_CurrentWidthChar = 0
         G_G_Tmp = 0
         If G_Header = "" Then
@@ -240,7 +240,7 @@ Partial Friend Class PrintDialog
             'TmpStr is a string that contains all columns in a single row single loop
             'It represents a full width of page for single row and get printed as single line
             If G_MergeColStr = "" Then Exit For
-            For G_ColPointer = G_FromColumn To G_ToColumn 'Search Row Range
+            For G_ColPointer = G_FromRow To G_ToRow 'Search Row Range
                 'Add empty record
                 G_GridStack.AddNew()
                 'Set initial column
@@ -411,8 +411,8 @@ Partial Friend Class PrintDialog
                                             ' and the new text is appended.
                                             G_LastSpaceItem = Len(G_PostStr)  'Length of Last whole Column Searched
                                             G_LastCell = G_LastSpaceItem - G_GetLastCol  'length screened
-                                            G_BaseColor = Strings.Left(G_PostStr, G_LastCell)   'ActualCell
-                                            G_PostStr = G_BaseColor & G_AddSpace 'Complete contents received
+                                            G_PostStrHead = Strings.Left(G_PostStr, G_LastCell)   'ActualCell
+                                            G_PostStr = G_PostStrHead & G_AddSpace 'Complete contents received
                                         End If
                                         G_MoreColumn = 5
                                     End If

@@ -8,8 +8,8 @@ Partial Friend Class PrintDialog
         ' Any error shows its description and resumes at the next statement, so later steps still
         ' run after a failure.
         On Error GoTo ErrPart
-        Dim J1, J2, GAP, Fsiz, ItemsTot, PK, StrRow, EndRow, PrnString, ColWidthTot, ColMark, strColWidth, ColmStrTmp, ColmTotwdth, PrintRowMatrix, I1, I2 As Object
-        Dim RangeIdx, strSpace1, ReportStr, strHead, PrintStr, HdngStr, StagesStr, ColmWidthAdd, ReportStrcellHide, ColmLeng, I3, hdgSTR, TempCellWidth, CellHideLeng1, CellHideLeng2, CellhideStr As Object
+        Dim J1, J2, GAP, Fsiz, ItemsTot, PK, StrRow, EndRow, PrnString, RangeStartCol, ColMark, strRangeList, ColmStrTmp, ColmTotwdth, RangeEndCol, I1, I2 As Object
+        Dim RangeIdx, RangeEnds, ReportStr, strHead, PrintStr, HdngStr, RowLineStr, CellHideFlag, ReportStrcellHide, ColmLeng, I3, hdgSTR, TempCellWidth, CellHideLeng1, CellHideLeng2, CellhideStr As Object
         Dim ColmList As String
         Dim ColmStr1() As String
         Dim ReportStrLine As String
@@ -108,53 +108,53 @@ Partial Friend Class PrintDialog
                 ' Columns are packed into page-wide ranges of J2 characters. An exact fit closes
                 ' the range at this column, and the next range starts at I + 1.
                 If Val(ItemsTot) = Val(J2) Then
-                    PrintRowMatrix = I
-                    PrnString = Val(ColWidthTot) & "-" & Val(PrintRowMatrix)
-                    ColWidthTot = I + 1
+                    RangeEndCol = I
+                    PrnString = Val(RangeStartCol) & "-" & Val(RangeEndCol)
+                    RangeStartCol = I + 1
                     ItemsTot = 0
                     ColmTotwdth = 0
 
-                    If strColWidth = "" Then
-                        strColWidth = PrnString
+                    If strRangeList = "" Then
+                        strRangeList = PrnString
                     Else
-                        strColWidth = strColWidth & "," & PrnString
+                        strRangeList = strRangeList & "," & PrnString
                     End If
 
                 ElseIf Val(ItemsTot) > Val(J2) Then
-                    PrintRowMatrix = I - 1
-                    PrnString = Val(ColWidthTot) & "-" & Val(PrintRowMatrix)
-                    ColWidthTot = I
+                    RangeEndCol = I - 1
+                    PrnString = Val(RangeStartCol) & "-" & Val(RangeEndCol)
+                    RangeStartCol = I
                     ItemsTot = Val(PK)
                     ColmTotwdth = 0
 
-                    If strColWidth = "" Then
-                        strColWidth = PrnString
+                    If strRangeList = "" Then
+                        strRangeList = PrnString
                     Else
-                        strColWidth = strColWidth & "," & PrnString
+                        strRangeList = strRangeList & "," & PrnString
                     End If
                 End If
             End If
             ColmTotwdth = ColmTotwdth + 1
         Next I
-        PrintRowMatrix = I - 1
-        PrnString = Val(ColWidthTot) & "-" & Val(PrintRowMatrix)
+        RangeEndCol = I - 1
+        PrnString = Val(RangeStartCol) & "-" & Val(RangeEndCol)
         ItemsTot = 0
         ColmTotwdth = 0
 
 
-        If strColWidth = "" Then
-            strColWidth = PrnString
+        If strRangeList = "" Then
+            strRangeList = PrnString
         Else
-            strColWidth = strColWidth & "," & PrnString
+            strRangeList = strRangeList & "," & PrnString
         End If
 
-        ' strColWidth holds ranges as "start-end" joined by commas, e.g. "0-7,8-12". Each range
+        ' strRangeList holds ranges as "start-end" joined by commas, e.g. "0-7,8-12". Each range
         ' prints as its own block of rows.
-        ColmStrTmp = Split(strColWidth, ",")
+        ColmStrTmp = Split(strRangeList, ",")
         For RangeIdx = LBound(ColmStrTmp) To UBound(ColmStrTmp)
-            strSpace1 = Split(ColmStrTmp(RangeIdx), "-")
-            I1 = Val(strSpace1(0))
-            I2 = Val(strSpace1(1))
+            RangeEnds = Split(ColmStrTmp(RangeIdx), "-")
+            I1 = Val(RangeEnds(0))
+            I2 = Val(RangeEnds(1))
             ReportStr = ""
             strHead = ""
             ColmList = ""
@@ -233,8 +233,8 @@ Partial Friend Class PrintDialog
                     End If
 
                 Else
-                    StagesStr = ""
-                    ColmWidthAdd = 0
+                    RowLineStr = ""
+                    CellHideFlag = 0
                     ReportStrcellHide = ""
                     ColmLeng = 0
 
@@ -270,10 +270,10 @@ Partial Friend Class PrintDialog
                                     End If
                                 End If
                                 hdgSTR = "<b>" & hdgSTR & "</b>"
-                                If StagesStr = "" Then
-                                    StagesStr = hdgSTR
+                                If RowLineStr = "" Then
+                                    RowLineStr = hdgSTR
                                 Else
-                                    StagesStr = StagesStr & hdgSTR
+                                    RowLineStr = RowLineStr & hdgSTR
                                 End If
                                 ColmLeng = I11
                             Else
@@ -302,10 +302,10 @@ Partial Friend Class PrintDialog
                                     End If
 
                                     hdgSTR = "<b>" & hdgSTR & "</b>"
-                                    If StagesStr = "" Then
-                                        StagesStr = hdgSTR
+                                    If RowLineStr = "" Then
+                                        RowLineStr = hdgSTR
                                     Else
-                                        StagesStr = StagesStr & hdgSTR
+                                        RowLineStr = RowLineStr & hdgSTR
                                     End If
                                     ColmLeng = I11
                                 End If
@@ -337,10 +337,10 @@ Partial Friend Class PrintDialog
                                         hdgSTR = PrintStr & StrDup(I11 - PrintStrLeng, "&").Replace("&", "&nbsp;")
                                     End If
                                 End If
-                                If StagesStr = "" Then
-                                    StagesStr = hdgSTR
+                                If RowLineStr = "" Then
+                                    RowLineStr = hdgSTR
                                 Else
-                                    StagesStr = StagesStr & hdgSTR
+                                    RowLineStr = RowLineStr & hdgSTR
                                 End If
                                 ColmLeng = I11
 
@@ -372,9 +372,9 @@ Partial Friend Class PrintDialog
                                             CellhideStr = Strings.Left(ReportStrcellHide, CellHideLeng2)
                                             ReportStrcellHide = CellhideStr & hdgSTR
                                         End If
-                                        ' ColmWidthAdd marks that the second line has content and
+                                        ' CellHideFlag marks that the second line has content and
                                         ' must be written below.
-                                        ColmWidthAdd = 5
+                                        CellHideFlag = 5
                                     End If
                                 End If
                                 P_Tgt.Row = 1
@@ -395,14 +395,14 @@ Partial Friend Class PrintDialog
                     Next K3
 
                     If ReportStr = "" Then
-                        ReportStr = StagesStr
+                        ReportStr = RowLineStr
                     Else
                         ' <BR> separates lines inside one record. The second line follows only
                         ' when a magenta cell filled it.
-                        ReportStr = ReportStr & "<BR>" & StagesStr
+                        ReportStr = ReportStr & "<BR>" & RowLineStr
                     End If
 
-                    If Val(ColmWidthAdd) > 0 And (ColMark > 0) Then
+                    If Val(CellHideFlag) > 0 And (ColMark > 0) Then
                         If ReportStr = "" Then
                             ReportStr = ReportStrcellHide
                         Else

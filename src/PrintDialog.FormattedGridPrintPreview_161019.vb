@@ -22,7 +22,7 @@ Partial Friend Class PrintDialog
         'Declarations
         Dim RowIndex, ColIndex As Integer
         Dim ColMaxWidth, TotalCurPageRows, StrSpacestoFill, FromRow, ToRow, FromCol, ToCol, ColUsedSpace, firstcolused, flagpr As Object
-        Dim CellText, ExtendedText, HeaderExtText, Colwidth, ColLength, ActualColUsedspace, ColPrintRange, ColumnRange As Object
+        Dim CellText, ExtendedText, HeaderExtText, CellTextLen, ColLength, ActualColUsedspace, ColPrintRange, ColumnRange As Object
         Dim CellStr, HeaderStr As Object
         Dim SplitArr, tmpSplitArr, DistinctColList, SplitIndex, I As Object
         Dim ExtLengh, BdrPrtFlag, TmpColor As Object
@@ -167,23 +167,23 @@ Partial Friend Class PrintDialog
                     ColLength = ColMaxWidth / (PrinterFontSize * 14)
                     ColLength = Fix(Val(ColLength))
                     CellText = LTrim(RTrim(P_Tgt.TextMatrix(0, ColIndex)))
-                    Colwidth = Len(Trim(CellText))
+                    CellTextLen = Len(Trim(CellText))
                     ' Alignment 7 is right-center. Right-aligned text is padded on the left with
                     ' one trailing space. Other alignments pad on the right. Text that is too long
                     ' is cut so each piece stays exactly ColLength wide. For example, ColLength 10
                     ' and "12345" give 4 spaces, the text, then 1 space. The cut needs ColLength
                     ' of at least 2.
                     If P_Tgt.ColAlignment(ColIndex) = 7 Then
-                        If Colwidth >= ColLength Then
+                        If CellTextLen >= ColLength Then
                             HeaderExtText = Space(1) & Microsoft.VisualBasic.Left(CellText, ColLength - 2) & Space(1)
                         Else
-                            HeaderExtText = Space(ColLength - Colwidth - 1) & CellText & Space(1)
+                            HeaderExtText = Space(ColLength - CellTextLen - 1) & CellText & Space(1)
                         End If
                     Else
-                        If Colwidth >= ColLength Then
+                        If CellTextLen >= ColLength Then
                             HeaderExtText = Microsoft.VisualBasic.Left(CellText, ColLength - 1) & Space(1)
                         Else
-                            HeaderExtText = CellText & Space(ColLength - Colwidth)
+                            HeaderExtText = CellText & Space(ColLength - CellTextLen)
                         End If
                     End If
                     If HeaderStr = "" Then HeaderStr = HeaderExtText Else HeaderStr = HeaderStr & HeaderExtText
@@ -233,18 +233,18 @@ Partial Friend Class PrintDialog
                         If P_Tgt.CellBackColor = Color.Yellow Then ' If Extended Case
                             If BdrPrtFlag = 0 Then
                                 CellText = LTrim(RTrim(P_Tgt.TextMatrix(RowIndex, I)))
-                                Colwidth = Len(Trim(CellText))
+                                CellTextLen = Len(Trim(CellText))
                                 If P_Tgt.ColAlignment(I) = 7 Then
-                                    If Colwidth >= ColLength Then
+                                    If CellTextLen >= ColLength Then
                                         ExtendedText = RG_FillSpace(1) & Microsoft.VisualBasic.Left(CellText, ColLength - 2) & RG_FillSpace(1)
                                     Else
-                                        ExtendedText = RG_FillSpace(ColLength - Colwidth - 1) & CellText & RG_FillSpace(1)
+                                        ExtendedText = RG_FillSpace(ColLength - CellTextLen - 1) & CellText & RG_FillSpace(1)
                                     End If
                                 Else
-                                    If Colwidth >= ColLength Then
+                                    If CellTextLen >= ColLength Then
                                         ExtendedText = Microsoft.VisualBasic.Left(CellText, ColLength - 1) & RG_FillSpace(1)
                                     Else
-                                        ExtendedText = CellText & RG_FillSpace(ColLength - Colwidth)
+                                        ExtendedText = CellText & RG_FillSpace(ColLength - CellTextLen)
                                     End If
                                 End If
 
@@ -258,18 +258,18 @@ Partial Friend Class PrintDialog
                                 P_Tgt.Col = I
                                 If (BdrPrtFlag <> 0 And P_Tgt.CellBackColor = Color.Red) Or (P_Tgt.ColWidth(I) > 0 And BdrPrtFlag = 6) Or I <= P_Tgt.FixedCols Then
                                     CellText = LTrim(RTrim(P_Tgt.TextMatrix(RowIndex, I)))
-                                    Colwidth = Len(Trim(CellText))
+                                    CellTextLen = Len(Trim(CellText))
                                     If P_Tgt.ColAlignment(I) = 7 Then
-                                        If Colwidth >= ColLength Then
+                                        If CellTextLen >= ColLength Then
                                             ExtendedText = RG_FillSpace(1) & Microsoft.VisualBasic.Left(CellText, ColLength - 2) & RG_FillSpace(1)
                                         Else
-                                            ExtendedText = RG_FillSpace(ColLength - Colwidth - 1) & CellText & RG_FillSpace(1)
+                                            ExtendedText = RG_FillSpace(ColLength - CellTextLen - 1) & CellText & RG_FillSpace(1)
                                         End If
                                     Else
-                                        If Colwidth >= ColLength Then
+                                        If CellTextLen >= ColLength Then
                                             ExtendedText = Microsoft.VisualBasic.Left(CellText, ColLength - 1) & RG_FillSpace(1)
                                         Else
-                                            ExtendedText = CellText & RG_FillSpace(ColLength - Colwidth)
+                                            ExtendedText = CellText & RG_FillSpace(ColLength - CellTextLen)
                                         End If
                                     End If
                                     ExtendedText = "<b>" & ExtendedText & "</b>"
@@ -292,18 +292,18 @@ Partial Friend Class PrintDialog
                                 If InStr(CellText, Space(2)) > 0 Then 'whether two consecutive spaces in a cell
                                     CellText = Replace(CellText, Space(2), Space(1)) 'Replace the two Consecutive str with one space for alignment adjustment purpose
                                 End If
-                                Colwidth = Len(Trim(CellText))
+                                CellTextLen = Len(Trim(CellText))
                                 If P_Tgt.ColAlignment(I) = 7 Then
-                                    If Colwidth >= ColLength Then
+                                    If CellTextLen >= ColLength Then
                                         ExtendedText = RG_FillSpace(1) & Microsoft.VisualBasic.Left(CellText, ColLength - 2) & RG_FillSpace(1)
                                     Else
-                                        ExtendedText = RG_FillSpace(ColLength - Colwidth - 1) & CellText & RG_FillSpace(1)
+                                        ExtendedText = RG_FillSpace(ColLength - CellTextLen - 1) & CellText & RG_FillSpace(1)
                                     End If
                                 Else
-                                    If Colwidth >= ColLength Then
+                                    If CellTextLen >= ColLength Then
                                         ExtendedText = Microsoft.VisualBasic.Left(CellText, ColLength - 1) & RG_FillSpace(1)
                                     Else
-                                        ExtendedText = CellText & RG_FillSpace(ColLength - Colwidth)
+                                        ExtendedText = CellText & RG_FillSpace(ColLength - CellTextLen)
                                     End If
                                 End If
                                 If TmpExtendedHdr = "" Then TmpExtendedHdr = ExtendedText Else TmpExtendedHdr = TmpExtendedHdr & ExtendedText
@@ -316,11 +316,11 @@ Partial Friend Class PrintDialog
                                     If BdrPrtFlag > 0 Then
                                         ActualColUsedspace = ExtLengh
                                         CellText = LTrim(RTrim(P_Tgt.TextMatrix(RowIndex, I)))
-                                        Colwidth = Len(Trim(CellText))
-                                        If Colwidth > ActualColUsedspace Then
+                                        CellTextLen = Len(Trim(CellText))
+                                        If CellTextLen > ActualColUsedspace Then
                                             ExtendedText = Microsoft.VisualBasic.Left(CellText, ActualColUsedspace - 1) & RG_FillSpace(1)
                                         Else
-                                            ExtendedText = CellText & RG_FillSpace(ActualColUsedspace - Colwidth)
+                                            ExtendedText = CellText & RG_FillSpace(ActualColUsedspace - CellTextLen)
                                         End If
                                         If BdrTmpString = "" Then
                                             BdrTmpString = ExtendedText

@@ -18,8 +18,8 @@ Partial Friend Class PrintDialog
         Dim MCalWid As Object
         Dim MOverCharLen As Object
         Dim MOverColPos As Object
-        Dim M_FromColNo As Object
-        Dim M_ToColNo As Object
+        Dim M_FromRowNo As Object
+        Dim M_ToRowNo As Object
         Dim M_LineLen As Object
         Dim m_DataStr As Object
         Dim M_Data As Object
@@ -40,13 +40,13 @@ Partial Friend Class PrintDialog
         Dim FromColNo As Object
         Dim StrData() As String
         Dim ColData As Object
-        Dim ColHead As Object
+        Dim ColDataLen As Object
         Dim M_ColNo As Object
         Dim OverColPos As Object
         Dim M_ColInc As Object
         Dim SubPClen As Object
-        Dim L_COM_GrDesc As Object
-        Dim Com_Address As Object
+        Dim M_KeepLen As Object
+        Dim M_KeptStr As Object
 
 		Dim Rst_Temp As New ADODB.Recordset
 		Dim Rst_Comp As New ADODB.Recordset
@@ -86,21 +86,21 @@ Partial Friend Class PrintDialog
 		M_CharLen = (Val(P_CharLen) * 1000) / Val(MCharWid)
 		M_CharLen = Fix(Val(M_CharLen))
 
-		M_FromColNo = P_Tgt.Row
-		M_ToColNo = P_Tgt.RowSel
-		If Val(M_FromColNo) > Val(M_ToColNo) Then
-			M_FromColNo = P_Tgt.RowSel
-			M_ToColNo = P_Tgt.Row
+		M_FromRowNo = P_Tgt.Row
+		M_ToRowNo = P_Tgt.RowSel
+		If Val(M_FromRowNo) > Val(M_ToRowNo) Then
+			M_FromRowNo = P_Tgt.RowSel
+			M_ToRowNo = P_Tgt.Row
 		End If
 		M_ColNo = P_Tgt.Col
 		M_ColInc = P_Tgt.ColSel
 		OverColPos = 0
 
 		' When the selection covers one row, the data rows 1 to Rows - 1 print instead, leaving
-		' out header row 0. M_FromColNo and M_ToColNo hold row numbers here.
-		If Val(M_FromColNo) = Val(M_ToColNo) Then
-			M_FromColNo = 1
-			M_ToColNo = P_Tgt.Rows - 1
+		' out header row 0.
+		If Val(M_FromRowNo) = Val(M_ToRowNo) Then
+			M_FromRowNo = 1
+			M_ToRowNo = P_Tgt.Rows - 1
 		End If
 
 		' When the selection covers one column, every column prints.
@@ -220,18 +220,18 @@ Partial Friend Class PrintDialog
                     ' spaces. A column under 2 characters wide gives Left or Space a negative
                     ' length. That raises an error, which goes to EER.
                     ColData = LTrim(RTrim(P_Tgt.get_TextMatrix(0, CntI)))
-                    ColHead = (Len(Trim(ColData)))
+                    ColDataLen = (Len(Trim(ColData)))
                         If P_Tgt.get_ColAlignment(CntI) = 7 Then
-                            If ColHead >= Chkover Then
+                            If ColDataLen >= Chkover Then
                                 OverwriteCol = Space(1) & VB.Left(ColData, Chkover - 2) & Space(1)
                             Else
-                                OverwriteCol = Space(Chkover - ColHead - 1) & ColData & Space(1)
+                                OverwriteCol = Space(Chkover - ColDataLen - 1) & ColData & Space(1)
                             End If
                         Else
-                            If ColHead >= Chkover Then
+                            If ColDataLen >= Chkover Then
                                 OverwriteCol = VB.Left(ColData, Chkover - 1) & Space(1)
                             Else
-                                OverwriteCol = ColData & Space(Chkover - ColHead)
+                                OverwriteCol = ColData & Space(Chkover - ColDataLen)
                             End If
                         End If
                     If M_OverWriteData = "" Then
@@ -252,7 +252,7 @@ Partial Friend Class PrintDialog
                     End If
                 End If
             Next CntI
-            For CntI = M_FromColNo To M_ToColNo
+            For CntI = M_FromRowNo To M_ToRowNo
                 Rst_Temp.AddNew()
                 ' The row type is read from the first non-fixed column. Blue marks a separator row
                 ' of dashes: 80 dashes for orientation 1, 120 for orientation 2 and 50 otherwise,
@@ -291,18 +291,18 @@ Partial Friend Class PrintDialog
                         If P_Tgt.CellBackColor = System.Drawing.Color.Yellow Then
                             If OverColPos = 0 Then
                                 ColData = LTrim(RTrim(P_Tgt.get_TextMatrix(CntI, m_OverColNo)))
-                                ColHead = (Len(Trim(ColData)))
+                                ColDataLen = (Len(Trim(ColData)))
                                     If P_Tgt.get_ColAlignment(m_OverColNo) = 7 Then
-                                        If ColHead >= Chkover Then
+                                        If ColDataLen >= Chkover Then
                                             OverwriteCol = RG_FillSpace(1) & VB.Left(ColData, Chkover - 2) & RG_FillSpace(1)
                                         Else
-                                            OverwriteCol = RG_FillSpace(Chkover - ColHead - 1) & ColData & RG_FillSpace(1)
+                                            OverwriteCol = RG_FillSpace(Chkover - ColDataLen - 1) & ColData & RG_FillSpace(1)
                                         End If
                                     Else
-                                        If ColHead >= Chkover Then
+                                        If ColDataLen >= Chkover Then
                                             OverwriteCol = VB.Left(ColData, Chkover - 1) & RG_FillSpace(1)
                                         Else
-                                            OverwriteCol = ColData & RG_FillSpace(Chkover - ColHead)
+                                            OverwriteCol = ColData & RG_FillSpace(Chkover - ColDataLen)
                                         End If
                                     End If
                                 OverwriteCol = "<b>" & OverwriteCol & "</b>"
@@ -320,18 +320,18 @@ Partial Friend Class PrintDialog
                                 ' FixedCols - 1.
                                 If (OverColPos <> 0 And P_Tgt.CellBackColor = System.Drawing.Color.Red) Or (P_Tgt.get_ColWidth(m_OverColNo) > 0 And OverColPos = 6) Or m_OverColNo <= P_Tgt.FixedCols Then
                                     ColData = LTrim(RTrim(P_Tgt.get_TextMatrix(CntI, m_OverColNo)))
-                                    ColHead = (Len(Trim(ColData)))
+                                    ColDataLen = (Len(Trim(ColData)))
                                         If P_Tgt.get_ColAlignment(m_OverColNo) = 7 Then
-                                            If ColHead >= Chkover Then
+                                            If ColDataLen >= Chkover Then
                                                 OverwriteCol = RG_FillSpace(1) & VB.Left(ColData, Chkover - 2) & RG_FillSpace(1)
                                             Else
-                                                OverwriteCol = RG_FillSpace(Chkover - ColHead - 1) & ColData & RG_FillSpace(1)
+                                                OverwriteCol = RG_FillSpace(Chkover - ColDataLen - 1) & ColData & RG_FillSpace(1)
                                             End If
                                         Else
-                                            If ColHead >= Chkover Then
+                                            If ColDataLen >= Chkover Then
                                                 OverwriteCol = VB.Left(ColData, Chkover - 1) & RG_FillSpace(1)
                                             Else
-                                                OverwriteCol = ColData & RG_FillSpace(Chkover - ColHead)
+                                                OverwriteCol = ColData & RG_FillSpace(Chkover - ColDataLen)
                                             End If
                                         End If
                                     OverwriteCol = "<b>" & OverwriteCol & "</b>"
@@ -353,18 +353,18 @@ Partial Friend Class PrintDialog
                                 If (InStr(ColData, Space(2))) > 0 Then
                                     ColData = Replace(ColData, Space(2), Space(1))
                                 End If
-                                ColHead = (Len(Trim(ColData)))
+                                ColDataLen = (Len(Trim(ColData)))
                                     If P_Tgt.get_ColAlignment(m_OverColNo) = 7 Then
-                                        If ColHead >= Chkover Then
+                                        If ColDataLen >= Chkover Then
                                             OverwriteCol = RG_FillSpace(1) & VB.Left(ColData, Chkover - 2) & RG_FillSpace(1)
                                         Else
-                                            OverwriteCol = RG_FillSpace(Chkover - ColHead - 1) & ColData & RG_FillSpace(1)
+                                            OverwriteCol = RG_FillSpace(Chkover - ColDataLen - 1) & ColData & RG_FillSpace(1)
                                         End If
                                     Else
-                                        If ColHead >= Chkover Then
+                                        If ColDataLen >= Chkover Then
                                             OverwriteCol = VB.Left(ColData, Chkover - 1) & RG_FillSpace(1)
                                         Else
-                                            OverwriteCol = ColData & RG_FillSpace(Chkover - ColHead)
+                                            OverwriteCol = ColData & RG_FillSpace(Chkover - ColDataLen)
                                         End If
                                     End If
                                 If m_HeadStr = "" Then
@@ -382,11 +382,11 @@ Partial Friend Class PrintDialog
                                     If OverColPos > 0 Then
                                         SubPClen = m_VarStr
                                         ColData = LTrim(RTrim(P_Tgt.get_TextMatrix(CntI, m_OverColNo)))
-                                        ColHead = (Len(Trim(ColData)))
-                                        If ColHead > SubPClen Then
+                                        ColDataLen = (Len(Trim(ColData)))
+                                        If ColDataLen > SubPClen Then
                                             OverwriteCol = VB.Left(ColData, SubPClen - 1) & RG_FillSpace(1)
                                         Else
-                                            OverwriteCol = ColData & RG_FillSpace(SubPClen - ColHead)
+                                            OverwriteCol = ColData & RG_FillSpace(SubPClen - ColDataLen)
                                         End If
                                         If m_MGrDatStr = "" Then
                                             m_MGrDatStr = OverwriteCol
@@ -399,9 +399,9 @@ Partial Friend Class PrintDialog
                                             ' column with no printed column between them
                                             ' overwrites the same tail.
                                             M_LineLen = Len(m_MGrDatStr)
-                                            L_COM_GrDesc = M_LineLen - SubPClen
-                                            Com_Address = VB.Left(m_MGrDatStr, L_COM_GrDesc)
-                                            m_MGrDatStr = Com_Address & OverwriteCol
+                                            M_KeepLen = M_LineLen - SubPClen
+                                            M_KeptStr = VB.Left(m_MGrDatStr, M_KeepLen)
+                                            m_MGrDatStr = M_KeptStr & OverwriteCol
                                         End If
                                         m_MSpcLen = 5
                                     End If
@@ -481,22 +481,22 @@ Partial Friend Class PrintDialog
         Next CntJ
 
 		Dim Rs() As ADODB.Recordset
-		Dim ConStr As String
+		Dim GridSql As String
 		Dim Cst As String
-        Dim Propath As String
+        Dim JoinedSql As String
 
-		ConStr = String.Empty
+		GridSql = String.Empty
 		Cst = String.Empty
 
-		ConStr = "Select * From GridData"
+		GridSql = "Select * From GridData"
 		Cst = "SELECT * FROM company"
 
-		Propath = ""
-		Propath = ConStr & "::" & Cst
+		JoinedSql = ""
+		JoinedSql = GridSql & "::" & Cst
 
 		Dim Strarray() As String
 		' This yields Rs(0) for GridData and Rs(1) for company.
-		Strarray = Split(Propath, "::")
+		Strarray = Split(JoinedSql, "::")
 		Dim J As Integer
 		J = UBound(Strarray)
 

@@ -23,18 +23,18 @@ Partial Friend Class PrintDialog
         ' Any failing statement is skipped, and the method carries on with the next one.
         On Error Resume Next
         Dim RecCount As Object
-        Dim IsFixed As Object, ColSpace As Object, RowspaceCounter As Object, ColWidth As Object, RowLimit As Object, IsWidth As Object, CautionCol As Object
-        Dim RowHeadCount As Integer, RowCountsFrmBtm As Object
+        Dim GridFromRow As Object, GridToRow As Object, ChunkFromCol As Object, ColWidth As Object, ColChars As Object, ChunkToCol As Object, CautionCol As Object
+        Dim LoopIdx As Integer, CharCnt As Object
         Dim ColIndex As Integer
         Dim jr As Object, ColRange As Object, StartCol As Object, ColCounter As Object, ColRanges As Object
         Dim dtsGrid As New DataTable
         Dim SqlCommand As String = String.Empty
-        Dim OleCommand As New OleDbConnection
-        OleCommand.ConnectionString = asModSaleInvoicePrint.ConnectionString
-        OleCommand.Open()
+        Dim OleConn As New OleDbConnection
+        OleConn.ConnectionString = asModSaleInvoicePrint.ConnectionString
+        OleConn.Open()
         ' GridData is emptied first so the preview shows only the lines from this call.
         SqlCommand = "Delete * from GridData"
-        Dim sqlcmd1 As OleDbCommand = New OleDbCommand(SqlCommand, OleCommand)
+        Dim sqlcmd1 As OleDbCommand = New OleDbCommand(SqlCommand, OleConn)
         sqlcmd1.ExecuteNonQuery()
         Dim ColFontWidth As Long
         ' Larger fonts widen every column. Font 10 adds (10 - 8) * 100 = 200, and font 14 adds (14
@@ -55,79 +55,79 @@ Partial Friend Class PrintDialog
         Else
             FontSize = P_Font
         End If
-        Dim colcount As Object
+        Dim ChunkBudget As Object
         ' The chunk budget is 120 units, or 210 for orientation 2.
-        colcount = 120
+        ChunkBudget = 120
         If P_Orientation = 2 Then
-            colcount = 210
+            ChunkBudget = 210
         End If
-        RecCount = Val(colcount) * 100 / Val(FontSize)
+        RecCount = Val(ChunkBudget) * 100 / Val(FontSize)
         RecCount = Fix(Val(RecCount))
-        IsFixed = 0
-        ColSpace = 0
-        RowspaceCounter = 0
-        IsWidth = 0
+        GridFromRow = 0
+        GridToRow = 0
+        ChunkFromCol = 0
+        ChunkToCol = 0
         CautionCol = 0
-        If (Val(IsFixed) = Val(ColSpace)) Then
-            IsFixed = 0
+        If (Val(GridFromRow) = Val(GridToRow)) Then
+            GridFromRow = 0
         End If
-        ColSpace = P_Tgt.Rows.Count - 1
-        If (Val(RowspaceCounter) = Val(IsWidth)) Then
-            RowspaceCounter = 0
+        GridToRow = P_Tgt.Rows.Count - 1
+        If (Val(ChunkFromCol) = Val(ChunkToCol)) Then
+            ChunkFromCol = 0
         End If
-        IsWidth = P_Tgt.Columns.Count - 1
+        ChunkToCol = P_Tgt.Columns.Count - 1
         ' Row 0 marks the columns. If any of its cells is red, CautionCol becomes 5 and only
         ' red-marked columns print.
-        For RowHeadCount = RowspaceCounter To IsWidth
-            If (P_Tgt.Item(RowHeadCount, 0).Style.BackColor = Color.Red) Then
+        For LoopIdx = ChunkFromCol To ChunkToCol
+            If (P_Tgt.Item(LoopIdx, 0).Style.BackColor = Color.Red) Then
                 CautionCol = 5
                 Exit For
             End If
-        Next RowHeadCount
+        Next LoopIdx
         ' This loop stops after column 0. When no red cell was found it sets 6, which prints every
         ' visible column. With no columns at all, CautionCol stays 0.
         If CautionCol = 0 Then
-            For RowHeadCount = RowspaceCounter To IsWidth
-                If (P_Tgt.Item(RowHeadCount, 0).Style.BackColor = Color.Red) Then
+            For LoopIdx = ChunkFromCol To ChunkToCol
+                If (P_Tgt.Item(LoopIdx, 0).Style.BackColor = Color.Red) Then
                     CautionCol = 5
                 Else
                     CautionCol = 6
                 End If
                 Exit For
-            Next RowHeadCount
+            Next LoopIdx
         End If
-        RowCountsFrmBtm = 0
+        CharCnt = 0
         ' Columns are grouped into page-width chunks. Each printed column costs Fix(width /
-        ' (FontSize * 14)) units against the colcount budget; at font 8 a 300-wide column costs
+        ' (FontSize * 14)) units against ChunkBudget; at font 8 a 300-wide column costs
         ' Fix(300 / 112) = 2 units. Reaching the budget exactly ends the chunk at this column.
         ' Passing it ends the chunk before this column, which then starts the next chunk. Ranges
         ' collect as "start-end" pairs joined by commas, such as "0-9,10-17".
-        For RowHeadCount = RowspaceCounter To IsWidth
-            If (P_Tgt.Item(RowHeadCount, 0).Style.BackColor = Color.Red) Or (P_Tgt.Columns.Item(RowHeadCount).Visible = True And CautionCol = 6) Then
-                ColWidth = P_Tgt.Columns.Item(RowHeadCount).Width + ColFontWidth
+        For LoopIdx = ChunkFromCol To ChunkToCol
+            If (P_Tgt.Item(LoopIdx, 0).Style.BackColor = Color.Red) Or (P_Tgt.Columns.Item(LoopIdx).Visible = True And CautionCol = 6) Then
+                ColWidth = P_Tgt.Columns.Item(LoopIdx).Width + ColFontWidth
                 ' A negative width falls back to 100.
                 If ColWidth <= -1 Then
                     ColWidth = 100
                 End If
-                RowLimit = ColWidth / (FontSize * 14)
-                RowLimit = Fix(Val(RowLimit))
-                RowCountsFrmBtm = Val(RowCountsFrmBtm) + Val(RowLimit)
-                If Val(RowCountsFrmBtm) = Val(colcount) Then
-                    jr = RowHeadCount
+                ColChars = ColWidth / (FontSize * 14)
+                ColChars = Fix(Val(ColChars))
+                CharCnt = Val(CharCnt) + Val(ColChars)
+                If Val(CharCnt) = Val(ChunkBudget) Then
+                    jr = LoopIdx
                     ColRange = Val(StartCol) & "-" & Val(jr)
-                    StartCol = RowHeadCount + 1
-                    RowCountsFrmBtm = 0
+                    StartCol = LoopIdx + 1
+                    CharCnt = 0
                     ColCounter = 0
                     If (ColRanges = "") Then
                         ColRanges = ColRange
                     Else
                         ColRanges = ColRanges & "," & ColRange
                     End If
-                ElseIf Val(RowCountsFrmBtm) > Val(colcount) Then
-                    jr = RowHeadCount - 1
+                ElseIf Val(CharCnt) > Val(ChunkBudget) Then
+                    jr = LoopIdx - 1
                     ColRange = Val(StartCol) & "-" & Val(jr)
-                    StartCol = RowHeadCount
-                    RowCountsFrmBtm = Val(RowLimit)
+                    StartCol = LoopIdx
+                    CharCnt = Val(ColChars)
                     ColCounter = 0
                     If (ColRanges = "") Then
                         ColRanges = ColRange
@@ -137,12 +137,12 @@ Partial Friend Class PrintDialog
                 End If
             End If
             ColCounter = ColCounter + 1
-        Next RowHeadCount
-        ' After the loop RowHeadCount is one past the last column, so the columns from StartCol to
+        Next LoopIdx
+        ' After the loop LoopIdx is one past the last column, so the columns from StartCol to
         ' the end form the final range.
-        jr = RowHeadCount - 1
+        jr = LoopIdx - 1
         ColRange = Val(StartCol) & "-" & Val(jr)
-        RowCountsFrmBtm = 0
+        CharCnt = 0
         ColCounter = 0
         If (ColRanges = "") Then
             ColRanges = ColRange
@@ -153,145 +153,145 @@ Partial Friend Class PrintDialog
         StrArray = Split(ColRanges, ",")
         Dim i As Object
         For i = LBound(StrArray) To UBound(StrArray) Step 1
-            Dim StrRows As Object
+            Dim ChunkEnds As Object
             Dim ColumnString As Object
-            StrRows = Split(StrArray(i), "-")
-            RowspaceCounter = Val(StrRows(0))
-            IsWidth = Val(StrRows(1))
-            Dim DetailsFixed As Object
-            Dim DetailsWidth As Object
-            DetailsFixed = ""
-            DetailsWidth = ""
+            ChunkEnds = Split(StrArray(i), "-")
+            ChunkFromCol = Val(ChunkEnds(0))
+            ChunkToCol = Val(ChunkEnds(1))
+            Dim GridDataText As Object
+            Dim HeaderLineStr As Object
+            GridDataText = ""
+            HeaderLineStr = ""
             ' The header line pads each printed column's name to Fix(width / 10) characters. A
             ' 150-wide column at font 8 gives 15. A right-aligned 5-character name becomes 9
             ' spaces, the name and 1 space, and a left-aligned one becomes the name and 10 spaces.
             ' Longer names are cut so the slot stays 15 wide. The column Name is used, not its
             ' header text.
-            For RowHeadCount = RowspaceCounter To IsWidth
-                If (P_Tgt.Item(RowHeadCount, 0).Style.BackColor = Color.Red) Or (P_Tgt.Columns.Item(RowHeadCount).Visible = True And CautionCol = 6) Then
-                    ColWidth = ColFontWidth + P_Tgt.Columns.Item(RowHeadCount).Width
+            For LoopIdx = ChunkFromCol To ChunkToCol
+                If (P_Tgt.Item(LoopIdx, 0).Style.BackColor = Color.Red) Or (P_Tgt.Columns.Item(LoopIdx).Visible = True And CautionCol = 6) Then
+                    ColWidth = ColFontWidth + P_Tgt.Columns.Item(LoopIdx).Width
                     If ColWidth <= -1 Then
                         ColWidth = 100
                     End If
-                    RowLimit = ColWidth / 10
-                    RowLimit = Fix(Val(RowLimit))
+                    ColChars = ColWidth / 10
+                    ColChars = Fix(Val(ColChars))
                     ColumnString = ""
-                    ColumnString = LTrim(RTrim(P_Tgt.Columns.Item(RowHeadCount).Name))
-                    RowCountsFrmBtm = Len(Trim(ColumnString))
-                    If P_Tgt.Columns.Item(RowHeadCount).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
-                        If RowCountsFrmBtm >= RowLimit Then
-                            ColumnString = Space(1) & Strings.Left(ColumnString, RowLimit - 2) & Space(1)
+                    ColumnString = LTrim(RTrim(P_Tgt.Columns.Item(LoopIdx).Name))
+                    CharCnt = Len(Trim(ColumnString))
+                    If P_Tgt.Columns.Item(LoopIdx).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
+                        If CharCnt >= ColChars Then
+                            ColumnString = Space(1) & Strings.Left(ColumnString, ColChars - 2) & Space(1)
                         Else
-                            ColumnString = Space(RowLimit - RowCountsFrmBtm - 1) & ColumnString & Space(1)
+                            ColumnString = Space(ColChars - CharCnt - 1) & ColumnString & Space(1)
                         End If
                     Else
-                        If RowCountsFrmBtm >= RowLimit Then
-                            ColumnString = Strings.Left(ColumnString, RowLimit - 1) & Space(1)
+                        If CharCnt >= ColChars Then
+                            ColumnString = Strings.Left(ColumnString, ColChars - 1) & Space(1)
                         Else
-                            ColumnString = ColumnString & Space(RowLimit - RowCountsFrmBtm)
+                            ColumnString = ColumnString & Space(ColChars - CharCnt)
 
                         End If
                     End If
-                    If DetailsWidth = "" Then
-                        DetailsWidth = ColumnString
+                    If HeaderLineStr = "" Then
+                        HeaderLineStr = ColumnString
                     Else
-                        DetailsWidth = DetailsWidth & ColumnString
+                        HeaderLineStr = HeaderLineStr & ColumnString
                     End If
                 End If
-            Next RowHeadCount
-            ' Every grid row is written once for each chunk. ColSpace is the last row index.
-            For RowHeadCount = IsFixed To ColSpace
+            Next LoopIdx
+            ' Every grid row is written once for each chunk.
+            For LoopIdx = GridFromRow To GridToRow
                 ' GetColumnCount(Frozen) is the number of frozen columns, used here as an index,
                 ' so the test looks at the first column after the frozen ones. A blue cell there
                 ' turns the whole row into a dash rule: 80 characters for orientation 1, 120 for
                 ' orientation 2 and 50 otherwise.
-                If P_Tgt.Item(P_Tgt.Columns.GetColumnCount(DataGridViewElementStates.Frozen), RowHeadCount).Style.BackColor = Color.Blue Then
-                    Dim ColTotal1 As String
+                If P_Tgt.Item(P_Tgt.Columns.GetColumnCount(DataGridViewElementStates.Frozen), LoopIdx).Style.BackColor = Color.Blue Then
+                    Dim DashLine As String
                     If P_Orientation = 1 Then
-                        ColTotal1 = New String("-"c, 80)
+                        DashLine = New String("-"c, 80)
                     ElseIf P_Orientation = 2 Then
-                        ColTotal1 = New String("-"c, 120)
+                        DashLine = New String("-"c, 120)
                     Else
-                        ColTotal1 = New String("-"c, 50)
+                        DashLine = New String("-"c, 50)
                     End If
-                    If DetailsFixed = "" Then
-                        DetailsFixed = ColTotal1
+                    If GridDataText = "" Then
+                        GridDataText = DashLine
                     Else
-                        DetailsFixed = DetailsFixed & "<BR>" & ColTotal1
+                        GridDataText = GridDataText & "<BR>" & DashLine
                     End If
                 Else
-                    Dim ColTotal As Object
+                    Dim CellPadded As Object
                     Dim TDetails As Object
                     TDetails = ""
-                    Dim ERows As Object
-                    ERows = 0
+                    Dim SecondLineFlag As Object
+                    SecondLineFlag = 0
                     Dim BTDetails As Object
                     BTDetails = ""
-                    Dim bERows As Object
-                    bERows = 0
+                    Dim LastColChars As Object
+                    LastColChars = 0
                     ' Cells use the same Fix(width / 10) slot widths as the header, so values line
                     ' up under the names.
-                    For ColIndex = RowspaceCounter To IsWidth
+                    For ColIndex = ChunkFromCol To ChunkToCol
                         ColWidth = ColFontWidth + P_Tgt.Columns.Item(ColIndex).Width
                         If ColWidth <= -1 Then
                             ColWidth = 100
                         End If
-                        RowLimit = ColWidth / 10
-                        RowLimit = Fix(Val(RowLimit))
-                        If (P_Tgt.Item(ColIndex, RowHeadCount).Style.BackColor = Color.Yellow) Then
+                        ColChars = ColWidth / 10
+                        ColChars = Fix(Val(ColChars))
+                        If (P_Tgt.Item(ColIndex, LoopIdx).Style.BackColor = Color.Yellow) Then
                             ' CautionCol is 0, 5 or 6 here, so a yellow cell is printed bold
                             ' whatever its column's marking or visibility.
                             If (CautionCol >= 0) Then
                                 ColumnString = ""
-                                ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, RowHeadCount).Value))
-                                RowCountsFrmBtm = Len(Trim(ColumnString))
+                                ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, LoopIdx).Value))
+                                CharCnt = Len(Trim(ColumnString))
                                 If P_Tgt.Columns.Item(ColIndex).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
-                                    If RowCountsFrmBtm >= RowLimit Then
-                                        ColTotal = RG_FillSpace(1) & Strings.Left(ColumnString, RowLimit - 2) & RG_FillSpace(1)
+                                    If CharCnt >= ColChars Then
+                                        CellPadded = RG_FillSpace(1) & Strings.Left(ColumnString, ColChars - 2) & RG_FillSpace(1)
                                     Else
-                                        ColTotal = RG_FillSpace(RowLimit - RowCountsFrmBtm - 1) & ColumnString & RG_FillSpace(1)
+                                        CellPadded = RG_FillSpace(ColChars - CharCnt - 1) & ColumnString & RG_FillSpace(1)
                                     End If
                                 Else
-                                    If RowCountsFrmBtm >= RowLimit Then
-                                        ColTotal = Strings.Left(ColumnString, RowLimit - 1) & RG_FillSpace(1)
+                                    If CharCnt >= ColChars Then
+                                        CellPadded = Strings.Left(ColumnString, ColChars - 1) & RG_FillSpace(1)
                                     Else
-                                        ColTotal = ColumnString & RG_FillSpace(RowLimit - RowCountsFrmBtm)
+                                        CellPadded = ColumnString & RG_FillSpace(ColChars - CharCnt)
                                     End If
                                 End If
                                 ' Yellow cells are wrapped in <b> tags. Lines inside one record
                                 ' are joined with <BR>.
-                                ColTotal = "<b>" & ColTotal & "</b>"
+                                CellPadded = "<b>" & CellPadded & "</b>"
                                 If TDetails = "" Then
-                                    TDetails = ColTotal
+                                    TDetails = CellPadded
                                 Else
-                                    TDetails = TDetails & ColTotal
+                                    TDetails = TDetails & CellPadded
                                 End If
-                                bERows = RowLimit
+                                LastColChars = ColChars
                             Else
-                                If (CautionCol <> 0 And (P_Tgt.Item(RowHeadCount, 0).Style.BackColor = Color.Red)) Or (P_Tgt.Columns.Item(ColIndex).Visible = True And CautionCol = 6) Then
+                                If (CautionCol <> 0 And (P_Tgt.Item(LoopIdx, 0).Style.BackColor = Color.Red)) Or (P_Tgt.Columns.Item(ColIndex).Visible = True And CautionCol = 6) Then
                                     ColumnString = ""
-                                    ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, RowHeadCount).Value))
-                                    RowCountsFrmBtm = Len(Trim(ColumnString))
+                                    ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, LoopIdx).Value))
+                                    CharCnt = Len(Trim(ColumnString))
                                     If P_Tgt.Columns.Item(ColIndex).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
-                                        If RowCountsFrmBtm >= RowLimit Then
-                                            ColTotal = RG_FillSpace(1) & Strings.Left(ColumnString, RowLimit - 2) & RG_FillSpace(1)
+                                        If CharCnt >= ColChars Then
+                                            CellPadded = RG_FillSpace(1) & Strings.Left(ColumnString, ColChars - 2) & RG_FillSpace(1)
                                         Else
-                                            ColTotal = RG_FillSpace(RowLimit - RowCountsFrmBtm - 1) & ColumnString & RG_FillSpace(1)
+                                            CellPadded = RG_FillSpace(ColChars - CharCnt - 1) & ColumnString & RG_FillSpace(1)
                                         End If
                                     Else
-                                        If RowCountsFrmBtm >= RowLimit Then
-                                            ColTotal = Strings.Left(ColumnString, RowLimit - 1) & RG_FillSpace(1)
+                                        If CharCnt >= ColChars Then
+                                            CellPadded = Strings.Left(ColumnString, ColChars - 1) & RG_FillSpace(1)
                                         Else
-                                            ColTotal = ColumnString & RG_FillSpace(RowLimit - RowCountsFrmBtm)
+                                            CellPadded = ColumnString & RG_FillSpace(ColChars - CharCnt)
                                         End If
                                     End If
-                                    ColTotal = "<b>" & ColTotal & "</b>"
+                                    CellPadded = "<b>" & CellPadded & "</b>"
                                     If TDetails = "" Then
-                                        TDetails = ColTotal
+                                        TDetails = CellPadded
                                     Else
-                                        TDetails = TDetails & ColTotal
+                                        TDetails = TDetails & CellPadded
                                     End If
-                                    bERows = RowLimit
+                                    LastColChars = ColChars
                                 End If
                             End If
                         Else
@@ -300,61 +300,61 @@ Partial Friend Class PrintDialog
 
                                 ColumnString = ""
 
-                                ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, RowHeadCount).Value))
+                                ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, LoopIdx).Value))
                                 ' A single Replace pass halves runs of spaces rather than
                                 ' collapsing them, so four spaces become two.
                                 If InStr(ColumnString, Space(2)) > 0 Then
                                     ColumnString = Replace(ColumnString, Space(2), Space(1))
                                 End If
-                                RowCountsFrmBtm = Len(Trim(ColumnString))
+                                CharCnt = Len(Trim(ColumnString))
                                 If P_Tgt.Columns.Item(ColIndex).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight Then
-                                    If RowCountsFrmBtm >= RowLimit Then
-                                        ColTotal = RG_FillSpace(1) & Strings.Left(ColumnString, RowLimit - 2) & RG_FillSpace(1)
+                                    If CharCnt >= ColChars Then
+                                        CellPadded = RG_FillSpace(1) & Strings.Left(ColumnString, ColChars - 2) & RG_FillSpace(1)
                                     Else
-                                        ColTotal = RG_FillSpace(RowLimit - RowCountsFrmBtm - 1) & ColumnString & RG_FillSpace(1)
+                                        CellPadded = RG_FillSpace(ColChars - CharCnt - 1) & ColumnString & RG_FillSpace(1)
                                     End If
                                 Else
-                                    If RowCountsFrmBtm >= RowLimit Then
-                                        ColTotal = Strings.Left(ColumnString, RowLimit - 1) & RG_FillSpace(1)
+                                    If CharCnt >= ColChars Then
+                                        CellPadded = Strings.Left(ColumnString, ColChars - 1) & RG_FillSpace(1)
                                     Else
-                                        ColTotal = ColumnString & RG_FillSpace(RowLimit - RowCountsFrmBtm)
+                                        CellPadded = ColumnString & RG_FillSpace(ColChars - CharCnt)
                                     End If
                                 End If
                                 If TDetails = "" Then
-                                    TDetails = ColTotal
+                                    TDetails = CellPadded
                                 Else
-                                    TDetails = TDetails & ColTotal
+                                    TDetails = TDetails & CellPadded
                                 End If
-                                bERows = RowLimit
+                                LastColChars = ColChars
                             ElseIf P_Tgt.Item(ColIndex, 0).Style.BackColor = Color.Magenta Then
                                 If CautionCol > 0 Then
                                     Dim bcom As Object
-                                    ' bERows holds the width of the last column printed on the
+                                    ' LastColChars holds the width of the last column printed on the
                                     ' first line. The magenta value is cut or padded to that width
                                     ' and replaces the last bcom characters of BTDetails, so it
                                     ' lands on the second line under that preceding column, over
                                     ' the spaces laid down for it.
-                                    bcom = bERows
+                                    bcom = LastColChars
                                     ColumnString = ""
-                                    ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, RowHeadCount).Value))
-                                    RowCountsFrmBtm = Len(Trim(ColumnString))
-                                    If RowCountsFrmBtm > bcom Then
-                                        ColTotal = Strings.Left(ColumnString, bcom - 1) & RG_FillSpace(1)
+                                    ColumnString = LTrim(RTrim(P_Tgt.Item(ColIndex, LoopIdx).Value))
+                                    CharCnt = Len(Trim(ColumnString))
+                                    If CharCnt > bcom Then
+                                        CellPadded = Strings.Left(ColumnString, bcom - 1) & RG_FillSpace(1)
                                     Else
-                                        ColTotal = ColumnString & RG_FillSpace(bcom - RowCountsFrmBtm)
+                                        CellPadded = ColumnString & RG_FillSpace(bcom - CharCnt)
                                     End If
-                                    Dim ID As Object
+                                    Dim BTDetailsLen As Object
                                     Dim KeepLen As Object
                                     Dim KeptText As Object
                                     If BTDetails = "" Then
-                                        BTDetails = ColTotal
+                                        BTDetails = CellPadded
                                     Else
-                                        ID = Len(BTDetails)
-                                        KeepLen = ID - bcom
+                                        BTDetailsLen = Len(BTDetails)
+                                        KeepLen = BTDetailsLen - bcom
                                         KeptText = Strings.Left(BTDetails, KeepLen)
-                                        BTDetails = KeptText & ColTotal
+                                        BTDetails = KeptText & CellPadded
                                     End If
-                                    ERows = 5
+                                    SecondLineFlag = 5
                                 End If
                             End If
 
@@ -364,25 +364,25 @@ Partial Friend Class PrintDialog
                             ' spaces.
                             If (CautionCol > 0) And (P_Tgt.Item(ColIndex, 0).Style.BackColor = Color.Red) Then
                                 If BTDetails = "" Then
-                                    BTDetails = RG_FillSpace(RowLimit)
+                                    BTDetails = RG_FillSpace(ColChars)
                                 Else
-                                    BTDetails = BTDetails & RG_FillSpace(RowLimit)
+                                    BTDetails = BTDetails & RG_FillSpace(ColChars)
                                 End If
                             End If
                         End If
                     Next
-                    If DetailsFixed = "" Then
-                        DetailsFixed = TDetails
+                    If GridDataText = "" Then
+                        GridDataText = TDetails
                     Else
-                        DetailsFixed = DetailsFixed & "<BR>" & TDetails
+                        GridDataText = GridDataText & "<BR>" & TDetails
                     End If
-                    ' The second line is written only when a magenta cell filled it. ERows serves
-                    ' only as that flag.
-                    If (Val(ERows) > 0) And (CautionCol > 0) Then
-                        If DetailsFixed = "" Then
-                            DetailsFixed = BTDetails
+                    ' The second line is written only when a magenta cell filled it and set
+                    ' SecondLineFlag.
+                    If (Val(SecondLineFlag) > 0) And (CautionCol > 0) Then
+                        If GridDataText = "" Then
+                            GridDataText = BTDetails
                         Else
-                            DetailsFixed = DetailsFixed & "<BR>" & BTDetails
+                            GridDataText = GridDataText & "<BR>" & BTDetails
                         End If
                     End If
                 End If
@@ -420,13 +420,13 @@ Partial Friend Class PrintDialog
                     reportdatetime = ""
                 End If
                 SqlCommand = "insert into GridData(Sno,Griddata,Header,CompanyHeader,ReportHeader,PageFooter, Noofpages,ReportdatetimeLocation) values(?,?,?,?,?,?,?,?)"
-                Dim sqlcmd As OleDbCommand = New OleDbCommand(SqlCommand, OleCommand)
+                Dim sqlcmd As OleDbCommand = New OleDbCommand(SqlCommand, OleConn)
                 ' OLE DB parameters are positional. The names are ignored, and the AddWithValue
                 ' order must match the column order in the insert. Sno is the grid row index, so
                 ' it repeats once for each column chunk.
-                sqlcmd.Parameters.AddWithValue("@Sno", Val(RowHeadCount))
-                sqlcmd.Parameters.AddWithValue("@Griddata", CStr(DetailsFixed))
-                sqlcmd.Parameters.AddWithValue("@Header", CStr(DetailsWidth))
+                sqlcmd.Parameters.AddWithValue("@Sno", Val(LoopIdx))
+                sqlcmd.Parameters.AddWithValue("@Griddata", CStr(GridDataText))
+                sqlcmd.Parameters.AddWithValue("@Header", CStr(HeaderLineStr))
                 sqlcmd.Parameters.AddWithValue("@CompanyHeader", CompanyHeaderFlag)
                 sqlcmd.Parameters.AddWithValue("@ReportHeader", ReportHeaderFlag)
                 sqlcmd.Parameters.AddWithValue("@PageFooter", PageFooterFlag)
@@ -434,13 +434,13 @@ Partial Friend Class PrintDialog
                 ' The location text is stored with one leading space.
                 sqlcmd.Parameters.AddWithValue("@ReportdatetimeLocation", " " & reportdatetime)
                 sqlcmd.ExecuteNonQuery()
-                ' DetailsFixed is cleared after each insert so each record holds one grid row. The
-                ' header string DetailsWidth is stored again on every record of the chunk.
-                DetailsFixed = ""
-            Next RowHeadCount
+                ' GridDataText is cleared after each insert so each record holds one grid row. The
+                ' header string HeaderLineStr is stored again on every record of the chunk.
+                GridDataText = ""
+            Next LoopIdx
         Next i
-        OleCommand.Close()
-        OleCommand.Dispose()
+        OleConn.Close()
+        OleConn.Dispose()
 
         Dim ADOConn As New ADODB.Connection
         ADOConn.ConnectionString = asModSaleInvoicePrint.ConnectionString
@@ -457,10 +457,10 @@ Partial Friend Class PrintDialog
         RowSet = UBound(strSqlArray)
         ReDim rsRptInfo(RowSet)
         Dim strPath As Object
-        For RowHeadCount = LBound(strSqlArray) To UBound(strSqlArray)
-            rsRptInfo(RowHeadCount) = New ADODB.Recordset
-            rsRptInfo(RowHeadCount).Open(strSqlArray(RowHeadCount), ADOConn, ADODB.CursorTypeEnum.adOpenStatic)
-        Next RowHeadCount
+        For LoopIdx = LBound(strSqlArray) To UBound(strSqlArray)
+            rsRptInfo(LoopIdx) = New ADODB.Recordset
+            rsRptInfo(LoopIdx).Open(strSqlArray(LoopIdx), ADOConn, ADODB.CursorTypeEnum.adOpenStatic)
+        Next LoopIdx
         ' The report file is loaded from the application's startup folder.
         strPath = System.Windows.Forms.Application.StartupPath & "\" & P_RptName
         Dim CryRpt As New ReportDocument
@@ -496,9 +496,9 @@ Partial Friend Class PrintDialog
         frmRep.Dispose()
         CryRpt.Close()
         CryRpt.Dispose()
-        For RowHeadCount = LBound(rsRptInfo) To UBound(rsRptInfo)
-            rsRptInfo(RowHeadCount).Close()
-        Next RowHeadCount
+        For LoopIdx = LBound(rsRptInfo) To UBound(rsRptInfo)
+            rsRptInfo(LoopIdx).Close()
+        Next LoopIdx
         ADOConn.Close()
     End Sub
 

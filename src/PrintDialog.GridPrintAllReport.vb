@@ -80,7 +80,7 @@ NoDeclModeHead:
             ' File number 1 must be free before FileOpen reuses it.
             FileClose(1)
 
-            Dim prtfilename As String = Application.StartupPath & "\OPERATION\PRINTING\print.txt" 'SP-5339 - [ PMS ] Print preview overriding issue
+            Dim prtfilename As String = Application.StartupPath & "\OPERATION\PRINTING\print.txt"
             If System.IO.File.Exists(prtfilename) Then
                 System.IO.File.Delete(prtfilename)
             End If

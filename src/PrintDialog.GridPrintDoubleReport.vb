@@ -29,10 +29,10 @@ Partial Friend Class PrintDialog
         Dim chw As Object
         Dim cwidth As Short
         Dim e As Object
-        Dim refno As Object
+        Dim colcnt As Object
         Dim v As Object
         Dim rec As Object
-        Dim fontsize As Object
+        Dim blnk As Object
         Dim pcolno As Object
         Dim pcol As Object
         Dim coln As Object
@@ -41,11 +41,11 @@ Partial Friend Class PrintDialog
         Dim rv As Object
         Dim Xl As Object
         Dim pagec As Object
-        Dim lastspace As Object
+        Dim rownum As Object
         Dim x As Object
         Dim a1 As Object
         Dim s2 As Object
-        Dim avwidth As Object
+        Dim colnum As Object
         Dim disp As Object
         Dim colv As Object
         Dim helpx As Object
@@ -61,7 +61,7 @@ Partial Friend Class PrintDialog
         pwidth = 1
         tar1 = tar
         rec = tar1.Rows
-        refno = tar1.Cols
+        colcnt = tar1.Cols
         ph = tar1.FindForm()
         i1 = Len(remarks)
         If i1 > 0 Then
@@ -163,7 +163,7 @@ Partial Friend Class PrintDialog
 
         ''get grid on each page and write it to file
         x = 1
-        For lastspace = 1 To rec
+        For rownum = 1 To rec
             ''''check for page length and check proformna is completed
             coln = 4
 
@@ -175,26 +175,26 @@ Partial Friend Class PrintDialog
 
                 ' Only column 0 is tested. A blue cell there turns the whole row into a dashed
                 ' rule.
-                For avwidth = 0 To 0
-                    tar1.Row = lastspace - 1
-                    tar1.Col = avwidth
+                For colnum = 0 To 0
+                    tar1.Row = rownum - 1
+                    tar1.Col = colnum
                     If tar1.CellBackColor.Equals(System.Drawing.Color.Blue) Then
                         chk = 1
                     End If
-                Next avwidth
+                Next colnum
 
                 If chk = 1 Then
 
                     For a1 = 1 To pagec
 
 
-                        avwidth = dclick(a1)
-                        tar1.Row = lastspace - 1
-                        tar1.Col = avwidth
+                        colnum = dclick(a1)
+                        tar1.Row = rownum - 1
+                        tar1.Col = colnum
 
                         ' The rule spans one dash plus each printed column's width and gap. For
                         ' example, widths 1350 and 2700 give 1 + 11 + 21 = 33 dashes.
-                        hs = hs + Int(tar1.ColWidth(avwidth) / 135) + 1
+                        hs = hs + Int(tar1.ColWidth(colnum) / 135) + 1
                     Next a1
                     PrintLine(1, TAB(4), New String("-", hs))
                     ' This skips the rest of the row, its blank-line padding and the page-break
@@ -203,7 +203,7 @@ Partial Friend Class PrintDialog
                 End If
 
 
-                tar1.Row = lastspace - 1
+                tar1.Row = rownum - 1
                 tar1.Col = rv
                 rs = 0
                 ' A yellow cell is printed between ESC G and ESC H, the ESC/P double-strike on and
@@ -213,7 +213,7 @@ Partial Friend Class PrintDialog
                 End If
                 ' The character width is taken as the integer part of ColWidth divided by 135.
                 cwidth = Int(tar1.ColWidth(rv) / 135)
-                disp = tar1.TextMatrix(lastspace - 1, rv)
+                disp = tar1.TextMatrix(rownum - 1, rv)
                 ' In the grid, alignment values 6, 7 and 8 are its right-aligned settings.
                 If tar1.ColAlignment(rv) = 7 Then
                     ' RSet pads on the left or keeps only the leftmost characters, to fit the
@@ -221,7 +221,7 @@ Partial Friend Class PrintDialog
                     dispsix.Value = RSet(disp, Len(dispsix.Value))
                     ' Row 0 is the heading row. It is trimmed and then shifted right by the unused
                     ' width, so it ends at coln + cwidth.
-                    If lastspace = 1 Then
+                    If rownum = 1 Then
                         b = Len(Mid(LTrim(dispsix.Value), 1, cwidth))
                         If rs = 1 Then
 
@@ -244,7 +244,7 @@ Partial Friend Class PrintDialog
 
                     If tar1.ColAlignment(rv) = 6 Then
                         disptwo.Value = RSet(disp, Len(disptwo.Value))
-                        If lastspace = 1 Then
+                        If rownum = 1 Then
                             b = Len(Mid(LTrim(disptwo.Value), 1, cwidth))
                             If rs = 1 Then
                                 Print(1, TAB(coln + (cwidth - b)), Chr(27) & "G" & Mid(LTrim(disptwo.Value), 1, cwidth) & Chr(27) & "H")
@@ -262,7 +262,7 @@ Partial Friend Class PrintDialog
                     Else
                         If tar1.ColAlignment(rv) = 8 Then
                             dispeight.Value = RSet(disp, Len(dispeight.Value))
-                            If lastspace = 1 Then
+                            If rownum = 1 Then
                                 b = Len(Mid(LTrim(dispeight.Value), 1, cwidth))
 
                                 If rs = 1 Then
@@ -282,7 +282,7 @@ Partial Friend Class PrintDialog
                         Else
                             ' Any other alignment is printed left-aligned, cut to cwidth, with one
                             ' trailing space.
-                            disp = Mid(tar1.TextMatrix(lastspace - 1, rv), 1, cwidth) & " "
+                            disp = Mid(tar1.TextMatrix(rownum - 1, rv), 1, cwidth) & " "
                             If rs = 1 Then
                                 Print(1, TAB(coln), Chr(27) & "G" & disp & Chr(27) & "H")
                             Else
@@ -310,7 +310,7 @@ Partial Friend Class PrintDialog
             ''''NOTE STATEMENTS 
             ''''remarks
             ''''page no 
-            If lastspace = 1 Then
+            If rownum = 1 Then
                 ' After the heading row, a rule is drawn in normal pitch, and then the chosen
                 ' print mode is sent again.
                 PrintLine(1, TAB(4), Chr(18) & New String("-", pcol))
@@ -321,14 +321,14 @@ Partial Friend Class PrintDialog
                 End If
             End If
 
-            ' linespace - 1 blank lines follow each row. s counts them, so lastspace + s is the
+            ' linespace - 1 blank lines follow each row. s counts them, so rownum + s is the
             ' number of body lines printed.
-            For fontsize = 1 To linespace - 1
+            For blnk = 1 To linespace - 1
                 s = s + 1
 
                 PrintLine(1, TAB(4), " ")
 
-            Next fontsize
+            Next blnk
 
             ' Only the first page gives up pX lines.
             If x = 1 Then
@@ -339,7 +339,7 @@ Partial Friend Class PrintDialog
 
             ' A page break falls when the printed line count plus pX is a multiple of c, and never
             ' after the last row. For example, linespace 2, c 50 and pX 0 break after every 25 rows.
-            If (((lastspace + s + pX) Mod c) = 0 And lastspace < rec) Then
+            If (((rownum + s + pX) Mod c) = 0 And rownum < rec) Then
                 PrintLine(1, TAB(4), Chr(18) & New String("-", pcol))
                 coln = 4
                 Print(1, Chr(18))
@@ -433,7 +433,7 @@ Partial Friend Class PrintDialog
 
             End If
 MOVEFWD:
-        Next lastspace
+        Next rownum
         PrintLine(1, TAB(4), Chr(18) & New String("-", pcol))
         Print(1, Chr(18))
 
@@ -464,7 +464,7 @@ MOVEFWD:
         Next e
         pagec = 0
         ' The return value is the printed-line count modulo the page body length v.
-        GridPrintDoubleReport = (lastspace + s) Mod v
+        GridPrintDoubleReport = (rownum + s) Mod v
 
         Exit Function
 AlneLorSaveErr: 

@@ -6,7 +6,7 @@ Partial Friend Class PrintDialog
         ' Any failure, such as a missing field or file number 1 not being open, skips only that
         ' statement. The line counter can still advance for a line that did not print.
         On Error Resume Next
-        Dim IndiaStateDispCentre As Object
+        Dim lineWidthTab As Object
         Dim Spaces As Object
         Dim PrnHead As String
         CompanyHeadDosGeneralReport = 0
@@ -19,42 +19,42 @@ Partial Friend Class PrintDialog
         PmsModDos1.Mytable1000.Open("select * from company", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified, -1)
         If PrintSize = 1 Then
             'with width 40
-            IndiaStateDispCentre = 40
+            lineWidthTab = 40
             ' A null field makes this string assignment fail and be skipped, so PrnHead keeps its
             ' earlier value. The later fields are read just after PrnHead is set to "", so a null
             ' there prints as nothing or as a blank line.
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("name").Value
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
             ' The centre column uses the trimmed length before any cut. For example, a
             ' 20-character name gives (40 - 20) / 2 = 10. An odd length gives a fractional column,
             ' which is rounded when passed to Tab.
-            IndiaStateDispCentre = (40 - Spaces) / 2
+            lineWidthTab = (40 - Spaces) / 2
             ' This leading line counts toward the returned total.
             Print(1, Chr(18), " ")
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             Print(1, Chr(14))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             PrnHead = ""
-            IndiaStateDispCentre = 80
+            lineWidthTab = 80
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("nature").Value
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = Mid(PrnHead, 1, IndiaStateDispCentre)
+            If Spaces > lineWidthTab Then
+                PrnHead = Mid(PrnHead, 1, lineWidthTab)
             End If
-            IndiaStateDispCentre = (80 - Spaces) / 2
+            lineWidthTab = (80 - Spaces) / 2
             If Len(LTrim(RTrim(PrnHead))) > 0 Then
                 Print(1, Chr(18))
-                Print(1, Tab(IndiaStateDispCentre), PrnHead)
+                Print(1, Tab(lineWidthTab), PrnHead)
                 CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             End If
             PrnHead = ""
-            IndiaStateDispCentre = 80
+            lineWidthTab = 80
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("address1").Value
             ' The address parts are joined with no separator, so any spacing must already be in
             ' the stored values.
@@ -69,15 +69,15 @@ Partial Friend Class PrintDialog
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
-            IndiaStateDispCentre = (80 - Spaces) / 2
+            lineWidthTab = (80 - Spaces) / 2
             Print(1, Chr(18))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             PrnHead = ""
-            IndiaStateDispCentre = 80
+            lineWidthTab = 80
             PrnHead = ""
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("bstno").Value))) > 0 Then
                 PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("bstno").Value))
@@ -106,44 +106,44 @@ Partial Friend Class PrintDialog
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
-            IndiaStateDispCentre = (80 - Spaces) / 2
+            lineWidthTab = (80 - Spaces) / 2
             Print(1, Chr(18))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
         Else
             ' The wide format uses the same steps with 68/136 in place of 40/80.
-            IndiaStateDispCentre = 68
+            lineWidthTab = 68
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("name").Value
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
-            IndiaStateDispCentre = (68 - Spaces) / 2
+            lineWidthTab = (68 - Spaces) / 2
             Print(1, Chr(18), " ")
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             Print(1, Chr(14))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             PrnHead = ""
-            IndiaStateDispCentre = 136
+            lineWidthTab = 136
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("nature").Value
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = Mid(PrnHead, 1, IndiaStateDispCentre)
+            If Spaces > lineWidthTab Then
+                PrnHead = Mid(PrnHead, 1, lineWidthTab)
             End If
-            IndiaStateDispCentre = (136 - Spaces) / 2
+            lineWidthTab = (136 - Spaces) / 2
             If Len(LTrim(RTrim(PrnHead))) > 0 Then
                 Print(1, Chr(18))
-                Print(1, Tab(IndiaStateDispCentre), PrnHead)
+                Print(1, Tab(lineWidthTab), PrnHead)
                 CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             End If
             PrnHead = ""
-            IndiaStateDispCentre = 136
+            lineWidthTab = 136
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("address1").Value
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))) > 0 Then
                 PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))
@@ -156,15 +156,15 @@ Partial Friend Class PrintDialog
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
-            IndiaStateDispCentre = (136 - Spaces) / 2
+            lineWidthTab = (136 - Spaces) / 2
             Print(1, Chr(18))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
             PrnHead = ""
-            IndiaStateDispCentre = 136
+            lineWidthTab = 136
             PrnHead = ""
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("bstno").Value))) > 0 Then
                 PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("bstno").Value))
@@ -189,12 +189,12 @@ Partial Friend Class PrintDialog
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
-            If Spaces > IndiaStateDispCentre Then
-                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, IndiaStateDispCentre)))
+            If Spaces > lineWidthTab Then
+                PrnHead = LTrim(RTrim(Mid(PrnHead, 1, lineWidthTab)))
             End If
-            IndiaStateDispCentre = (136 - Spaces) / 2
+            lineWidthTab = (136 - Spaces) / 2
             Print(1, Chr(18))
-            Print(1, Tab(IndiaStateDispCentre), PrnHead)
+            Print(1, Tab(lineWidthTab), PrnHead)
             CompanyHeadDosGeneralReport = CompanyHeadDosGeneralReport + 1
         End If
     End Function

@@ -95,7 +95,7 @@ Partial Friend Class PrintDialog
         'UPGRADE_WARNING: Dim j was changed from As Short to As Object. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="0EED7F75-8410-4727-A6D5-6E5ED272311C"'
         Dim TR As Object
         Dim k, bfld, buf, d, e, j, str1, f, a, B As Object
-        Dim lineNo As Integer
+        Dim fldLen As Integer
         Dim C1 As String
         Dim C2 As String
         Dim s As String
@@ -145,10 +145,10 @@ Partial Friend Class PrintDialog
                     i = InStr(buf, a, ",")
                     d = Mid$(a, buf, i - buf)
                     buf = i + 1
-                    lineNo = Val(Mid$(a, buf, Len(a) - i))
+                    fldLen = Val(Mid$(a, buf, Len(a) - i))
                     buf = i + 1
                     C2 = ""
-                    C2 = pmsModDos2.ParaMeterValue(s, lineNo)
+                    C2 = pmsModDos2.ParaMeterValue(s, fldLen)
                     ' The dash and line parameters keep their full value. Any other value is cut
                     ' to the length, so "ABCDEFG" with length 3 gives "ABC".
                     If UCase(s) = "DASH" Then
@@ -172,7 +172,7 @@ Partial Friend Class PrintDialog
                                             If UCase(s) = "SDDASH" Then
                                                 C2 = C2
                                             Else
-                                                C2 = VB.Mid(C2, 1, lineNo)
+                                                C2 = VB.Mid(C2, 1, fldLen)
                                             End If
                                         End If
                                     End If
@@ -181,7 +181,7 @@ Partial Friend Class PrintDialog
                         End If
                     End If
                     C1 = ""
-                    C1 = pmsModDos2.TextStyle(C2, d, lineNo)
+                    C1 = pmsModDos2.TextStyle(C2, d, fldLen)
                     ' A column above 0 places the text at that position with TAB. Otherwise it
                     ' follows whatever was printed before.
                     If B > 0 Then

@@ -71,7 +71,7 @@ Err_Renamed:
 
         Dim DefaultPrintMode As Object
         Dim DefaultPrintDestination As Object
-        Dim pServer As Object
+        Dim defCopiesQuery As Object
         Dim J As Object
         Dim GPrintHFlex As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid
         On Error GoTo Err_Renamed
@@ -84,12 +84,12 @@ Err_Renamed:
         ' Rows(0) is read before the Rows.Count check further down. An empty parameter table
         ' raises an error here, and the handler logs it and resumes at the next line.
         printDetination_ = dtparamprinter.Rows(0)("defaultprintdestination")
-        pServer = "Select FieldValue1 FROM parameter2 WHERE FieldName1='defaultprintset'"
+        defCopiesQuery = "Select FieldValue1 FROM parameter2 WHERE FieldName1='defaultprintset'"
         'Building the Recordset
         Dim sqlRecordset As Recordset = New Recordset()
         ' With a static cursor (3), RecordCount reports the real row count, which the test below
         ' depends on.
-        sqlRecordset.Open(pServer, GlobalConnection, 3, LockTypeEnum.adLockUnspecified, -1)
+        sqlRecordset.Open(defCopiesQuery, GlobalConnection, 3, LockTypeEnum.adLockUnspecified, -1)
         If sqlRecordset.RecordCount > 0 AndAlso Not IsDBNull(sqlRecordset.Fields("FieldValue1").Value) AndAlso Len(LTrim(RTrim(sqlRecordset.Fields("FieldValue1").Value))) > 0 Then
             ' A stored 0 is shown as 1. A null or blank value leaves Text4 as it was.
             Text4.Text = IIf(sqlRecordset.Fields("FieldValue1").Value = 0, 1, sqlRecordset.Fields("FieldValue1").Value)
@@ -320,7 +320,7 @@ Err_Renamed:
         Dim Total_Len As Integer
         Dim AvgSize As Object
         Dim P, Q As Object
-        Dim Wkade_Size As Object
+        Dim fixedAndMarkedCols As Object
         Dim ColPrt_Rpt As Object
         Dim WKl, WKlSEL As Object
         Dim ColInc As Object
@@ -349,13 +349,13 @@ Err_Renamed:
             Next P
         ElseIf ColPrt_Rpt = 2 Then
             '<--- Passing GPrintHFlex grid next to form to get Paper Size Coding
-            Wkade_Size = 0
+            fixedAndMarkedCols = 0
             ' Row is moved to 1 in the loops below, so the current row and selection are saved
             ' here and put back at the end of this branch.
             WKl = GPrintHFlex.Row
             WKlSEL = GPrintHFlex.RowSel
             For P = 0 To GPrintHFlex.FixedCols - 1
-                Wkade_Size = Wkade_Size + 1
+                fixedAndMarkedCols = fixedAndMarkedCols + 1
                 AvgSize = GPrintHFlex.ColWidth(P) / 135
                 Total_Len = Total_Len + AvgSize
             Next P
@@ -365,17 +365,17 @@ Err_Renamed:
                 GPrintHFlex.Col = Q
                 ' Only columns whose row-1 cell is painted red are counted in this mode.
                 If GPrintHFlex.CellBackColor = System.Drawing.Color.Red Then
-                    Wkade_Size = Wkade_Size + 1
+                    fixedAndMarkedCols = fixedAndMarkedCols + 1
                     AvgSize = GPrintHFlex.ColWidth(Q) / 135
                     Total_Len = Total_Len + AvgSize
                     ColInc = 1
                 End If
             Next Q
-            ' When no red column exists, every column after the fixed ones is counted. Wkade_Size
-            ' equals FixedCols here, so with 2 fixed columns and 6 in all, columns 2 to 5 are
-            ' added.
+            ' When no red column exists, every column after the fixed ones is counted.
+            ' fixedAndMarkedCols equals FixedCols here, so with 2 fixed columns and 6 in all,
+            ' columns 2 to 5 are added.
             If ColInc = 0 Then
-                For Q = Wkade_Size To GPrintHFlex.Cols - 1
+                For Q = fixedAndMarkedCols To GPrintHFlex.Cols - 1
                     GPrintHFlex.Row = 1
                     GPrintHFlex.Col = Q
                     AvgSize = GPrintHFlex.ColWidth(Q) / 135
@@ -408,7 +408,7 @@ Err_Renamed:
             Next P
         End If
 
-        Wkade_Size = 0
+        fixedAndMarkedCols = 0
         ' Option1 thresholds are up to 80 gives 1, 81 to 132 gives 2, anything larger gives 3.
         ' Option2 thresholds are up to 120 gives 1, 121 to 190 gives 2, and anything larger
         ' returns the width itself, not 3. Callers treat every value other than 1 or 2 as the ">

@@ -21,7 +21,7 @@ Partial Friend Class PrintDialog
         Dim pm1WhRcrd As Object
         Dim sqlWindowCr13 As String = String.Empty
 
-        Dim StartCorieRecordLoad As Object
+        Dim createCloudDefaults As Object
         Dim dtWindowCr13 As New DataTable
         sqlWindowCr13 = "select * from parameter"
         dtWindowCr13 = pmsFillDataTable(sqlWindowCr13, ConnectionString)
@@ -254,7 +254,7 @@ Partial Friend Class PrintDialog
                 Next
             End If
 
-            If StartCorieRecordLoad = True Then
+            If createCloudDefaults = True Then
                 Dim recordno As Integer
                 recordno = lsWhere.ToString.Substring(lsWhere.ToString.LastIndexOf("=") + 1)
                 CreateDefaultBillOnCloudRecords(dtWinPrint, recordno)

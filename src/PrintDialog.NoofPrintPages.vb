@@ -64,7 +64,7 @@ Partial Friend Class PrintDialog
         Dim L_ColRange As Object
         Dim L_VLineStartPos As Object
         Dim L_VLinePosition1 As Object
-        Dim L_ShowRedCell As Object
+        Dim L_ColBands As Object
         Dim L_CellColor As Object
         Dim L_VRed As Object
         Dim L_Col As Integer
@@ -122,10 +122,10 @@ Partial Friend Class PrintDialog
                     L_VLinePosition1 = 0
                     ' Builds a comma-separated list of "start-end" column ranges, one per
                     ' page-wide band.
-                    If L_ShowRedCell = "" Then
-                        L_ShowRedCell = L_ColRange
+                    If L_ColBands = "" Then
+                        L_ColBands = L_ColRange
                     Else
-                        L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
+                        L_ColBands = L_ColBands & "," & L_ColRange
                     End If
                 Else
                     If Val(L_VLinePosition) > Val(L_LinePosition) Then
@@ -134,10 +134,10 @@ Partial Friend Class PrintDialog
                         L_VLineStartPos = L_Col
                         L_VLinePosition = Val(L_CalcColWidth2)
                         L_VLinePosition1 = 0
-                        If L_ShowRedCell = "" Then
-                            L_ShowRedCell = L_ColRange
+                        If L_ColBands = "" Then
+                            L_ColBands = L_ColRange
                         Else
-                            L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
+                            L_ColBands = L_ColBands & "," & L_ColRange
                         End If
                     End If
                 End If
@@ -150,10 +150,10 @@ Partial Friend Class PrintDialog
                         L_VLineStartPos = L_Col + 1
                         L_VLinePosition = 0
                         L_VLinePosition1 = 0
-                        If L_ShowRedCell = "" Then
-                            L_ShowRedCell = L_ColRange
+                        If L_ColBands = "" Then
+                            L_ColBands = L_ColRange
                         Else
-                            L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
+                            L_ColBands = L_ColBands & "," & L_ColRange
                         End If
                     Else
                         If Val(L_VLinePosition) > Val(L_LinePosition) Then
@@ -162,10 +162,10 @@ Partial Friend Class PrintDialog
                             L_VLineStartPos = L_Col
                             L_VLinePosition = Val(L_CalcColWidth2)
                             L_VLinePosition1 = 0
-                            If L_ShowRedCell = "" Then
-                                L_ShowRedCell = L_ColRange
+                            If L_ColBands = "" Then
+                                L_ColBands = L_ColRange
                             Else
-                                L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
+                                L_ColBands = L_ColBands & "," & L_ColRange
                             End If
                         End If
                     End If
@@ -192,10 +192,10 @@ Partial Friend Class PrintDialog
         L_ColRange = Val(L_VLineStartPos) & "-" & Val(L_VLinePrintPos)
         L_VLinePosition = 0
         L_VLinePosition1 = 0
-        If L_ShowRedCell = "" Then
-            L_ShowRedCell = L_ColRange
+        If L_ColBands = "" Then
+            L_ColBands = L_ColRange
         ElseIf Val(L_VLineStartPos) <= Val(L_VLinePrintPos) Then
-            L_ShowRedCell = L_ShowRedCell & "," & L_ColRange
+            L_ColBands = L_ColBands & "," & L_ColRange
         End If
         Dim L_HeaderLineCount As Object, L_PageHeader As Object, L_Header As Object, L_PageLength As Object
         L_HeaderLineCount = 0
@@ -228,19 +228,19 @@ Partial Friend Class PrintDialog
         ' 56.
         L_PageLength = Val(P_PageLength) - Val(L_HeaderLineCount) - Val(L_PageHeader) - 4
         Dim L_ArrDb As Object
-        Dim L_FooterLineCount As Object
+        Dim L_PageCount As Object
         Dim L_DbPrintLineCount As Object
         Dim L_ToPage As Object
         Dim L_ShowRowColor As Object
-        L_ArrDb = Split(L_ShowRedCell, ",")
-        L_FooterLineCount = 0
+        L_ArrDb = Split(L_ColBands, ",")
+        L_PageCount = 0
         L_DbPrintLineCount = 0
         L_ToPage = P_ToPage
         L_ShowRowColor = Split(L_VRed, ",")
         Dim L_TagColStart As Object = L_ColStart
         Dim L_Db As Object
         Dim L_ArrShowRow As Object
-        Dim L_ShowRow2 As Object
+        Dim L_PageLineCount As Object
         Dim L_RowWidth As Object
         Dim L_RowText As Object
         Dim L_SelectedCol As Object
@@ -253,18 +253,18 @@ Partial Friend Class PrintDialog
             L_ArrShowRow = Split(L_ArrDb(L_Db), "-")
             L_ColStart = Val(L_ArrShowRow(0))
             L_ColEnd = Val(L_ArrShowRow(1))
-            L_ShowRow2 = 0
-            L_FooterLineCount = Val(L_FooterLineCount) + 1
+            L_PageLineCount = 0
+            L_PageCount = Val(L_PageCount) + 1
             For L_Col = L_RowStart To L_RowEnd
                 P_Tgt.Col = P_Tgt.FixedCols
                 P_Tgt.Row = L_Col
                 L_RowWidth = 0
                 ' A blue cell in the first non-fixed column adds one extra line for that row.
                 If P_Tgt.CellBackColor = Color.Blue Then
-                    L_ShowRow2 = L_ShowRow2 + 1
-                    If Val(L_ShowRow2) = Val(L_PageLength) Then
-                        L_ShowRow2 = 0
-                        L_FooterLineCount = Val(L_FooterLineCount) + 1
+                    L_PageLineCount = L_PageLineCount + 1
+                    If Val(L_PageLineCount) = Val(L_PageLength) Then
+                        L_PageLineCount = 0
+                        L_PageCount = Val(L_PageCount) + 1
                     End If
                 End If
                 L_RowText = ""
@@ -278,74 +278,74 @@ Partial Friend Class PrintDialog
                         L_SelectedCol = 5 ''Only Selected Column
                     End If
                 Next
-                L_ShowRow2 = L_ShowRow2 + 1
+                L_PageLineCount = L_PageLineCount + 1
                 ' When the line count reaches the page length, another page is counted. The first
                 ' time this happens with page numbers on, one line is taken off the usable length
                 ' for every later page and band.
-                If Val(L_ShowRow2) = Val(L_PageLength) Then
+                If Val(L_PageLineCount) = Val(L_PageLength) Then
                     If Val(P_PageNo) > 0 Then
                         If Val(L_DbPrintLineCount) = 0 Then
                             L_DbPrintLineCount = 5
                             L_PageLength = Val(L_PageLength) - 1
                         End If
                     End If
-                    L_ShowRow2 = 0
-                    L_FooterLineCount = Val(L_FooterLineCount) + 1
+                    L_PageLineCount = 0
+                    L_PageCount = Val(L_PageCount) + 1
                 End If
                 If Val(L_SelectedCol) > 0 And L_ChkPaint > 0 Then
-                    L_ShowRow2 = L_ShowRow2 + 1
-                    If Val(L_ShowRow2) = Val(L_PageLength) Then
+                    L_PageLineCount = L_PageLineCount + 1
+                    If Val(L_PageLineCount) = Val(L_PageLength) Then
                         If Val(P_PageNo) > 0 Then
                             If Val(L_DbPrintLineCount) = 0 Then
                                 L_DbPrintLineCount = 5
                                 L_PageLength = Val(L_PageLength) - 1
                             End If
                         End If
-                        L_ShowRow2 = 0
-                        L_FooterLineCount = Val(L_FooterLineCount) + 1
+                        L_PageLineCount = 0
+                        L_PageCount = Val(L_PageCount) + 1
                     End If
                 End If
                 If Val(P_Hline) > 0 Then
-                    L_ShowRow2 = L_ShowRow2 + 1
-                    If Val(L_ShowRow2) = Val(L_PageLength) Then
+                    L_PageLineCount = L_PageLineCount + 1
+                    If Val(L_PageLineCount) = Val(L_PageLength) Then
                         If Val(P_PageNo) > 0 Then
                             If Val(L_DbPrintLineCount) = 0 Then
                                 L_DbPrintLineCount = 5
                                 L_PageLength = Val(L_PageLength) - 1
                             End If
                         End If
-                        L_ShowRow2 = 0
-                        L_FooterLineCount = Val(L_FooterLineCount) + 1
+                        L_PageLineCount = 0
+                        L_PageCount = Val(L_PageCount) + 1
                     End If
                 End If
                 If Val(P_LineSpacing) > 0 Then
                     ' All P_LineSpacing lines are added at once, and the page test that follows
                     ' checks for equality.
-                    L_ShowRow2 = L_ShowRow2 + Val(P_LineSpacing)
-                    If Val(L_ShowRow2) = Val(L_PageLength) Then
+                    L_PageLineCount = L_PageLineCount + Val(P_LineSpacing)
+                    If Val(L_PageLineCount) = Val(L_PageLength) Then
                         If Val(P_PageNo) > 0 Then
                             If Val(L_DbPrintLineCount) = 0 Then
                                 L_DbPrintLineCount = 5
                                 L_PageLength = Val(L_PageLength) - 1
                             End If
                         End If
-                        L_ShowRow2 = 0
-                        L_FooterLineCount = Val(L_FooterLineCount) + 1
+                        L_PageLineCount = 0
+                        L_PageCount = Val(L_PageCount) + 1
                     End If
                 End If
             Next
             ' Leftover lines need no extra page because the band's first page was already counted
             ' on entry.
-            If Val(L_ShowRow2) > 0 Then
+            If Val(L_PageLineCount) > 0 Then
                 If Val(P_PageNo) > 0 Then
                     If Val(L_DbPrintLineCount) = 0 Then
                         L_DbPrintLineCount = 5
                         L_PageLength = Val(L_PageLength) - 1
                     End If
                 End If
-                L_ShowRow2 = 0
+                L_PageLineCount = 0
             End If
         Next
-        SK_NoofPrintPages = Val(L_FooterLineCount)
+        SK_NoofPrintPages = Val(L_PageCount)
     End Function
 End Class

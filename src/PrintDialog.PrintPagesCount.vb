@@ -11,10 +11,10 @@ Partial Friend Class PrintDialog
     Function PrintPagesCount(ByVal prnDialog As PrintDialog) As Object
         Dim DefPrnValue As Object
         Dim DefPrnUnit As Object
-        Dim DefPrnMode As Object
-        Dim DefPrnCopies As Object
-        Dim DefPrnLnPerPage As Object
-        Dim DefPrnMaxchar As Object
+        Dim compHeadFlag As Object
+        Dim reportHeadFlag As Object
+        Dim pageNoFlag As Object
+        Dim compHeadLines As Object
         Dim DefPrnCpi As Object
         Dim DefPrnLpi As Object
         Dim CompData As Object
@@ -23,11 +23,11 @@ Partial Friend Class PrintDialog
         Dim ArInfo As Object
         Dim GridObj As AxMSHFlexGrid
         Dim DefPrnLnFromTop As Object
-        Dim DefPrnLnBttom As Object
+        Dim vLineFlag As Object
         Dim PagesCount As Object
-        Dim PrintRecords As Long
-        Dim TotalPages As Long
-        Dim ChkMulti As Object
+        Dim fromPage As Long
+        Dim toPage As Long
+        Dim hLineFlag As Object
         Dim MultiGrid As Object
 
         ' A failing line is logged and Resume Next carries on from the following statement, so the
@@ -53,21 +53,21 @@ Partial Friend Class PrintDialog
         End If
 
         If prnDialog.Check1.Checked = True Then
-            DefPrnMode = 1 'form head
+            compHeadFlag = 1 'form head
         Else
-            DefPrnMode = 0
+            compHeadFlag = 0
         End If
         If prnDialog.Check2.Checked = True Then
-            DefPrnCopies = 1
+            reportHeadFlag = 1
         Else
-            DefPrnCopies = 0
+            reportHeadFlag = 0
         End If
         If prnDialog.Check5.Checked = True Then
-            DefPrnLnPerPage = 1
+            pageNoFlag = 1
         Else
-            DefPrnLnPerPage = 0
+            pageNoFlag = 0
         End If
-        DefPrnMaxchar = 4
+        compHeadLines = 4
         DefPrnCpi = 2
 
         DefPrnLnFromTop = 72
@@ -75,14 +75,14 @@ Partial Friend Class PrintDialog
         ' text gives -1.
         DefPrnLpi = Val(prnDialog.ComboBox2.Text) - 1
         If prnDialog.Check7.Checked = True Then
-            DefPrnLnBttom = 1
+            vLineFlag = 1
         Else
-            DefPrnLnBttom = 0
+            vLineFlag = 0
         End If
         If prnDialog.Check8.Checked = True Then
-            ChkMulti = 1
+            hLineFlag = 1
         Else
-            ChkMulti = 0
+            hLineFlag = 0
         End If
         PrintSize = 80
         ' Text2 chooses the width: 11 or more gives 132 columns, anything lower or non-numeric
@@ -95,7 +95,7 @@ Partial Friend Class PrintDialog
         HeadSpace = 0
         ' Header lines count toward the page total only when the form head box is checked.
         ' Otherwise the count is 0.
-        If DefPrnMode = 1 Then
+        If compHeadFlag = 1 Then
             ' The shared recordset must be closed before it is reopened, because opening an open
             ' recordset raises an error.
             If Mytable328.State = 1 Then Mytable328.Close()
@@ -105,13 +105,13 @@ Partial Friend Class PrintDialog
                 ArInfo = Split(CompData, vbCr)
                 ' When every header line ends in vbCr, UBound equals the line count. Three
                 ' terminated lines split into 4 parts, so UBound is 3.
-                DefPrnMaxchar = UBound(ArInfo)
+                compHeadLines = UBound(ArInfo)
             Else
                 ArInfo = Split(CompData, vbCr)
-                DefPrnMaxchar = UBound(ArInfo) - 1
+                compHeadLines = UBound(ArInfo) - 1
             End If
         Else
-            DefPrnMaxchar = 0
+            compHeadLines = 0
         End If
         ' Only 100 and 1000 set MultiGrid. Any MenuDisp not listed here leaves GridObj as Nothing
         ' for the count call.
@@ -128,9 +128,9 @@ Partial Friend Class PrintDialog
         End If
 
         ' Val yields 0 for empty or non-numeric text.
-        PrintRecords = Val(prnDialog.Text6.Text)
-        TotalPages = Val(prnDialog.Text7.Text)
-        PagesCount = SK_NoofPrintPages(GridObj, DefPrnValue, DefPrnUnit, DefPrnMode, DefPrnCopies, DefPrnLnPerPage, DefPrnMaxchar, DefPrnCpi, DefPrnLpi, DefPrnLnFromTop, DefPrnLnBttom, ChkMulti, PrintSize, HeadSpace, PrintRecords, TotalPages, "", Val(prnDialog.Label14.Text), Val(prnDialog.Label15.Text))
+        fromPage = Val(prnDialog.Text6.Text)
+        toPage = Val(prnDialog.Text7.Text)
+        PagesCount = SK_NoofPrintPages(GridObj, DefPrnValue, DefPrnUnit, compHeadFlag, reportHeadFlag, pageNoFlag, compHeadLines, DefPrnCpi, DefPrnLpi, DefPrnLnFromTop, vLineFlag, hLineFlag, PrintSize, HeadSpace, fromPage, toPage, "", Val(prnDialog.Label14.Text), Val(prnDialog.Label15.Text))
         prnDialog.Label10.Text = "Total Pages:"
         prnDialog.Label13.Text = PagesCount
         prnDialog.txttotalnoofpages.Text = prnDialog.Label13.Text

@@ -35,23 +35,23 @@ Partial Friend Class PrintDialog
     Function PrintPagesReport(Optional ByVal frm As Object = Nothing)
         On Error Resume Next
         Dim rStr, gstr, InvAy, I, FilPath, rCompHead
-        Dim PgSize, FtSize, rItalicOnStr, rDefHead, rInvCustDet, strLnSpacing, rDrftFtStr, rLQFtStr, rGstTot, asOrigi, asDuplc
-        PgSize = If(frm.Option1.Checked, 0, 1)
-        FtSize = If(frm.Option3.Checked, 0, If(frm.Option4.Checked, 2, 1))
-        rItalicOnStr = If(frm.Check1.Checked, 1, 0)
-        rDefHead = If(frm.Check2.Checked, 1, 0)
-        rInvCustDet = If(frm.Check5.Checked, 1, 0)
+        Dim normalCondensed, printAreaMode, compHeadFlag, reportHeadFlag, pageNoFlag, strLnSpacing, vLineFlag, hLineFlag, paperColumns, fromPage, toPage
+        normalCondensed = If(frm.Option1.Checked, 0, 1)
+        printAreaMode = If(frm.Option3.Checked, 0, If(frm.Option4.Checked, 2, 1))
+        compHeadFlag = If(frm.Check1.Checked, 1, 0)
+        reportHeadFlag = If(frm.Check2.Checked, 1, 0)
+        pageNoFlag = If(frm.Check5.Checked, 1, 0)
         strLnSpacing = Val(frm.ComboBox2.Text) - 1
-        rDrftFtStr = If(frm.Check7.Checked, 1, 0)
-        rLQFtStr = If(frm.Check8.Checked, 1, 0)
-        rGstTot = If(Val(frm.Text2.Text) >= 11, 132, 80)
-        asOrigi = If(Val(frm.Text6.Text) > 0, CLng(Val(frm.Text6.Text)), 1)
-        asDuplc = If(Val(frm.Text7.Text) > 0 And Val(frm.Text7.Text) <= Val(frm.Label13.Text), CLng(Val(frm.Text7.Text)), 0)
+        vLineFlag = If(frm.Check7.Checked, 1, 0)
+        hLineFlag = If(frm.Check8.Checked, 1, 0)
+        paperColumns = If(Val(frm.Text2.Text) >= 11, 132, 80)
+        fromPage = If(Val(frm.Text6.Text) > 0, CLng(Val(frm.Text6.Text)), 1)
+        toPage = If(Val(frm.Text7.Text) > 0 And Val(frm.Text7.Text) <= Val(frm.Label13.Text), CLng(Val(frm.Text7.Text)), 0)
         If Mytable328.State = ObjectStateEnum.adStateOpen Then Mytable328.Close()
         Mytable328.Open("select * from parameter", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         If Mytable328.Fields("CustomHeadReport").Value = False Then rCompHead = CompanyHeadDosGeneralReportNew(1) Else rCompHead = ""
         If MenuDisp = 100 Or MenuDisp = 1000 Or MenuDisp = 10000 Or MenuDisp = 20000 Then
-            rStr = SK_PrintTextPages(frm.PTempFormforPrint, PgSize, FtSize, rItalicOnStr, rDefHead, rInvCustDet, rCompHead, lblTitle.Text.Replace("&&", "&"), 72, strLnSpacing, rDrftFtStr, rLQFtStr, rGstTot, 0, asOrigi, asDuplc, Chr(27) & "G", Chr(27) & "H", Val(frm.Label14.Text), Val(frm.Label15.Text))
+            rStr = SK_PrintTextPages(frm.PTempFormforPrint, normalCondensed, printAreaMode, compHeadFlag, reportHeadFlag, pageNoFlag, rCompHead, lblTitle.Text.Replace("&&", "&"), 72, strLnSpacing, vLineFlag, hLineFlag, paperColumns, 0, fromPage, toPage, Chr(27) & "G", Chr(27) & "H", Val(frm.Label14.Text), Val(frm.Label15.Text))
         End If
         FilPath = WAreaAppPath & "\OPERATION"
         If Not Directory.Exists(FilPath) Then Directory.CreateDirectory(FilPath)
@@ -66,7 +66,7 @@ Partial Friend Class PrintDialog
             gstr = InvAy(I)
             If Strings.Left(gstr, 3) = "|~|" Then
                 Print(1, TAB(1), Chr(18) & Chr(27) & Chr(71) & LTrim(RTrim(Mid(gstr, 4))) & Chr(27) & Chr(72) & Chr(18))
-            ElseIf PgSize = 0 Then
+            ElseIf normalCondensed = 0 Then
                 Print(1, TAB(1), Chr(18) & gstr & Chr(18))
             Else
                 Print(1, TAB(1), Chr(15) & gstr & Chr(15))

@@ -67,24 +67,24 @@ Partial Friend Class PrintDialog
             End If
         End If
         '///////////////////
-        Dim V_Header, V_FractalHChar, V_AddChar, V_TotalWidth, V_FixLineLen, V_LineLen, V_ColWidth
+        Dim V_Header, V_HeaderSize, V_AddChar, V_TotalWidth, V_FixLineLen, V_LineLen, V_ColWidth
         Dim V_FixLine, V_RXStFix, V_RXEndFix, V_RYStFix, V_RYEndFix, V_RowStart, V_RowEnd, V_ColStart, V_ColEnd, V_ColFix, V_RowCol
         Dim V_ColNo, V_Val, cntr, V_Arcnt, V_LineSpace, V_Clmn, V_Row, V_BlankLine As Integer
-        Dim V_PrintText, V_PrtT20, V_HeadText, V_Sw, V_ContFlag, V_PageLimit, V_TotalPage, V_TotalPageNo, V_ToPageCheck, V_PageNo, v_PageNoStartFrom As Object
-        Dim V_MagentaStr, V_ExtraRedStr, V_ExtraRedSw, V_ColorCyan, V_BlueFlag, V_TextRed, V_TextCol, V_AllRow, V_ColCnt, V_C20, V_Col20 As Object
-        Dim v_Print1, v_Print2, v_Print3, v_Print20, v_rhszLine, v_rhszLine1, V_RHead, V_RHead1, V_RHeadFont, V_RHLine1, V_RHLine2, V_DLine As Object
+        Dim V_PrintText, V_PrtT20, V_HeadText, V_Sw, V_ContFlag, V_PageLimit, V_TotalPage, V_HeadLineCnt, V_ToPageCheck, V_PageNo, v_PageNoStartFrom As Object
+        Dim V_PagesText, V_ExtraRedStr, V_ExtraRedSw, V_ColorCyan, V_BlueFlag, V_TextRed, V_TextCol, V_AllRow, V_ColCnt, V_C20, V_Col20 As Object
+        Dim v_Print1, v_Print2, v_Print3, v_Print20, v_rhszLine, v_rhszLine1, V_RHead, V_RHead1, V_RHeadLines, V_RHLine1, V_RHLine2, V_DLine As Object
         Dim V_Val1, V_Val2, V_Val3, V_Val11, V_LVal, V_TdVal, V_StrLen, V_LenHead, V_LenHeadR, V_SpaceChar, V_FistChr, V_Achar, V_LineSpacing As Object
         Dim RightC, LeftC, V_RightC, V_LeftC, tbl, tbl2 As Object
 
         V_Header = 0
-        V_FractalHChar = 0
+        V_HeaderSize = 0
         ' With a custom heading, captions are centred in HeaderSize characters taken from
         ' distributionparameter instead of the paper width.
         If Mytable328.Fields("CustomHeadReport").Value = True Then
             Dim tbldistributionparameter As New ADODB.Recordset
             tbldistributionparameter.Open("select * from distributionparameter where recordname='" & V_AddChar & "'", GlobalConnection, 3, -1)
             V_Header = 1
-            V_FractalHChar = tbldistributionparameter.Fields("HeaderSize").Value
+            V_HeaderSize = tbldistributionparameter.Fields("HeaderSize").Value
             tbldistributionparameter.Close()
         End If
 
@@ -237,10 +237,10 @@ Partial Friend Class PrintDialog
         End If
         '''''''''''''''''''Check If Page No Printing Or Not'''
 
-        V_TotalPageNo = 0
+        V_HeadLineCnt = 0
         V_PageNo = 0
         If Val(P_PageNo) > 0 And Val(v_PageNoStartFrom) > 0 Then
-            V_TotalPageNo = Val(V_TotalPageNo) + 1
+            V_HeadLineCnt = Val(V_HeadLineCnt) + 1
         End If
         If V_Header = 1 Then
             If Val(P_CHeader) > 0 Then
@@ -254,7 +254,7 @@ Partial Friend Class PrintDialog
                         RightC = 0
                         ' Left padding is half the spare width, rounded down: a 12-character
                         ' caption on 80-character paper gets Fix((80-12)/2) = 34 spaces.
-                        LeftC = Val(V_FractalHChar) - Val(Len(Trim(tbl(cntr))))
+                        LeftC = Val(V_HeaderSize) - Val(Len(Trim(tbl(cntr))))
                         RightC = Val(LeftC) / 2
                         RightC = Fix(Val(RightC))
                         If V_PrtT20 = "" Then
@@ -262,17 +262,17 @@ Partial Friend Class PrintDialog
                         Else
                             V_PrtT20 = V_PrtT20 & "|P|M|S|" & Space(Val(RightC)) & tbl(cntr)
                         End If
-                        V_TotalPageNo = Val(V_TotalPageNo) + 1
+                        V_HeadLineCnt = Val(V_HeadLineCnt) + 1
                     End If
                 Next
                 If V_PrtT20 = "" Then
                     ' A dash rule the full heading width closes the caption block and counts as
                     ' one heading line.
-                    V_PrtT20 = New String("-"c, Val(V_FractalHChar))
+                    V_PrtT20 = New String("-"c, Val(V_HeaderSize))
                 Else
-                    V_PrtT20 = V_PrtT20 & "|P|M|S|" & New String("-"c, Val(V_FractalHChar))
+                    V_PrtT20 = V_PrtT20 & "|P|M|S|" & New String("-"c, Val(V_HeaderSize))
                 End If
-                V_TotalPageNo = Val(V_TotalPageNo) + 1
+                V_HeadLineCnt = Val(V_HeadLineCnt) + 1
             End If
         Else
             If Val(P_CHeader) > 0 Then
@@ -291,7 +291,7 @@ Partial Friend Class PrintDialog
                         Else
                             V_PrtT20 = V_PrtT20 & "|P|M|S|" & Space(Val(RightC)) & tbl(cntr)
                         End If
-                        V_TotalPageNo = Val(V_TotalPageNo) + 1
+                        V_HeadLineCnt = Val(V_HeadLineCnt) + 1
                     End If
                 Next
                 If V_PrtT20 = "" Then
@@ -299,21 +299,21 @@ Partial Friend Class PrintDialog
                 Else
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & New String("-"c, Val(V_PaperWidth))
                 End If
-                V_TotalPageNo = Val(V_TotalPageNo) + 1
+                V_HeadLineCnt = Val(V_HeadLineCnt) + 1
             End If
         End If
         ' Putting Right Header
         If V_Header = 1 Then
             If Val(P_RHeader) > 0 Then
-                If Len(P_RHeaderText) > Val(V_FractalHChar) Then
-                    V_RHead = Mid(P_RHeaderText, 1, Val(V_FractalHChar))
+                If Len(P_RHeaderText) > Val(V_HeaderSize) Then
+                    V_RHead = Mid(P_RHeaderText, 1, Val(V_HeaderSize))
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHead
-                    V_RHead1 = Mid(P_RHeaderText, Val(V_FractalHChar) + 1, Val(V_FractalHChar))
+                    V_RHead1 = Mid(P_RHeaderText, Val(V_HeaderSize) + 1, Val(V_HeaderSize))
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHead1
-                    V_TotalPageNo = Val(V_TotalPageNo) + 2
+                    V_HeadLineCnt = Val(V_HeadLineCnt) + 2
                 Else
                     V_PrtT20 = V_PrtT20 & "|P|M|S|" & P_RHeaderText
-                    V_TotalPageNo = Val(V_TotalPageNo) + 1
+                    V_HeadLineCnt = Val(V_HeadLineCnt) + 1
                 End If
             End If
         Else
@@ -355,8 +355,8 @@ Partial Friend Class PrintDialog
                     V_RHLine1 = "|~|" & V_RHLine1
                     V_RHLine2 = "|~|" & V_RHLine2
 
-                    V_RHeadFont = LTrim(RTrim(V_RHLine1)) & "|P|M|S|" & LTrim(RTrim(V_RHLine2))
-                    V_TotalPageNo = Val(V_TotalPageNo) + 2
+                    V_RHeadLines = LTrim(RTrim(V_RHLine1)) & "|P|M|S|" & LTrim(RTrim(V_RHLine2))
+                    V_HeadLineCnt = Val(V_HeadLineCnt) + 2
                 Else
                     V_LeftC = 0
                     V_RightC = 0
@@ -367,13 +367,13 @@ Partial Friend Class PrintDialog
                     V_SpaceChar = Val(V_LeftC) - Val(V_RightC)
                     P_RHeaderText = Space(Val(V_RightC)) & P_RHeaderText
                     P_RHeaderText = "|~|" & P_RHeaderText
-                    V_RHeadFont = P_RHeaderText
-                    V_TotalPageNo = Val(V_TotalPageNo) + 1
+                    V_RHeadLines = P_RHeaderText
+                    V_HeadLineCnt = Val(V_HeadLineCnt) + 1
                 End If
                 If V_PrtT20 = "" Then
-                    V_PrtT20 = V_RHeadFont
+                    V_PrtT20 = V_RHeadLines
                 Else
-                    V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHeadFont
+                    V_PrtT20 = V_PrtT20 & "|P|M|S|" & V_RHeadLines
                 End If
             End If
         End If
@@ -383,7 +383,7 @@ Partial Friend Class PrintDialog
         Else
             V_PrtT20 = V_PrtT20 & "|P|M|S|" & Space(10)
         End If
-        V_TotalPageNo = Val(V_TotalPageNo) + 1
+        V_HeadLineCnt = Val(V_HeadLineCnt) + 1
         'For Cyan Color Purpose
         V_ColorCyan = 0
         ' The first row from 1 whose column-0 text is cyan ends a multi-row column header. Rows 0
@@ -399,7 +399,7 @@ Partial Friend Class PrintDialog
             End If
         Next
         If V_ColorCyan > 0 Then
-            V_TotalPageNo = Val(V_TotalPageNo) + V_ColorCyan
+            V_HeadLineCnt = Val(V_HeadLineCnt) + V_ColorCyan
         End If
         'End Cyan
 
@@ -410,7 +410,7 @@ Partial Friend Class PrintDialog
         ' page-number line, minus 4. Example: length 72, two captions, the rule, one right-header
         ' line and the spacer (5), page numbers on and v_PageNoStartFrom not above zero: 72 - 5 -
         ' 1 - 4 = 62.
-        V_PageLimit = Val(P_PageLength) - Val(V_TotalPageNo) - Val(V_PageNo) - 4
+        V_PageLimit = Val(P_PageLength) - Val(V_HeadLineCnt) - Val(V_PageNo) - 4
         V_LineSpace = 0
         ' Prebuilds P_LineSpacing blank lines, used after each row when vertical lines are off.
         Do Until V_LineSpace >= Val(P_LineSpacing)
@@ -590,10 +590,10 @@ Partial Friend Class PrintDialog
                         ' Pages outside the range are still built and counted, so page numbers
                         ' stay the same whatever range is asked for; only in-range pages are kept.
                         If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                            If V_MagentaStr = "" Then
-                                V_MagentaStr = V_PrintText
+                            If V_PagesText = "" Then
+                                V_PagesText = V_PrintText
                             Else
-                                V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                                V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                             End If
                         End If
                         V_Sw = 0
@@ -730,10 +730,10 @@ Partial Friend Class PrintDialog
                     End If
                     V_PrintText = V_PrintText & "|P|M|S|" & Space(10) & "|P|M|S|" & Space(10)
                     If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                        If V_MagentaStr = "" Then
-                            V_MagentaStr = V_PrintText
+                        If V_PagesText = "" Then
+                            V_PagesText = V_PrintText
                         Else
-                            V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                            V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                         End If
                     End If
                     V_PrintText = ""
@@ -778,10 +778,10 @@ Partial Friend Class PrintDialog
                         End If
                         V_PrintText = V_PrintText & "|P|M|S|" & Space(10) & "|P|M|S|" & Space(10)
                         If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                            If V_MagentaStr = "" Then
-                                V_MagentaStr = V_PrintText
+                            If V_PagesText = "" Then
+                                V_PagesText = V_PrintText
                             Else
-                                V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                                V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                             End If
                         End If
                         V_PrintText = ""
@@ -826,10 +826,10 @@ Partial Friend Class PrintDialog
                         End If
                         V_PrintText = V_PrintText & "|P|M|S|" & Space(10) & "|P|M|S|" & Space(10)
                         If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                            If V_MagentaStr = "" Then
-                                V_MagentaStr = V_PrintText
+                            If V_PagesText = "" Then
+                                V_PagesText = V_PrintText
                             Else
-                                V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                                V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                             End If
                         End If
                         V_PrintText = ""
@@ -889,10 +889,10 @@ Partial Friend Class PrintDialog
                         End If
                         V_PrintText = V_PrintText & "|P|M|S|" & Space(10) & "|P|M|S|" & Space(10)
                         If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                            If V_MagentaStr = "" Then
-                                V_MagentaStr = V_PrintText
+                            If V_PagesText = "" Then
+                                V_PagesText = V_PrintText
                             Else
-                                V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                                V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                             End If
                         End If
                         V_PrintText = ""
@@ -911,7 +911,7 @@ Partial Friend Class PrintDialog
             If Val(V_Sw) > 0 Then
 
                 If V_Header = 1 Then
-                    V_PrintText = V_PrintText & "|P|M|S|" & New String("-"c, Val(V_FractalHChar))
+                    V_PrintText = V_PrintText & "|P|M|S|" & New String("-"c, Val(V_HeaderSize))
                 Else
                     V_PrintText = V_PrintText & "|P|M|S|" & New String("-"c, Val(V_PaperWidth))
                 End If
@@ -960,10 +960,10 @@ Partial Friend Class PrintDialog
                 End If
                 V_PrintText = V_PrintText & "|P|M|S|" & Space(10)
                 If Val(V_TotalPage) >= Val(P_FromPage) And Val(V_TotalPage) <= Val(P_ToPage) Then
-                    If V_MagentaStr = "" Then
-                        V_MagentaStr = V_PrintText
+                    If V_PagesText = "" Then
+                        V_PagesText = V_PrintText
                     Else
-                        V_MagentaStr = V_MagentaStr & "|P|M|S|" & V_PrintText
+                        V_PagesText = V_PagesText & "|P|M|S|" & V_PrintText
                     End If
                 End If
                 V_PrintText = ""
@@ -973,7 +973,7 @@ Partial Friend Class PrintDialog
         Next
 
         ' The string is empty when no page fell in the requested range.
-        SK_PrintTextPages = V_MagentaStr
+        SK_PrintTextPages = V_PagesText
     End Function
 #End Region
 

@@ -27,10 +27,10 @@ Partial Friend Class PrintDialog
         Dim SK_ENV_HEADERSIZE As Object
         SK_ENV_HEADERON = 0
         SK_ENV_HEADERSIZE = 0
-        Dim ShortName, StrQr As Object
-        Dim M_Char As Object
+        Dim Col_Range, StrQr As Object
+        Dim Col_RangeList As Object
         Dim SubCnt As Integer
-        Dim From_Col, To_Col, From_Col_G As Object
+        Dim End_Col, Col_Cnt, From_Col_G As Object
         Dim P_RowCur, P_RowEnd, P_ColStart, P_ColEnd, P_AllCol As Object
         ' A custom header width comes from the HeaderSize field, and centring then uses that width
         ' instead of P_CharPerLine.
@@ -112,15 +112,15 @@ Partial Friend Class PrintDialog
                 ' line width. With fractional widths this equality seldom holds, so most groups
                 ' end through the "greater than" branch below.
                 If Val(SK_ENV_COLWIDTH) = Val(P_CharPerLine) Then
-                    From_Col = SubCnt
-                    ShortName = Val(From_Col_G) & "-" & Val(From_Col)
+                    End_Col = SubCnt
+                    Col_Range = Val(From_Col_G) & "-" & Val(End_Col)
                     From_Col_G = SubCnt + 1
                     SK_ENV_COLWIDTH = 0
-                    To_Col = 0
-                    If M_Char = "" Then
-                        M_Char = ShortName
+                    Col_Cnt = 0
+                    If Col_RangeList = "" Then
+                        Col_RangeList = Col_Range
                     Else
-                        M_Char = M_Char & "," & ShortName
+                        Col_RangeList = Col_RangeList & "," & Col_Range
                     End If
                 Else
                     ' When the width overflows, the group ends at the previous column and this
@@ -128,41 +128,41 @@ Partial Friend Class PrintDialog
                     ' characters with three 30-character columns, the third column makes 90 > 80,
                     ' so "0-1" is stored and the count restarts at 30.
                     If Val(SK_ENV_COLWIDTH) > Val(P_CharPerLine) Then
-                        From_Col = SubCnt - 1
-                        ShortName = Val(From_Col_G) & "-" & Val(From_Col)
+                        End_Col = SubCnt - 1
+                        Col_Range = Val(From_Col_G) & "-" & Val(End_Col)
                         From_Col_G = SubCnt
                         SK_ENV_COLWIDTH = Val(SK_ENV_COLCHAR)
-                        To_Col = 0
-                        If M_Char = "" Then
-                            M_Char = ShortName
+                        Col_Cnt = 0
+                        If Col_RangeList = "" Then
+                            Col_RangeList = Col_Range
                         Else
-                            M_Char = M_Char & "," & ShortName
+                            Col_RangeList = Col_RangeList & "," & Col_Range
                         End If
                     End If
                 End If
                 If Val(P_VLine) > 0 Then
                     If Val(SK_ENV_COLWIDTH) = Val(P_CharPerLine) Then
-                        From_Col = SubCnt
-                        ShortName = Val(From_Col_G) & "-" & Val(From_Col)
+                        End_Col = SubCnt
+                        Col_Range = Val(From_Col_G) & "-" & Val(End_Col)
                         From_Col_G = SubCnt + 1
                         SK_ENV_COLWIDTH = 0
-                        To_Col = 0
-                        If M_Char = "" Then
-                            M_Char = ShortName
+                        Col_Cnt = 0
+                        If Col_RangeList = "" Then
+                            Col_RangeList = Col_Range
                         Else
-                            M_Char = M_Char & "," & ShortName
+                            Col_RangeList = Col_RangeList & "," & Col_Range
                         End If
                     Else
                         If Val(SK_ENV_COLWIDTH) > Val(P_CharPerLine) Then
-                            From_Col = SubCnt - 1
-                            ShortName = Val(From_Col_G) & "-" & Val(From_Col)
+                            End_Col = SubCnt - 1
+                            Col_Range = Val(From_Col_G) & "-" & Val(End_Col)
                             From_Col_G = SubCnt
                             SK_ENV_COLWIDTH = Val(SK_ENV_COLCHAR)
-                            To_Col = 0
-                            If M_Char = "" Then
-                                M_Char = ShortName
+                            Col_Cnt = 0
+                            If Col_RangeList = "" Then
+                                Col_RangeList = Col_Range
                             Else
-                                M_Char = M_Char & "," & ShortName
+                                Col_RangeList = Col_RangeList & "," & Col_Range
                             End If
                         End If
                     End If
@@ -184,18 +184,18 @@ Partial Friend Class PrintDialog
             Else
                 SK_ENV_PRECOLTXT = SK_ENV_PRECOLTXT & "," & SK_ENV_CURCOLTXT
             End If
-            To_Col = To_Col + 1
+            Col_Cnt = Col_Cnt + 1
         Next SubCnt
         ' When the For loop ends, SubCnt is one past P_ColEnd, so the last open group is closed at
         ' P_ColEnd itself.
-        From_Col = SubCnt - 1
-        ShortName = Val(From_Col_G) & "-" & Val(From_Col)
+        End_Col = SubCnt - 1
+        Col_Range = Val(From_Col_G) & "-" & Val(End_Col)
         SK_ENV_COLWIDTH = 0
-        To_Col = 0
-        If M_Char = "" Then
-            M_Char = ShortName
+        Col_Cnt = 0
+        If Col_RangeList = "" Then
+            Col_RangeList = Col_Range
         Else
-            M_Char = M_Char & "," & ShortName
+            Col_RangeList = Col_RangeList & "," & Col_Range
         End If
         Dim SK_ENV_STARTROW, SK_ENV_TOTALROW As Object
         Dim SK_ENV_ADDEDCOLNU As Object
@@ -398,7 +398,7 @@ Partial Friend Class PrintDialog
         Dim SK_ENV_ADDEDCOLNUP, SK_ENV_CHARDIV, SK_ENV_DATACELLP, SK_ENV_STCPHEADBLNKCNT, SK_ENV_VLINESPACE, SK_ENV_BLANKLOOPS As Object
         ' Each entry has the form "first-last" in grid column numbers and becomes one set of
         ' pages. Page numbers run on across groups.
-        SK_ENV_ADDEDCOL = Split(M_Char, ",")
+        SK_ENV_ADDEDCOL = Split(Col_RangeList, ",")
         SK_ENV_ROWCOUNTGOODADD = 0
         SK_ENV_CONTDROW = 0
         SK_ENV_TOPAGESET = P_ToPage

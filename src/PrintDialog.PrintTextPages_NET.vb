@@ -16,12 +16,12 @@ Partial Friend Class PrintDialog
         Dim SK_ColStrWdth As Object
         Dim SK_CustHdng, CustomHdSize, SK_DistrPrintID As Object
         Dim SK_Row1, SK_Row2, SK_Col1, SK_Col2, SK_CustCol, SK_ColStrLen As Object
-        Dim SK_ColLen, SK_CalColwd, SK_Colstrl, SK_Colend, SK_Col_No, SK_Colstart, SK_Union, SK_TotCol_NO, SK_CalColorPos, SK_CalColor As Object
+        Dim SK_ColLen, SK_CalColwd, SK_Colstrl, SK_Colend, SK_Col_No, SK_Colstart, SK_ColCnt, SK_TotCol_NO, SK_CalColorPos, SK_CalColor As Object
         Dim SK_CurLine, SK_LineCnt, SK_K As Object
-        Dim SK_CustomHeader, SK_YYLen, SK_TmpSpaces, SK_InitSpace, SK_HdrString As Object
+        Dim SK_CustomHeader, SK_NoSpaceTxt, SK_TmpSpaces, SK_InitSpace, SK_HdrString As Object
         Dim SK_RightHeaderString, SK_RightHeaderString1, SK_RightHeaderLeft, SK_ArrayCol, SK_Hdrstring1, SK_Spaces, SK_StrSpace, SK_Spaces2, SK_lenoftxt, SK_ReturnStr1 As Object
-        Dim SK_EditBaseGridSelRow, SK_i, SK_PageLen, SK_BlankStr As Object
-        Dim SK_TabArray, SK_PageNo, SK_ContdSet, SK_AllColsVal, SK_ColHeadVal, SK_ColStr As Object
+        Dim SK_CyanRow, SK_i, SK_PageLen, SK_BlankStr As Object
+        Dim SK_TabArray, SK_PageNo, SK_ContdSet, SK_ToPageSet, SK_ColHeadVal, SK_ColStr As Object
         Dim SK_CalRow, SK_ColHead2, SK_Colhead3, SK_Linestr, SK_UnderLine, SK_Colhead4, SK_Row As Object
         Dim SK_CalColVal, SK_CalColVal1, SK_ColTxt, SK_CalCol, SK_Contd, SK_CntdLen As Object
         Dim SK_ColHead1, SK_ExTotCol, SK_SelRedStr, SK_Hlinestr, SK_FVal, SK_Colhead5, SK_NoOfCol_Wdth, SK_Chk, SK_TotRows As Object
@@ -146,7 +146,7 @@ Partial Friend Class PrintDialog
                     SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
                     SK_Colstart = i + 1
                     SK_Colstrl = 0
-                    SK_Union = 0
+                    SK_ColCnt = 0
                     If SK_TotCol_NO = "" Then
                         SK_TotCol_NO = SK_Col_No
                     Else
@@ -158,7 +158,7 @@ Partial Friend Class PrintDialog
                         SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
                         SK_Colstart = i
                         SK_Colstrl = Val(SK_CalColwd)
-                        SK_Union = 0
+                        SK_ColCnt = 0
                         If SK_TotCol_NO = "" Then
                             SK_TotCol_NO = SK_Col_No
                         Else
@@ -172,7 +172,7 @@ Partial Friend Class PrintDialog
                         SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
                         SK_Colstart = i + 1
                         SK_Colstrl = 0
-                        SK_Union = 0
+                        SK_ColCnt = 0
                         If SK_TotCol_NO = "" Then
                             SK_TotCol_NO = SK_Col_No
                         Else
@@ -184,7 +184,7 @@ Partial Friend Class PrintDialog
                             SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
                             SK_Colstart = i
                             SK_Colstrl = Val(SK_CalColwd)
-                            SK_Union = 0
+                            SK_ColCnt = 0
                             If SK_TotCol_NO = "" Then
                                 SK_TotCol_NO = SK_Col_No
                             Else
@@ -208,14 +208,14 @@ Partial Friend Class PrintDialog
             Else
                 SK_CalColor = SK_CalColor & "," & SK_CalColorPos
             End If
-            SK_Union = SK_Union + 1
+            SK_ColCnt = SK_ColCnt + 1
         Next i
 
         ' A finished For leaves i one past SK_Col2, so the last set always ends at SK_Col2. With
         ' no earlier break the result is one set from SK_Col1 to SK_Col2.
         SK_Colend = i - 1
         SK_Col_No = Val(SK_Colstart) & "-" & Val(SK_Colend)
-        SK_Colstrl = 0 : SK_Union = 0
+        SK_Colstrl = 0 : SK_ColCnt = 0
         If SK_TotCol_NO = "" Then
             SK_TotCol_NO = SK_Col_No
         Else
@@ -234,9 +234,9 @@ Partial Friend Class PrintDialog
                 ' 2 = 14.5, and Fix makes it 14 spaces.
                 SK_CustomHeader = Split(P_CHeaderText, vbCr)
                 For i = LBound(SK_CustomHeader) To UBound(SK_CustomHeader)
-                    SK_YYLen = Replace(SK_CustomHeader(i), " ", "")
-                    If Len(SK_YYLen) > 0 Then
-                        SK_CustomHeader(i) = SK_YYLen
+                    SK_NoSpaceTxt = Replace(SK_CustomHeader(i), " ", "")
+                    If Len(SK_NoSpaceTxt) > 0 Then
+                        SK_CustomHeader(i) = SK_NoSpaceTxt
                         SK_TmpSpaces = 0 : SK_InitSpace = 0
                         'INSERT SPACES S THAT ITS IN CENTRE
                         SK_TmpSpaces = Val(CustomHdSize) - Val(Len(Trim(SK_CustomHeader(i))))
@@ -369,17 +369,17 @@ Partial Friend Class PrintDialog
         End If
         SK_CurLine = Val(SK_CurLine) + 1
 
-        SK_EditBaseGridSelRow = 0
+        SK_CyanRow = 0
         For SK_i = 1 To P_Tgt.Rows.Count - 1
             ' A cyan cell in column 0, searched from row 1, marks the last heading row. The first
             ' match wins, and the rows up to it count as header lines.
             If P_Tgt.Item(0, SK_i).Style.BackColor = Color.Cyan Then
-                SK_EditBaseGridSelRow = SK_i
+                SK_CyanRow = SK_i
                 Exit For
             End If
         Next SK_i
         ' The heading rows take their share of the page as header lines.
-        If SK_EditBaseGridSelRow > 0 Then SK_CurLine = Val(SK_CurLine) + SK_EditBaseGridSelRow
+        If SK_CyanRow > 0 Then SK_CurLine = Val(SK_CurLine) + SK_CyanRow
         ' The page number line is reserved in the count.
         If Val(P_PageNo) > 0 Then SK_LineCnt = Val(SK_LineCnt) + 1
         ' Body lines per page are the page length minus every header line counted so far, the page
@@ -403,10 +403,10 @@ Partial Friend Class PrintDialog
         SK_TabArray = Split(SK_TotCol_NO, ",")
         SK_PageNo = 0
         SK_ContdSet = 0
-        ' SK_AllColsVal keeps the caller's last page. When it is 0, P_ToPage is kept one ahead of
+        ' SK_ToPageSet keeps the caller's last page. When it is 0, P_ToPage is kept one ahead of
         ' the current page, so every page is added and every page but the last of the last column
         ' set says "Contd...".
-        SK_AllColsVal = P_ToPage
+        SK_ToPageSet = P_ToPage
         SK_ColHeadVal = Split(SK_CalColor, ",")
 
         For SK_K = LBound(SK_TabArray) To UBound(SK_TabArray)
@@ -421,21 +421,21 @@ Partial Friend Class PrintDialog
             SK_Linestr = ""
             SK_UnderLine = ""
             SK_Colhead4 = ""
-            If Val(SK_AllColsVal) = 0 Then
+            If Val(SK_ToPageSet) = 0 Then
                 P_ToPage = Val(SK_PageNo) + 1
             End If
             ' This gives the same heading row as the search before the loop, since the grid is not
             ' changed in between.
-            SK_EditBaseGridSelRow = 0
+            SK_CyanRow = 0
             For SK_i = 1 To P_Tgt.Rows.Count - 1
                 If P_Tgt.Item(0, SK_i).Style.BackColor = Color.Cyan Then
-                    SK_EditBaseGridSelRow = SK_i
+                    SK_CyanRow = SK_i
                     Exit For
                 End If
             Next SK_i
 
             '---- column headings
-            For SK_Row = 0 To SK_EditBaseGridSelRow
+            For SK_Row = 0 To SK_CyanRow
                 SK_UnderLine = ""
                 SK_Linestr = ""
                 For i = SK_Col1 To SK_Col2
@@ -514,7 +514,7 @@ Partial Friend Class PrintDialog
             SK_Colhead3 = SK_Colhead3 & SK_UnderLine
 
             '---- data rows
-            For i = SK_Row1 + SK_EditBaseGridSelRow To SK_Row2
+            For i = SK_Row1 + SK_CyanRow To SK_Row2
                 SK_CalCol = 0
                 ' Blue in column 0 puts a blank line before the row, and that line counts toward
                 ' the page.
@@ -575,7 +575,7 @@ Partial Friend Class PrintDialog
                         SK_CalRow = 0
                         SK_PageNo = Val(SK_PageNo) + 1
                         SK_ColHead2 = ""
-                        If Val(SK_AllColsVal) = 0 Then
+                        If Val(SK_ToPageSet) = 0 Then
                             P_ToPage = Val(SK_PageNo) + 1
                         End If
                     End If
@@ -695,7 +695,7 @@ Partial Friend Class PrintDialog
                     SK_ColHead2 = ""
                     SK_CalRow = 0
                     SK_PageNo = Val(SK_PageNo) + 1
-                    If Val(SK_AllColsVal) = 0 Then
+                    If Val(SK_ToPageSet) = 0 Then
                         P_ToPage = Val(SK_PageNo) + 1
                     End If
                 End If
@@ -743,7 +743,7 @@ Partial Friend Class PrintDialog
                         SK_ColHead2 = ""
                         SK_CalRow = 0
                         SK_PageNo = Val(SK_PageNo) + 1
-                        If Val(SK_AllColsVal) = 0 Then
+                        If Val(SK_ToPageSet) = 0 Then
                             P_ToPage = Val(SK_PageNo) + 1
                         End If
                     End If
@@ -792,7 +792,7 @@ Partial Friend Class PrintDialog
                         SK_ColHead2 = ""
                         SK_CalRow = 0
                         SK_PageNo = Val(SK_PageNo) + 1
-                        If Val(SK_AllColsVal) = 0 Then
+                        If Val(SK_ToPageSet) = 0 Then
                             P_ToPage = Val(SK_PageNo) + 1
                         End If
                     End If
@@ -856,7 +856,7 @@ Partial Friend Class PrintDialog
                         SK_ColHead2 = ""
                         SK_CalRow = 0
                         SK_PageNo = Val(SK_PageNo) + 1
-                        If Val(SK_AllColsVal) = 0 Then
+                        If Val(SK_ToPageSet) = 0 Then
                             P_ToPage = Val(SK_PageNo) + 1
                         End If
                     End If
