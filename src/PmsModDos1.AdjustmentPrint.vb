@@ -82,9 +82,9 @@ Partial Module PmsModDos1
     Public Function SaleAdjustmentPrint(ByRef MyTempSale As ADODB.Recordset)
         On Error Resume Next
         Dim MyRec, MyRec1 As New Recordset
-        Dim NoRec, ProcessLooper1 As Object
+        Dim NoRec, AdjLineCount As Object
 
-        ProcessLooper1 = 0
+        AdjLineCount = 0
         If MyTempSale.Fields("adjustment").Value <> 0 Then
             MyRec1.Open("select adjustvalue.* from adjustvalue where fromno ='" & Replace(MyTempSale.Fields("invno").Value & "", "'", "''") & "' and type = 1", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             If MyRec1.RecordCount > 0 Then
@@ -94,8 +94,8 @@ Partial Module PmsModDos1
                         If MyRec.State = 1 Then MyRec.Close()
                         MyRec.Open("select * from credit where creditno='" & Replace(MyRec1.Fields("tono").Value & "", "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
                         Print(1, TAB(1), Chr(15))
-                        ' ProcessLooper1 counts the adjustment lines written.
-                        ProcessLooper1 = ProcessLooper1 + 1
+                        ' AdjLineCount counts the adjustment lines written.
+                        AdjLineCount = AdjLineCount + 1
                         PrintLine(1, "[#]C.Note No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("creditdate").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("gross").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
                     Else
                         If MyRec.State = 1 Then MyRec.Close()
@@ -105,7 +105,7 @@ Partial Module PmsModDos1
                         ' Unlike the credit-note branch, nothing is printed when no
                         ' opening-balance row matches.
                         If NoRec > 0 Then
-                            ProcessLooper1 = ProcessLooper1 + 1
+                            AdjLineCount = AdjLineCount + 1
                             Print(1, TAB(1), Chr(15))
                             PrintLine(1, "[#]Op.C/N No.:" & Trim(MyRec1.Fields("tono").Value) & " Dt.:" & Format(MyRec.Fields("date").Value, "dd/MM/yy") & " Total:" & Format(Trim(MyRec.Fields("cramount").Value), "########0.00") & " Adj.Amt.:" & Format(Trim(MyRec1.Fields("amount").Value), "#######0.00"))
                         End If
@@ -126,7 +126,7 @@ Partial Module PmsModDos1
                         MyRec.MoveFirst()
                         While Not MyRec.EOF
                             Print(1, TAB(1), Chr(15))
-                            ProcessLooper1 = ProcessLooper1 + 1
+                            AdjLineCount = AdjLineCount + 1
                             Print(1, TAB(1), "[#] M.Receipt No.:" & MyRec1.Fields("tono").Value & "  " & "Dt.:" & Format(MyRec.Fields("mdate").Value, "dd/MM/yy") & "  " & "Total :" & Format(MyRec.Fields("cramount").Value, "########0.00") & "  " & "Adj. Amount :" & Format(MyRec1.Fields("amount").Value, "#######0.00"))
                             MyRec.MoveNext()
                         End While

@@ -21,13 +21,13 @@ Partial Module PmsModDos1
                 If Len(C4) > 0 Then
                     ci1 = InStr(C4, ":")
                     If ci1 > 0 Then
-                        Dim plz1, plz2 As Object, plz3 As String
-                        plz1 = Mid(C4, 1, ci1 - 1)
-                        plz2 = Mid(C4, ci1 + 1)
+                        Dim ParaLeft, ParaRight As Object, ParaKey As String
+                        ParaLeft = Mid(C4, 1, ci1 - 1)
+                        ParaRight = Mid(C4, ci1 + 1)
                         ' An operand written as "a:b" inside a pair of "!" is turned into the
                         ' lookup key "a->b" and read from the sale record.
-                        plz3 = plz1 + "->" + plz2
-                        cc1 = ParaMeterValue(plz3, 20, MyTempSale)
+                        ParaKey = ParaLeft + "->" + ParaRight
+                        cc1 = ParaMeterValue(ParaKey, 20, MyTempSale)
                         cc2 = cc1
                     Else
                         cc2 = C4

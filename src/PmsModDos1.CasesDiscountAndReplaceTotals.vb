@@ -16,7 +16,7 @@ Partial Module PmsModDos1
 		On Error Resume Next
 		Dim X As Object
 		Dim y As Object
-		Dim Some As Object
+		Dim LineCases As Object
 		Dim CaseCount As Object
 		Dim Remainder As Object
 		Dim InvNo As Object
@@ -31,7 +31,7 @@ Partial Module PmsModDos1
 
 		If MyRecordSet5.RecordCount > 0 Then
 			MyRecordSet5.MoveFirst()
-			Some = 0
+			LineCases = 0
 			While MyRecordSet5.EOF = False
 				X = MyRecordSet5.Fields("pno1").Value
 				' Opening a recordset that is already open raises an error, so the previous
@@ -47,18 +47,18 @@ Partial Module PmsModDos1
 					' noofcase divides them exactly, the quotient is the case count. Otherwise Int
 					' drops the part case, so 25 units at 12 per case count as 2.
 					If (MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) / y = Int((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) / y) Then
-						Some = Format((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) / y, "########0")
+						LineCases = Format((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) / y, "########0")
 					Else
 						CaseCount = Int((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) / y)
 						Remainder = (MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) Mod y
-						Some = CaseCount
+						LineCases = CaseCount
 					End If
 				Else
 					' A negative noofcase is used as a multiplier instead of a divisor, so 10
 					' units with noofcase -3 add 30.00 to the total.
-					Some = Format((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) * (y * -1), "########0.00")
+					LineCases = Format((MyRecordSet5.Fields("quantity").Value + MyRecordSet5.Fields("freequantity").Value + MyRecordSet5.Fields("repqty").Value) * (y * -1), "########0.00")
 				End If
-				MyTotal = MyTotal + Some
+				MyTotal = MyTotal + LineCases
 				MyRecordSet5.MoveNext()
 			End While
 		End If

@@ -16,7 +16,7 @@ Partial Module PmsModDos1
         Dim hR As Object
         Dim tq, fq As Object
         Dim qty As Object
-        Dim Rate, Amount, pack, taxtype As Object
+        Dim Rate, LineMrp, pack, taxtype As Object
         Dim Expdate, thclass, st As Object
         Dim productcode As Object
         Dim productname As Object
@@ -266,7 +266,7 @@ Partial Module PmsModDos1
                 pack = RsProduct.Fields("pack1").Value
                 PackShort = RsProduct.Fields("pack2").Value
                 Rate = RS.Fields("rate1").Value
-                Amount = RS.Fields("mrp").Value
+                LineMrp = RS.Fields("mrp").Value
                 ' Packing shows pack1 alone when pack2 is 0, pack2 alone when pack1 is 0, or both
                 ' joined by "x". For example, 10 and 15 with unit "TABLETS" give "10x15TAB". When
                 ' the pack option is off, packk is never set here.
@@ -279,7 +279,7 @@ Partial Module PmsModDos1
                         packk = LTrim(RTrim(Str(pack))) & "x" & LTrim(RTrim(Str(PackShort))) & Mid(st, 1, 3)
                     End If
                 End If
-                Qty_Renamed.Value = RSet(Format(Amount, "######0.00"), Len(Qty_Renamed.Value))
+                Qty_Renamed.Value = RSet(Format(LineMrp, "######0.00"), Len(Qty_Renamed.Value))
                 ' Str puts a leading space before positive numbers, hence the trims.
                 qty = LTrim(RTrim(Str(RS.Fields("quantity").Value)))
                 tq = tq + RS.Fields("quantity").Value

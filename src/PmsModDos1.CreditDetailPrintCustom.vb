@@ -25,7 +25,7 @@ Partial Module PmsModDos1
         Dim rate As New VB6.FixedLengthString(5)
 
         Dim mfg As New VB6.FixedLengthString(11)
-        Dim MyTextPicQR As New VB6.FixedLengthString(11)
+        Dim AlignedText11 As New VB6.FixedLengthString(11)
         Dim qtycolamt As New VB6.FixedLengthString(13)
         ' Slots 1..20 hold one row's cells; index 0 is never used. An index past 20 raises, and
         ' under On Error Resume Next that cell is not stored.
@@ -46,10 +46,10 @@ Partial Module PmsModDos1
         Dim y As Object
         Dim l As Object
         Dim k As Object
-        Dim Sheet As Object
+        Dim TradeRateJustify As Object
         Dim l2 As Object
         Dim k2 As Object
-        Dim Sheet2 As Object
+        Dim SaleRateJustify As Object
         Dim PrevInvno As Object
         Dim ProductCode As Object
         Dim pack1 As Object
@@ -70,14 +70,14 @@ Partial Module PmsModDos1
         Dim sstatus As Object
         Dim tmp As Object
         Dim tmp2 As Object
-        Dim Retamt As Object
+        Dim CellCount As Object
         Dim Retstr As Object
         Dim TaxPrint As Object
         Dim taxname As Object
         Dim TradeRateVal As Object
         Dim SaleRateVal As Object
-        Dim packsize As Object
-        Dim SUncode As Object
+        Dim MfgText As Object
+        Dim SchemeText As Object
         Dim MyDate12 As Object
         Dim SPack As Object
         Dim Sqty As Object
@@ -87,7 +87,7 @@ Partial Module PmsModDos1
         Dim MyIndexCnt As Object
         Dim HeaderColCount As Object
         Dim halfPageHeadStartPos As Object, halfPageHeadStartLine As Object
-        Dim PstockStr As Object
+        Dim PageBreakCol As Object
         Dim myslino As Object
         Dim LINECNT As Object
         Dim IntFeed As Object
@@ -98,9 +98,9 @@ Partial Module PmsModDos1
         Dim MyUnitNameSet As String
         Dim ss123() As String
         Dim Mpos As Short
-        Dim MyAddNo As Short
+        Dim MfgPrintLen As Short
         Dim MyPackNo As Short
-        Dim MyChrnoAd As Short
+        Dim BatchCutLen As Short
         Dim DistPrintPara As New Recordset
         Dim DistPara As New Recordset
         Dim Mycommand As New Recordset
@@ -123,12 +123,12 @@ Partial Module PmsModDos1
         Else
             Exit Function
         End If
-        ' PstockStr is the tab column for the continuation note and the blank line after it; a
+        ' PageBreakCol is the tab column for the continuation note and the blank line after it; a
         ' stored 0 falls back to column 50.
         If DistPrintPara.Fields("pagebreakline").Value = 0 Then
-            PstockStr = 50
+            PageBreakCol = 50
         Else
-            PstockStr = DistPrintPara.Fields("pagebreakline").Value
+            PageBreakCol = DistPrintPara.Fields("pagebreakline").Value
         End If
         Dim strQ As String
         ' PMSW pivots InDetailVariety into one row per invno, pno1, batchno, productPos and
@@ -271,7 +271,7 @@ Partial Module PmsModDos1
                         Next IntFeed
                         PrintLine(1, TAB(DistPrintPara.Fields("pagebreakline").Value), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                         LINECNT = LINECNT + 1
-                        PrintLine(1, TAB(PstockStr), "  ")
+                        PrintLine(1, TAB(PageBreakCol), "  ")
                         LINECNT = LINECNT + 1
                         j = 0
                         ' PageBreake4444 prints the next page's header and returns how many lines
@@ -296,9 +296,9 @@ Partial Module PmsModDos1
                         PrintLine(1, TAB(1), "" & Chr(18) & " ")
                         LINECNT = LINECNT + 1
                     Next IntFeed
-                    PrintLine(1, TAB(PstockStr), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
+                    PrintLine(1, TAB(PageBreakCol), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                     LINECNT = LINECNT + 1
-                    PrintLine(1, TAB(PstockStr), "  ")
+                    PrintLine(1, TAB(PageBreakCol), "  ")
                     LINECNT = LINECNT + 1
                     j = 0
                     j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")
@@ -324,9 +324,9 @@ Partial Module PmsModDos1
                         PrintLine(1, TAB(1), "" & Chr(18) & " ")
                         LINECNT = LINECNT + 1
                     Next IntFeed
-                    PrintLine(1, TAB(PstockStr), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
+                    PrintLine(1, TAB(PageBreakCol), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                     LINECNT = LINECNT + 1
-                    PrintLine(1, TAB(PstockStr), "  ")
+                    PrintLine(1, TAB(PageBreakCol), "  ")
                     LINECNT = LINECNT + 1
                     j = 0
                     j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")
@@ -336,10 +336,10 @@ Partial Module PmsModDos1
                 End If
             End If
             Do While Not Mycommand.EOF
-                ' Retamt counts the cells built for this row and is reset per row.
-                ' shortHeaderColPos/Head are reused rather than cleared, so only entries 1..Retamt
+                ' CellCount counts the cells built for this row and is reset per row.
+                ' shortHeaderColPos/Head are reused rather than cleared, so only entries 1..CellCount
                 ' are valid.
-                Retamt = 0
+                CellCount = 0
                 ' Any other status code leaves sstatus as it was for the previous row.
                 If Mycommand.Fields("status").Value = "F" Then
                     sstatus = "Sale Return"
@@ -366,17 +366,17 @@ Partial Module PmsModDos1
                     MyUnitName1 = MyUnit.Fields("subhead1").Value
                 End If
                 If DistPrintPara.Fields("short").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("shortcol").Value
-                    shortHeaderColHead(Retamt) = sstatus
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("shortcol").Value
+                    shortHeaderColHead(CellCount) = sstatus
                 End If
 
                 If DistPrintPara.Fields("sno").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("snocol").Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("snocol").Value
                     ' Serial number is myslino + 1. myslino rises once per printed row, so at the
                     ' end it equals the item count shown in the totals.
-                    shortHeaderColHead(Retamt) = LTrim(Str(myslino + 1)) & "."
+                    shortHeaderColHead(CellCount) = LTrim(Str(myslino + 1)) & "."
                 End If
 
                 ' Names are cut to Mpos - 1 characters before AlignLeft fits them to Mpos; with a
@@ -386,17 +386,17 @@ Partial Module PmsModDos1
                     ' With the print-name setting off, pname is always used. With it on,
                     ' ProductPrintName is used unless it is blank, in which case pname is used.
                     If Mytable328.Fields("productprintname").Value = False Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("productcol").Value
-                        shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("pname").Value), 1, Mpos - 1), Mpos)
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("productcol").Value
+                        shortHeaderColHead(CellCount) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("pname").Value), 1, Mpos - 1), Mpos)
                     ElseIf Len(RTrim(LTrim(MyProduct.Fields("ProductPrintName").Value))) > 0 Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("productcol").Value
-                        shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("ProductPrintName").Value), 1, Mpos - 1), Mpos)
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("productcol").Value
+                        shortHeaderColHead(CellCount) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("ProductPrintName").Value), 1, Mpos - 1), Mpos)
                     Else
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("productcol").Value
-                        shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("pname").Value), 1, Mpos - 1), Mpos)
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("productcol").Value
+                        shortHeaderColHead(CellCount) = pmsModDos2.AlignLeft(Mid(RTrim(MyProduct.Fields("pname").Value), 1, Mpos - 1), Mpos)
                     End If
                 End If
 
@@ -405,17 +405,17 @@ Partial Module PmsModDos1
                 pack2 = MyProduct.Fields("pack2").Value
                 rate1 = Mycommand.Fields("rate1").Value
                 Mrp = Mycommand.Fields("mrp").Value
-                packsize = " "
-                ' packsize stays a single space when the product has no mfg text, so the mfg cell
+                MfgText = " "
+                ' MfgText stays a single space when the product has no mfg text, so the mfg cell
                 ' prints blank.
                 If Len(LTrim(RTrim(MyProduct.Fields("mfg").Value))) > 0 Then
-                    MyAddNo = DistPrintPara.Fields("mfgprintsize").Value
-                    packsize = pmsModDos2.AlignLeft(Mid(LTrim(RTrim(MyProduct.Fields("mfg").Value)), 1, MyAddNo), MyAddNo)
+                    MfgPrintLen = DistPrintPara.Fields("mfgprintsize").Value
+                    MfgText = pmsModDos2.AlignLeft(Mid(LTrim(RTrim(MyProduct.Fields("mfg").Value)), 1, MfgPrintLen), MfgPrintLen)
                 End If
                 If DistPrintPara.Fields("mfg").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("mfgcol").Value
-                    shortHeaderColHead(Retamt) = packsize
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("mfgcol").Value
+                    shortHeaderColHead(CellCount) = MfgText
                 End If
 
                 If DistPrintPara.Fields("pack").Value = True Then
@@ -431,18 +431,18 @@ Partial Module PmsModDos1
                     End If
                 End If
                 If DistPrintPara.Fields("pack").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("packcol").Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("packcol").Value
                     MyPackNo = DistPrintPara.Fields("packprintsize").Value
-                    shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(SPack, 1, DistPrintPara.Fields("packprintsize").Value), MyPackNo)
+                    shortHeaderColHead(CellCount) = pmsModDos2.AlignLeft(Mid(SPack, 1, DistPrintPara.Fields("packprintsize").Value), MyPackNo)
                 End If
                 If DistPrintPara.Fields("mrp").Value = True Then
                     ' MRP goes into the 7-wide quantity buffer. RSet keeps only the leftmost 7
                     ' characters, so a longer formatted price loses its trailing digits.
                     quantity.Value = RSet(Format(Mrp, "######0.00"), Len(quantity.Value))
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("mrpcol").Value
-                    shortHeaderColHead(Retamt) = quantity.Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("mrpcol").Value
+                    shortHeaderColHead(CellCount) = quantity.Value
                 End If
                 batch = " "
                 Q = DistPrintPara.Fields("batchprintsize").Value
@@ -461,10 +461,10 @@ Partial Module PmsModDos1
 
 
                 If DistPrintPara.Fields("batch").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("batchcol").Value
-                    MyChrnoAd = DistPrintPara.Fields("batchprintsize").Value
-                    shortHeaderColHead(Retamt) = pmsModDos2.AlignLeft(Mid(batch, 1, MyChrnoAd), MyChrnoAd)
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("batchcol").Value
+                    BatchCutLen = DistPrintPara.Fields("batchprintsize").Value
+                    shortHeaderColHead(CellCount) = pmsModDos2.AlignLeft(Mid(batch, 1, BatchCutLen), BatchCutLen)
                 End If
 
                 rate.Value = RSet(Format(Mrp, "######0.00"), Len(rate.Value))
@@ -478,8 +478,8 @@ Partial Module PmsModDos1
 
                     quantityfree.Value = RSet(LTrim(RTrim(Str(Mycommand.Fields("quantity").Value))), Len(quantityfree.Value))
                     If DistPrintPara.Fields("qty").Value = True Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("qtycol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("qtycol").Value
                     End If
 
                     Sqty = Sqty + Mycommand.Fields("quantity").Value
@@ -490,8 +490,8 @@ Partial Module PmsModDos1
                         End If
                     End If
                     If DistPrintPara.Fields("qtyfreelot").Value = 3 Then
-                        If Mycommand.Fields("scheme").Value <> "" Then SUncode = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]" Else SUncode = " "
-                        quantityfree.Value = RSet(LTrim(quantityfree.Value) & LTrim(RTrim(SUncode)), Len(quantityfree.Value))
+                        If Mycommand.Fields("scheme").Value <> "" Then SchemeText = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]" Else SchemeText = " "
+                        quantityfree.Value = RSet(LTrim(quantityfree.Value) & LTrim(RTrim(SchemeText)), Len(quantityfree.Value))
                     End If
                     ' qtyalign "L" left-aligns, "C" centres, and any other value, including blank,
                     ' right-aligns within the buffer width.
@@ -508,9 +508,9 @@ Partial Module PmsModDos1
                     ' then no longer padded to the buffer width.
                     If DistPrintPara.Fields("qty").Value = False Then
                     ElseIf DistPrintPara.Fields("qtywithpack").Value = False Then
-                        shortHeaderColHead(Retamt) = quantityfree.Value
+                        shortHeaderColHead(CellCount) = quantityfree.Value
                     Else
-                        shortHeaderColHead(Retamt) = LTrim(RTrim(quantityfree.Value)) + Retstr
+                        shortHeaderColHead(CellCount) = LTrim(RTrim(quantityfree.Value)) + Retstr
                     End If
 
                 ElseIf DistPrintPara.Fields("qtyfreelot").Value = 2 Then
@@ -519,8 +519,8 @@ Partial Module PmsModDos1
                     rate.Value = ""
                     rate.Value = RSet(LTrim(RTrim(Str(Mycommand.Fields("quantity").Value))), Len(rate.Value))
                     If DistPrintPara.Fields("qty").Value = True Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("qtycol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("qtycol").Value
                         If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
                             rate.Value = LSet(LTrim(RTrim(rate.Value)), Len(rate.Value))
                         ElseIf UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "C" Then
@@ -528,13 +528,13 @@ Partial Module PmsModDos1
                         Else
                             rate.Value = RSet(LTrim(RTrim(rate.Value)), Len(rate.Value))
                         End If
-                        shortHeaderColHead(Retamt) = rate.Value
+                        shortHeaderColHead(CellCount) = rate.Value
 
                     End If
                     Sqty = Sqty + Mycommand.Fields("quantity").Value
                     If DistPrintPara.Fields("free").Value = True Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("freecol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("freecol").Value
                         rate.Value = ""
                         rate.Value = RSet(LTrim(RTrim(Str(Mycommand.Fields("quantityfree").Value))), Len(rate.Value))
                         Sqtyfree = Sqtyfree + Mycommand.Fields("quantityfree").Value
@@ -545,7 +545,7 @@ Partial Module PmsModDos1
                         Else
                             rate.Value = RSet(LTrim(RTrim(rate.Value)), Len(rate.Value))
                         End If
-                        shortHeaderColHead(Retamt) = rate.Value
+                        shortHeaderColHead(CellCount) = rate.Value
                     End If
 
                 ElseIf DistPrintPara.Fields("qtyfreelot").Value = 6 Or DistPrintPara.Fields("qtyfreelot").Value = 7 Or DistPrintPara.Fields("qtyfreelot").Value = 8 Then
@@ -587,8 +587,8 @@ Partial Module PmsModDos1
                     End If
 
                     If DistPrintPara.Fields("qty").Value = True Then
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("qtycol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("qtycol").Value
                     End If
                     ' Joins the second unit level only when it is non-zero. With UV1=2 and UV2=5,
                     ' mode 7 gives "2/5", mode 8 gives "2Box,5Strip" using the product's first two
@@ -605,7 +605,7 @@ Partial Module PmsModDos1
 
                     If DistPrintPara.Fields("qtysize").Value = 13 Then
                         If Mycommand.Fields("UV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("UV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
-                        shortHeaderColHead(Retamt) = qtycolamt.Value
+                        shortHeaderColHead(CellCount) = qtycolamt.Value
                     Else
                         If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
                             quantity.Value = LSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
@@ -614,7 +614,7 @@ Partial Module PmsModDos1
                         Else
                             quantity.Value = RSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
                         End If
-                        shortHeaderColHead(Retamt) = quantity.Value
+                        shortHeaderColHead(CellCount) = quantity.Value
                     End If
 
                     If DistPrintPara.Fields("free").Value = True Then
@@ -625,8 +625,8 @@ Partial Module PmsModDos1
                             quantity.Value = RSet(LTrim(RTrim(Str(Mycommand.Fields("FUV1").Value))), Len(quantity.Value))
                         End If
 
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPrintPara.Fields("freecol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPrintPara.Fields("freecol").Value
                         rate.Value = ""
                         If Mycommand.Fields("FUV2").Value <> 0 Then
                             If DistPrintPara.Fields("qtyfreelot").Value = 7 Then
@@ -639,7 +639,7 @@ Partial Module PmsModDos1
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
                             If Mycommand.Fields("FUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("FUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
-                            shortHeaderColHead(Retamt) = qtycolamt.Value
+                            shortHeaderColHead(CellCount) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
                                 quantity.Value = LSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
@@ -648,7 +648,7 @@ Partial Module PmsModDos1
                             Else
                                 quantity.Value = RSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
                             End If
-                            shortHeaderColHead(Retamt) = quantity.Value
+                            shortHeaderColHead(CellCount) = quantity.Value
                         End If
                     End If
 
@@ -662,8 +662,8 @@ Partial Module PmsModDos1
                         Else
                             quantity.Value = RSet(LTrim(RTrim(Str(Mycommand.Fields("RUV1").Value))), Len(quantity.Value))
                         End If
-                        Retamt = Retamt + 1
-                        shortHeaderColPos(Retamt) = DistPara.Fields("RplQtyCol").Value
+                        CellCount = CellCount + 1
+                        shortHeaderColPos(CellCount) = DistPara.Fields("RplQtyCol").Value
                         quantity.Value = ""
                         If Mycommand.Fields("RUV2").Value <> 0 Then
                             If DistPrintPara.Fields("qtyfreelot").Value = 7 Then
@@ -676,7 +676,7 @@ Partial Module PmsModDos1
                         End If
                         If DistPrintPara.Fields("qtysize").Value = 13 Then
                             If Mycommand.Fields("RUV2").Value <> 0 Then qtycolamt.Value = RSet(LTrim(qtycolamt.Value) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 7, "/", IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName1 & ",", "-")) & LTrim(Str(Mycommand.Fields("RUV2").Value)) & IIf(DistPrintPara.Fields("qtyfreelot").Value = 8, UnitName2, ""), Len(qtycolamt.Value))
-                            shortHeaderColHead(Retamt) = qtycolamt.Value
+                            shortHeaderColHead(CellCount) = qtycolamt.Value
                         Else
                             If UCase(LTrim(RTrim(DistPrintPara.Fields("qtyalign").Value))) = "L" Then
                                 quantity.Value = LSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
@@ -685,7 +685,7 @@ Partial Module PmsModDos1
                             Else
                                 quantity.Value = RSet(LTrim(RTrim(quantity.Value)), Len(quantity.Value))
                             End If
-                            shortHeaderColHead(Retamt) = quantity.Value
+                            shortHeaderColHead(CellCount) = quantity.Value
                         End If
                     End If
 
@@ -699,9 +699,9 @@ Partial Module PmsModDos1
                     disc.Value = RSet(Format(Mycommand.Fields("discountper").Value, "#0.00"), Len(disc.Value))
 
                 End If
-                Retamt = Retamt + 1
-                shortHeaderColPos(Retamt) = DistPrintPara.Fields("discountratecol").Value
-                shortHeaderColHead(Retamt) = disc.Value
+                CellCount = CellCount + 1
+                shortHeaderColPos(CellCount) = DistPrintPara.Fields("discountratecol").Value
+                shortHeaderColHead(CellCount) = disc.Value
                 taxname = LTrim(RTrim(Mycommand.Fields("taxtype").Value))
 
 
@@ -720,9 +720,9 @@ Partial Module PmsModDos1
                     End If
                 End If
                 If DistPrintPara.Fields("taxrate").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("taxratecol").Value
-                    shortHeaderColHead(Retamt) = pmsModDos2.ItemAlignSize(TaxPrint, DistPrintPara.Fields("taxprintsize").Value, DistPrintPara.Fields("taxalign").Value)
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("taxratecol").Value
+                    shortHeaderColHead(CellCount) = pmsModDos2.ItemAlignSize(TaxPrint, DistPrintPara.Fields("taxprintsize").Value, DistPrintPara.Fields("taxalign").Value)
 
                 End If
 
@@ -730,24 +730,24 @@ Partial Module PmsModDos1
                 ' A non-empty scheme prints in brackets, e.g. "ABC" as "[ABC]"; otherwise a single
                 ' space.
                 If Mycommand.Fields("scheme").Value <> "" Then
-                    SUncode = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]"
+                    SchemeText = "[" & LTrim(RTrim(Mycommand.Fields("scheme").Value)) & "]"
                 Else
-                    SUncode = " "
+                    SchemeText = " "
                 End If
 
                 If DistPrintPara.Fields("leakage").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("leakagecol").Value
-                    shortHeaderColHead(Retamt) = SUncode
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("leakagecol").Value
+                    shortHeaderColHead(CellCount) = SchemeText
 
                 End If
 
                 If DistPrintPara.Fields("expdate").Value = True Then
                     ' expdateformat is used directly as the Format pattern for the expiry date.
                     MyDate12 = Format(expdate, RTrim(DistPrintPara.Fields("expdateformat").Value))
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("expdatecol").Value
-                    shortHeaderColHead(Retamt) = MyDate12
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("expdatecol").Value
+                    shortHeaderColHead(CellCount) = MyDate12
 
                 End If
 
@@ -755,9 +755,9 @@ Partial Module PmsModDos1
                 ' leftmost 9 characters.
                 samount.Value = RSet(Format(Mycommand.Fields("amount").Value, "########0.00"), Len(samount.Value))
                 If DistPrintPara.Fields("amountrate").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("amountratecol").Value
-                    shortHeaderColHead(Retamt) = samount.Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("amountratecol").Value
+                    shortHeaderColHead(CellCount) = samount.Value
 
                 End If
                 Snetamount = Snetamount + Mycommand.Fields("amount").Value
@@ -765,20 +765,20 @@ Partial Module PmsModDos1
                 quantity.Value = ""
                 quantity.Value = RSet(Format(Mycommand.Fields("netrate").Value, "########0.00"), Len(quantity.Value))
                 If DistPrintPara.Fields("netsalerate").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("netsaleratecol").Value
-                    shortHeaderColHead(Retamt) = quantity.Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("netsaleratecol").Value
+                    shortHeaderColHead(CellCount) = quantity.Value
                 End If
                 samount.Value = RSet(Format(Mycommand.Fields("netamount").Value, "########0.00"), Len(samount.Value))
                 If DistPrintPara.Fields("netsaleamount").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("netsaleamountcol").Value
-                    shortHeaderColHead(Retamt) = samount.Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("netsaleamountcol").Value
+                    shortHeaderColHead(CellCount) = samount.Value
                 End If
                 Sales = Sales + Mycommand.Fields("netamount").Value
                 If DistPrintPara.Fields("traderate").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("traderatecol").Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("traderatecol").Value
                     If Mytraderate.State = 1 Then Mytraderate.Close()
                     ' Trade rate comes from stock for this product and batch. When no stock row
                     ' matches, 0 is printed.
@@ -790,74 +790,74 @@ Partial Module PmsModDos1
 
                     ' k fixes the output width: up to 5 uses rate (5 wide), 6 disc (6), 7 quantity
                     ' (7), 8 CalcQty, 9 samount (9), and larger values the 11-wide buffer aligned
-                    ' by Sheet. With k = 7 the 7-wide quantity branch always runs and Sheet has no
-                    ' effect.
+                    ' by TradeRateJustify. With k = 7 the 7-wide quantity branch always runs and
+                    ' TradeRateJustify has no effect.
                     l = 1
                     k = 7
-                    Sheet = "R"
+                    TradeRateJustify = "R"
                     If k <= 5 Then
                         rate.Value = RSet(TradeRateVal, Len(rate.Value))
-                        shortHeaderColHead(Retamt) = rate.Value
+                        shortHeaderColHead(CellCount) = rate.Value
                     ElseIf k <= 6 Then
                         disc.Value = RSet(TradeRateVal, Len(disc.Value))
-                        shortHeaderColHead(Retamt) = disc.Value
+                        shortHeaderColHead(CellCount) = disc.Value
                     ElseIf k <= 7 Then
                         quantity.Value = RSet(TradeRateVal, Len(quantity.Value))
-                        shortHeaderColHead(Retamt) = quantity.Value
+                        shortHeaderColHead(CellCount) = quantity.Value
                     ElseIf k <= 8 Then
                         CalcQty = RSet(TradeRateVal, Len(CalcQty))
-                        shortHeaderColHead(Retamt) = CalcQty
+                        shortHeaderColHead(CellCount) = CalcQty
                     ElseIf k <= 9 Then
                         samount.Value = RSet(TradeRateVal, Len(samount.Value))
-                        shortHeaderColHead(Retamt) = samount.Value
+                        shortHeaderColHead(CellCount) = samount.Value
                     Else
-                        MyTextPicQR.Value = TradeRateVal
-                        If UCase(Sheet) = "L" Then
-                            MyTextPicQR.Value = LSet(LTrim(RTrim(MyTextPicQR.Value)), Len(MyTextPicQR.Value))
-                        ElseIf UCase(Sheet) = "R" Then
-                            MyTextPicQR.Value = RSet(LTrim(RTrim(MyTextPicQR.Value)), Len(MyTextPicQR.Value))
-                        ElseIf UCase(Sheet) = "C" Then
-                            MyTextPicQR.Value = AlignCentre(MyTextPicQR.Value, Len(MyTextPicQR.Value))
+                        AlignedText11.Value = TradeRateVal
+                        If UCase(TradeRateJustify) = "L" Then
+                            AlignedText11.Value = LSet(LTrim(RTrim(AlignedText11.Value)), Len(AlignedText11.Value))
+                        ElseIf UCase(TradeRateJustify) = "R" Then
+                            AlignedText11.Value = RSet(LTrim(RTrim(AlignedText11.Value)), Len(AlignedText11.Value))
+                        ElseIf UCase(TradeRateJustify) = "C" Then
+                            AlignedText11.Value = AlignCentre(AlignedText11.Value, Len(AlignedText11.Value))
                         End If
-                        shortHeaderColHead(Retamt) = MyTextPicQR.Value
+                        shortHeaderColHead(CellCount) = AlignedText11.Value
                     End If
 
                 End If
                 If DistPrintPara.Fields("salerate").Value = True Then
-                    Retamt = Retamt + 1
-                    shortHeaderColPos(Retamt) = DistPrintPara.Fields("saleratecol").Value
+                    CellCount = CellCount + 1
+                    shortHeaderColPos(CellCount) = DistPrintPara.Fields("saleratecol").Value
                     l2 = 1
                     ' Same width rule as the trade rate: k2 = 7 selects the 7-wide quantity
-                    ' buffer, so Sheet2 applies only when k2 is above 9.
+                    ' buffer, so SaleRateJustify applies only when k2 is above 9.
                     k2 = 7
-                    Sheet2 = "L"
+                    SaleRateJustify = "L"
                     SaleRateVal = pmsModDos2.DecimalUpto24Num(LTrim(RTrim(Str(Mycommand.Fields("rate1").Value))))
                     If k2 <= 5 Then
                         rate.Value = RSet(SaleRateVal, Len(rate.Value))
-                        shortHeaderColHead(Retamt) = rate.Value
+                        shortHeaderColHead(CellCount) = rate.Value
                     ElseIf k2 <= 6 Then
                         disc.Value = RSet(SaleRateVal, Len(disc.Value))
-                        shortHeaderColHead(Retamt) = disc.Value
+                        shortHeaderColHead(CellCount) = disc.Value
                     ElseIf k2 <= 7 Then
                         quantity.Value = RSet(SaleRateVal, Len(quantity.Value))
-                        shortHeaderColHead(Retamt) = quantity.Value
+                        shortHeaderColHead(CellCount) = quantity.Value
                     ElseIf k2 <= 8 Then
                         CalcQty = RSet(SaleRateVal, Len(CalcQty))
-                        shortHeaderColHead(Retamt) = CalcQty
+                        shortHeaderColHead(CellCount) = CalcQty
 
                     ElseIf k2 <= 9 Then
                         samount.Value = RSet(SaleRateVal, Len(samount.Value))
-                        shortHeaderColHead(Retamt) = samount.Value
+                        shortHeaderColHead(CellCount) = samount.Value
                     Else
-                        MyTextPicQR.Value = SaleRateVal
-                        If UCase(Sheet2) = "L" Then
-                            MyTextPicQR.Value = LSet(LTrim(RTrim(MyTextPicQR.Value)), Len(MyTextPicQR.Value))
-                        ElseIf UCase(Sheet2) = "R" Then
-                            MyTextPicQR.Value = RSet(LTrim(RTrim(MyTextPicQR.Value)), Len(MyTextPicQR.Value))
-                        ElseIf UCase(Sheet2) = "C" Then
-                            MyTextPicQR.Value = AlignCentre(MyTextPicQR.Value, Len(MyTextPicQR.Value))
+                        AlignedText11.Value = SaleRateVal
+                        If UCase(SaleRateJustify) = "L" Then
+                            AlignedText11.Value = LSet(LTrim(RTrim(AlignedText11.Value)), Len(AlignedText11.Value))
+                        ElseIf UCase(SaleRateJustify) = "R" Then
+                            AlignedText11.Value = RSet(LTrim(RTrim(AlignedText11.Value)), Len(AlignedText11.Value))
+                        ElseIf UCase(SaleRateJustify) = "C" Then
+                            AlignedText11.Value = AlignCentre(AlignedText11.Value, Len(AlignedText11.Value))
                         End If
-                        shortHeaderColHead(Retamt) = MyTextPicQR.Value
+                        shortHeaderColHead(CellCount) = AlignedText11.Value
                     End If
 
                 End If
@@ -866,7 +866,7 @@ Partial Module PmsModDos1
                 ' Sorts the row's cells by column, ascending, swapping position and text together.
                 ' The order in which the cells were added above therefore does not matter. Cells
                 ' sharing a column keep their relative order.
-                For j1 = 1 To Retamt
+                For j1 = 1 To CellCount
                     For k1 = 1 To j1 - 1
                         If shortHeaderColPos(j1) < shortHeaderColPos(k1) Then
                             tmp2 = shortHeaderColPos(j1)
@@ -885,7 +885,7 @@ Partial Module PmsModDos1
                 ' header is silently dropped. If two cells share a column, Exit For keeps only the
                 ' first one after sorting.
                 For j1 = 1 To HeaderColCount
-                    For i = 1 To Retamt
+                    For i = 1 To CellCount
                         If HeaderColPos(j1) = shortHeaderColPos(i) Then
                             If DistPrintPara.Fields("hline").Value = False Then
                                 Print(1, TAB(HeaderColPos(j1)), shortHeaderColHead(i))
@@ -909,7 +909,7 @@ Partial Module PmsModDos1
                 If DistPrintPara.Fields("page2").Value = True Then
                     x1 = DistPrintPara.Fields("page2pos").Value
                     For j1 = 1 To HeaderColCount
-                        For i = 1 To Retamt
+                        For i = 1 To CellCount
                             If HeaderColPos(j1) = shortHeaderColPos(i) Then
                                 If DistPrintPara.Fields("hline").Value = False Then
                                     Print(1, TAB(CShort(x1 + HeaderColPos(j1))), shortHeaderColHead(i))
@@ -939,9 +939,9 @@ Partial Module PmsModDos1
                         PrintLine(1, TAB(1), "" & Chr(18) & " ")
                         LINECNT = LINECNT + 1
                     Next IntFeed
-                    PrintLine(1, TAB(PstockStr), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
+                    PrintLine(1, TAB(PageBreakCol), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                     LINECNT = LINECNT + 1
-                    PrintLine(1, TAB(PstockStr), "  ")
+                    PrintLine(1, TAB(PageBreakCol), "  ")
                     LINECNT = LINECNT + 1
                     j = 0
                     j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")
@@ -1028,9 +1028,9 @@ Partial Module PmsModDos1
                     PrintLine(1, TAB(1), "" & Chr(18) & " ")
                     LINECNT = LINECNT + 1
                 Next IntFeed
-                PrintLine(1, TAB(PstockStr), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
+                PrintLine(1, TAB(PageBreakCol), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                 LINECNT = LINECNT + 1
-                PrintLine(1, TAB(PstockStr), "  ")
+                PrintLine(1, TAB(PageBreakCol), "  ")
                 LINECNT = LINECNT + 1
                 j = 0
                 j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")
@@ -1050,7 +1050,7 @@ Partial Module PmsModDos1
                 Next IntFeed
                 PrintLine(1, TAB(DistPrintPara.Fields("pagebreakline").Value), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                 LINECNT = LINECNT + 1
-                PrintLine(1, TAB(PstockStr), "  ")
+                PrintLine(1, TAB(PageBreakCol), "  ")
                 LINECNT = LINECNT + 1
                 j = 0
                 j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")
@@ -1073,7 +1073,7 @@ Partial Module PmsModDos1
                         Next IntFeed
                         PrintLine(1, TAB(DistPrintPara.Fields("pagebreakline").Value), "Pg: " & nextpage & " Cont.. on Pg: " & nextpage + 1)
                         LINECNT = LINECNT + 1
-                        PrintLine(1, TAB(PstockStr), "  ")
+                        PrintLine(1, TAB(PageBreakCol), "  ")
                         LINECNT = LINECNT + 1
                         j = 0
                         j = PageBreake4444(invno, DistPrintPara.Fields("PageHeaderSize").Value, nextpage, Pcode1, invDate, 0, "")

@@ -19,7 +19,7 @@ Partial Module PmsModDos1
         Dim TaxVariable, SubTotalFlag, SpaceLine, MidHpg, QQ, tottaxtotalamount, mnl, DiscountCount, ToutOtherAdCount, OtherAdCount
         Dim DstItem, CF, [OF], DSTF, SPCT, bpcode, PartChk, MidExtraLine, MTotalLine, TempDis, TotTaxtotalcol, tx
         Dim tpos, pv1, M1, ManyLine, TaxStr, J1, Pname, GstPart, GstLine, ICnt, Rsl
-        Dim rcgt2, gstTax, rcgt3, gstTaxCount, rcgt1, Koi, koi1
+        Dim rcgt2, CgstTaxTotal, rcgt3, SgstTaxTotal, rcgt1, IgstTaxTotal, CgstSgstOnAmt
         Dim AlignStr, CT, StartPos, ReadStr, X, j, TempStr, Lenid, FindNewLine, FooterLine, FunLoop
         Dim RateCnt, SchDisrateCnt, TDiscountCount, TSchDisrateCnt, DiscountCnt, OtherAdjAcno
         Dim CommanS, tstyle
@@ -32,12 +32,12 @@ Partial Module PmsModDos1
         Dim k As Short
         ' This counts lines printed beyond one per layout line by the tax, HSN, subtotal and
         ' adjustment parts. The final count adds it less one.
-        Dim TaxExtraAmount As Short
-        Dim pageno As Short
+        Dim ExtraLineCount As Short
+        Dim TaxSectionCount As Short
         Dim RsAdj As New ADODB.Recordset
         Dim RsAcNa As New ADODB.Recordset
         Dim RsGstTa As New ADODB.Recordset
-        Dim TCSTaxAmt As Double
+        Dim IgstOnAmt As Double
         Dim ParaStr As String
         Dim RsAdjP As ADODB.Recordset
         Dim ArrTempGST() As String
@@ -84,7 +84,7 @@ Partial Module PmsModDos1
         End If
 
         FunLoop = 1
-        pageno = 0
+        TaxSectionCount = 0
         ' With no footer layout nothing is printed, and the result is a single space instead
         ' of a line count.
         FooterLine = LTrim(RTrim(SafeDosFieldString(Mytable900, "footerline", "")))
@@ -96,9 +96,9 @@ Partial Module PmsModDos1
         End If
 
         If Mytable900.Fields("SubTotalTax").Value = True Then
-            TaxExtraAmount = 0
+            ExtraLineCount = 0
         Else
-            TaxExtraAmount = 0
+            ExtraLineCount = 0
         End If
 
         'split the footer layout into its lines
@@ -208,41 +208,41 @@ Partial Module PmsModDos1
                             PTempStr = Format(TradeDisc, "########0.00")
 
                         ElseIf UCase(ParaStr) = "GSTTAXSTRUCTUREHEADWITHON&TAX" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             If RsGstTa.State = ADODB.ObjectStateEnum.adStateOpen Then RsGstTa.Close()
                             ' The temp4 rows for this invoice are summed. Amounts from string3
                             ' are printed as CGST tax, string1 as SGST tax and string2 as IGST
-                            ' tax. The first "|PMS|" piece of string3 is summed into koi1, the
-                            ' CGST and SGST taxable amount, and of string2 into TCSTaxAmt, the
+                            ' tax. The first "|PMS|" piece of string3 is summed into CgstSgstOnAmt, the
+                            ' CGST and SGST taxable amount, and of string2 into IgstOnAmt, the
                             ' IGST taxable amount.
                             RsGstTa.Open("select string3, string1, string2 from temp4 where invno='" & Replace(MyTempSale.Fields("invno").Value & "", "'", "''") & "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic)
                             rcgt2 = 0
-                            gstTax = 0
+                            CgstTaxTotal = 0
                             rcgt3 = 0
-                            gstTaxCount = 0
+                            SgstTaxTotal = 0
                             rcgt1 = 0
-                            Koi = 0
-                            koi1 = 0
-                            TCSTaxAmt = 0.0#
+                            IgstTaxTotal = 0
+                            CgstSgstOnAmt = 0
+                            IgstOnAmt = 0.0#
                             Do Until RsGstTa.EOF
 
                                 rcgt2 = pmsModDos2.RG_ReturnGstTaxAmt(RsGstTa.Fields("string3").Value)
                                 rcgt3 = pmsModDos2.RG_ReturnGstTaxAmt(RsGstTa.Fields("string1").Value)
                                 rcgt1 = pmsModDos2.RG_ReturnGstTaxAmt(RsGstTa.Fields("string2").Value)
 
-                                gstTax = Val(gstTax) + Val(rcgt2)
-                                gstTaxCount = Val(gstTaxCount) + Val(rcgt3)
-                                Koi = Val(Koi) + Val(rcgt1)
+                                CgstTaxTotal = Val(CgstTaxTotal) + Val(rcgt2)
+                                SgstTaxTotal = Val(SgstTaxTotal) + Val(rcgt3)
+                                IgstTaxTotal = Val(IgstTaxTotal) + Val(rcgt1)
 
                                 ' Blank values are skipped so that no Split result from an
                                 ' empty string is read.
                                 If RsGstTa.Fields("string2").Value <> "" Then
                                     ArrTempGST = Split(RsGstTa.Fields("string2").Value, "|PMS|")
-                                    TCSTaxAmt = TCSTaxAmt + Val(ArrTempGST(0))
+                                    IgstOnAmt = IgstOnAmt + Val(ArrTempGST(0))
                                 End If
                                 If RsGstTa.Fields("string3").Value <> "" Then
                                     ArrTempCGST = Split(RsGstTa.Fields("string3").Value, "|PMS|")
-                                    koi1 = koi1 + Val(ArrTempCGST(0))
+                                    CgstSgstOnAmt = CgstSgstOnAmt + Val(ArrTempCGST(0))
                                 End If
                                 RsGstTa.MoveNext()
                             Loop
@@ -258,44 +258,44 @@ Partial Module PmsModDos1
                                 Rsl = 80
                             End If
                             ICnt = 0
-                            If Val(gstTax) > 0 Then
-                                GstLine = "CGST ON " & Format(Val(koi1), "########0.00") & " TAX " & Format(Val(gstTax), "########0.00")
-                                GstLine = GstLine & ", SGST ON " & Format(Val(koi1), "########0.00") & " TAX " & Format(Val(gstTaxCount), "########0.00")
+                            If Val(CgstTaxTotal) > 0 Then
+                                GstLine = "CGST ON " & Format(Val(CgstSgstOnAmt), "########0.00") & " TAX " & Format(Val(CgstTaxTotal), "########0.00")
+                                GstLine = GstLine & ", SGST ON " & Format(Val(CgstSgstOnAmt), "########0.00") & " TAX " & Format(Val(SgstTaxTotal), "########0.00")
 
                                 ' CGST and SGST share one line only if it fits between TextLen
                                 ' and Rsl. For example, TextLen 10 and a 75-character line
                                 ' give 85, which is over 80, so two lines are printed. Both
-                                ' use koi1 as the amount the tax is on.
+                                ' use CgstSgstOnAmt as the amount the tax is on.
                                 If Len(GstLine) + TextLen <= Rsl Then
                                     PrintStr = pmsModDos2.TextStyle(CStr(GstLine), tstyle, CShort(Rsl - Len(GstLine)))
                                     Print(1, TAB(TextLen), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
                                 Else
-                                    Pname = "CGST ON " & Format(koi1, "########0.00") & " TAX " & Format(Val(gstTax), "########0.00")
+                                    Pname = "CGST ON " & Format(CgstSgstOnAmt, "########0.00") & " TAX " & Format(Val(CgstTaxTotal), "########0.00")
                                     ICnt = Rsl - TextLen
                                     PrintStr = pmsModDos2.TextStyle(CStr(Pname), tstyle, CShort(ICnt))
                                     Print(1, TAB(TextLen), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
                                     ICnt = 0
-                                    Pname = "SGST ON " & Format(koi1, "########0.00") & " TAX " & Format(Val(gstTaxCount), "########0.00")
+                                    Pname = "SGST ON " & Format(CgstSgstOnAmt, "########0.00") & " TAX " & Format(Val(SgstTaxTotal), "########0.00")
                                     ICnt = Rsl - TextLen
                                     PrintStr = pmsModDos2.TextStyle(CStr(Pname), tstyle, CShort(ICnt))
                                     Print(1, TAB(TextLen), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
                                 End If
                             End If
                             ' IGST gets its own line whenever its tax is above zero, and this
                             ' can be in addition to the CGST and SGST lines.
-                            If Koi > 0 Then
-                                Pname = "IGST ON " & Format(TCSTaxAmt, "########0.00") & " TAX " & Format(Val(Koi), "########0.00")
+                            If IgstTaxTotal > 0 Then
+                                Pname = "IGST ON " & Format(IgstOnAmt, "########0.00") & " TAX " & Format(Val(IgstTaxTotal), "########0.00")
                                 ICnt = Rsl - TextLen
                                 PrintStr = pmsModDos2.TextStyle(CStr(Pname), tstyle, CShort(ICnt))
                                 Print(1, TAB(TextLen), PrintStr)
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
                             End If
 
                         ElseIf UCase(ParaStr) = "GSTTAXHEADWITHON&TAX" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             TaxStr = ""
 
                             J1 = UBound(Arr2)
@@ -346,7 +346,7 @@ Partial Module PmsModDos1
 
                             tpos = 1
                             For mnl = 1 To ManyLine
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
                                 tmt = Mid(TaxStr, tpos, FL)
                                 PrintStr = pmsModDos2.TextStyle(tmt, tstyle, FL)
                                 tpos = tpos + FL
@@ -354,15 +354,15 @@ Partial Module PmsModDos1
                             Next mnl
 
                         ElseIf UCase(ParaStr) = "HSNSUMMARY" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             Dim TotHsnUsed As Short
                             ' For this field the style part is read as a number and passed on.
                             ' The returned number of printed lines is added to the count.
                             TotHsnUsed = RG_Invoice_HSNSummary(CStr(MyTempSale.Fields("invno").Value), CStr(Mytable900.Fields("recordname").Value), CShort(Val(tstyle)))
-                            TaxExtraAmount = TaxExtraAmount + TotHsnUsed
+                            ExtraLineCount = ExtraLineCount + TotHsnUsed
 
                         ElseIf UCase(ParaStr) = "TAXDETAILHEADWITHON&TOT" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             tottaxtotalamount = 0
                             DiscountCount = 0
                             J1 = UBound(Arr2)
@@ -391,7 +391,7 @@ Partial Module PmsModDos1
                                     PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
 
                                     If Mytable900.Fields("SubTotalTax").Value = True Then
                                         ' DiscountCount is reset at the start of this section.
@@ -420,14 +420,14 @@ Partial Module PmsModDos1
                                         ' and TAB(taxtotalcol) then put the rule under the
                                         ' amount column.
                                         Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                        TaxExtraAmount = TaxExtraAmount + 1
+                                        ExtraLineCount = ExtraLineCount + 1
 
                                         PTempStr = Format(tottaxtotalamount, "#########0.00")
                                         PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                         tx = pmsModDos2.TextStyle(" ", "NL", 1)
                                         TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                         Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                        TaxExtraAmount = TaxExtraAmount + 1
+                                        ExtraLineCount = ExtraLineCount + 1
                                     End If
                                 End If
                             Next
@@ -439,7 +439,7 @@ Partial Module PmsModDos1
                             GoTo NextPara
 
                         ElseIf UCase(ParaStr) = "TAXDETAILHEAD&TOT" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             J1 = UBound(Arr2)
                             For k = 1 To J1
                                 If Arr2(k) > 0 Then
@@ -458,14 +458,14 @@ Partial Module PmsModDos1
                                     PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
 
                                 End If
                             Next
                             GoTo NextPara
 
                         ElseIf UCase(ParaStr) = "TAXDETAILHEADWITHON" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             J1 = UBound(Arr2)
                             ' This section and TAXDETAILHEAD print entries 1 to UBound - 1.
                             ' The TOTTAX variants print only the last entry, so the layout can
@@ -486,14 +486,14 @@ Partial Module PmsModDos1
                                     PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
 
                                 End If
                             Next
                             GoTo NextPara
 
                         ElseIf UCase(ParaStr) = "TOTTAXDETAILHEADWITHON" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             J1 = UBound(Arr2)
                             ' Only the last slot, UBound(Arr2), is printed here.
                             k = J1
@@ -512,13 +512,13 @@ Partial Module PmsModDos1
                                 PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                 TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                 Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
 
                             End If
                             GoTo NextPara
 
                         ElseIf UCase(ParaStr) = "TAXDETAILHEAD" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             J1 = UBound(Arr2)
                             For k = 1 To J1 - 1
                                 If Arr2(k) > 0 Then
@@ -536,14 +536,14 @@ Partial Module PmsModDos1
                                     PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
 
                                 End If
                             Next
                             GoTo NextPara
 
                         ElseIf UCase(ParaStr) = "TOTTAXDETAILHEAD" Then
-                            pageno = pageno + 1
+                            TaxSectionCount = TaxSectionCount + 1
                             J1 = UBound(Arr2)
                             k = J1
                             If Arr2(k) > 0 Then
@@ -561,7 +561,7 @@ Partial Module PmsModDos1
                                 PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                 TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                 Print(1, TAB(TotTaxtotalcol), PrintStr)
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
 
                             End If
                             GoTo NextPara
@@ -597,7 +597,7 @@ Partial Module PmsModDos1
                                     End If
                                 End If
                                 ' Each discount line beyond the first adds one line through
-                                ' DiscountCnt, not through TaxExtraAmount.
+                                ' DiscountCnt, not through ExtraLineCount.
                                 DiscountCnt = DiscountCnt + 1
 
                                 PTempStr = Mid(PTempStr, 1, FL)
@@ -621,7 +621,7 @@ Partial Module PmsModDos1
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     tx = pmsModDos2.TextStyle(" ", "NL", 1)
                                     Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
                                     If QQ = 1 Then
                                         If Val(Mytable900.Fields("IntimationPrintName").Value) <> 0 Then
                                             tottaxtotalamount = Format(Val(Mytable900.Fields("IntimationPrintName").Value) - DisArr3(QQ), "#########0.00")
@@ -636,7 +636,7 @@ Partial Module PmsModDos1
                                     PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                     TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                     Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                    TaxExtraAmount = TaxExtraAmount + 1
+                                    ExtraLineCount = ExtraLineCount + 1
                                 End If
                             Next QQ
                             ' This is written only when SubTotalTax is on and at least one
@@ -837,10 +837,10 @@ Partial Module PmsModDos1
                                 MTotalLine = MTotalLine + DiscountCnt
                             End If
 
-                            If pageno > 0 And TaxExtraAmount <= 0 Then
-                                MidExtraLine = MTotalLine + (TaxExtraAmount - 1)
-                            ElseIf TaxExtraAmount > 0 Then
-                                MidExtraLine = MTotalLine + (TaxExtraAmount - 1)
+                            If TaxSectionCount > 0 And ExtraLineCount <= 0 Then
+                                MidExtraLine = MTotalLine + (ExtraLineCount - 1)
+                            ElseIf ExtraLineCount > 0 Then
+                                MidExtraLine = MTotalLine + (ExtraLineCount - 1)
                             Else
                                 MidExtraLine = MTotalLine
                             End If
@@ -1062,22 +1062,22 @@ Partial Module PmsModDos1
 
                             Dim charCount As Double = 0
                             Dim PTempLine() As String
-                            Dim StrTemp As Double = 0
+                            Dim ItemLen As Double = 0
                             Dim NewStr As String = ""
                             PTempLine = PTempStr.Split(",")
                             For Each item In PTempLine
-                                StrTemp = item.Length
-                                If charCount + StrTemp < 100 Then
+                                ItemLen = item.Length
+                                If charCount + ItemLen < 100 Then
                                     If NewStr.Length = 0 Then
                                         NewStr = item
-                                        charCount = charCount + StrTemp
+                                        charCount = charCount + ItemLen
                                     Else
                                         NewStr = NewStr & "," & item
-                                        charCount = charCount + 1 + StrTemp
+                                        charCount = charCount + 1 + ItemLen
                                     End If
                                 Else
                                     NewStr = NewStr & vbCrLf & "," & item
-                                    charCount = 1 + StrTemp
+                                    charCount = 1 + ItemLen
                                 End If
                             Next
 
@@ -1170,14 +1170,14 @@ Partial Module PmsModDos1
                                 TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                 tx = pmsModDos2.TextStyle(" ", "NL", 1)
                                 Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
 
                                 PTempStr = Format(TaxVariable, "#########0.00")
                                 PrintStr = pmsModDos2.TextStyle(PTempStr, "NR", 12)
                                 tx = pmsModDos2.TextStyle(" ", "NL", 1)
                                 TotTaxtotalcol = Mytable900.Fields("taxtotalcol").Value
                                 Print(1, TAB(1), tx, TAB(TotTaxtotalcol), PrintStr)
-                                TaxExtraAmount = TaxExtraAmount + 1
+                                ExtraLineCount = ExtraLineCount + 1
                                 SubTotalFlag = 0
                             End If
                         End If
@@ -1210,19 +1210,19 @@ NextPara:
         ' loop, so i - 2 = 3.
         i = i - 2
         If OtherAdjAcno > 0 Then
-            TaxExtraAmount = TaxExtraAmount + OtherAdjAcno
+            ExtraLineCount = ExtraLineCount + OtherAdjAcno
         End If
         If DiscountCnt > 0 Then
-            TaxExtraAmount = TaxExtraAmount + DiscountCnt
+            ExtraLineCount = ExtraLineCount + DiscountCnt
         End If
 
-        ' Both non-final branches give the same result: layout lines plus TaxExtraAmount - 1.
+        ' Both non-final branches give the same result: layout lines plus ExtraLineCount - 1.
         ' For example, 5 layout lines, 3 tax lines and 2 sale adjustment rows (OtherAdjAcno =
-        ' 1) give TaxExtraAmount = 4 and a result of 5 + 3 = 8.
-        If pageno > 0 And TaxExtraAmount <= 0 Then
-            FooterDosGeneralCustom = i + (TaxExtraAmount - 1)
-        ElseIf TaxExtraAmount > 0 Then
-            FooterDosGeneralCustom = i + (TaxExtraAmount - 1)
+        ' 1) give ExtraLineCount = 4 and a result of 5 + 3 = 8.
+        If TaxSectionCount > 0 And ExtraLineCount <= 0 Then
+            FooterDosGeneralCustom = i + (ExtraLineCount - 1)
+        ElseIf ExtraLineCount > 0 Then
+            FooterDosGeneralCustom = i + (ExtraLineCount - 1)
         Else
             FooterDosGeneralCustom = i
         End If

@@ -224,10 +224,10 @@ Partial Module PmsModDos1
         Dim F As Object
         Dim Total As Double
         Dim Rsdq As New ADODB.Recordset
-        Dim BatchNo As Object
+        Dim SaleInvNo As Object
 
-        BatchNo = MyTempSale.Fields("invno").Value
-        OpenByValue(Rsdq, "select saledetail.* from saledetail where invno =? order by recpos", LTrim(BatchNo))
+        SaleInvNo = MyTempSale.Fields("invno").Value
+        OpenByValue(Rsdq, "select saledetail.* from saledetail where invno =? order by recpos", LTrim(SaleInvNo))
         Total = 0
         If Rsdq.RecordCount > 0 Then
             Rsdq.MoveFirst()

@@ -18,7 +18,7 @@ Partial Module PmsModDos1
         On Error Resume Next
         Dim strVat_str, strTaxableAmt_str, strCgstAmt_Str, strsgstAmt_str, strigstAmt_str
         Dim strBottomLine
-        Dim IntHsnSummDay
+        Dim HsnRowsAdded
 
         strVat_str = "HSN"
         strTaxableAmt_str = "TAXABLE AMT"
@@ -68,9 +68,9 @@ Partial Module PmsModDos1
         ' Column starts are 2, 12, 18, 29, 35, 46, 57 and 68. With widths 5, 11, 5 and 10, the
         ' last column ends at 77, which fits the 80-character rule.
         field_page_collen = 2
-        Dim strBarcodeCode As New FixedLengthString(10)
-        Dim strDozenStr As New FixedLengthString(5)
-        Dim strBarcodeRate As New FixedLengthString(11)
+        Dim strTaxAmtCell As New FixedLengthString(10)
+        Dim strQtyRateCell As New FixedLengthString(5)
+        Dim strTaxableCell As New FixedLengthString(11)
         strBottomLine = Chr(27) & "!" & Chr(0) + strVat_str
 
         Print(1, TAB(field_page_collen), strBottomLine)
@@ -78,43 +78,43 @@ Partial Module PmsModDos1
 
         ' RSet right-aligns text within the fixed width, so captions line up over the
         ' right-aligned numbers.
-        strDozenStr.Value = RSet("QTY", Len(strDozenStr.Value))
-        Print(1, TAB(field_page_collen), strDozenStr.Value)
-        strBarcodeRate.Value = RSet(strTaxableAmt_str, Len(strBarcodeRate.Value))
+        strQtyRateCell.Value = RSet("QTY", Len(strQtyRateCell.Value))
+        Print(1, TAB(field_page_collen), strQtyRateCell.Value)
+        strTaxableCell.Value = RSet(strTaxableAmt_str, Len(strTaxableCell.Value))
 
         field_page_collen = field_page_collen + 6
-        Print(1, TAB(field_page_collen), strBarcodeRate.Value)
-        strDozenStr.Value = RSet("RATE", Len(strDozenStr.Value))
+        Print(1, TAB(field_page_collen), strTaxableCell.Value)
+        strQtyRateCell.Value = RSet("RATE", Len(strQtyRateCell.Value))
 
         field_page_collen = field_page_collen + 11
-        Print(1, TAB(field_page_collen), strDozenStr.Value)
+        Print(1, TAB(field_page_collen), strQtyRateCell.Value)
 
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(strCgstAmt_Str, Len(strBarcodeCode.Value))
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(strCgstAmt_Str, Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 6
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(strsgstAmt_str, Len(strBarcodeCode.Value))
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(strsgstAmt_str, Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 11
 
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(strigstAmt_str, Len(strBarcodeCode.Value))
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(strigstAmt_str, Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 11
 
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet("TOTAL TAX", Len(strBarcodeCode.Value))
-        strBottomLine = strBarcodeCode.Value & Chr(27) & "!" & Chr(0)
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet("TOTAL TAX", Len(strTaxAmtCell.Value))
+        strBottomLine = strTaxAmtCell.Value & Chr(27) & "!" & Chr(0)
         field_page_collen = field_page_collen + 11
         Print(1, TAB(field_page_collen), strBottomLine)
 
         strBottomLine = Chr(27) & "!" & Chr(0) & New String("-"c, 80) & Chr(27) & "!" & Chr(0)
         Print(1, TAB(0), strBottomLine)
-        Dim recpos1
+        Dim InvNoLiteral
 
         ' Quotes are doubled so the invoice number can be embedded as an SQL string literal.
-        recpos1 = "'" & Replace(invno_, "'", "''") & "'"
+        InvNoLiteral = "'" & Replace(invno_, "'", "''") & "'"
 
         Dim field_serial_no As Object
         ' Counts the rule, caption and rule lines already printed.
@@ -123,7 +123,7 @@ Partial Module PmsModDos1
         ' Only prodpack is sorted, so rows for one pack are adjacent. Within a pack, every change
         ' of rate starts a new group.
         str2 = "SELECT temp4.string1, temp4.string2, temp4.string3, temp4.double1, product.ProdPack,saledetail.quantity " &
-        " FROM (saledetail LEFT JOIN temp4 ON (saledetail.RecPos = temp4.double3) AND (saledetail.batchno = temp4.string4) AND (saledetail.pno1 = temp4.double2) AND (saledetail.invno = temp4.InvNo)) LEFT JOIN product ON saledetail.pno1 = product.pno1 WHERE saledetail.invno= " & recpos1 & " order by product.prodpack"
+        " FROM (saledetail LEFT JOIN temp4 ON (saledetail.RecPos = temp4.double3) AND (saledetail.batchno = temp4.string4) AND (saledetail.pno1 = temp4.double2) AND (saledetail.invno = temp4.InvNo)) LEFT JOIN product ON saledetail.pno1 = product.pno1 WHERE saledetail.invno= " & InvNoLiteral & " order by product.prodpack"
 
         Dim p_ProdPack
         Dim c_ProdPack
@@ -161,41 +161,41 @@ Partial Module PmsModDos1
             If p_ProdPack <> c_ProdPack Or dblTaxGstPer <> dblCompareGstPer Then
                 ' This counter stays empty until the first record is added, so no blank row is
                 ' printed before the first group.
-                If IntHsnSummDay > 0 Then
+                If HsnRowsAdded > 0 Then
                     strBottomLine = Chr(27) & "!" & Chr(0) & Left(c_ProdPack, field_page_width)
                     Print(1, TAB(field_page_collen), strBottomLine)
                     field_page_collen = field_page_collen + 10
-                    strDozenStr.Value = RSet(dblQty1, Len(strDozenStr.Value))
-                    Print(1, TAB(field_page_collen), strDozenStr.Value)
+                    strQtyRateCell.Value = RSet(dblQty1, Len(strQtyRateCell.Value))
+                    Print(1, TAB(field_page_collen), strQtyRateCell.Value)
                     ' Prints with two decimals after a leading space. For example, 1234.5 becomes
                     ' " 1234.50", right-aligned in 11 characters.
-                    strBarcodeRate.Value = RSet(Format(Val(dblTaxableAmt), " ########0.00"), Len(strBarcodeRate.Value))
+                    strTaxableCell.Value = RSet(Format(Val(dblTaxableAmt), " ########0.00"), Len(strTaxableCell.Value))
                     field_page_collen = field_page_collen + 6
-                    Print(1, TAB(field_page_collen), strBarcodeRate.Value)
+                    Print(1, TAB(field_page_collen), strTaxableCell.Value)
 
                     ' The rate printed belongs to the group being printed, not to the current
                     ' record.
-                    strDozenStr.Value = RSet(dblCompareGstPer, Len(strDozenStr.Value))
+                    strQtyRateCell.Value = RSet(dblCompareGstPer, Len(strQtyRateCell.Value))
                     field_page_collen = field_page_collen + 11
-                    Print(1, TAB(field_page_collen), strDozenStr.Value)
-                    strBarcodeCode.Value = ""
+                    Print(1, TAB(field_page_collen), strQtyRateCell.Value)
+                    strTaxAmtCell.Value = ""
 
-                    strBarcodeCode.Value = RSet(Format(Val(CCgst1), " ########0.00"), Len(strBarcodeCode.Value))
+                    strTaxAmtCell.Value = RSet(Format(Val(CCgst1), " ########0.00"), Len(strTaxAmtCell.Value))
                     field_page_collen = field_page_collen + 6
-                    Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-                    strBarcodeCode.Value = ""
-                    strBarcodeCode.Value = RSet(Format(Val(CSgst1), " ########0.00"), Len(strBarcodeCode.Value))
+                    Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+                    strTaxAmtCell.Value = ""
+                    strTaxAmtCell.Value = RSet(Format(Val(CSgst1), " ########0.00"), Len(strTaxAmtCell.Value))
                     field_page_collen = field_page_collen + 11
 
-                    Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-                    strBarcodeCode.Value = ""
-                    strBarcodeCode.Value = RSet(Format(Val(CIgst1), " ########0.00"), Len(strBarcodeCode.Value))
+                    Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+                    strTaxAmtCell.Value = ""
+                    strTaxAmtCell.Value = RSet(Format(Val(CIgst1), " ########0.00"), Len(strTaxAmtCell.Value))
                     field_page_collen = field_page_collen + 11
 
-                    Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-                    strBarcodeCode.Value = ""
-                    strBarcodeCode.Value = RSet(Format(Val(CSgst1) + Val(CCgst1) + Val(CIgst1), " ########0.00"), Len(strBarcodeCode.Value))
-                    strBottomLine = strBarcodeCode.Value & Chr(27) & "!" & Chr(0)
+                    Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+                    strTaxAmtCell.Value = ""
+                    strTaxAmtCell.Value = RSet(Format(Val(CSgst1) + Val(CCgst1) + Val(CIgst1), " ########0.00"), Len(strTaxAmtCell.Value))
+                    strBottomLine = strTaxAmtCell.Value & Chr(27) & "!" & Chr(0)
                     field_page_collen = field_page_collen + 11
                     Print(1, TAB(field_page_collen), strBottomLine)
                     field_serial_no = field_serial_no + 1
@@ -218,7 +218,7 @@ Partial Module PmsModDos1
 
             dblTaxableAmt = dblTaxableAmt + rs_rate.Fields("double1").Value
 
-            IntHsnSummDay = IntHsnSummDay + 1
+            HsnRowsAdded = HsnRowsAdded + 1
 
             ' string1 holds the SGST amount, string2 the IGST amount and string3 the CGST amount.
             CSgst1 = CSgst1 + RG_ReturnGstTaxAmt(rs_rate.Fields("string1").Value)
@@ -237,33 +237,33 @@ Partial Module PmsModDos1
         strBottomLine = Chr(27) & "!" & Chr(0) & Left(c_ProdPack, field_page_width)
         Print(1, TAB(field_page_collen), strBottomLine)
         field_page_collen = field_page_collen + 10
-        strDozenStr.Value = RSet(dblQty1, Len(strDozenStr.Value))
-        Print(1, TAB(field_page_collen), strDozenStr.Value)
-        strBarcodeRate.Value = RSet(Format(Val(dblTaxableAmt), " ########0.00"), Len(strBarcodeRate.Value))
+        strQtyRateCell.Value = RSet(dblQty1, Len(strQtyRateCell.Value))
+        Print(1, TAB(field_page_collen), strQtyRateCell.Value)
+        strTaxableCell.Value = RSet(Format(Val(dblTaxableAmt), " ########0.00"), Len(strTaxableCell.Value))
         field_page_collen = field_page_collen + 6
-        Print(1, TAB(field_page_collen), strBarcodeRate.Value)
+        Print(1, TAB(field_page_collen), strTaxableCell.Value)
 
-        strDozenStr.Value = RSet(dblCompareGstPer, Len(strDozenStr.Value))
+        strQtyRateCell.Value = RSet(dblCompareGstPer, Len(strQtyRateCell.Value))
         field_page_collen = field_page_collen + 11
-        Print(1, TAB(field_page_collen), strDozenStr.Value)
-        strBarcodeCode.Value = ""
+        Print(1, TAB(field_page_collen), strQtyRateCell.Value)
+        strTaxAmtCell.Value = ""
 
-        strBarcodeCode.Value = RSet(Format(Val(CCgst1), " ########0.00"), Len(strBarcodeCode.Value))
+        strTaxAmtCell.Value = RSet(Format(Val(CCgst1), " ########0.00"), Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 6
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(Format(Val(CSgst1), " ########0.00"), Len(strBarcodeCode.Value))
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(Format(Val(CSgst1), " ########0.00"), Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 11
 
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(Format(Val(CIgst1), " ########0.00"), Len(strBarcodeCode.Value))
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(Format(Val(CIgst1), " ########0.00"), Len(strTaxAmtCell.Value))
         field_page_collen = field_page_collen + 11
 
-        Print(1, TAB(field_page_collen), strBarcodeCode.Value)
-        strBarcodeCode.Value = ""
-        strBarcodeCode.Value = RSet(Format(Val(CSgst1) + Val(CCgst1) + Val(CIgst1), " ########0.00"), Len(strBarcodeCode.Value))
-        strBottomLine = strBarcodeCode.Value & Chr(27) & "!" & Chr(0)
+        Print(1, TAB(field_page_collen), strTaxAmtCell.Value)
+        strTaxAmtCell.Value = ""
+        strTaxAmtCell.Value = RSet(Format(Val(CSgst1) + Val(CCgst1) + Val(CIgst1), " ########0.00"), Len(strTaxAmtCell.Value))
+        strBottomLine = strTaxAmtCell.Value & Chr(27) & "!" & Chr(0)
         field_page_collen = field_page_collen + 11
         Print(1, TAB(field_page_collen), strBottomLine)
         field_serial_no = field_serial_no + 1

@@ -19,7 +19,7 @@ Partial Module PmsModDos1
         Dim NII, Line11, Ln, i, RPCode, HC4, HC2, HC1, RDetail, RHeader, ShortLp, PrnC As Object
         Dim MfgPrintSize, IntselPS As Short
         Dim PrintItemArr() As String
-        Dim R1, RPCode1, TotPageLen, KHeadR, FdPgLen As Object
+        Dim R1, RPCode1, TotPageAmt, KHeadR, FdPgLen As Object
         Dim MytableTax As New ADODB.Recordset
         ' These fixed-length buffers set the width of numeric cells: FLStyle 7, Qty 10, Amt 9,
         ' MFTotal1 8, Disper 6, DisRs 5. RSet right-aligns text into that width and keeps only the
@@ -60,8 +60,8 @@ Partial Module PmsModDos1
         ' printing.
         PrintItemCode = RG_ProductBoldStyle()
 
-        Dim ssss As Object
-        ssss = RG_SimpleDiscount()
+        Dim SimpleDisc As Object
+        SimpleDisc = RG_SimpleDiscount()
 
         Dim Mytable As New ADODB.Recordset
         Dim Mytable5 As New ADODB.Recordset
@@ -161,15 +161,15 @@ Partial Module PmsModDos1
         Dim d As Object
 
         Call TearOff()
-        Dim InvDate As New VB6.FixedLengthString(6)
+        Dim SNoText As New VB6.FixedLengthString(6)
 
         ' Each copy walks all invoices again from the first row. With Ncopy of 0 or less, the file
         ' is created and closed but stays empty.
         For PrnC = 1 To Ncopy
 
-            ' TotPageLen is the running page amount. It is cleared only here and after an
+            ' TotPageAmt is the running page amount. It is cleared only here and after an
             ' invoice's totals, so it carries across page breaks within one invoice.
-            TotPageLen = 0
+            TotPageAmt = 0
             If (Mytable4.RecordCount > 0) Then
                 Mytable4.MoveFirst()
             End If
@@ -177,8 +177,8 @@ Partial Module PmsModDos1
                 If (Mytable3.State = 1) Then Mytable3.Close()
                 ' pcode is placed into the SQL without quotes, so it has to be numeric.
                 Mytable3.Open("select * from party where pcode=" & Mytable4.Fields("pcode").Value, GlobalConnection, 3, -1)
-                Dim InvNoAddress As String = Mytable4.Fields("invno").Value
-                Dim InvNo As Object = InvNoAddress
+                Dim FooterInvNo As String = Mytable4.Fields("invno").Value
+                Dim InvNo As Object = FooterInvNo
                 ' printcopy goes up once for each invoice in each copy. Three invoices printed
                 ' with Ncopy 2 each gain 2. The update runs before any line of that invoice is
                 ' written.
@@ -195,14 +195,14 @@ Partial Module PmsModDos1
 
                 Mytable.Open("select " & Dtable & ".* from " & Dtable & " where invno ='" & Replace(LTrim(InvNo), "'", "''") & "' order by recpos", GlobalConnection, 3, -1)
                 Do While Not Mytable.EOF
-                    Dim RMrp1, ROrgMRP, Rs1 As Object
+                    Dim RMrp1, RDisForNet, Rs1 As Object
                     RMrp1 = 0
-                    ROrgMRP = 0
+                    RDisForNet = 0
                     Rs1 = 0
                     ' A null disfornet or discountrs counts as 0. TotDisRs is their sum, so 2.5
                     ' and 10 give 12.5.
                     If (Not IsDBNull(Mytable.Fields("disfornet").Value)) Then
-                        ROrgMRP = Mytable.Fields("disfornet").Value
+                        RDisForNet = Mytable.Fields("disfornet").Value
                     End If
                     If (Not IsDBNull(Mytable.Fields("discountrs").Value)) Then
                         Rs1 = Mytable.Fields("discountrs").Value
@@ -223,7 +223,7 @@ Partial Module PmsModDos1
                     Dim RDisPer1 As Single = Mytable.Fields("discountper").Value
                     Dim RTaxPer As String = Mytable.Fields("taxper").Value
                     Dim MFTotalRs As Double = 0
-                    Dim TotDisRs As Double = ROrgMRP + Rs1
+                    Dim TotDisRs As Double = RDisForNet + Rs1
                     Dim ROrgRate As Double = Mytable.Fields("orgrate").Value
 
                     Dim RetData As Object
@@ -232,28 +232,28 @@ Partial Module PmsModDos1
 
                 Loop
 
-                Dim ProductsSql As Object = ""
+                Dim EntryTable As Object = ""
                 Dim WCndr As Object = "'" & Replace(CStr(InvNo), "'", "''") & "'"
                 ' ProductOrder 3 skips the product-wise preparation. Otherwise the header table
                 ' name, compared without regard to case, picks the mode passed to
-                ' RG_PrepareTaxCalProductWise and sets ProductsSql. Any other table name leaves
-                ' ProductsSql empty and prepares nothing.
+                ' RG_PrepareTaxCalProductWise and sets EntryTable. Any other table name leaves
+                ' EntryTable empty and prepares nothing.
                 If (Mytable900.Fields("ProductOrder").Value = 3) Then
                 Else
                     If (UCase(Mtable) = "SALE") Then
-                        ProductsSql = "SALE"
+                        EntryTable = "SALE"
                         RG_PrepareTaxCalProductWise(WCndr, 0, 0, "")
                     ElseIf (UCase(Mtable) = "TRANSFEROUT") Then
                         RG_PrepareTaxCalProductWise(WCndr, 1, 0, "")
-                        ProductsSql = "TRANSFEROUT"
+                        EntryTable = "TRANSFEROUT"
                     ElseIf (UCase(Mtable) = "PACK") Then
-                        ProductsSql = "PACK"
+                        EntryTable = "PACK"
                         RG_PrepareTaxCalProductWise(WCndr, 8, 0, "")
                     ElseIf (UCase(Mtable) = "QUOTATION") Then
-                        ProductsSql = "QUOTATION"
+                        EntryTable = "QUOTATION"
                         RG_PrepareTaxCalProductWise(WCndr, 15, 0, "")
                     ElseIf (UCase(Mtable) = "SAMPLE") Then
-                        ProductsSql = "SAMPLE"
+                        EntryTable = "SAMPLE"
                         RG_PrepareTaxCalProductWise(WCndr, 10, 0, "")
                     End If
                 End If
@@ -270,17 +270,17 @@ Partial Module PmsModDos1
                 ' PrnLine is the page length used by the break checks. A value of 0 or less turns
                 ' the exact-line break checks off.
                 Dim PrnLine As Object = Mytable900.Fields("pagelength").Value
-                Dim Pglength As Short
+                Dim PageBreakCol As Short
                 ' pagebreakline is the column where the "Pg: n Cont.. on Pg: n+1" note starts. A
                 ' value of 0 means column 50.
                 If (Mytable900.Fields("pagebreakline").Value = 0) Then
-                    Pglength = 50
+                    PageBreakCol = 50
                 Else
-                    Pglength = Mytable900.Fields("pagebreakline").Value
+                    PageBreakCol = Mytable900.Fields("pagebreakline").Value
                 End If
 
-                Dim TScheme As Object
-                TScheme = 0
+                Dim CreditLines As Object
+                CreditLines = 0
                 Dim TotAmt As Object
                 TotAmt = 0
                 TotGross = 0
@@ -515,7 +515,7 @@ SReplace:
                                     End If
                                     HC4 = Mytable6.Fields("groupname").Value
                                 End If
-                                InvDate.Value = RSet(LTrim(Str(SNo + 1)), Len(InvDate.Value))
+                                SNoText.Value = RSet(LTrim(Str(SNo + 1)), Len(SNoText.Value))
 
                                 ' The serial number prints as the next count followed by a dot,
                                 ' for example "3.".
@@ -561,17 +561,17 @@ SReplace:
                                 ' RFlatRate only ever becomes 0 or 1 here.
                                 If (Mytable6.Fields("flatrate").Value <> 0) Then RFlatRate = 1
                                 Dim RMRP As Object = Mytable6.Fields("mrp").Value
-                                Dim SchM As Object
-                                Dim BPnoL As Object
+                                Dim BatchMfg As Object
+                                Dim PackText As Object
                                 If (Mytable900.Fields("mfg").Value = True) Then
 
-                                    Dim MRPno As String = Mytable6.Fields("pno1").Value
+                                    Dim MfgPno1 As String = Mytable6.Fields("pno1").Value
                                     Dim Batchno As String = Mytable6.Fields("batchno").Value
                                     ' A non-blank result from MfgBatchWise replaces the mfg text,
                                     ' cut to MfgPrintSize characters.
-                                    SchM = MfgBatchWise(MRPno, Batchno)
-                                    If (Len(LTrim(RTrim(CStr(SchM)))) > 0) Then
-                                        Batchno = Mid(LTrim(RTrim(CStr(SchM))), 1, MfgPrintSize)
+                                    BatchMfg = MfgBatchWise(MfgPno1, Batchno)
+                                    If (Len(LTrim(RTrim(CStr(BatchMfg)))) > 0) Then
+                                        Batchno = Mid(LTrim(RTrim(CStr(BatchMfg))), 1, MfgPrintSize)
                                         MfgTrim = AlignLeft(Batchno, MfgPrintSize)
                                     End If
                                     RDetail = RDetail + 1
@@ -588,20 +588,20 @@ SReplace:
                                 ' because only 3 characters are used. Both counts at 0 give the
                                 ' whole subhead1.
                                 If ((MBQty = 0 And PBQty = 0)) Then
-                                    BPnoL = Mid(Sub1, 1)
+                                    PackText = Mid(Sub1, 1)
                                 ElseIf (PBQty = 0) Then
-                                    BPnoL = LTrim(RTrim(Str(MBQty))) & Mid(Sub1, 1, 5)
+                                    PackText = LTrim(RTrim(Str(MBQty))) & Mid(Sub1, 1, 5)
                                 ElseIf (MBQty = 0) Then
-                                    BPnoL = LTrim(RTrim(Str(PBQty))) & Mid(Sub1, 1, 5)
+                                    PackText = LTrim(RTrim(Str(PBQty))) & Mid(Sub1, 1, 5)
                                 Else
-                                    BPnoL = LTrim(RTrim(Str(MBQty))) & "x" & LTrim(RTrim(Str(PBQty))) & Mid(Sub1, 1, 3)
+                                    PackText = LTrim(RTrim(Str(MBQty))) & "x" & LTrim(RTrim(Str(PBQty))) & Mid(Sub1, 1, 3)
                                 End If
 
                                 If (Mytable900.Fields("pack").Value = True) Then
                                     RDetail = RDetail + 1
                                     SPrintCol(RDetail) = Mytable900.Fields("packcol").Value
                                     PackPrintSize = Mytable900.Fields("packprintsize").Value
-                                    SItemString(RDetail) = AlignLeft(Mid(BPnoL, 1, Mytable900.Fields("packprintsize").Value), PackPrintSize)
+                                    SItemString(RDetail) = AlignLeft(Mid(PackText, 1, Mytable900.Fields("packprintsize").Value), PackPrintSize)
                                 End If
 
                                 If (Mytable900.Fields("cases").Value = True) Then
@@ -630,9 +630,9 @@ SReplace:
                                     SPrintCol(RDetail) = Mytable900.Fields("leakagecol").Value
                                     SItemString(RDetail) = BRS
                                 End If
-                                Dim DFormat As Object = ""
+                                Dim DistParaRecName As Object = ""
                                 If (Mytable901.RecordCount > 0) Then
-                                    DFormat = Mytable901.Fields("recordname").Value
+                                    DistParaRecName = Mytable901.Fields("recordname").Value
                                 End If
                                 Dim Exdate As Object = RG_ReturnExpDate(Mytable6)
                                 ' .NET date patterns are case-sensitive, and mm means minutes. So
@@ -671,8 +671,8 @@ SReplace:
 
                                 End If
 
-                                Dim FBorder As Object = ""
-                                FBorder = Mytable901.Fields("QtyFormat").Value
+                                Dim QtyFormatVal As Object = ""
+                                QtyFormatVal = Mytable901.Fields("QtyFormat").Value
 
                                 If (Mytable900.Fields("Qty").Value = True Or Mytable900.Fields("Free").Value = True) Then
 
@@ -832,22 +832,22 @@ SReplace:
                                 ' style shows NetAmount. With amount 100, tax 12 and discount 5,
                                 ' style 2 prints 112.00 and style 5 prints 107.00. With netrate
                                 ' 9.5 and quantity 4, style 6 prints 38.00.
-                                Dim AMnt1 As Object = 0
+                                Dim NetAmtStyle As Object = 0
                                 If (Not Mytable901.EOF) Then
-                                    AMnt1 = Mytable901.Fields("NetAmountStyle").Value
+                                    NetAmtStyle = Mytable901.Fields("NetAmountStyle").Value
                                 End If
                                 Dim rsAmt As Object = 0
 
                                 If (Mytable900.Fields("netsaleamount").Value = True) Then
 
                                     Amt.Value = " "
-                                    If AMnt1 = 1 Then
+                                    If NetAmtStyle = 1 Then
                                         rsAmt = SafeDosFieldDouble(Mytable6, "NetAmount", 0.0)
-                                    ElseIf AMnt1 = 2 Then
+                                    ElseIf NetAmtStyle = 2 Then
                                         rsAmt = SafeDosFieldDouble(Mytable6, "Amount", 0.0) + SafeDosFieldDouble(Mytable6, "tax", 0.0)
-                                    ElseIf AMnt1 = 5 Then
+                                    ElseIf NetAmtStyle = 5 Then
                                         rsAmt = SafeDosFieldDouble(Mytable6, "Amount", 0.0) + SafeDosFieldDouble(Mytable6, "tax", 0.0) - SafeDosFieldDouble(Mytable6, "discount", 0.0)
-                                    ElseIf AMnt1 = 6 Then
+                                    ElseIf NetAmtStyle = 6 Then
                                         rsAmt = SafeDosFieldDouble(Mytable6, "netrate", 0.0) * SafeDosFieldDouble(Mytable6, "quantity", 0.0)
                                     Else
                                         rsAmt = SafeDosFieldDouble(Mytable6, "NetAmount", 0.0)
@@ -907,16 +907,16 @@ SReplace:
                                     Call Invoice4444ProductAdd(Mytable6, SPrintCol, SItemString, RDetail, "BATCHTOPRINT", "")
 
                                 End If
-                                Dim ProdOrder As Object = 1
+                                Dim ProdCodeStyle As Object = 1
                                 If (Not Mytable901.EOF) Then
-                                    ProdOrder = Mytable901.Fields("productcodeStyle").Value
+                                    ProdCodeStyle = Mytable901.Fields("productcodeStyle").Value
                                 End If
 
                                 ' productcodeStyle 1 or below prints pno1 and style 2 prints pno.
                                 ' Any other style leaves RPCode as it was for the previous row.
-                                If (ProdOrder <= 1) Then
+                                If (ProdCodeStyle <= 1) Then
                                     RPCode = LTrim(RTrim(Str(Mytable6.Fields("pno1").Value)))
-                                ElseIf (ProdOrder = 2) Then
+                                ElseIf (ProdCodeStyle = 2) Then
                                     RPCode = RPnostr
                                 End If
                                 If (Mytable900.Fields("productcode").Value = True) Then
@@ -939,9 +939,9 @@ SReplace:
                                 ' The extra columns from Mytable901 apply only when its record
                                 ' name matches Mytable900's, ignoring case and surrounding spaces.
                                 If (Mytable901.RecordCount > 0) Then
-                                    Dim PrdArrName1 As Object = ""
-                                    PrdArrName1 = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value)))
-                                    If (UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) <> PrdArrName1) Then
+                                    Dim DistParaRecNameU As Object = ""
+                                    DistParaRecNameU = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value)))
+                                    If (UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) <> DistParaRecNameU) Then
                                     Else
 
                                         If (Mytable901.Fields("DiscountRsqty").Value = True) Then
@@ -1196,12 +1196,12 @@ SReplace:
                                 ' 1 adds amount. Style 2 adds netmount, falling back to NetAmount.
                                 ' Style 3 adds amount - discount. Any other style adds nothing.
                                 If (Mytable900.Fields("pagetotal").Value = 1) Then
-                                    TotPageLen = TotPageLen + SafeDosFieldDouble(Mytable6, "amount", 0.0)
+                                    TotPageAmt = TotPageAmt + SafeDosFieldDouble(Mytable6, "amount", 0.0)
                                 ElseIf (Mytable900.Fields("pagetotal").Value = 2) Then
-                                    TotPageLen = TotPageLen + SafeDosFieldDouble(Mytable6, "netmount", SafeDosFieldDouble(Mytable6, "NetAmount", 0.0))
+                                    TotPageAmt = TotPageAmt + SafeDosFieldDouble(Mytable6, "netmount", SafeDosFieldDouble(Mytable6, "NetAmount", 0.0))
 
                                 ElseIf (Mytable900.Fields("pagetotal").Value = 3) Then
-                                    TotPageLen = TotPageLen + (SafeDosFieldDouble(Mytable6, "amount", 0.0) - SafeDosFieldDouble(Mytable6, "discount", 0.0))
+                                    TotPageAmt = TotPageAmt + (SafeDosFieldDouble(Mytable6, "amount", 0.0) - SafeDosFieldDouble(Mytable6, "discount", 0.0))
                                 End If
 ' Cells are sorted by column, left to right, for example 40, 5, 20 become 5, 20, 40. TAB to a
 ' column left of the current position moves to a new line, so unsorted cells would split the row.
@@ -1307,7 +1307,7 @@ SPrint:
                                 ' 55 (55 + 10 + 1 = 66).
                                 If (Mytable900.Fields("pagewithoutheader").Value = 0) Then
                                     If ((D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0 And PrnLine > 0) Then
-                                        PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                        PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                         GoTo PageBreak
                                     End If
                                 Else
@@ -1328,9 +1328,9 @@ SPrint:
                                             ' This applies only when footersize is 1: the note and
                                             ' a blank line fill the last two lines.
                                             If (D1 + 2) = PrnLine Then
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 GoTo PageBreak
                                             End If
@@ -1340,9 +1340,9 @@ SPrint:
                                             End If
                                         Else
                                             If (D1 + 2) = PrnLine Then
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 IntselPS = 1
                                                 GoTo PageBreak
@@ -1362,9 +1362,9 @@ SPrint:
                                                     PrintLine(1, TAB(1), " ")
                                                     D1 = D1 + 1
                                                 Next
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 IntselPS = 1
                                                 GoTo PageBreak
@@ -1384,16 +1384,16 @@ SPrint:
 
                                 If (Mytable900.Fields("pagewithoutheader").Value = 0) Then
                                     If (((D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0 And PrnLine > 0)) Then
-                                        PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                        PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                         GoTo PageBreak
                                     End If
                                 Else
                                     If (PrnLine > 0) Then
                                         If (D1 + Mytable900.Fields("footersize").Value + 1) = PrnLine Then
                                             If (D1 + 2) = PrnLine Then
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 GoTo PageBreak
                                             End If
@@ -1403,9 +1403,9 @@ SPrint:
                                             End If
                                         Else
                                             If (D1 + 2) = PrnLine Then
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 IntselPS = 1
                                                 GoTo PageBreak
@@ -1419,9 +1419,9 @@ SPrint:
                                                     PrintLine(1, TAB(1), " ")
                                                     D1 = D1 + 1
                                                 Next
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
-                                                PrintLine(1, TAB(Pglength), "  ")
+                                                PrintLine(1, TAB(PageBreakCol), "  ")
                                                 D1 = D1 + 1
                                                 IntselPS = 1
                                                 GoTo PageBreak
@@ -1456,12 +1456,12 @@ SPrint:
                                 MytableRet.Open("select recordname from distributionparameter where ucase(recordname) ='" & Replace(CStr(R1), "'", "''") & "'", GlobalConnection, 3, -1)
 
                                 If (MytableRet.RecordCount > 0) Then
-                                    TScheme = CreditDetailPrint4444Custom(Mytable4.Fields("invno").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, R1, Mytable4, ProductsSql)
+                                    CreditLines = CreditDetailPrint4444Custom(Mytable4.Fields("invno").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, R1, Mytable4, EntryTable)
                                 Else
-                                    TScheme = CreditDetailPrint4444(Mytable4.Fields("invno").Value, Val(PC), Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, ProductsSql)
+                                    CreditLines = CreditDetailPrint4444(Mytable4.Fields("invno").Value, Val(PC), Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, EntryTable)
                                 End If
 
-                                D1 = TScheme
+                                D1 = CreditLines
                             End If
 
                             ' Blank filler lines bring the page down to pagelength - footersize -
@@ -1527,43 +1527,43 @@ SPrint:
                             ' In ESC/P, control character 18 cancels condensed printing.
                             Print(1, TAB(1), Chr(18))
                         End If
-                        Dim TosTxSum As Object = 0
+                        Dim TotCellCount As Object = 0
                         If (Mytable900.Fields("privatemark").Value = True) Then
                             If (Len(LTrim(RTrim(Mytable900.Fields("privatemarkprint").Value))) > 0) Then
-                                TosTxSum = TosTxSum + 1
-                                SNCPrintCol(TosTxSum) = Mytable900.Fields("privatemarkcol").Value
-                                SNCItemString(TosTxSum) = Mytable900.Fields("privatemarkprint").Value + LTrim(RTrim(Mytable4.Fields("privatemark").Value))
+                                TotCellCount = TotCellCount + 1
+                                SNCPrintCol(TotCellCount) = Mytable900.Fields("privatemarkcol").Value
+                                SNCItemString(TotCellCount) = Mytable900.Fields("privatemarkprint").Value + LTrim(RTrim(Mytable4.Fields("privatemark").Value))
                             End If
                         End If
                         ' The item count prints as the noofitemprint label, a space, and the
                         ' invoice header's noitem.
                         If (IsDBNull(Mytable900.Fields("noofitemprint").Value) = False) Then
 
-                            TosTxSum = TosTxSum + 1
-                            SNCPrintCol(TosTxSum) = Mytable900.Fields("noofitemcol").Value
-                            SNCItemString(TosTxSum) = Mytable900.Fields("noofitemprint").Value + " " + LTrim(Str(Mytable4.Fields("noitem").Value))
+                            TotCellCount = TotCellCount + 1
+                            SNCPrintCol(TotCellCount) = Mytable900.Fields("noofitemcol").Value
+                            SNCItemString(TotCellCount) = Mytable900.Fields("noofitemprint").Value + " " + LTrim(Str(Mytable4.Fields("noitem").Value))
                         End If
 
                         If (Mytable900.Fields("totalcases").Value = True) Then
                             DisRs.Value = RSet(LTrim(RTrim(Str(TotSCases))), Len(DisRs.Value))
-                            TosTxSum = TosTxSum + 1
-                            SNCPrintCol(TosTxSum) = Mytable900.Fields("casescol").Value
-                            SNCItemString(TosTxSum) = DisRs.Value
+                            TotCellCount = TotCellCount + 1
+                            SNCPrintCol(TotCellCount) = Mytable900.Fields("casescol").Value
+                            SNCItemString(TotCellCount) = DisRs.Value
                         End If
 
                         If (Mytable900.Fields("totalqty").Value = True) Then
-                            TosTxSum = TosTxSum + 1
-                            SNCPrintCol(TosTxSum) = Mytable900.Fields("qtycol").Value
+                            TotCellCount = TotCellCount + 1
+                            SNCPrintCol(TotCellCount) = Mytable900.Fields("qtycol").Value
                             ' The quantity total is right-aligned into 10 characters for both "L"
                             ' and any value other than "C". "C" centres it.
                             If (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L") Then
                                 Qty.Value = RSet(LTrim(RTrim(Str(KQty))), Len(Qty.Value))
-                                SNCItemString(TosTxSum) = Qty.Value
+                                SNCItemString(TotCellCount) = Qty.Value
                             ElseIf (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "C") Then
-                                SNCItemString(TosTxSum) = AlignCentre(LTrim(RTrim(KQty)), Len(KQty))
+                                SNCItemString(TotCellCount) = AlignCentre(LTrim(RTrim(KQty)), Len(KQty))
                             Else
                                 Qty.Value = RSet(LTrim(RTrim(Str(KQty))), Len(Qty.Value))
-                                SNCItemString(TosTxSum) = Qty.Value
+                                SNCItemString(TotCellCount) = Qty.Value
                             End If
                         End If
 
@@ -1572,20 +1572,20 @@ SPrint:
                         If (Mytable900.Fields("totalfree").Value = True) Then
                             Dim TFree As Object
                             If (Mytable900.Fields("totalqty").Value = False) Then
-                                TosTxSum = TosTxSum + 1
-                                SNCPrintCol(TosTxSum) = Mytable900.Fields("qtycol").Value
-                                SNCItemString(TosTxSum) = "0"
+                                TotCellCount = TotCellCount + 1
+                                SNCPrintCol(TotCellCount) = Mytable900.Fields("qtycol").Value
+                                SNCItemString(TotCellCount) = "0"
                             End If
-                            TFree = SafeDosValueToDouble(SNCItemString(TosTxSum), 0.0) + SafeDosValueToDouble(KFree, 0.0)
+                            TFree = SafeDosValueToDouble(SNCItemString(TotCellCount), 0.0) + SafeDosValueToDouble(KFree, 0.0)
                             Qty.Value = RSet(LTrim(RTrim(Str(TFree))), Len(Qty.Value))
                             If (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L") Then
                                 Qty.Value = LSet(LTrim(RTrim(Qty.Value)), Len(Qty.Value))
-                                SNCItemString(TosTxSum) = Qty.Value
+                                SNCItemString(TotCellCount) = Qty.Value
                             ElseIf (UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "C") Then
-                                SNCItemString(TosTxSum) = AlignCentre(LTrim(RTrim(TFree)), Len(TFree))
+                                SNCItemString(TotCellCount) = AlignCentre(LTrim(RTrim(TFree)), Len(TFree))
                             Else
                                 Qty.Value = RSet(LTrim(RTrim(Qty.Value)), Len(Qty.Value))
-                                SNCItemString(TosTxSum) = Qty.Value
+                                SNCItemString(TotCellCount) = Qty.Value
                             End If
                         End If
 
@@ -1595,14 +1595,14 @@ SPrint:
                             ' 1234.00 and 1235.50 prints as 1236.00.
                             rsNet = Math.Round(TotGross, 0)
                             Qty.Value = RSet(Format(rsNet, "######0.00"), Len(Qty.Value))
-                            TosTxSum = TosTxSum + 1
-                            SNCPrintCol(TosTxSum) = Mytable900.Fields("netsaleamountcol").Value
-                            SNCItemString(TosTxSum) = Qty.Value
+                            TotCellCount = TotCellCount + 1
+                            SNCPrintCol(TotCellCount) = Mytable900.Fields("netsaleamountcol").Value
+                            SNCItemString(TotCellCount) = Qty.Value
                         End If
                         ' The total cells are sorted by column, left to right, for the same TAB
                         ' reason as the product row.
-                        For TotLp = 1 To TosTxSum
-                            For TotLn = 1 To TosTxSum - 1
+                        For TotLp = 1 To TotCellCount
+                            For TotLn = 1 To TotCellCount - 1
                                 If (SNCPrintCol(TotLn) > SNCPrintCol(TotLp)) Then
                                     AGCount = SNCPrintCol(TotLp)
                                     SNCPrintCol(TotLp) = SNCPrintCol(TotLn)
@@ -1615,7 +1615,7 @@ SPrint:
                         Next
 
                         Call PrintStyle()
-                        For TotLp = 1 To TosTxSum
+                        For TotLp = 1 To TotCellCount
                             Print(1, TAB(SNCPrintCol(TotLp)), SNCItemString(TotLp))
                         Next
                         Print(1, Chr(27) & "!" & Chr(0) & Chr(27) & "-" & Chr(48))
@@ -1633,13 +1633,13 @@ SPrint:
                         Print(1, Chr(18))
                         ' This clear is skipped whenever a break jumps to PageBreak, so the page
                         ' amount keeps running into the next page.
-                        TotPageLen = 0
+                        TotPageAmt = 0
 ' This point is reached both after the totals and from each page-break GoTo. IntselPS decides
 ' whether a continuation header is printed here.
 PageBreak:
                         If (IntselPS = 1) Then
                             ' Styles below 5 print the page header without a carried amount. Style
-                            ' 6 passes the running TotPageLen and the party name. Both styles
+                            ' 6 passes the running TotPageAmt and the party name. Both styles
                             ' count the header lines and advance PC.
                             If (Mytable900.Fields("pagewithoutheader").Value < 5) Then
                                 Dim RetHeadLine As Object = 0
@@ -1665,28 +1665,28 @@ PageBreak:
                             ElseIf (Mytable900.Fields("pagewithoutheader").Value = 6) Then
                                 Dim RetHeadLine As Object = 0
                                 D1 = 0
-                                RetHeadLine = PageBreake4444(InvNo, Mytable900.Fields("PageHeaderSize").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, Val(TotPageLen), Mytable4.Fields("party_nm").Value)
+                                RetHeadLine = PageBreake4444(InvNo, Mytable900.Fields("PageHeaderSize").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, Val(TotPageAmt), Mytable4.Fields("party_nm").Value)
                                 D1 = D1 + RetHeadLine
                                 PC = PC + 1
                             End If
                         End If
                         ' The footer is printed when style 0 is in use or the rows are finished.
                         If (Mytable900.Fields("pagewithoutheader").Value = 0 Or Mytable6.EOF) Then
-                            ' TScheme 0 means the credit detail has not been printed yet, which is
+                            ' CreditLines 0 means the credit detail has not been printed yet, which is
                             ' the case when pageend is non-zero. It is printed here before the
                             ' footer.
-                            If (TScheme = 0 And Mytable6.EOF) Then
+                            If (CreditLines = 0 And Mytable6.EOF) Then
                                 If (Mytable900.Fields("e&oe").Value = False) Then
                                     R1 = LTrim(RTrim(Mytable900.Fields("recordname").Value)) & "_return"
                                     If (MytableRet.State = 1) Then MytableRet.Close()
                                     MytableRet.Open("select recordname from distributionparameter where ucase(recordname) ='" & Replace(CStr(R1), "'", "''") & "'", GlobalConnection, 3, -1)
                                     If (MytableRet.RecordCount > 0) Then
-                                        TScheme = CreditDetailPrint4444Custom(Mytable4.Fields("invno").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, R1, Mytable4, ProductsSql)
+                                        CreditLines = CreditDetailPrint4444Custom(Mytable4.Fields("invno").Value, PC, Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, R1, Mytable4, EntryTable)
                                     Else
-                                        TScheme = CreditDetailPrint4444(Mytable4.Fields("invno").Value, Val(PC), Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, ProductsSql)
+                                        CreditLines = CreditDetailPrint4444(Mytable4.Fields("invno").Value, Val(PC), Mytable4.Fields("pcode").Value, Mytable4.Fields("invdate").Value, D1, EntryTable)
                                     End If
                                     D1 = 0
-                                    D1 = D1 + TScheme
+                                    D1 = D1 + CreditLines
                                 End If
                             End If
                             ' With pageend 0, space is inserted first so that the footer sits at
@@ -1696,10 +1696,10 @@ PageBreak:
                                 Dim RSpace As Object
                                 RSpace = InsertSpace(Mytable900.Fields("pagelength").Value - (D1 + Mytable900.Fields("footersize").Value), ProdColHeader, SPrintCol, SItemString, UMRet, RDetail)
                                 D1 = D1 + RSpace
-                                KHeadR = FooterDosGeneralCustom(MfgNameArr, MfgMrpArr, MfgOrgMrpArr, InvNoAddress, SMFTotal1, SMFTotal, MFTotal, Val(FooterTotal), PRS1, PRS2, Mytable4, D1, 0, CStr(ProductsSql))
+                                KHeadR = FooterDosGeneralCustom(MfgNameArr, MfgMrpArr, MfgOrgMrpArr, FooterInvNo, SMFTotal1, SMFTotal, MFTotal, Val(FooterTotal), PRS1, PRS2, Mytable4, D1, 0, CStr(EntryTable))
                                 D1 = D1 + KHeadR
                             Else
-                                KHeadR = FooterDosGeneralCustom(MfgNameArr, MfgMrpArr, MfgOrgMrpArr, InvNoAddress, SMFTotal1, SMFTotal, MFTotal, Val(FooterTotal), PRS1, PRS2, Mytable4, D1, 0, CStr(ProductsSql))
+                                KHeadR = FooterDosGeneralCustom(MfgNameArr, MfgMrpArr, MfgOrgMrpArr, FooterInvNo, SMFTotal1, SMFTotal, MFTotal, Val(FooterTotal), PRS1, PRS2, Mytable4, D1, 0, CStr(EntryTable))
                                 D1 = D1 + KHeadR
                                 Dim RSpace As Object
                                 RSpace = InsertSpace(Mytable900.Fields("pagelength").Value - D1, ProdColHeader, SPrintCol, SItemString, UMRet, RDetail)
@@ -1721,7 +1721,7 @@ PageBreak:
                                         RemLines = Mytable900.Fields("pagelength").Value - (D1 + 1)
                                         For LineLp = 1 To RemLines
                                             If (Mytable900.Fields("pagelength").Value = (D1 + 2)) Then
-                                                PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                                                PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                                 D1 = D1 + 1
                                                 Exit For
                                             End If

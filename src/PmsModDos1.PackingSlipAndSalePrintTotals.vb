@@ -253,7 +253,7 @@ Partial Module PmsModDos1
         Dim MyTable1, Mytable2 As New ADODB.Recordset
         Dim CasesTot As Object
         Dim NOC, tNoc As Object
-        Dim CaseNo, ActCaseNo As Object
+        Dim LinePno1, ActCaseNo As Object
         CasesTot = 0
         Dim Invno As Object
         Invno = MyTempSale.Fields("invno").Value
@@ -262,11 +262,11 @@ Partial Module PmsModDos1
             MyTable1.MoveFirst()
             tNoc = 0
             Do While MyTable1.EOF = False
-                CaseNo = MyTable1.Fields("pno1").Value
+                LinePno1 = MyTable1.Fields("pno1").Value
                 If Mytable2.State = 1 Then Mytable2.Close()
                 ' Str puts a leading space before a positive number, and the trims strip it before
                 ' the number goes into the SQL text.
-                Mytable2.Open("select noofcase from product where pno1 =" & LTrim(RTrim(Str(CaseNo))), asModSaleInvoicePrint.GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                Mytable2.Open("select noofcase from product where pno1 =" & LTrim(RTrim(Str(LinePno1))), asModSaleInvoicePrint.GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                 NOC = 0
                 NOC = Mytable2.Fields("noofcase").Value
                 If NOC > 0 Then

@@ -22,8 +22,8 @@ Partial Module PmsModDos1
         Dim mlAMt1, Mydisc1 As Object
         Dim mlAMtS As Object
         Dim mlamt, mlAMt2 As Object
-        Dim myorgmrp, mystr, Mypper, myfree, Mytper, myDiscper As Object
-        Dim MyTaxSur, MyBeforeAfter, MyTaxOnrate, MyTaxOnFree, MyCalculateOn, MyPlas As Object
+        Dim myorgmrp, LineMrpVal, LineQty, myfree, Mytper, myDiscper As Object
+        Dim MyTaxSur, MyBeforeAfter, MyTaxOnrate, MyTaxOnFree, MyCalculateOn, MyLessPerAmt As Object
         Dim MyDifTotAmt, MyNetAmt, MyLSubTotal, MyLNetAmt, MyMoveVal As Object
         Dim myreimbSum As Object
         Dim Myrec1 As New ADODB.Recordset
@@ -52,11 +52,11 @@ Partial Module PmsModDos1
                 ' zero.
                 myorgmrp = Myrec1.Fields("orgmrp").Value
                 If Not IsDBNull(myorgmrp) AndAlso myorgmrp <> 0 Then
-                    mystr = myorgmrp
+                    LineMrpVal = myorgmrp
                 Else
-                    mystr = Myrec1.Fields("mrp").Value
+                    LineMrpVal = Myrec1.Fields("mrp").Value
                 End If
-                Mypper = Myrec1.Fields("quantity").Value
+                LineQty = Myrec1.Fields("quantity").Value
                 myfree = Myrec1.Fields("freequantity").Value
                 Mytper = Myrec1.Fields("taxper").Value
                 myDiscper = Myrec1.Fields("discountper").Value
@@ -92,7 +92,7 @@ Partial Module PmsModDos1
                     MyTaxOnrate = Myrecordset18.Fields("taxonrate").Value
                     MyTaxOnFree = Myrecordset18.Fields("taxonfree").Value
                     MyCalculateOn = Myrecordset18.Fields("calculateon").Value
-                    MyPlas = Myrecordset18.Fields("LessPerOnAmt").Value
+                    MyLessPerAmt = Myrecordset18.Fields("LessPerOnAmt").Value
 
                     ' taxonrate picks the base. 1 is rate × free quantity, 2 is MRP × free
                     ' quantity, and 3 is MRP × free quantity with this row's percent taken out.
@@ -117,7 +117,7 @@ Partial Module PmsModDos1
                         If MyTaxOnFree = False Then
                             mlamt = 0
                         Else
-                            mlamt = ((mystr * myfree))
+                            mlamt = ((LineMrpVal * myfree))
                         End If
                         MyDisca = 0
                     ElseIf MyTaxOnrate = 3 Then
@@ -127,7 +127,7 @@ Partial Module PmsModDos1
                             ' This takes the tax out of an MRP that already includes it. For
                             ' example, percent 12, MRP 112 and 1 free give 100/112 × 112 × 1 =
                             ' 100.
-                            mlamt = ((100 / (100 + (Val(Myrecordset18.Fields("percent").Value)))) * mystr * myfree)
+                            mlamt = ((100 / (100 + (Val(Myrecordset18.Fields("percent").Value)))) * LineMrpVal * myfree)
                         End If
                         MyDisca = 0
                     End If
@@ -143,11 +143,11 @@ Partial Module PmsModDos1
                     End If
                     ' LessPerOnAmt lowers the base by that percent first. For example, a base of
                     ' 100 with 10 becomes 90.
-                    If MyPlas <> 0 Then
-                        mlamt = mlamt - ((mlamt * MyPlas) / 100)
+                    If MyLessPerAmt <> 0 Then
+                        mlamt = mlamt - ((mlamt * MyLessPerAmt) / 100)
                     End If
                     If MyRCalc <> 0 Then
-                        mlamt = mlamt + (MyRCalc * Mypper)
+                        mlamt = mlamt + (MyRCalc * LineQty)
                     End If
                     If MDiscper > 0 Then
                         MyDisca = MyDisca - ((MyDisca * MDiscper) / 100)

@@ -20,15 +20,15 @@ Partial Module PmsModDos1
         Dim MySlQty, MyRate, MyTaxPer, MySp8, MyFlatDisc As Object
         Dim MyTotel2, MyTotel4, MyTotal4, MyTotolTax2, MyTempTax, MyTotel5, MyTotel6, MySp11Tax As Object
         Dim MyTotalDis, MyAdgTotal1, MyAdnTotal2 As Object
-        Dim MyCalTaxSp11, MyTaxOnMrpAmt As Object
+        Dim MyCalTaxSp11, MyTaxOnRateMode As Object
         Dim MyInvoiceNo As Object
         Dim MyFreeQty, MyMrp As Object
         Dim MyCalculatedDisc As Object
         Dim MyReturnToDisc As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(12)
         Dim G_CalculateOnMRP As Object
-        Dim MyTotCrAdj As Object
+        Dim MyLessPerOnAmtPct As Object
         Dim MyTaxAfterProfitFlg As Object
-        Dim MySp11TaxAfterProfitFlg As Object
+        Dim MyTaxOnFreeFlg As Object
         Dim MyTotalTax As Double
         Dim MyTaxSur, MySp9, MyHelpDisc, MyCrAdj, MyBillDiscAmt As Object
         MyInvoiceNo = MyTempSale.Fields("invno").Value
@@ -77,19 +77,19 @@ Partial Module PmsModDos1
                 End If
 ' The label and the GoTo below loop over the plan rows. If no row matches, EOF is already true and
 ' the line adds nothing.
-Inil:
+NextPlanRow:
                 If MyRs.State = ADODB.ObjectStateEnum.adStateOpen AndAlso MyRs.EOF = False Then
                     MyTaxSur = MyRs.Fields("taxsur").Value
                     MyTaxAfterProfitFlg = MyRs.Fields("afterbefore").Value
-                    MyTaxOnMrpAmt = MyRs.Fields("taxonrate").Value
-                    MySp11TaxAfterProfitFlg = MyRs.Fields("taxonfree").Value
+                    MyTaxOnRateMode = MyRs.Fields("taxonrate").Value
+                    MyTaxOnFreeFlg = MyRs.Fields("taxonfree").Value
                     G_CalculateOnMRP = MyRs.Fields("calculateon").Value
-                    MyTotCrAdj = MyRs.Fields("LessPerOnAmt").Value
+                    MyLessPerOnAmtPct = MyRs.Fields("LessPerOnAmt").Value
                     ' taxonrate 1 uses rate times sold or free quantity, as taxonfree selects.
                     ' Values 2 and 3 use the MRP and only the free quantity, and give 0 when
                     ' taxonfree is False.
-                    If MyTaxOnMrpAmt = 1 Then
-                        If MySp11TaxAfterProfitFlg = False Then
+                    If MyTaxOnRateMode = 1 Then
+                        If MyTaxOnFreeFlg = False Then
                             MySp8 = MyRate * MySlQty
                             MyAdnTotal2 = 0
                         Else
@@ -104,15 +104,15 @@ Inil:
                         If MyBillDisc > 0 Then
                             MyHelpDisc = MyHelpDisc + MyBillDisc
                         End If
-                    ElseIf MyTaxOnMrpAmt = 2 Then
-                        If MySp11TaxAfterProfitFlg = False Then
+                    ElseIf MyTaxOnRateMode = 2 Then
+                        If MyTaxOnFreeFlg = False Then
                             MySp8 = 0
                         Else
                             MySp8 = MyMrp * MyFreeQty
                         End If
                         MyHelpDisc = 0
-                    ElseIf MyTaxOnMrpAmt = 3 Then
-                        If MySp11TaxAfterProfitFlg = False Then
+                    ElseIf MyTaxOnRateMode = 3 Then
+                        If MyTaxOnFreeFlg = False Then
                             MySp8 = 0
                         Else
                             ' This takes the row's own percent back out of the MRP. For example,
@@ -129,10 +129,10 @@ Inil:
                         ' 100, so the next row works on 1100.
                         MySp8 = MySp8 + MyTotel4
                     End If
-                    If MyTotCrAdj <> 0 Then
+                    If MyLessPerOnAmtPct <> 0 Then
                         ' The less percent cuts the base. For example, 200 with LessPerOnAmt 10
                         ' becomes 180.
-                        MySp8 = MySp8 - ((MySp8 * MyTotCrAdj) / 100)
+                        MySp8 = MySp8 - ((MySp8 * MyLessPerOnAmtPct) / 100)
                     End If
                     If MyBillDiscAmt <> 0 Then
                         MySp8 = MySp8 + (MyBillDiscAmt * MySlQty)
@@ -199,7 +199,7 @@ Inil:
                     End If
                     MyRs.MoveNext()
                     MyTotel6 = TempAfterTaxAdj
-                    GoTo Inil
+                    GoTo NextPlanRow
                 End If
                 MyTempSaleDetail.MoveNext()
             Loop

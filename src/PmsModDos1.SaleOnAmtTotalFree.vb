@@ -9,7 +9,7 @@ Partial Module PmsModDos1
 		' to the next statement, so a bad line adds a partial amount or nothing instead of
 		' raising.
 		On Error Resume Next
-		Dim MySaleDetail, MyChem As New Recordset
+		Dim MySaleDetail, MyTaxPlanRows As New Recordset
 		Dim InvNo As Object
 		Dim MRP As Object
 		Dim ORGMRP As Object
@@ -81,22 +81,22 @@ Partial Module PmsModDos1
 				TaxName = TaxPer
 				' An open ADO Recordset cannot be opened again, so the tax plan recordset is
 				' closed before each invoice line reuses it.
-				If MyChem.State = 1 Then MyChem.Close()
+				If MyTaxPlanRows.State = 1 Then MyTaxPlanRows.Close()
 				' Plan rows run in orderby order, because later rows use totals built by earlier
 				' ones.
-				MyChem.Open("select taxplan.* from taxplan where (taxname ='" & LTrim(RTrim(Replace(TaxName, "'", "''"))) & "') order by orderby asc", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+				MyTaxPlanRows.Open("select taxplan.* from taxplan where (taxname ='" & LTrim(RTrim(Replace(TaxName, "'", "''"))) & "') order by orderby asc", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 				TaxSCt = 0
-				If MyChem.RecordCount > 0 Then
-					MyChem.MoveFirst()
+				If MyTaxPlanRows.RecordCount > 0 Then
+					MyTaxPlanRows.MoveFirst()
 				Else
 				End If
-				Do While Not MyChem.EOF
-					Taxsur = MyChem.Fields("taxsur").Value
-					AfterBefore = MyChem.Fields("afterbefore").Value
-					TaxOnRate = MyChem.Fields("taxonrate").Value
-					TaxOnFree = MyChem.Fields("taxonfree").Value
-					CalculateOn = MyChem.Fields("calculateon").Value
-					LessPerOnAmt = MyChem.Fields("LessPerOnAmt").Value
+				Do While Not MyTaxPlanRows.EOF
+					Taxsur = MyTaxPlanRows.Fields("taxsur").Value
+					AfterBefore = MyTaxPlanRows.Fields("afterbefore").Value
+					TaxOnRate = MyTaxPlanRows.Fields("taxonrate").Value
+					TaxOnFree = MyTaxPlanRows.Fields("taxonfree").Value
+					CalculateOn = MyTaxPlanRows.Fields("calculateon").Value
+					LessPerOnAmt = MyTaxPlanRows.Fields("LessPerOnAmt").Value
 					' taxonrate picks the base for free goods: 1 uses rate, 2 uses MRP, and 3 uses
 					' MRP with this row's tax taken out.
 					If TaxOnRate = 1 Then
@@ -132,7 +132,7 @@ Partial Module PmsModDos1
 								Else
 									' For example, percent 12, MRP 112 and 2 free gives
 									' 100/112*112*2 = 200.
-									NoTaxNet = ((100 / (100 + Val(MyChem.Fields("percent").Value))) * MRP) * FreeQuantity
+									NoTaxNet = ((100 / (100 + Val(MyTaxPlanRows.Fields("percent").Value))) * MRP) * FreeQuantity
 								End If
 
 								DiscountAmt = 0
@@ -157,9 +157,9 @@ Partial Module PmsModDos1
 					TempDisPer = NoTaxNet
 					TaxNet = TempDisPer
 					' Rows with a negative percent are skipped and add nothing to the total.
-					If (Val(MyChem.Fields("percent").Value) >= 0) Then
+					If (Val(MyTaxPlanRows.Fields("percent").Value) >= 0) Then
 						' For taxsur 2 the base is tax already worked out, not the goods amount.
-						If MyChem.Fields("taxsur").Value = 2 Then
+						If MyTaxPlanRows.Fields("taxsur").Value = 2 Then
 							If CalculateOn = 2 Then
 								TaxNet = TaxableSCt
 							Else
@@ -169,53 +169,53 @@ Partial Module PmsModDos1
 
 						' When afterbefore is 1, tax is charged on the amount after the discount.
 						' Otherwise it is charged before the discount.
-						If MyChem.Fields("afterbefore").Value = 1 Then
+						If MyTaxPlanRows.Fields("afterbefore").Value = 1 Then
 							AmtTaxOnRate = TaxNet - DiscountAmt
 						Else
 							AmtTaxOnRate = TaxNet
 						End If
 
-						If MyChem.Fields("afterbefore").Value = 1 Then
-							If MyChem.Fields("taxsur").Value = 3 Then
-								TaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								NoTaxableSCt = NoTaxableSCt + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								TempDisPer = TempDisPer - ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
+						If MyTaxPlanRows.Fields("afterbefore").Value = 1 Then
+							If MyTaxPlanRows.Fields("taxsur").Value = 3 Then
+								TaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								NoTaxableSCt = NoTaxableSCt + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempDisPer = TempDisPer - ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
 							Else
-								NoTaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								TotalFreeRate = TotalFreeRate + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								TempTax = ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								TempDisPer = TempDisPer + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
+								NoTaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								TotalFreeRate = TotalFreeRate + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempTax = ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempDisPer = TempDisPer + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
 							End If
 						Else
-							If MyChem.Fields("taxsur").Value = 3 Then
-								TaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								NoTaxableSCt = NoTaxableSCt + ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
-								TempDisPer = TempDisPer - ((TaxNet - DiscountAmt) * MyChem.Fields("percent").Value) / 100
+							If MyTaxPlanRows.Fields("taxsur").Value = 3 Then
+								TaxableAmt = (NoTaxableAmt - TaxableAmt) + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								NoTaxableSCt = NoTaxableSCt + ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempDisPer = TempDisPer - ((TaxNet - DiscountAmt) * MyTaxPlanRows.Fields("percent").Value) / 100
 							Else
-								NoTaxableAmt = (NoTaxableAmt - TaxableAmt) + (TaxNet * MyChem.Fields("percent").Value) / 100
-								TotalFreeRate = TotalFreeRate + (TaxNet * MyChem.Fields("percent").Value) / 100
-								TempTax = (TaxNet * MyChem.Fields("percent").Value) / 100
-								TempDisPer = TempDisPer + (TaxNet * MyChem.Fields("percent").Value) / 100
+								NoTaxableAmt = (NoTaxableAmt - TaxableAmt) + (TaxNet * MyTaxPlanRows.Fields("percent").Value) / 100
+								TotalFreeRate = TotalFreeRate + (TaxNet * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempTax = (TaxNet * MyTaxPlanRows.Fields("percent").Value) / 100
+								TempDisPer = TempDisPer + (TaxNet * MyTaxPlanRows.Fields("percent").Value) / 100
 							End If
 						End If
 						' This keeps the first non-zero running tax total, which later taxsur 2
 						' rows with calculateon 2 use as their base.
 						If TaxableSCt = 0 Then TaxableSCt = TotalFreeRate
-						If MyChem.Fields("taxsur").Value = 1 Then
+						If MyTaxPlanRows.Fields("taxsur").Value = 1 Then
 							TaxNet = TempDisPer
 						Else
-							If MyChem.Fields("taxsur").Value = 3 Then
+							If MyTaxPlanRows.Fields("taxsur").Value = 3 Then
 								TaxNet = TempDisPer
 							End If
 						End If
 						' This adds the taxable base, not the tax, once for each qualifying plan
 						' row of each line.
 						TotCltr = TotCltr + AmtTaxOnRate
-						If MyChem.Fields("reimbursable").Value = True Then
+						If MyTaxPlanRows.Fields("reimbursable").Value = True Then
 							aDbl = aDbl + TempTax
 						End If
 					End If
-					MyChem.MoveNext()
+					MyTaxPlanRows.MoveNext()
 					TMPTotalAmt = TempTax
 				Loop
 				MySaleDetail.MoveNext()
@@ -223,7 +223,7 @@ Partial Module PmsModDos1
 		End If
 		' The pattern always shows at least one integer digit and two decimals. For example,
 		' 1234.5 becomes "1234.50".
-		If MyChem.State = 1 Then MyChem.Close()
+		If MyTaxPlanRows.State = 1 Then MyTaxPlanRows.Close()
 		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleOnAmtTotalFree = Format(TotCltr, "###########0.00")
 	End Function
@@ -234,7 +234,7 @@ Partial Module PmsModDos1
 	''' </summary>
 	Public Function SaleDisTotalFree(ByRef MyTempSale As Recordset) As Object
 		On Error Resume Next
-		Dim MySaleDetail, MyChem As New Recordset
+		Dim MySaleDetail, MyTaxPlanRows As New Recordset
 		Dim InvNo As Object
 		Dim MRP As Object
 		Dim ORGMRP As Object
@@ -278,27 +278,27 @@ Partial Module PmsModDos1
 				TempTax = TaxNet
 
 				TaxName = TaxPer
-				If MyChem.State = 1 Then MyChem.Close()
+				If MyTaxPlanRows.State = 1 Then MyTaxPlanRows.Close()
 				' Only the first plan row for the line's tax name is read here.
-				MyChem.Open("select taxplan.* from taxplan where (taxname ='" & LTrim(RTrim(Replace(TaxName, "'", "''"))) & "') order by orderby asc", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+				MyTaxPlanRows.Open("select taxplan.* from taxplan where (taxname ='" & LTrim(RTrim(Replace(TaxName, "'", "''"))) & "') order by orderby asc", asModSaleInvoicePrint.GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 				AmtTaxOnFree = 0
-				If MyChem.RecordCount > 0 Then
-					MyChem.MoveFirst()
+				If MyTaxPlanRows.RecordCount > 0 Then
+					MyTaxPlanRows.MoveFirst()
 				Else
 				End If
 
-				Taxsur = MyChem.Fields("taxsur").Value
-				AfterBefore = MyChem.Fields("afterbefore").Value
-				TaxOnRate = MyChem.Fields("taxonrate").Value
-				TaxOnFree = MyChem.Fields("taxonfree").Value
-				CalculateOn = MyChem.Fields("calculateon").Value
-				LessPerOnAmt = MyChem.Fields("LessPerOnAmt").Value
+				Taxsur = MyTaxPlanRows.Fields("taxsur").Value
+				AfterBefore = MyTaxPlanRows.Fields("afterbefore").Value
+				TaxOnRate = MyTaxPlanRows.Fields("taxonrate").Value
+				TaxOnFree = MyTaxPlanRows.Fields("taxonfree").Value
+				CalculateOn = MyTaxPlanRows.Fields("calculateon").Value
+				LessPerOnAmt = MyTaxPlanRows.Fields("LessPerOnAmt").Value
 				' A discount counts only when taxonrate is 1, taxonfree is set and afterbefore is
 				' 1.
 				If TaxOnRate = 1 Then
 					If TaxOnFree = False Then
 					Else
-						If MyChem.Fields("afterbefore").Value = 1 Then
+						If MyTaxPlanRows.Fields("afterbefore").Value = 1 Then
 							FreeQuantity = MySaleDetail.Fields("freequantity").Value
 							DisPer = MySaleDetail.Fields("discountper").Value
 							Rate = MySaleDetail.Fields("rate").Value
@@ -312,7 +312,7 @@ Partial Module PmsModDos1
 				MySaleDetail.MoveNext()
 			Loop
 		End If
-		If MyChem.State = 1 Then MyChem.Close()
+		If MyTaxPlanRows.State = 1 Then MyTaxPlanRows.Close()
 		If MySaleDetail.State = 1 Then MySaleDetail.Close()
 		SaleDisTotalFree = Format(SaleDisTotalFree, "###########0.00")
 	End Function

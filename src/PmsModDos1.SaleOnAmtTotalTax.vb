@@ -20,10 +20,10 @@ Partial Module PmsModDos1
 		Dim taxperlessby As Object
 		Dim TaxCalOn As Object
 		Dim TaxAfterBefore As Object
-		Dim MyTempBuy As Object
+		Dim TmpFreeQty As Object
 		Dim MyTmpOnDisc As Object
-		Dim TmpSale As Object
-		Dim TmpSaleDetail As Object
+		Dim LastStepTax As Object
+		Dim TmpLineOrgMrp As Object
 		Dim TmpMrp As Object
 		Dim MyInv As Object
 		Dim mytaxper As Object
@@ -58,16 +58,16 @@ Partial Module PmsModDos1
 			vTotalTaxAmt = 0
 			MyTempAmt = 0
 			While onRs.EOF <> True
-				TmpSaleDetail = 0
+				TmpLineOrgMrp = 0
 				' A nonzero orgmrp takes precedence; zero falls back to mrp.
-				TmpSaleDetail = onRs("orgmrp").Value
-				If Not IsDBNull(TmpSaleDetail) AndAlso TmpSaleDetail <> 0 Then
-					TmpMrp = TmpSaleDetail
+				TmpLineOrgMrp = onRs("orgmrp").Value
+				If Not IsDBNull(TmpLineOrgMrp) AndAlso TmpLineOrgMrp <> 0 Then
+					TmpMrp = TmpLineOrgMrp
 				Else
 					TmpMrp = onRs("mrp").Value
 				End If
 				MyTempAmtQty = onRs("quantity").Value
-				MyTempBuy = onRs("freequantity").Value
+				TmpFreeQty = onRs("freequantity").Value
 				mytaxper = onRs("taxper").Value
 				MyTmpOnDisc = onRs("discountper").Value
 				OnAmt = onRs("rate").Value
@@ -78,7 +78,7 @@ Partial Module PmsModDos1
 				Tottaxsur = 0
 				taxperlessby = 0
 				Taxamt = 0
-				TmpSale = 0
+				LastStepTax = 0
 				tmpAfterBefore = 0
 				TotTaxHd = 0
 				Dim taxName As String = mytaxper
@@ -217,7 +217,7 @@ Partial Module PmsModDos1
 						End If
 					End If
 					Call msRs.MoveNext()
-					TmpSale = Taxamt
+					LastStepTax = Taxamt
 				Loop
 				Call onRs.MoveNext()
 			End While

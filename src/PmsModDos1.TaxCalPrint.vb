@@ -68,7 +68,7 @@ Partial Module PmsModDos1
         Dim taxonrate As Object
         Dim taxonfree As Object
         Dim Calculateon As Object
-        Dim LessPercent As Object
+        Dim AfterBeforeFlag As Object
         Dim mtax As Object
         Dim ftax As Object
         Dim Ttax As Object
@@ -118,7 +118,7 @@ Partial Module PmsModDos1
         If TaxRs.RecordCount > 0 Then TaxRs.MoveFirst()
         Do While Not TaxRs.EOF
             calu = TaxRs.Fields("taxsur").Value
-            LessPercent = TaxRs.Fields("afterbefore").Value
+            AfterBeforeFlag = TaxRs.Fields("afterbefore").Value
             taxonrate = TaxRs.Fields("taxonrate").Value
             taxonfree = TaxRs.Fields("taxonfree").Value
             Calculateon = TaxRs.Fields("calculateon").Value

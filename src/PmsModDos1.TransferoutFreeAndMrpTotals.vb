@@ -60,15 +60,15 @@ Partial Module PmsModDos1
                     PrevTaxOnAmt = 0
                     TotalTaxfree = 0
                     TaxOnAmt = 0
-                    Dim Text As String
-                    Text = Taxr
+                    Dim TaxPlanName As String
+                    TaxPlanName = Taxr
                     ' TaxPlanRs is reused for every detail line. Opening an already open recordset
                     ' fails, and that error would be skipped, leaving the previous line's plan
                     ' rows in place.
                     If TaxPlanRs.State = ObjectStateEnum.adStateOpen Then TaxPlanRs.Close()
                     ' Plan steps are read in orderby order because each step adds onto TaxOnAmt
                     ' built up by the earlier steps (see the calculateon check below).
-                    TaxPlanRs.Open("select taxplan.* from taxplan where (taxname ='" & Replace(LTrim(RTrim(Text)), "'", "''") & "') order by orderby asc", GlobalConnection, 3, -1)
+                    TaxPlanRs.Open("select taxplan.* from taxplan where (taxname ='" & Replace(LTrim(RTrim(TaxPlanName)), "'", "''") & "') order by orderby asc", GlobalConnection, 3, -1)
                     Dim loopno
                     loopno = 0
                     With TaxPlanRs

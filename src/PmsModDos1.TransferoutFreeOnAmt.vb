@@ -15,7 +15,7 @@ Partial Module PmsModDos1
         Dim MyTaxTemp As ADODB.Recordset = New Recordset
         Dim InvoiceNoText As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(12)
         Dim TempInvoiceNo As Object
-        Dim Cqty As Object, SecondTemp, SecondTemptemp, SecondTable As Object, Discount As Object
+        Dim Cqty As Object, LineTaxTotal, SecondTemptemp, FirstTaxTotal As Object, Discount As Object
         Dim Mrp, Rate, CessA, OtherTaxes, Decper As Object
         Dim Tax As Object, Amount As Object, tempTax As Object
         Dim TaxCalOn As Object, TaxOnA As Object, ReimbursableTaxAmount As Double
@@ -23,7 +23,7 @@ Partial Module PmsModDos1
         Dim TaxOn As Object, TaxCalFirst As Object, TaxCalAfter As Object, Grossamt As Object
         Dim TaxCalOnDefault As Object, TaxCalOnDefaulttemp As Object, TaxCalOnDefaultReversal As Object
         Dim TaxDiff As Object, NETTAX As Object, FreeQty As Object
-        Dim Caption As String
+        Dim TaxPlanName As String
         Dim LineTotal As Object, GrossTotal As Object, bcessv As Object, totfreeqty As Object
         TempInvoiceNo = MyTempSale.Fields("invno").Value
         ' Apostrophes are doubled so that an invoice number containing a quote stays inside the
@@ -49,18 +49,18 @@ Partial Module PmsModDos1
                 NETTAX = 0
                 bcessv = 0
                 CessA = 0
-                SecondTable = 0
-                SecondTemp = 0
+                FirstTaxTotal = 0
+                LineTaxTotal = 0
                 ' The line's tax percent text is the key that picks the matching taxplan rows.
-                Caption = Tax
+                TaxPlanName = Tax
                 ' The same recordset is reused for every line, so it has to be closed before it is
                 ' opened again.
                 If MyTaxTemp.State = 1 Then
                     MyTaxTemp.Close()
                 End If
                 ' Rules run in orderby order because later rules build on the tax amounts that
-                ' earlier ones accumulate in SecondTemp and TaxOnA.
-                MyTaxTemp.Open("select taxplan.* from taxplan where (taxname ='" & Replace(LTrim(RTrim(Caption)), "'", "''") & "') order by orderby asc", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+                ' earlier ones accumulate in LineTaxTotal and TaxOnA.
+                MyTaxTemp.Open("select taxplan.* from taxplan where (taxname ='" & Replace(LTrim(RTrim(TaxPlanName)), "'", "''") & "') order by orderby asc", GlobalConnection, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
                 TaxCalOnDefaultReversal = 0
                 If MyTaxTemp.RecordCount > 0 Then
                     MyTaxTemp.MoveFirst()
@@ -119,7 +119,7 @@ Partial Module PmsModDos1
                     If TaxCalOn = 2 Then
                         tempTax = tempTax
                     Else
-                        tempTax = tempTax + SecondTemp
+                        tempTax = tempTax + LineTaxTotal
                     End If
                     If LessFromMrp <> 0 Then
                         ' Abatement off the base, e.g. 1000 less 35% gives 650.
@@ -139,7 +139,7 @@ Partial Module PmsModDos1
                         ' goods value.
                         If MyTaxTemp.Fields("taxsur").Value = 2 Then
                             If TaxCalOn = 2 Then
-                                Grossamt = SecondTable
+                                Grossamt = FirstTaxTotal
                             Else
                                 Grossamt = TaxOnA
                             End If
@@ -153,14 +153,14 @@ Partial Module PmsModDos1
                         End If
                         If MyTaxTemp.Fields("afterbefore").Value = 1 Then
                             ' taxsur 3 is a deduction. It lowers the running amount and goes to
-                            ' NETTAX and TaxDiff rather than SecondTemp.
+                            ' NETTAX and TaxDiff rather than LineTaxTotal.
                             If MyTaxTemp.Fields("taxsur").Value = 3 Then
                                 NETTAX = TaxOnA - NETTAX + (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                                 TaxDiff = TaxDiff + (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                                 SecondTemptemp = SecondTemptemp - (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                             Else
                                 TaxOnA = TaxOnA - NETTAX + ((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100
-                                SecondTemp = SecondTemp + (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
+                                LineTaxTotal = LineTaxTotal + (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                                 bcessv = ((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100
                                 SecondTemptemp = SecondTemptemp + (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                             End If
@@ -171,15 +171,15 @@ Partial Module PmsModDos1
                                 SecondTemptemp = SecondTemptemp - (((Grossamt - TaxCalOnDefault) * MyTaxTemp.Fields("percent").Value) / 100)
                             Else
                                 TaxOnA = TaxOnA - NETTAX + ((Grossamt * MyTaxTemp.Fields("percent").Value) / 100)
-                                SecondTemp = SecondTemp + ((Grossamt * MyTaxTemp.Fields("percent").Value) / 100)
+                                LineTaxTotal = LineTaxTotal + ((Grossamt * MyTaxTemp.Fields("percent").Value) / 100)
                                 bcessv = ((Grossamt * MyTaxTemp.Fields("percent").Value) / 100)
                                 SecondTemptemp = SecondTemptemp + ((Grossamt * MyTaxTemp.Fields("percent").Value) / 100)
                             End If
                         End If
-                        ' SecondTable keeps the first non-zero accumulated tax for this line and
+                        ' FirstTaxTotal keeps the first non-zero accumulated tax for this line and
                         ' is not changed by later rules.
-                        If SecondTable = 0 Then
-                            SecondTable = SecondTemp
+                        If FirstTaxTotal = 0 Then
+                            FirstTaxTotal = LineTaxTotal
                         End If
                         If MyTaxTemp.Fields("taxsur").Value = 1 Then
                             Grossamt = SecondTemptemp

@@ -18,7 +18,7 @@ Partial Module PmsModDos1
         Dim FromStateFirstLetters, FromState, ToStateFirstLetters, ToState As String
         Dim st, tt, ress, diffrate, IsAnyHSNNot5, IsAnyHSNNot0 As String
         Dim billno, mCompanyFirstLetters, Mfirmfirstletters, o_total, r_total, Afterbefore, MyReimbursable As Object
-        Dim mOnRate, temptaxper, ttaxper, taxsur, MyCalON, MyMRP, quantity, freequantity, orgmrp, taxper, discountper, discount, rate As Object
+        Dim mCalcOn, temptaxper, ttaxper, taxsur, MyCalON, MyMRP, quantity, freequantity, orgmrp, taxper, discountper, discount, rate As Object
         Dim amount, temprate, famount, discountamount, discamount, totalamount, tamount, taxonrate, taxonfree, tempstatus, LessPerOnAmt As Object
         Dim pTotDiscountAmount, ITax, surtotal, TaxAmount, tpereq, perc, Taxsurper, Sur, ITaxAftr, IAmount, IITax As Object
         Dim tempsql, tempsql1 As String
@@ -92,7 +92,7 @@ Partial Module PmsModDos1
                     Afterbefore = MyRecordSet4.Fields("afterbefore").Value
                     taxonrate = MyRecordSet4.Fields("taxonrate").Value
                     taxonfree = MyRecordSet4.Fields("taxonfree").Value
-                    mOnRate = MyRecordSet4.Fields("calculateon").Value
+                    mCalcOn = MyRecordSet4.Fields("calculateon").Value
                     LessPerOnAmt = MyRecordSet4.Fields("LessPerOnAmt").Value
                     ' taxonrate picks the base. 1 is rate times quantity with a percentage
                     ' deduction in ITax. 2 is MRP times quantity. 3 is MRP with this row's percent
@@ -131,7 +131,7 @@ Partial Module PmsModDos1
 
                     ' calculateon 2 taxes the bare base. Any other value adds tax from earlier
                     ' rows, so rates compound.
-                    If mOnRate = 2 Then
+                    If mCalcOn = 2 Then
                         amount = amount
                     Else
                         amount = amount + totalamount
@@ -154,7 +154,7 @@ Partial Module PmsModDos1
                     If Val(MyRecordSet4.Fields("percent").Value) >= 0 Then
                         ' taxsur 2 taxes a running total of earlier tax instead of the item base.
                         If MyRecordSet4.Fields("taxsur").Value = 2 Then
-                            If mOnRate = 2 Then
+                            If mCalcOn = 2 Then
                                 tamount = r_total
                             Else
                                 tamount = o_total

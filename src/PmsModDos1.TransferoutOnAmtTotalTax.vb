@@ -23,9 +23,9 @@ Partial Module PmsModDos1
         Dim TaxOnPlusParaVal As Object
         Dim TaxOnGross, TaxOnTax As Object
         Dim ReimbursableAmount As Double
-        Dim LessPer, taxon, taxsur, taxid As Object
+        Dim LessPer, TaxAfterBeforeFlag, taxsur, TaxOnRateMode As Object
         Dim freeqty, quantity As Object
-        Dim cid1 As Object
+        Dim CalcOnMode As Object
         Dim TaxPlanId As Object
         Dim Prate As Object
         Dim TotalITCValue As Object
@@ -34,7 +34,7 @@ Partial Module PmsModDos1
         Dim TotalFreeTax As Object
         Dim LastTaxAmount As Object
         Dim GrossTotal As Object
-        Dim OriginalTraceInvoice As Object
+        Dim LineOrgMrp As Object
 
         invno = MyTempSale.Fields("invno").Value
         rsTransferoutDetail.Open("select transferoutdetail.* from transferoutdetail where invno ='" & Replace(LTrim(invno), "'", "''") & "'", GlobalConnection, CursorTypeEnum.adOpenStatic)
@@ -51,11 +51,11 @@ Partial Module PmsModDos1
 
                 ' Reset for each line, so a failed read of orgmrp falls back to mrp and never
                 ' reuses the last line's value.
-                OriginalTraceInvoice = 0
-                OriginalTraceInvoice = Val(rsTransferoutDetail.Fields("orgmrp").Value)
+                LineOrgMrp = 0
+                LineOrgMrp = Val(rsTransferoutDetail.Fields("orgmrp").Value)
 
-                If OriginalTraceInvoice <> 0 Then
-                    mrp = OriginalTraceInvoice
+                If LineOrgMrp <> 0 Then
+                    mrp = LineOrgMrp
                 Else
                     mrp = rsTransferoutDetail.Fields("mrp").Value
                 End If
@@ -93,14 +93,14 @@ Partial Module PmsModDos1
                     taxamount = 0
 
                     taxsur = rsTax.Fields("taxsur").Value
-                    taxon = rsTax.Fields("afterbefore").Value
-                    taxid = rsTax.Fields("taxonrate").Value  '//tax on Rate or MRP
+                    TaxAfterBeforeFlag = rsTax.Fields("afterbefore").Value
+                    TaxOnRateMode = rsTax.Fields("taxonrate").Value  '//tax on Rate or MRP
                     TaxOnFree = rsTax.Fields("taxonfree").Value
-                    cid1 = rsTax.Fields("calculateon").Value
+                    CalcOnMode = rsTax.Fields("calculateon").Value
                     LessPer = rsTax.Fields("LessPerOnAmt").Value
 
 
-                    If taxid = 1 Then
+                    If TaxOnRateMode = 1 Then
                         If TaxOnFree = False Then
                             MyGross = Prate * quantity
                             GrossTaxable = Prate * quantity
@@ -116,14 +116,14 @@ Partial Module PmsModDos1
                             Gross = GrossTaxable * Dis / 100
                         End If
                         If OnAmountGross > 0 Then Gross = Gross + OnAmountGross
-                    ElseIf taxid = 2 Then
+                    ElseIf TaxOnRateMode = 2 Then
                         If TaxOnFree = False Then
                             MyGross = (mrp) * quantity
                         Else
                             MyGross = (mrp) * quantity
                         End If
                         Gross = 0
-                    ElseIf taxid = 3 Then
+                    ElseIf TaxOnRateMode = 3 Then
                         If TaxOnFree = False Then
                             ' MRP-inclusive: strips the row's percent out of MRP, e.g. percent 12,
                             ' mrp 112, quantity 1 gives 100.
@@ -134,7 +134,7 @@ Partial Module PmsModDos1
                         Gross = 0
                     End If
 
-                    If cid1 = 2 Then
+                    If CalcOnMode = 2 Then
                         MyGross = MyGross 'Net Amount Atfer Discount
                     Else
                         ' When calculateon is not 2, tax already added on this line joins the
@@ -155,7 +155,7 @@ Partial Module PmsModDos1
                         ' For taxsur 2 the base is tax already computed on this line rather than
                         ' the goods value, e.g. earlier tax 120 at 10 percent gives 12.
                         If rsTax.Fields("taxsur").Value = 2 Then
-                            If cid1 = 2 Then
+                            If CalcOnMode = 2 Then
                                 AfterDisOnTax = TaxOnGross
                             Else
                                 AfterDisOnTax = TaxOnTax

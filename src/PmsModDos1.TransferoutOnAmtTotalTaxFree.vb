@@ -17,10 +17,10 @@ Partial Module PmsModDos1
         Dim rs1 As New ADODB.Recordset
         Dim rs3 As New ADODB.Recordset
         Dim myroundoff As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(12)
-        Dim mytaxedasmrp As Object
+        Dim myplantaxonfree As Object
         Dim myinvno As Object
-        Dim myplan As Object
-        Dim mycreditbank As Object
+        Dim myplantaxsur As Object
+        Dim myplanafterbefore As Object
         Dim mymrp As Object
         Dim myorgmrp As Object
         Dim myqty As Object
@@ -34,12 +34,12 @@ Partial Module PmsModDos1
         Dim myaddamt As Object
         Dim mylessamt As Object
         Dim mynetamt As Object
-        Dim dbPercent As Object
+        Dim myplantaxonrate As Object
         Dim mycalculateon As Object
         Dim myperc As Double
         Dim mynoitem As Object
         Dim strtaxName As String
-        Dim myconstantvalue As Object
+        Dim myplanlessper As Object
 
         Dim ntaxamount, pnetamount As Object
         Dim mypnetamt As Object
@@ -116,19 +116,19 @@ Partial Module PmsModDos1
                 ' With no plan rows for the name, the line adds nothing to the total.
                 Do Until rs3.EOF
                     spAmtAddAmt = 0
-                    myplan = rs3.Fields("taxsur").Value
-                    mycreditbank = rs3.Fields("afterbefore").Value
-                    dbPercent = rs3.Fields("taxonrate").Value
-                    mytaxedasmrp = rs3.Fields("taxonfree").Value
+                    myplantaxsur = rs3.Fields("taxsur").Value
+                    myplanafterbefore = rs3.Fields("afterbefore").Value
+                    myplantaxonrate = rs3.Fields("taxonrate").Value
+                    myplantaxonfree = rs3.Fields("taxonfree").Value
                     mycalculateon = rs3.Fields("calculateon").Value
-                    myconstantvalue = rs3.Fields("LessPerOnAmt").Value
+                    myplanlessper = rs3.Fields("LessPerOnAmt").Value
 
 
                     ' taxonrate picks the base. 1 uses rate times free quantity, 2 uses mrp times
                     ' free quantity, and 3 takes the tax out of mrp, e.g. percent 5, mrp 105, free
                     ' 2 gives 100/105*105*2 = 200. When taxonfree is False, the base is 0.
-                    If dbPercent = 1 Then    'dis per
-                        If mytaxedasmrp = False Then
+                    If myplantaxonrate = 1 Then    'dis per
+                        If myplantaxonfree = False Then
                             mytaxperamount = 0
                             myrateamt = 0
                         Else
@@ -146,16 +146,16 @@ Partial Module PmsModDos1
                         End If
 
                     Else
-                        If dbPercent = 2 Then
-                            If mytaxedasmrp = False Then
+                        If myplantaxonrate = 2 Then
+                            If myplantaxonfree = False Then
                                 mytaxperamount = 0
                             Else
                                 mytaxperamount = mymrp * myfreeqty
                             End If
                             ntaxamount = 0
                         Else
-                            If dbPercent = 3 Then
-                                If mytaxedasmrp = False Then
+                            If myplantaxonrate = 3 Then
+                                If myplantaxonfree = False Then
                                     mytaxperamount = 0
                                 Else
                                     mytaxperamount = (100 / (100 + Val(rs3.Fields("percent").Value))) * mymrp * myfreeqty
@@ -174,8 +174,8 @@ Partial Module PmsModDos1
                     End If
 
                     ' LessPerOnAmt cuts the base by that percent, e.g. 200 with 10 becomes 180.
-                    If myconstantvalue <> 0 Then
-                        mytaxperamount = mytaxperamount - ((mytaxperamount * myconstantvalue) / 100)
+                    If myplanlessper <> 0 Then
+                        mytaxperamount = mytaxperamount - ((mytaxperamount * myplanlessper) / 100)
                     End If
 
                     If myaddamt <> 0 Then

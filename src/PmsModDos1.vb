@@ -188,13 +188,13 @@ Partial Module PmsModDos1
         Dim line_ As Object
         Dim BuyerPartyName As Object
         Dim FieldTotal As Object
-        Dim myshortagecol As Object
+        Dim PageBreakCol As Object
         Dim TextCF As Object
         ' A pagebreakline of 0 means unset, so the right-hand header column falls back to 50.
         If Mytable900.Fields("pagebreakline").Value = 0 Then
-            myshortagecol = 50
+            PageBreakCol = 50
         Else
-            myshortagecol = Mytable900.Fields("pagebreakline").Value
+            PageBreakCol = Mytable900.Fields("pagebreakline").Value
         End If
         Dim FormatPgTotal As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(9)
 
@@ -234,12 +234,12 @@ Partial Module PmsModDos1
         If party_nm <> "" Then
             ' Print does not end the line, so the party name and the "Cont.. From Pg No." text
             ' from the next PrintLine share one line. The party name is cut to 25 characters so it
-            ' stays left of myshortagecol.
+            ' stays left of PageBreakCol.
             Print(1, TAB(2), Chr(27) & "!" & Chr(8) & BuyerPartyName & LTrim(Mid(party_nm, 1, 25)) & Chr(27) & "!" & Chr(0))
         Else
             Print(1, TAB(1), "    ")
         End If
-        PrintLine(1, TAB(myshortagecol), "Cont.. From Pg No.:  " & nextpage)
+        PrintLine(1, TAB(PageBreakCol), "Cont.. From Pg No.:  " & nextpage)
         line_ = line_ + 1
         Dim pre, su
         pre = Mytable1000.Fields("prefix").Value
@@ -264,7 +264,7 @@ Partial Module PmsModDos1
         Else
             InvoiceDateprint = "Date :"
         End If
-        PrintLine(1, TAB(myshortagecol), InvoiceDateprint & invDate)
+        PrintLine(1, TAB(PageBreakCol), InvoiceDateprint & invDate)
         line_ = line_ + 1
         If Mytable900.Fields("pagewithoutheader").Value = 6 Then
             If Len(RTrim(Mytable900.Fields("PageB_FText").Value)) > 0 Then
