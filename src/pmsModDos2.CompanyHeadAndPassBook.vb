@@ -176,7 +176,7 @@ Partial Module pmsModDos2
         StartLine = 0
         Dim db As Object = New DAO.Database(ConnectionString)
         Dim mq As DAO.Recordset
-        Dim pageno As Short
+        Dim StopLineNo As Short
         Dim PP1 As FixedLengthString
         Dim pr2 As DAO.Recordset
         Dim ds, dsl, pdate, ptype, pdd, Y As String
@@ -194,23 +194,23 @@ Partial Module pmsModDos2
             CurBal = 1
             mq = db.OpenRecordset("select * from passbookLine where pcode= " & Val(pcode) & _
                                        " order by id desc", DAO.RecordsetTypeEnum.dbOpenDynaset)
-            pageno = 0
+            StopLineNo = 0
             If mq.RecordCount > 0 Then
-                pageno = mq.Fields("Linenumber").Value
+                StopLineNo = mq.Fields("Linenumber").Value
                 CurBal = 0
             End If
             pMC = 0
             ' NewPg = 1 ignores the stored line, starts below the header and prints Brought
             ' Forward instead.
             If NewPg = 1 Then
-                pageno = 0
+                StopLineNo = 0
                 pMC = 1
             End If
             ' Each Print here begins with TAB(1); once the print position is past column 1, TAB
             ' moves to the next line, so each loop pass advances one line. With a stored stop line
             ' of 12, 13 lines are skipped and PrLine becomes 13.
-            If pageno > 0 Then
-                For n1 = 0 To pageno
+            If StopLineNo > 0 Then
+                For n1 = 0 To StopLineNo
                     Print(1, TAB(1), "     ")
                     PrLine = PrLine + 1
                 Next
@@ -279,7 +279,7 @@ Partial Module pmsModDos2
                 End If
                 pr2.MoveNext()
             Loop
-            If pageno = PrLine Then
+            If StopLineNo = PrLine Then
                 PrLine = PrLine + 1
             End If
             ' The next call reads this row as the starting line.

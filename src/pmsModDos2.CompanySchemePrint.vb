@@ -8,9 +8,9 @@ Partial Module pmsModDos2
     ''' </summary>
     Public Sub CompanySchemePrint(ByRef invno As String)
         On Error Resume Next
-        Dim columnno As String, BoxLine As String, FormatNo As Short
-        Dim j As Object, i As Object, ZI As Short, mRs As Object, l As Object, k As Object, m As Object, n As Object, o As Object, p As Object, PrintFlag As Short
-        Dim grp As Object, prdpack As Object, SrNo As Object
+        Dim TitleText As String, BoxLine As String, FormatNo As Short
+        Dim j As Object, i As Object, ZI As Short, mRs As Object, l As Object, k As Object, m As Object, n As Object, o As Object, p As Object, ChunkLen As Short
+        Dim grp As Object, OfferText As Object, SrNo As Object
 
         Dim newdd As New VB6.FixedLengthString(12)
         Dim newmm As New VB6.FixedLengthString(8)
@@ -28,8 +28,8 @@ Partial Module pmsModDos2
             MyTable.Open("select companyscheme.*,party.pname,party.city from companyscheme left join party on companyscheme.pcode=party.pcode where companyscheme.sno=" & o, GlobalConnection, CursorTypeEnum.adOpenStatic, , -1)
             ' The width is 40 and not 80 because the Chr(14) sent below prints this line at double
             ' width on common text printers. Chr(18) returns later lines to the normal pitch.
-            columnno = "Scheme Circular" : FormatNo = 40
-            n = AlignCentre(columnno, FormatNo)
+            TitleText = "Scheme Circular" : FormatNo = 40
+            n = AlignCentre(TitleText, FormatNo)
 
             CompanyHeadDosGeneral()
             Print(1, Chr(14))
@@ -62,13 +62,13 @@ Partial Module pmsModDos2
                     End If
                 Next
                 If i > 0 Then
-                    PrintFlag = ZI - l
-                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, PrintFlag - 1) + "~"
+                    ChunkLen = ZI - l
+                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, ChunkLen - 1) + "~"
                     l = l + 1
-                    l = l + PrintFlag
+                    l = l + ChunkLen
                 Else
-                    PrintFlag = 70
-                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, PrintFlag)
+                    ChunkLen = 70
+                    BoxLine = Mid(MyTable.Fields("header").Value, l + 1, ChunkLen)
                     l = l + Len(BoxLine)
                 End If
                 PrintLine(3, BoxLine)
@@ -119,8 +119,8 @@ Partial Module pmsModDos2
                     Print(1, TAB(26), LTrim(RTrim(Str(Mytable2.Fields("pack1").Value))) & " x " & LTrim(RTrim(Str(Mytable2.Fields("pack2").Value))))
                     Print(1, TAB(36), Mid(LTrim(RTrim(Mytable2.Fields("pname").Value)), 1, 10))
                     ' The offer is shown as quantity plus free goods, for example "10+1".
-                    prdpack = LTrim(Str(Mytable2.Fields("quantity").Value)) & "+" & LTrim(Str(Mytable2.Fields("free").Value))
-                    Print(1, TAB(47), prdpack)
+                    OfferText = LTrim(Str(Mytable2.Fields("quantity").Value)) & "+" & LTrim(Str(Mytable2.Fields("free").Value))
+                    Print(1, TAB(47), OfferText)
                     Print(1, TAB(57), Mytable2.Fields("fromdate").Value)
                     Print(1, TAB(68), Mytable2.Fields("todate").Value)
                     Mytable2.MoveNext()
@@ -155,13 +155,13 @@ Partial Module pmsModDos2
                     End If
                 Next
                 If i > 0 Then
-                    PrintFlag = ZI - l
-                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, PrintFlag - 1) + "~"
+                    ChunkLen = ZI - l
+                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, ChunkLen - 1) + "~"
                     l = l + 1
-                    l = l + PrintFlag
+                    l = l + ChunkLen
                 Else
-                    PrintFlag = 70
-                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, PrintFlag)
+                    ChunkLen = 70
+                    BoxLine = Mid(MyTable.Fields("footer").Value, l + 1, ChunkLen)
                     l = l + Len(BoxLine)
                 End If
                 PrintLine(3, BoxLine)

@@ -95,8 +95,8 @@ here:
                     Dim Length As Object = Mid(t, TextPos, loc - TextPos)
                     TextPos = loc + 1
                     Dim Length2 As Short = Val(Mid(t, TextPos, Len(t) - loc))
-                    Dim SchNm As Object = Mid(t, TextPos, Len(t) - loc)
-                    Dim FmtStr As Object = Right(SchNm, 1)
+                    Dim WidthAlignText As Object = Mid(t, TextPos, Len(t) - loc)
+                    Dim FmtStr As Object = Right(WidthAlignText, 1)
                     TextPos = loc + 1
                     C = ""
 

@@ -41,7 +41,7 @@ Partial Module pmsModDos2
         Dim LooseQty As Object
         Dim ExpFormat As Object
         Dim MyPrintExpDate As Object
-        Dim stramt As String
+        Dim strbatchno As String
         Dim FPack As Short
         Dim FBatch As Short
         Dim UnitCount As Object
@@ -57,14 +57,14 @@ Partial Module pmsModDos2
         Dim salerateprintalign As Object
         Dim Mydis As Object
         Dim salRate As Object
-        Dim Sambal As Object
+        Dim LineTaxAmt As Object
         Dim MyTotalMrp As Object
         Dim myPrintbatchnamesize As Object
         Dim Mychck As Object
         Dim ProductName As Object
         Dim ProSize As Short
         Dim RecNo As Short
-        Dim PCodeString() As String
+        Dim ProductNameLines() As String
         Dim CurCol As Object
         Dim CurLineInColumn As Object
         Dim IndexColumnPrint As Object
@@ -124,7 +124,7 @@ Partial Module pmsModDos2
         Dim MyPrintValue(10) As String
 
         Dim rs As New ADODB.Recordset
-        Dim mymadbl As New ADODB.Recordset
+        Dim mydetailtable As New ADODB.Recordset
         Dim TotalAccount As Short
         Dim rs4 As New ADODB.Recordset
         RecNo = 1
@@ -373,10 +373,10 @@ Partial Module pmsModDos2
                     End If
                 End If
 
-                If mymadbl.State = 1 Then mymadbl.Close()
-                mymadbl.Open(mysql, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-                If mymadbl.RecordCount > 0 Then
-                    mymadbl.MoveFirst()
+                If mydetailtable.State = 1 Then mydetailtable.Close()
+                mydetailtable.Open(mysql, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                If mydetailtable.RecordCount > 0 Then
+                    mydetailtable.MoveFirst()
                 End If
 
                 'Take Variables For Detail Record On This Page
@@ -428,14 +428,14 @@ NextPage:
 
                     IndexColumnPrint = 0 'To Clear Column To Print In Detail Record
 
-                    Do While Not mymadbl.EOF
+                    Do While Not mydetailtable.EOF
 
-                        Old_Pno = mymadbl.Fields("pno1").Value
+                        Old_Pno = mydetailtable.Fields("pno1").Value
 
                         Ms = " "
 
                         If adorsmrp.State = 1 Then adorsmrp.Close()
-                        adorsmrp.Open("select  distinct stock.mrp from stock where pno1 = " & LTrim(Str(mymadbl.Fields("pno1").Value)) & " and quantity > 0 ", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                        adorsmrp.Open("select  distinct stock.mrp from stock where pno1 = " & LTrim(Str(mydetailtable.Fields("pno1").Value)) & " and quantity > 0 ", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                         If Mytable900.Fields("multimrp").Value = True Then
                             If adorsmrp.RecordCount > 1 Then Ms = "#"
                         End If
@@ -449,85 +449,85 @@ NextPage:
                             If Mytable328.Fields("productprintname").Value = False Then
                                 CurCol = CurCol + 1
                                 ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("pname").Value), 1, ProSize - 1), ProSize)
+                                ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("pname").Value), 1, ProSize - 1), ProSize)
                             ElseIf Mytable901.RecordCount > 0 Then
                                 If UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value))) Then
                                     If Mytable901.Fields("ProductMultiLine").Value = False Then
-                                        If Len(RTrim(LTrim(mymadbl.Fields("ProductPrintName").Value))) > 0 Then
+                                        If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
                                             CurCol = CurCol + 1
                                             ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                            ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
+                                            ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
                                         Else
                                             CurCol = CurCol + 1
                                             ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                            ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("pname").Value), 1, ProSize - 1), ProSize)
+                                            ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("pname").Value), 1, ProSize - 1), ProSize)
                                         End If
                                     Else
-                                        If Len(mymadbl.Fields("productprintname").Value) > 0 Then
-                                            ProductName = mymadbl.Fields("productprintname").Value
+                                        If Len(mydetailtable.Fields("productprintname").Value) > 0 Then
+                                            ProductName = mydetailtable.Fields("productprintname").Value
                                         Else
-                                            ProductName = mymadbl.Fields("productprintname").Value
+                                            ProductName = mydetailtable.Fields("productprintname").Value
                                         End If
 
                                         RecNo = NoOfLinesMemo(ProductName)
 
-                                        ReDim PCodeString(RecNo)
-                                        LinesMemo(ProductName, PCodeString)
+                                        ReDim ProductNameLines(RecNo)
+                                        LinesMemo(ProductName, ProductNameLines)
 ProductLine:
                                         CurCol = 0
                                         CurLineInColumn = CurLineInColumn + 1
                                         If CurLineInColumn > 0 And CurLineInColumn <= RecNo Then
                                             CurCol = CurCol + 1
                                             ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                            ColumnHead(CurCol) = AlignLeft(Mid(RTrim(PCodeString(CurLineInColumn)), 1, ProSize - 1), ProSize)
+                                            ColumnHead(CurCol) = AlignLeft(Mid(RTrim(ProductNameLines(CurLineInColumn)), 1, ProSize - 1), ProSize)
                                             If CurLineInColumn > 1 Then GoTo PrintProduct
                                         Else
                                             GoTo PrintProduct
                                         End If
                                     End If
                                 Else
-                                    If Len(RTrim(LTrim(mymadbl.Fields("ProductPrintName").Value))) > 0 Then
+                                    If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
                                         CurCol = CurCol + 1
                                         ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                        ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
+                                        ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
                                     Else
                                         CurCol = CurCol + 1
                                         ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                        ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("pname").Value), 1, ProSize - 1), ProSize)
+                                        ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("pname").Value), 1, ProSize - 1), ProSize)
                                     End If
                                 End If
                             Else
-                                If Len(RTrim(LTrim(mymadbl.Fields("ProductPrintName").Value))) > 0 Then
+                                If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
                                     CurCol = CurCol + 1
                                     ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                    ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
+                                    ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
                                 Else
                                     CurCol = CurCol + 1
                                     ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
-                                    ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mymadbl.Fields("pname").Value), 1, ProSize - 1), ProSize)
+                                    ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("pname").Value), 1, ProSize - 1), ProSize)
                                 End If
                             End If
                         End If
                         Mynds = " "
-                        Mynds = mymadbl.Fields("pno").Value
+                        Mynds = mydetailtable.Fields("pno").Value
                         mynds1 = " "
-                        mynds1 = mymadbl.Fields("pno").Value
-                        MyFlat = mymadbl.Fields("flat").Value
+                        mynds1 = mydetailtable.Fields("pno").Value
+                        MyFlat = mydetailtable.Fields("flat").Value
                         MFG = " "
 
-                        If Len(LTrim(RTrim(mymadbl.Fields("mfg").Value))) > 0 Then
+                        If Len(LTrim(RTrim(mydetailtable.Fields("mfg").Value))) > 0 Then
                             mfgprintsize = Mytable900.Fields("mfgprintsize").Value
-                            MFG = AlignLeft(Mid(LTrim(RTrim(mymadbl.Fields("mfg").Value)), 1, mfgprintsize), mfgprintsize)
+                            MFG = AlignLeft(Mid(LTrim(RTrim(mydetailtable.Fields("mfg").Value)), 1, mfgprintsize), mfgprintsize)
                         End If
                         If Mytable900.Fields("leakage").Value = True Then
                             CurCol = CurCol + 1
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("leakagecol").Value
-                            ColumnHead(CurCol) = mymadbl.Fields("fromgno").Value
+                            ColumnHead(CurCol) = mydetailtable.Fields("fromgno").Value
                         End If
                         If Mytable900.Fields("packinv").Value = True Then
                             CurCol = CurCol + 1
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("packinvcol").Value
-                            ColumnHead(CurCol) = mymadbl.Fields("togno").Value
+                            ColumnHead(CurCol) = mydetailtable.Fields("togno").Value
                         End If
 
                         Sord.Value = RSet(LTrim(Str(SNo + 1)), Len(Sord.Value))
@@ -536,21 +536,21 @@ ProductLine:
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("snocol").Value
                             ColumnHead(CurCol) = LTrim(Str(SNo + 1)) & "."
                         End If
-                        MyExpDate = mymadbl.Fields("exp").Value
-                        Mymf = mymadbl.Fields("mfgdate").Value
-                        MyPack1 = mymadbl.Fields("pack1").Value
-                        Mypack2 = mymadbl.Fields("pack2").Value
-                        MyCasting = mymadbl.Fields("noofcase").Value
-                        stramt = " "
-                        stramt = mymadbl.Fields("batchno").Value
-                        MyPurRate = mymadbl.Fields("rate").Value
+                        MyExpDate = mydetailtable.Fields("exp").Value
+                        Mymf = mydetailtable.Fields("mfgdate").Value
+                        MyPack1 = mydetailtable.Fields("pack1").Value
+                        Mypack2 = mydetailtable.Fields("pack2").Value
+                        MyCasting = mydetailtable.Fields("noofcase").Value
+                        strbatchno = " "
+                        strbatchno = mydetailtable.Fields("batchno").Value
+                        MyPurRate = mydetailtable.Fields("rate").Value
                         Mydiscount = 0
-                        Mymrp = mymadbl.Fields("mrp").Value
+                        Mymrp = mydetailtable.Fields("mrp").Value
 
                         If Mytable900.Fields("mfg").Value = True Then
                             If Mytable901.Fields("mfgprintstyle").Value = 1 Then
                             Else
-                                MfgName = MfgBatchWise(mymadbl.Fields("pno1").Value, mymadbl.Fields("batchno").Value)
+                                MfgName = MfgBatchWise(mydetailtable.Fields("pno1").Value, mydetailtable.Fields("batchno").Value)
 
                                 If Len(LTrim(RTrim(MfgName))) > 0 Then
                                     MFG = AlignLeft(Mid(LTrim(RTrim(MfgName)), 1, mfgprintsize), mfgprintsize)
@@ -583,29 +583,29 @@ ProductLine:
                             TotCases = ""
                             If Mytable900.Fields("casecalculation").Value = False Then
                                 If MyCasting >= 0 Then
-                                    If (mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) / MyCasting = Int((mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) / MyCasting) Then
-                                        TotCases = LTrim(RTrim(Str(CDbl(Format((mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) / MyCasting, "########0")))))
+                                    If (mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting = Int((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting) Then
+                                        TotCases = LTrim(RTrim(Str(CDbl(Format((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting, "########0")))))
                                     Else
-                                        FullCases = Int((mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) / MyCasting)
-                                        LooseQty = (mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) Mod MyCasting
+                                        FullCases = Int((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting)
+                                        LooseQty = (mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) Mod MyCasting
                                         TotCases = FullCases & "-" & LooseQty
                                     End If
                                 Else
-                                    TotCases = LTrim(RTrim(Str(CDbl(Format((mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) * (MyCasting * -1), "########0.00")))))
+                                    TotCases = LTrim(RTrim(Str(CDbl(Format((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) * (MyCasting * -1), "########0.00")))))
                                 End If
                                 ColumnHead(CurCol) = TotCases
                             ElseIf Mytable900.Fields("casecalculation").Value = True Then
-                                TotCases = RetPackUnit(mymadbl.Fields("pno1").Value, mymadbl.Fields("packing").Value, APack, (mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value), MyCasting, mymadbl)
+                                TotCases = RetPackUnit(mydetailtable.Fields("pno1").Value, mydetailtable.Fields("packing").Value, APack, (mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value), MyCasting, mydetailtable)
                                 ColumnHead(CurCol) = TotCases
                             End If
-                            CTCases = CTCases + ((mymadbl.Fields("quantity").Value + mymadbl.Fields("freequantity").Value + mymadbl.Fields("repqty").Value) / MyCasting)
+                            CTCases = CTCases + ((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting)
                         End If
 
                         If (Mytable900.Fields("batch").Value = True) Then
                             CurCol = CurCol + 1
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("batchcol").Value
                             FBatch = Mytable900.Fields("batchprintsize").Value
-                            ColumnHead(CurCol) = AlignLeft(Mid(stramt, 1, FBatch), FBatch)
+                            ColumnHead(CurCol) = AlignLeft(Mid(strbatchno, 1, FBatch), FBatch)
                         End If
 
                         ExpFormat = Trim(Mytable900.Fields("expdateformat").Value)
@@ -637,7 +637,7 @@ ProductLine:
                                     If MyMRPStyle = 1 Then
                                     ElseIf MyMRPStyle = 2 Then
                                         Myinstrate = 0
-                                        Myinstrate = mymadbl.Fields("instRate").Value
+                                        Myinstrate = mydetailtable.Fields("instRate").Value
                                         If Val(Mymrp) >= Val(Myinstrate) Then
                                             Zrate.Value = RSet(Format(Val(Mymrp), "######0.00"), Len(Zrate.Value))
                                         Else
@@ -652,30 +652,30 @@ ProductLine:
 
                         If Mytable900.Fields("qtyfreelot").Value = 1 Or Mytable900.Fields("qtyfreelot").Value = 3 Then
                             If Mytable900.Fields("qtysize").Value = 13 Then
-                                ZFullRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("quantity").Value))), Len(ZFullRate.Value))
+                                ZFullRate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("quantity").Value))), Len(ZFullRate.Value))
                             Else
-                                ZQty.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("quantity").Value))), Len(ZQty.Value))
+                                ZQty.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("quantity").Value))), Len(ZQty.Value))
                             End If
 
                             If Mytable900.Fields("qty").Value = True Then
                                 CurCol = CurCol + 1
                                 ColumnHeadPrint(CurCol) = Mytable900.Fields("qtycol").Value
                             End If
-                            CQty = CQty + mymadbl.Fields("quantity").Value
-                            If mymadbl.Fields("freequantity").Value <> 0 Then
+                            CQty = CQty + mydetailtable.Fields("quantity").Value
+                            If mydetailtable.Fields("freequantity").Value <> 0 Then
                                 If Mytable900.Fields("qtysize").Value = 13 Then
-                                    ZFullRate.Value = RSet(LTrim(ZFullRate.Value) + "+" + LTrim(RTrim(Str(mymadbl.Fields("freequantity").Value))), Len(ZFullRate.Value))
+                                    ZFullRate.Value = RSet(LTrim(ZFullRate.Value) + "+" + LTrim(RTrim(Str(mydetailtable.Fields("freequantity").Value))), Len(ZFullRate.Value))
                                 Else
-                                    ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(RTrim(Str(mymadbl.Fields("freequantity").Value))), Len(ZQty.Value))
+                                    ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(RTrim(Str(mydetailtable.Fields("freequantity").Value))), Len(ZQty.Value))
                                 End If
                                 If Mytable900.Fields("free").Value = True Then
-                                    CTFreeQty = CTFreeQty + mymadbl.Fields("freequantity").Value
+                                    CTFreeQty = CTFreeQty + mydetailtable.Fields("freequantity").Value
                                 End If
                             End If
 
-                            If mymadbl.Fields("repqty").Value <> 0 Then
-                                ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(Str(mymadbl.Fields("repqty").Value)) + "R", Len(ZQty.Value))
-                                CTFreeQty = CTFreeQty + mymadbl.Fields("repqty").Value
+                            If mydetailtable.Fields("repqty").Value <> 0 Then
+                                ZQty.Value = RSet(LTrim(ZQty.Value) + "+" + LTrim(Str(mydetailtable.Fields("repqty").Value)) + "R", Len(ZQty.Value))
+                                CTFreeQty = CTFreeQty + mydetailtable.Fields("repqty").Value
                             End If
                             If Mytable900.Fields("qty").Value = False Then
                             ElseIf Mytable900.Fields("qtysize").Value = 13 Then
@@ -701,7 +701,7 @@ ProductLine:
                             End If
                         ElseIf Mytable900.Fields("qtyfreelot").Value = 2 Then
                             SmallRate.Value = ""
-                            SmallRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("quantity").Value))), Len(SmallRate.Value))
+                            SmallRate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("quantity").Value))), Len(SmallRate.Value))
 
                             If Mytable900.Fields("qty").Value = True Then
                                 CurCol = CurCol + 1
@@ -716,13 +716,13 @@ ProductLine:
 
                                 ColumnHead(CurCol) = SmallRate.Value
                             End If
-                            CQty = CQty + mymadbl.Fields("quantity").Value
+                            CQty = CQty + mydetailtable.Fields("quantity").Value
                             If Mytable900.Fields("free").Value = True Then
                                 CurCol = CurCol + 1
                                 ColumnHeadPrint(CurCol) = Mytable900.Fields("freecol").Value
                                 SmallRate.Value = ""
-                                SmallRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("freequantity").Value))), Len(SmallRate.Value))
-                                CTFreeQty = CTFreeQty + mymadbl.Fields("freequantity").Value
+                                SmallRate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("freequantity").Value))), Len(SmallRate.Value))
+                                CTFreeQty = CTFreeQty + mydetailtable.Fields("freequantity").Value
 
                                 If Mytable901.Fields("rplqty").Value = True Then
                                 Else
@@ -745,7 +745,7 @@ ProductLine:
                                         " FROM ((product LEFT JOIN Unit ON product.unit=unit.unitno)" &
                                         " LEFT JOIN unitdetail ON unit.unitno=unitdetail.unitno)" &
                                         "LEFT JOIN UnitName ON unitdetail.unitNameNo=UnitName.Sno" &
-                                        " WHERE pno1=" & mymadbl.Fields("pno1").Value,
+                                        " WHERE pno1=" & mydetailtable.Fields("pno1").Value,
                                         GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                             UnitCount = 0
                             UnitCount = rs4.RecordCount
@@ -767,26 +767,26 @@ ProductLine:
                             If UBound(ArrName) >= 1 Then unitname1 = ArrName(1)
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
-                                ZFullRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("UV1").Value))), Len(ZFullRate.Value))
+                                ZFullRate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("UV1").Value))), Len(ZFullRate.Value))
                             Else
-                                Zrate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("UV1").Value))), Len(Zrate.Value))
+                                Zrate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("UV1").Value))), Len(Zrate.Value))
                             End If
 
                             If Mytable900.Fields("qty").Value = True Then
                                 CurCol = CurCol + 1
                                 ColumnHeadPrint(CurCol) = Mytable900.Fields("qtycol").Value
                             End If
-                            If mymadbl.Fields("UV2").Value <> 0 Then
+                            If mydetailtable.Fields("UV2").Value <> 0 Then
                                 If Mytable900.Fields("qtyfreelot").Value = 7 Then
-                                    Zrate.Value = RSet(LTrim(Zrate.Value) + "/" + LTrim(Str(mymadbl.Fields("UV2").Value)) + "", Len(Zrate.Value))
+                                    Zrate.Value = RSet(LTrim(Zrate.Value) + "/" + LTrim(Str(mydetailtable.Fields("UV2").Value)) + "", Len(Zrate.Value))
                                 ElseIf Mytable900.Fields("qtyfreelot").Value = 8 Then
-                                    Zrate.Value = RSet(LTrim(Zrate.Value) + unitname + "," + LTrim(Str(mymadbl.Fields("UV2").Value)) + unitname1 + "", Len(Zrate.Value))
+                                    Zrate.Value = RSet(LTrim(Zrate.Value) + unitname + "," + LTrim(Str(mydetailtable.Fields("UV2").Value)) + unitname1 + "", Len(Zrate.Value))
                                 Else
-                                    Zrate.Value = RSet(LTrim(Zrate.Value) + "-" + LTrim(Str(mymadbl.Fields("UV2").Value)) + "", Len(Zrate.Value))
+                                    Zrate.Value = RSet(LTrim(Zrate.Value) + "-" + LTrim(Str(mydetailtable.Fields("UV2").Value)) + "", Len(Zrate.Value))
                                 End If
                             End If
                             If Mytable900.Fields("qtysize").Value = 13 Then
-                                If mymadbl.Fields("UV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
+                                If mydetailtable.Fields("UV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mydetailtable.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                 ColumnHead(CurCol) = ZFullRate.Value
                             Else
                                 If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -801,26 +801,26 @@ ProductLine:
                             If Mytable900.Fields("free").Value = True Then
                                 Zrate.Value = ""
                                 If Mytable900.Fields("qtysize").Value = 13 Then
-                                    ZFullRate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("FUV1").Value))), Len(ZFullRate.Value))
+                                    ZFullRate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("FUV1").Value))), Len(ZFullRate.Value))
                                 Else
-                                    Zrate.Value = RSet(LTrim(RTrim(Str(mymadbl.Fields("FUV1").Value))), Len(Zrate.Value))
+                                    Zrate.Value = RSet(LTrim(RTrim(Str(mydetailtable.Fields("FUV1").Value))), Len(Zrate.Value))
                                 End If
                                 CurCol = CurCol + 1
                                 ColumnHeadPrint(CurCol) = Mytable900.Fields("freecol").Value
 
                                 SmallRate.Value = ""
-                                If mymadbl.Fields("FUV2").Value <> 0 Then
+                                If mydetailtable.Fields("FUV2").Value <> 0 Then
                                     If Mytable900.Fields("qtyfreelot").Value = 7 Then
-                                        Zrate.Value = RSet(LTrim(Zrate.Value) + "/" + LTrim(Str(mymadbl.Fields("FUV2").Value)) + "", Len(Zrate.Value))
+                                        Zrate.Value = RSet(LTrim(Zrate.Value) + "/" + LTrim(Str(mydetailtable.Fields("FUV2").Value)) + "", Len(Zrate.Value))
                                     ElseIf Mytable900.Fields("qtyfreelot").Value = 8 Then
-                                        Zrate.Value = RSet(LTrim(Zrate.Value) + unitname + "," + LTrim(Str(mymadbl.Fields("FUV2").Value)) + unitname1 + "", Len(Zrate.Value))
+                                        Zrate.Value = RSet(LTrim(Zrate.Value) + unitname + "," + LTrim(Str(mydetailtable.Fields("FUV2").Value)) + unitname1 + "", Len(Zrate.Value))
                                     Else
-                                        Zrate.Value = RSet(LTrim(Zrate.Value) + "-" + LTrim(Str(mymadbl.Fields("FUV2").Value)) + "", Len(Zrate.Value))
+                                        Zrate.Value = RSet(LTrim(Zrate.Value) + "-" + LTrim(Str(mydetailtable.Fields("FUV2").Value)) + "", Len(Zrate.Value))
                                     End If
                                 End If
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
-                                    If mymadbl.Fields("FUV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mymadbl.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
+                                    If mydetailtable.Fields("FUV2").Value <> 0 Then ZFullRate.Value = RSet(LTrim(ZFullRate.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname & ",", "-")) & LTrim(Str(mydetailtable.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unitname1, ""), Len(ZFullRate.Value))
                                     ColumnHead(CurCol) = ZFullRate.Value
                                 Else
                                     If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -836,7 +836,7 @@ ProductLine:
                         End If
 
                         If Mytable900.Fields("traderate").Value = True Then
-                            Zrate.Value = RSet(DecimalUpto24Num(mymadbl.Fields("traderate").Value), Len(Zrate.Value))
+                            Zrate.Value = RSet(DecimalUpto24Num(mydetailtable.Fields("traderate").Value), Len(Zrate.Value))
                             CurCol = CurCol + 1
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("traderatecol").Value
 
@@ -853,16 +853,16 @@ ProductLine:
                                 End If
 
                                 If MStyle = 1 Then
-                                    Mydis = DecimalUpto24Num(mymadbl.Fields("traderate").Value)
+                                    Mydis = DecimalUpto24Num(mydetailtable.Fields("traderate").Value)
                                 ElseIf MStyle = 2 Then
-                                    Mydis = DecimalUpto24Num(mymadbl.Fields("traderate").Value - ((mymadbl.Fields("traderate").Value / 100) * mymadbl.Fields("discountper").Value))
+                                    Mydis = DecimalUpto24Num(mydetailtable.Fields("traderate").Value - ((mydetailtable.Fields("traderate").Value / 100) * mydetailtable.Fields("discountper").Value))
                                 ElseIf MStyle = 3 Then
-                                    Mydis = mymadbl.Fields("traderate").Value
-                                    Sambal = 0
-                                    Sambal = TaxCalFirst(mymadbl.Fields("rate").Value, mymadbl.Fields("mrp").Value, mymadbl.Fields("quantity").Value, mymadbl.Fields("freequantity").Value, mymadbl.Fields("discountper").Value, mymadbl.Fields("taxper").Value, 0, 0, 0)
-                                    Mydis = DecimalUpto24Num(Val(Mydis) + (Sambal / mymadbl.Fields("quantity").Value))
+                                    Mydis = mydetailtable.Fields("traderate").Value
+                                    LineTaxAmt = 0
+                                    LineTaxAmt = TaxCalFirst(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, mydetailtable.Fields("freequantity").Value, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value, 0, 0, 0)
+                                    Mydis = DecimalUpto24Num(Val(Mydis) + (LineTaxAmt / mydetailtable.Fields("quantity").Value))
                                 Else
-                                    Mydis = DecimalUpto24Num(mymadbl.Fields("traderate").Value)
+                                    Mydis = DecimalUpto24Num(mydetailtable.Fields("traderate").Value)
                                 End If
 
                                 If tradeRateprintsize <= 5 Then
@@ -892,8 +892,8 @@ ProductLine:
                                     ColumnHead(CurCol) = FullRate.Value
                                 End If
                             Else
-                                Sambal = 0
-                                Mydis = DecimalUpto24Num(mymadbl.Fields("traderate").Value)
+                                LineTaxAmt = 0
+                                Mydis = DecimalUpto24Num(mydetailtable.Fields("traderate").Value)
                                 ColumnHead(CurCol) = Mydis
                             End If
                         End If
@@ -915,32 +915,32 @@ ProductLine:
 
                                 If SStyle = 1 Then
                                     If Mytable900.Fields("actualratescheme").Value > 0 Then
-                                        salRate = DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("rate").Value))))
+                                        salRate = DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("rate").Value))))
                                     Else
-                                        If mymadbl.Fields("orgrate").Value <> 0 Then
-                                            salRate = DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("orgrate").Value))))
+                                        If mydetailtable.Fields("orgrate").Value <> 0 Then
+                                            salRate = DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("orgrate").Value))))
                                         Else
-                                            salRate = DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("rate").Value))))
+                                            salRate = DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("rate").Value))))
                                         End If
                                     End If
                                 ElseIf SStyle = 2 Then
                                     If Mytable900.Fields("actualratescheme").Value > 0 Then
-                                        salRate = DecimalUpto24Num(mymadbl.Fields("rate").Value - ((mymadbl.Fields("rate").Value / 100) * mymadbl.Fields("discountper").Value))
+                                        salRate = DecimalUpto24Num(mydetailtable.Fields("rate").Value - ((mydetailtable.Fields("rate").Value / 100) * mydetailtable.Fields("discountper").Value))
                                     Else
-                                        If mymadbl.Fields("orgrate").Value <> 0 Then
-                                            salRate = DecimalUpto24Num(mymadbl.Fields("orgrate").Value - ((mymadbl.Fields("rate").Value / 100) * mymadbl.Fields("discountper").Value))
+                                        If mydetailtable.Fields("orgrate").Value <> 0 Then
+                                            salRate = DecimalUpto24Num(mydetailtable.Fields("orgrate").Value - ((mydetailtable.Fields("rate").Value / 100) * mydetailtable.Fields("discountper").Value))
                                         Else
-                                            salRate = DecimalUpto24Num(mymadbl.Fields("rate").Value - ((mymadbl.Fields("rate").Value / 100) * mymadbl.Fields("discountper").Value))
+                                            salRate = DecimalUpto24Num(mydetailtable.Fields("rate").Value - ((mydetailtable.Fields("rate").Value / 100) * mydetailtable.Fields("discountper").Value))
                                         End If
                                     End If
                                 Else
                                     If Mytable900.Fields("actualratescheme").Value > 0 Then
-                                        salRate = DecimalUpto24Num(LTrim(RTrim(mymadbl.Fields("rate").Value)))
+                                        salRate = DecimalUpto24Num(LTrim(RTrim(mydetailtable.Fields("rate").Value)))
                                     Else
-                                        If mymadbl.Fields("orgrate").Value <> 0 Then
-                                            salRate = DecimalUpto24Num(LTrim(RTrim(mymadbl.Fields("orgrate").Value)))
+                                        If mydetailtable.Fields("orgrate").Value <> 0 Then
+                                            salRate = DecimalUpto24Num(LTrim(RTrim(mydetailtable.Fields("orgrate").Value)))
                                         Else
-                                            salRate = DecimalUpto24Num(LTrim(RTrim(mymadbl.Fields("rate").Value)))
+                                            salRate = DecimalUpto24Num(LTrim(RTrim(mydetailtable.Fields("rate").Value)))
                                         End If
                                     End If
                                 End If
@@ -973,19 +973,19 @@ ProductLine:
                                 End If
                             Else
                                 If Mytable900.Fields("actualratescheme").Value > 0 Then
-                                    Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("rate").Value)))), Len(Zrate.Value))
+                                    Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("rate").Value)))), Len(Zrate.Value))
                                 Else
-                                    If mymadbl.Fields("orgrate").Value <> 0 Then
-                                        Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("orgrate").Value)))), Len(Zrate.Value))
+                                    If mydetailtable.Fields("orgrate").Value <> 0 Then
+                                        Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("orgrate").Value)))), Len(Zrate.Value))
                                     Else
-                                        Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mymadbl.Fields("rate").Value)))), Len(Zrate.Value))
+                                        Zrate.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(mydetailtable.Fields("rate").Value)))), Len(Zrate.Value))
                                     End If
                                 End If
                                 ColumnHead(CurCol) = Zrate.Value
                             End If
                         End If
 
-                        AAmount.Value = RSet(Format(Val(mymadbl.Fields("amount").Value), "########0.00"), Len(AAmount.Value))
+                        AAmount.Value = RSet(Format(Val(mydetailtable.Fields("amount").Value), "########0.00"), Len(AAmount.Value))
 
                         If Mytable900.Fields("amountrate").Value = True Then
                             CurCol = CurCol + 1
@@ -993,7 +993,7 @@ ProductLine:
                             ColumnHead(CurCol) = AAmount.Value
                         End If
 
-                        TotalGrossAmt = TotalGrossAmt + mymadbl.Fields("amount").Value
+                        TotalGrossAmt = TotalGrossAmt + mydetailtable.Fields("amount").Value
                         If Mytable900.Fields("batchtoprint").Value = True Then
                             CurCol = CurCol + 1
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("batchtoprintcol").Value
@@ -1002,8 +1002,8 @@ ProductLine:
                                 ColumnHead(CurCol) = New String("-"c, myPrintbatchnamesize)
                             Else
                                 myPrintbatchnamesize = Mytable900.Fields("BatchToPrintNameSize").Value
-                                If Len(LTrim(RTrim(mymadbl.Fields("batchtoprint").Value))) > 0 Then
-                                    ColumnHead(CurCol) = Mid(LTrim(RTrim(mymadbl.Fields("batchtoprint").Value)), 1, myPrintbatchnamesize)
+                                If Len(LTrim(RTrim(mydetailtable.Fields("batchtoprint").Value))) > 0 Then
+                                    ColumnHead(CurCol) = Mid(LTrim(RTrim(mydetailtable.Fields("batchtoprint").Value)), 1, myPrintbatchnamesize)
                                 Else
                                     ColumnHead(CurCol) = " "
                                 End If
@@ -1014,7 +1014,7 @@ ProductLine:
                             Mychck = Mytable901.Fields("productcodeStyle").Value
                         End If
                         If Mychck <= 1 Then
-                            Zx = LTrim(RTrim(Str(mymadbl.Fields("pno1").Value)))
+                            Zx = LTrim(RTrim(Str(mydetailtable.Fields("pno1").Value)))
                         ElseIf Mychck = 2 Then
                             Zx = mynds1
                         End If
@@ -1029,18 +1029,18 @@ ProductLine:
                             If UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) <> strrecname Then
                             Else
                                 If Mytable901.Fields("totqty").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "totqty", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "totqty", "")
                                 End If
                                 MyTotalMrp = 0
                                 If Mytable901.Fields("MrpTotalSTYLE").Value = 2 Then
                                     If Mytable901.Fields("mrptotal").Value = True Then
-                                        Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "mrptotal", "")
+                                        Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "mrptotal", "")
                                     End If
                                 Else
                                     If Mytable901.Fields("MrpTotalwithFree").Value = False Then
-                                        MyTotalMrp = TaxCalOnAmtProduct(mymadbl.Fields("rate").Value, mymadbl.Fields("mrp").Value, mymadbl.Fields("quantity").Value, mymadbl.Fields("freequantity").Value, mymadbl.Fields("discountper").Value, mymadbl.Fields("taxper").Value)
+                                        MyTotalMrp = TaxCalOnAmtProduct(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, mydetailtable.Fields("freequantity").Value, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value)
                                     Else
-                                        MyTotalMrp = TaxCalOnAmtProduct(mymadbl.Fields("rate").Value, mymadbl.Fields("mrp").Value, mymadbl.Fields("quantity").Value, mymadbl.Fields("freequantity").Value, mymadbl.Fields("discountper").Value, mymadbl.Fields("taxper").Value)
+                                        MyTotalMrp = TaxCalOnAmtProduct(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, mydetailtable.Fields("freequantity").Value, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value)
                                     End If
                                     If Mytable901.Fields("MrpTotal").Value = True Then
                                         tradeRate.Value = " "
@@ -1051,19 +1051,19 @@ ProductLine:
                                     End If
                                 End If
                                 If Mytable901.Fields("freeamt").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "FreeAmt", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "FreeAmt", "")
                                 End If
                                 If Mytable901.Fields("instrate").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "InstRate", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "InstRate", "")
                                 End If
                                 If Mytable901.Fields("trateamount").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "TRateAmount", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "TRateAmount", "")
                                 End If
                                 If Mytable901.Fields("Godown").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "Godown", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "Godown", "")
                                 End If
                                 If Mytable901.Fields("RACK").Value = True Then
-                                    Invoice4444ProductAdd(mymadbl, ColumnHeadPrint, ColumnHead, CurCol, "RACK", "")
+                                    Invoice4444ProductAdd(mydetailtable, ColumnHeadPrint, ColumnHead, CurCol, "RACK", "")
                                 End If
                             End If
                         End If
@@ -1132,7 +1132,7 @@ PrintProduct:
                                 PrintLines = PrintLines + 1
                             End If
                         End If
-                        mymadbl.MoveNext()
+                        mydetailtable.MoveNext()
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Then
                             If ((PrintLines + Mytable900.Fields("footersize").Value + 1) Mod TotalLines = 0 And TotalLines > 0) Then
                                 Print(1, TAB(45), "Pg: " & PageNo & " Cont.. on Pg: " & PageNo + 1)
@@ -1146,7 +1146,7 @@ PrintProduct:
                                     Print(1, TAB(60), "  ")
                                     PrintLines = PrintLines + 1
                                     GoTo PageEnd
-                                ElseIf mymadbl.EOF Then
+                                ElseIf mydetailtable.EOF Then
                                     PageFlag = 0
                                     GoTo PageEnd
                                 End If
@@ -1157,7 +1157,7 @@ PrintProduct:
                                 PrintLines = PrintLines + 1
                                 PageFlag = 1
                                 GoTo PageEnd
-                            ElseIf mymadbl.EOF Then
+                            ElseIf mydetailtable.EOF Then
                                 If (PrintLines + Mytable900.Fields("footersize").Value) <= TotalLines Then
                                     PageFlag = 0
                                     GoTo PageEnd
@@ -1193,7 +1193,7 @@ PrintProduct:
                                     Print(1, TAB(60), "  ")
                                     PrintLines = PrintLines + 1
                                     GoTo PageEnd
-                                ElseIf mymadbl.EOF Then
+                                ElseIf mydetailtable.EOF Then
                                     PageFlag = 0
                                     GoTo PageEnd
                                 End If
@@ -1204,7 +1204,7 @@ PrintProduct:
                                 PrintLines = PrintLines + 1
                                 PageFlag = 1
                                 GoTo PageEnd
-                            ElseIf mymadbl.EOF Then
+                            ElseIf mydetailtable.EOF Then
                                 If (PrintLines + Mytable900.Fields("footersize").Value) <= TotalLines Then
                                     PageFlag = 0
                                     GoTo PageEnd
@@ -1221,7 +1221,7 @@ PrintProduct:
                                 GoTo PageEnd
                             End If
                         End If
-                        If mymadbl.EOF Then Exit Do
+                        If mydetailtable.EOF Then Exit Do
                     Loop
                     If Mytable900.Fields("pageend").Value = 0 Then
                         TempFooterSize = 0
@@ -1373,7 +1373,7 @@ PageEnd:
                             PrintLines = PrintLines + BreakHeaderLine
                             PageNo = PageNo + 1
                         Else
-                            If mymadbl.EOF Then
+                            If mydetailtable.EOF Then
                                 PrintLines = 0
                                 If Mytable900.Fields("companyhead").Value = True Then
                                     'Take Variables For Company Head
@@ -1388,7 +1388,7 @@ PageEnd:
                             End If
                         End If
                     End If
-                    If Mytable900.Fields("pagewithoutheader").Value = 0 Or mymadbl.EOF = True Then
+                    If Mytable900.Fields("pagewithoutheader").Value = 0 Or mydetailtable.EOF = True Then
                         If Mytable900.Fields("pageend").Value = 0 Then
                             MyTempFooterLine = InsertSpace(Mytable900.Fields("pagelength").Value - (PrintLines + Mytable900.Fields("footersize").Value), ColumnHeadPrintp, ColumnHeadPrint, ColumnHead, ColMaxValue, CurCol)
                             PrintLines = PrintLines + MyTempFooterLine
@@ -1401,7 +1401,7 @@ PageEnd:
                             PrintLines = PrintLines + MyTempFooterLine
                         End If
                     End If
-                    If Not mymadbl.EOF Then
+                    If Not mydetailtable.EOF Then
                         'Check whether the footer is printed for pagewithoutheader 0, 1 or 5 before starting the next page
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Or Mytable900.Fields("pagewithoutheader").Value = 1 Or Mytable900.Fields("pagewithoutheader").Value = 5 Then
                             If Mytable900.Fields("pagewithoutheader").Value = 5 Then

@@ -15,16 +15,16 @@ Partial Module pmsModDos2
         ' or prints partially, and the loop carries on.
         On Error Resume Next
         Dim count As Object
-        Dim BodyNumber, X, Y, ScanPos As Object
-        Dim GoPrintPos As Object
-        Dim Alignment As String
+        Dim TildePos, X, Y, ScanPos As Object
+        Dim HeaderLineText As Object
+        Dim ParamName As String
         Dim Style As Object
         Dim ValueParameter As String
         Dim Formula As Object
         Dim TempString As FixedLengthString = New FixedLengthString(25)
         Dim NextA As Object
-        Dim TempDis_Count As Object
-        Dim LineNumbers As Short
+        Dim TabPos As Object
+        Dim FieldWidth As Short
         Dim RedoRecSet As Recordset = New Recordset
         Dim CommaPos As Integer
         Dim HeadersAll(0 To 100) As Object
@@ -73,21 +73,21 @@ Partial Module pmsModDos2
             ' count ends one past the last stored line, so the final pass reads an empty slot and
             ' prints nothing.
             For HEDLOOPCOUNTER = 1 To count
-                GoPrintPos = HeadersAll(HEDLOOPCOUNTER)
-                X = Len(GoPrintPos)
+                HeaderLineText = HeadersAll(HEDLOOPCOUNTER)
+                X = Len(HeaderLineText)
                 ScanPos = 1
                 While ScanPos < X
                     ' Each field is "name,tab,style,width" closed by "~"; text after the last "~"
                     ' is never printed.
-                    BodyNumber = InStr(CInt(ScanPos), CStr(GoPrintPos), "~")
-                    If BodyNumber > 0 Then
-                        Formula = Mid(GoPrintPos, CInt(ScanPos), CInt(BodyNumber - ScanPos))
-                        ScanPos = BodyNumber + 1
+                    TildePos = InStr(CInt(ScanPos), CStr(HeaderLineText), "~")
+                    If TildePos > 0 Then
+                        Formula = Mid(HeaderLineText, CInt(ScanPos), CInt(TildePos - ScanPos))
+                        ScanPos = TildePos + 1
                         CommaPos = InStr(1, Formula, ",")
-                        Alignment = Mid(Formula, 1, CommaPos - 1)
+                        ParamName = Mid(Formula, 1, CommaPos - 1)
                         NextA = CommaPos + 1
                         CommaPos = InStr(CInt(NextA), Formula, ",")
-                        TempDis_Count = Mid(Formula, CInt(NextA), CInt(CommaPos - NextA))
+                        TabPos = Mid(Formula, CInt(NextA), CInt(CommaPos - NextA))
                         NextA = CommaPos + 1
                         CommaPos = InStr(CInt(NextA), Formula, ",")
                         Style = Mid(Formula, CInt(NextA), CInt(CommaPos - NextA))
@@ -95,7 +95,7 @@ Partial Module pmsModDos2
 
                         ' Val reads only the leading digits of the width, so "12R" gives 12 while
                         ' Justify takes the trailing "R".
-                        LineNumbers = Val(Mid(Formula, CInt(NextA), Len(Formula) - CommaPos))
+                        FieldWidth = Val(Mid(Formula, CInt(NextA), Len(Formula) - CommaPos))
                         WidthText = Mid(Formula, CInt(NextA), Len(Formula) - CommaPos)
                         Justify = Right(WidthText, 1)
                         NextA = CommaPos + 1
@@ -105,40 +105,40 @@ Partial Module pmsModDos2
                         ' empty string.
                         If fmtp = 1 Then
                         Else
-                            ValueParameter = CStr(ParaMeterValue(Alignment, LineNumbers, MyTempSale))
+                            ValueParameter = CStr(ParaMeterValue(ParamName, FieldWidth, MyTempSale))
                         End If
                         ' Dash and line fields keep their full value and are not cut to the width.
-                        If UCase(Alignment) = "DASH" Then
+                        If UCase(ParamName) = "DASH" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "DDASH" Then
+                        ElseIf UCase(ParamName) = "DDASH" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "GDASH" Then
+                        ElseIf UCase(ParamName) = "GDASH" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "GDDASH" Then
+                        ElseIf UCase(ParamName) = "GDDASH" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "SLINE" Then
+                        ElseIf UCase(ParamName) = "SLINE" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "SLINE1" Then
+                        ElseIf UCase(ParamName) = "SLINE1" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "SDASH" Then
+                        ElseIf UCase(ParamName) = "SDASH" Then
                             ValueParameter = ValueParameter
-                        ElseIf UCase(Alignment) = "SDDASH" Then
+                        ElseIf UCase(ParamName) = "SDDASH" Then
                             ValueParameter = ValueParameter
                         Else
                             ' "R" keeps the rightmost characters, so 12345 at width 3 prints 345;
                             ' anything else keeps the leftmost.
                             If UCase(Justify) = "R" Then
-                                ValueParameter = Right(ValueParameter, CInt(LineNumbers))
+                                ValueParameter = Right(ValueParameter, CInt(FieldWidth))
                             Else
-                                ValueParameter = Mid(ValueParameter, 1, CInt(LineNumbers))
+                                ValueParameter = Mid(ValueParameter, 1, CInt(FieldWidth))
                             End If
                         End If
 
                         PrintText = ""
-                        PrintText = TextStyle(ValueParameter, Style, LineNumbers)
+                        PrintText = TextStyle(ValueParameter, Style, FieldWidth)
                         ' A tab of 0 or less prints at the current position.
-                        If TempDis_Count > 0 Then
-                            Print(1, TAB(CShort(TempDis_Count)), PrintText)
+                        If TabPos > 0 Then
+                            Print(1, TAB(CShort(TabPos)), PrintText)
                         Else
                             Print(1, PrintText)
                         End If

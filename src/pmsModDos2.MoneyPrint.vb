@@ -16,9 +16,9 @@ Partial Module pmsModDos2
         Dim rssaleInvAdj2 As New ADODB.Recordset
         Dim rsInvoiceAdjOPb As New ADODB.Recordset
         Dim mymoneytable As New ADODB.Recordset
-        Dim mysaletable As ADODB.Recordset
+        Dim PartyGroupRs As ADODB.Recordset
 
-        Dim Yop As Object
+        Dim SlipPageLength As Object
         Dim Re As Object
         Dim RRc As Object
         Dim PageHeadSize As Object
@@ -53,13 +53,13 @@ Partial Module pmsModDos2
         Dim totdramount As Object
         Dim totcramount As Double
 
-        Dim Fy As String
+        Dim CurVoucherNo As String
         Dim xPosition As Short
         Dim MP As Short
         Dim col As Short
 
         Dim Rupees As Double
-        Dim StkQty As New FixedLengthString(9)
+        Dim AmtCell As New FixedLengthString(9)
         Dim ChequeAmount As New FixedLengthString(11)
         Dim xyarray(20) As Short
         Dim xyarrayCode(20) As String
@@ -72,7 +72,7 @@ Partial Module pmsModDos2
         Dim TT(), TSA(), MTEx(), SRef(), ACRef() As Double
         Dim PrintBufferValue() As String
         Dim PrintBufferTotal() As Double
-        Dim PrintBufferRupeesInWord() As String
+        Dim PrintBufferAdjLine() As String
 
         Dim VoucherNos() As String
         ' Each comma-separated voucher number is quoted, with inner quotes doubled, for the IN
@@ -107,18 +107,18 @@ Partial Module pmsModDos2
         Mytable901.Open("select  * from distributionpara where recordname='" & Replace(RecPrintName, "'", "''") & "'", GlobalConnection, 3, -1)
         Re = ProdColumnHeaderAccount(xyarray, xyarrayCode)
 
-        mysaletable = New ADODB.Recordset
+        PartyGroupRs = New ADODB.Recordset
         ' Accounts in group 20 or its subgroups are counted to size the per-product arrays passed
         ' to the footer.
-        mysaletable.Open("select  party.* from party where accounttype in (select groupaccount.groupaccno from groupaccount where groupaccno = 20 or groupunder = 20) order by accountorder,pname", GlobalConnection, 3, -1)
+        PartyGroupRs.Open("select  party.* from party where accounttype in (select groupaccount.groupaccno from groupaccount where groupaccno = 20 or groupunder = 20) order by accountorder,pname", GlobalConnection, 3, -1)
         Dim Y As Short
         Y = 0
-        If mysaletable.RecordCount > 0 Then
-            mysaletable.MoveFirst()
+        If PartyGroupRs.RecordCount > 0 Then
+            PartyGroupRs.MoveFirst()
 
-            While Not mysaletable.EOF
+            While Not PartyGroupRs.EOF
                 Y = Y + 1
-                mysaletable.MoveNext()
+                PartyGroupRs.MoveNext()
             End While
         End If
         ' These arrays are 1-based and index 0 stays unused, so SP(1) to SP(Y) hold the product
@@ -127,12 +127,12 @@ Partial Module pmsModDos2
         ReDim TT(Y)
         ReDim TSA(Y)
         rowno1 = 0
-        If mysaletable.RecordCount > 0 Then
-            mysaletable.MoveFirst()
-            While Not mysaletable.EOF
+        If PartyGroupRs.RecordCount > 0 Then
+            PartyGroupRs.MoveFirst()
+            While Not PartyGroupRs.EOF
                 rowno1 = rowno1 + 1
-                SP(rowno1) = LTrim(Str(mysaletable.Fields("pcode").Value))
-                mysaletable.MoveNext()
+                SP(rowno1) = LTrim(Str(PartyGroupRs.Fields("pcode").Value))
+                PartyGroupRs.MoveNext()
             End While
         End If
 
@@ -145,7 +145,7 @@ Partial Module pmsModDos2
         ReDim MTEx(20)
         ReDim SRef(20)
         ReDim ACRef(20)
-        Dim DocNo As New FixedLengthString(6)
+        Dim SlipSnoText As New FixedLengthString(6)
 
         '------------------------------------------------------------------------------
         For vv = 1 To Ncopy
@@ -153,7 +153,7 @@ Partial Module pmsModDos2
             ' slip by slip.
             If mymoneytable.RecordCount > 0 Then mymoneytable.MoveFirst()
             While Not mymoneytable.EOF
-                Fy = mymoneytable.Fields("mno").Value
+                CurVoucherNo = mymoneytable.Fields("mno").Value
                 xPosition = 0
                 For RowIdx = 1 To Y
                     ' Product totals are cleared per voucher so the footer never carries figures
@@ -201,7 +201,7 @@ Partial Module pmsModDos2
                 If Mytable6.RecordCount > 0 Then Mytable6.MoveFirst()
 
                 ' A page length of zero turns off both page breaks and end-of-slip padding.
-                Yop = Mytable900.Fields("pagelength").Value
+                SlipPageLength = Mytable900.Fields("pagelength").Value
                 totdramount = 0
                 totcramount = 0
 
@@ -239,7 +239,7 @@ Back:
                             VAdj = Mytable6.Fields("padjustment").Value
                         End If
                         ' This is the running line number, right-aligned in six characters.
-                        DocNo.Value = RSet(LTrim(Str(p + 1)), Len(DocNo.Value))
+                        SlipSnoText.Value = RSet(LTrim(Str(p + 1)), Len(SlipSnoText.Value))
 
                         nCol = 0
                         If Mytable900.Fields("sno").Value = True Then
@@ -258,21 +258,21 @@ Back:
 
                         If Mytable900.Fields("netsaleamount").Value = True Then
                             CrAmt = SafeDosFieldDouble(Mytable6, "cramount", 0)
-                            StkQty.Value = RSet(Format(Val(CrAmt), "########0.00"), Len(StkQty.Value))
+                            AmtCell.Value = RSet(Format(Val(CrAmt), "########0.00"), Len(AmtCell.Value))
                             nCol = nCol + 1
                             xArr(nCol) = Mytable900.Fields("netsaleamountcol").Value
-                            xArrCode(nCol) = StkQty.Value
+                            xArrCode(nCol) = AmtCell.Value
                         End If
 
                         ' The credit total adds CrAmt as last read, even when the amount column is
                         ' switched off.
                         totcramount = totcramount + Val(CrAmt)
-                        StkQty.Value = RSet(Format(SafeDosFieldDouble(Mytable6, "dramount", 0), "########0.00"), Len(StkQty.Value))
+                        AmtCell.Value = RSet(Format(SafeDosFieldDouble(Mytable6, "dramount", 0), "########0.00"), Len(AmtCell.Value))
 
                         If Mytable900.Fields("amountrate").Value = True Then
                             nCol = nCol + 1
                             xArr(nCol) = Mytable900.Fields("amountratecol").Value
-                            xArrCode(nCol) = StkQty.Value
+                            xArrCode(nCol) = AmtCell.Value
                         End If
                         totdramount = totdramount + SafeDosFieldDouble(Mytable6, "dramount", 0)
                         ' This sorts the collected cells by column position and swaps their texts
@@ -353,12 +353,12 @@ Back:
 
                         Mytable6.MoveNext()
                         ' A page break fires when rows so far, plus the footer height, plus one
-                        ' reach a multiple of the page length. With Yop 33 and footersize 8 it
-                        ' fires at xPosition 24 and 57. It jumps to Hare to print the footer, then
+                        ' reach a multiple of the page length. With SlipPageLength 33 and footersize 8 it
+                        ' fires at xPosition 24 and 57. It jumps to SlipFooter to print the footer, then
                         ' returns to Back to start the next page.
-                        If ((xPosition + Mytable900.Fields("footersize").Value + 1) Mod Yop = 0) And Yop > 0 Then
+                        If ((xPosition + Mytable900.Fields("footersize").Value + 1) Mod SlipPageLength = 0) And SlipPageLength > 0 Then
                             PrintLine(1, TAB(60), "Cont.. on Next Page")
-                            GoTo Hare
+                            GoTo SlipFooter
                         End If
                         ' After the last detail row the loop ends here, before the page-break test
                         ' is repeated.
@@ -405,7 +405,7 @@ Back:
                     ' total.
                     ReDim PrintBufferValue(ProdCount + 16)
                     ReDim PrintBufferTotal(ProdCount + 16)
-                    ReDim PrintBufferRupeesInWord(ProdCount + 16)
+                    ReDim PrintBufferAdjLine(ProdCount + 16)
 
                     ItemCount = 0
                     NoOfProducts = ProdCount
@@ -422,7 +422,7 @@ Back:
                             ' Money vouchers look up type 15 adjustments by text number.
                             ' Distribution targets are read from sale and Opening targets from
                             ' openingbalance. Any other target type prints nothing.
-                            rsInvoiceAdj2.Open("select  adjustvalue.* from adjustvalue where fromno ='" & Replace(LTrim(RTrim(Fy)), "'", "''") & "' and type = 15", GlobalConnection, 3, -1)
+                            rsInvoiceAdj2.Open("select  adjustvalue.* from adjustvalue where fromno ='" & Replace(LTrim(RTrim(CurVoucherNo)), "'", "''") & "' and type = 15", GlobalConnection, 3, -1)
                             If rsInvoiceAdj2.RecordCount > 0 Then
                                 rsInvoiceAdj2.MoveFirst()
                                 While Not rsInvoiceAdj2.EOF
@@ -457,7 +457,7 @@ Back:
                             ' Voucher and journal tables look up type 1 adjustments by numeric
                             ' number against purchase. Their lines are collected into the buffer,
                             ' not written to the file here.
-                            rsInvoiceAdj2.Open("select  adjustvalue.* from adjustvalue where fromno = " & LTrim(RTrim(Str(CDbl(Fy)))) & " and type = 1", GlobalConnection, 3, -1)
+                            rsInvoiceAdj2.Open("select  adjustvalue.* from adjustvalue where fromno = " & LTrim(RTrim(Str(CDbl(CurVoucherNo)))) & " and type = 1", GlobalConnection, 3, -1)
                             If rsInvoiceAdj2.RecordCount > 0 Then
                                 rsInvoiceAdj2.MoveFirst()
                                 While Not rsInvoiceAdj2.EOF
@@ -466,7 +466,7 @@ Back:
                                     rssaleInvAdj2.Open("select  * from purchase where sno='" & rsInvoiceAdj2.Fields("tono").Value & "'", GlobalConnection, 3, -1)
                                     If rssaleInvAdj2.RecordCount > 0 Then
                                         ItemCount = ItemCount + 1
-                                        PrintBufferRupeesInWord(ItemCount) = "[#]S No.:" + rsInvoiceAdj2.Fields("tono").Value + " " + "Dt.:" + Format(rssaleInvAdj2.Fields("sdate").Value, "dd/MM/yy") + " Total:" + Format(rssaleInvAdj2.Fields("gross").Value, "########0.00") + " " + "Adj.Amt.:" + Format(rsInvoiceAdj2.Fields("amount").Value, "#######0.00")
+                                        PrintBufferAdjLine(ItemCount) = "[#]S No.:" + rsInvoiceAdj2.Fields("tono").Value + " " + "Dt.:" + Format(rssaleInvAdj2.Fields("sdate").Value, "dd/MM/yy") + " Total:" + Format(rssaleInvAdj2.Fields("gross").Value, "########0.00") + " " + "Adj.Amt.:" + Format(rsInvoiceAdj2.Fields("amount").Value, "#######0.00")
                                         If ItemTotal < ProdCount Then
                                             ItemTotal = ItemTotal + 1
                                             ChequeAmount.Value = RSet(Format(PrintBufferTotal(ItemTotal), "########0.00"), Len(ChequeAmount.Value))
@@ -483,9 +483,9 @@ Back:
                     Print(1, Chr(18))
 ' The footer runs both at a page break and at the end of the slip. When pagewithoutheader is
 ' nonzero, no footer prints and the Do loop repeats without the company header.
-Hare:
+SlipFooter:
                     If Mytable900.Fields("pagewithoutheader").Value = 0 Then
-                        RRc = FooterDosGeneralCustom(SP, TT, TSA, Fy, _
+                        RRc = FooterDosGeneralCustom(SP, TT, TSA, CurVoucherNo, _
                                           MTEx, SRef, ACRef, Val(q), totdramount, totcramount, mymoneytable, 0, 0, "MONEY")
                         xPosition = xPosition + RRc
                     End If

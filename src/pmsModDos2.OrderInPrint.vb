@@ -79,12 +79,12 @@ Partial Module pmsModDos2
         Dim dbGeneral As New ADODB.Recordset
         Dim dbProduct As New ADODB.Recordset
 
-        Dim PrintRecCount, CumTotal, TotalCases, Total, shortagetmp, TmpPrint, TotalDiscountRS As Object
+        Dim PrintRecCount, CumTotal, TotalCases, Total, DocRowCount, TmpPrint, CarriedTotal As Object
         Dim PageLeft, LineHeader, LineFooter, ColNo, PageDesc, ReportStage, Tmpvar, Count, Product, PrintPno As Object
         Dim MfgProd, Tmp, S1, S2, Count1, PfPack, PrPack, PInPack, PURate, PackVal As Object
-        Dim ByhText, PName, Umalign, FlgFlatDisc, TaxCode, ProcName, Prod, DiscRSVal As Object
-        Dim NetSaleVal, TotalEffRate, PRate, PQty, PFQty, PAmt, PDis, PDR, PDRs, TaxBack, TestArth As Object
-        Dim K, kk, Tmps, Newpos, PullCase, G, LineCnt, TotalFreevar, Qty, ProName, RecSize, m1 As Object
+        Dim ByhText, PName, Umalign, FlgFlatDisc, TaxCode, TaxPrintText, Prod, DiscRSVal As Object
+        Dim NetSaleVal, TotalEffRate, PRate, PQty, PFQty, PAmt, PDis, PDR, PDRs, TaxBack, NetUnitRate As Object
+        Dim K, kk, Tmps, Newpos, PullCase, G, LineCnt, TotalFreevar, GroupLineCount, GroupPartyName, RecSize, m1 As Object
         Dim FileHead As Short
         Dim PageTotal As Short
         Dim Temppos As Short
@@ -288,7 +288,7 @@ Partial Module pmsModDos2
                 TotalFree = 0
                 TotalCases = 0
                 Total = 0
-                shortagetmp = 0
+                DocRowCount = 0
                 TmpPrint = 0
                 Do
                     LineHeader = 0
@@ -339,7 +339,7 @@ PageHead: 'In Addition Label For Goto
                             End If
                         End If
 
-                        SQty_Renamed.Value = RSet(Format(TotalDiscountRS, "########0.00"), Len(SQty_Renamed.Value))
+                        SQty_Renamed.Value = RSet(Format(CarriedTotal, "########0.00"), Len(SQty_Renamed.Value))
                         Call PrintStyle()
                         If Mytable900.Fields("PageBreakStyle").Value = 2 Or Mytable900.Fields("PageBreakStyle").Value = 3 Then Print(1, "Contd.. From " & PrintRecCount - 1)
                         If Len(RTrim(Mytable900.Fields("PageB_FText").Value)) > 0 Then
@@ -390,15 +390,15 @@ ReportProduct: 'In Addition Label For Goto
                         End If
                         S1 = " "
                         S2 = RepoParameter.Fields("subhead1").Value
-                        BName.Value = RSet(LTrim(Str(shortagetmp + 1)), Len(BName.Value))
+                        BName.Value = RSet(LTrim(Str(DocRowCount + 1)), Len(BName.Value))
                         Count1 = 0
-                        ' Serial numbers come from shortagetmp + 1, and shortagetmp counts the
+                        ' Serial numbers come from DocRowCount + 1, and DocRowCount counts the
                         ' rows printed in this document. Numbering therefore runs on across pages
                         ' instead of restarting.
                         If Mytable900.Fields("sno").Value = (True) Then
                             Count1 = Count1 + 1
                             PColPos(Count1) = Mytable900.Fields("snocol").Value
-                            PColName(Count1) = LTrim(Str((shortagetmp + 1))) & "."
+                            PColName(Count1) = LTrim(Str((DocRowCount + 1))) & "."
                         End If
                         ProdLen = Mytable900.Fields("productprintsize").Value
                         If Mytable900.Fields("product").Value = (True) Then
@@ -641,12 +641,12 @@ ReportProduct: 'In Addition Label For Goto
                         DbStatic.Open("select * from taxplan where taxname='" & Replace(TaxCode, "'", "''") & "'", GlobalConnection, 3)
                         If DbStatic.RecordCount > 0 Then
                             If Not IsDBNull(DbStatic.Fields("printname").Value) Then
-                                ProcName = LTrim(RTrim(DbStatic.Fields("printname").Value)) 'Global Save Product Print Name
+                                TaxPrintText = LTrim(RTrim(DbStatic.Fields("printname").Value)) 'Global Save Tax Print Name
                             Else
-                                ProcName = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Product Print Name
+                                TaxPrintText = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Tax Print Name
                             End If
                         Else
-                            ProcName = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Product Print Name
+                            TaxPrintText = LTrim(RTrim(RepoParameter.Fields("taxper").Value)) 'Global Save Tax Print Name
                         End If
                         If Mytable900.Fields("taxrate").Value = (True) Then
                             Count1 = Count1 + 1
@@ -655,7 +655,7 @@ ReportProduct: 'In Addition Label For Goto
                             ' uses 6, 7 uses 7, and anything larger uses 9. Longer names are cut
                             ' to that width.
                             If Mytable900.Fields("taxprintsize").Value <= 5 Then
-                                DiscRS_Renamed.Value = LTrim(RTrim(ProcName))
+                                DiscRS_Renamed.Value = LTrim(RTrim(TaxPrintText))
                                 If UCase(Mytable900.Fields("taxalign").Value) = "L" Then
                                     DiscRS_Renamed.Value = LSet(LTrim(RTrim(DiscRS_Renamed.Value)), Len(DiscRS_Renamed.Value))
                                 ElseIf UCase(Mytable900.Fields("taxalign").Value) = "R" Then
@@ -665,7 +665,7 @@ ReportProduct: 'In Addition Label For Goto
                                 End If
                                 PColName(Count1) = DiscRS_Renamed.Value
                             ElseIf Mytable900.Fields("taxprintsize").Value = 6 Then
-                                DRate_Renamed.Value = ProcName
+                                DRate_Renamed.Value = TaxPrintText
                                 If UCase(Mytable900.Fields("taxalign").Value) = "L" Then
                                     DRate_Renamed.Value = LSet(LTrim(RTrim(DRate_Renamed.Value)), Len(DRate_Renamed.Value))
                                 ElseIf UCase(Mytable900.Fields("taxalign").Value) = "R" Then
@@ -675,7 +675,7 @@ ReportProduct: 'In Addition Label For Goto
                                 End If
                                 PColName(Count1) = DRate_Renamed.Value
                             ElseIf Mytable900.Fields("taxprintsize").Value = 7 Then
-                                RQty_Renamed.Value = ProcName
+                                RQty_Renamed.Value = TaxPrintText
                                 If UCase(Mytable900.Fields("taxalign").Value) = "L" Then
                                     RQty_Renamed.Value = LSet(LTrim(RTrim(RQty_Renamed.Value)), Len(RQty_Renamed.Value))
                                 ElseIf UCase(Mytable900.Fields("taxalign").Value) = "R" Then
@@ -685,7 +685,7 @@ ReportProduct: 'In Addition Label For Goto
                                 End If
                                 PColName(Count1) = LTrim(RTrim(RQty_Renamed.Value))
                             Else
-                                SQty_Renamed.Value = ProcName
+                                SQty_Renamed.Value = TaxPrintText
                                 If UCase(Mytable900.Fields("taxalign").Value) = "L" Then
                                     SQty_Renamed.Value = LSet(LTrim(RTrim(SQty_Renamed.Value)), Len(SQty_Renamed.Value))
                                 ElseIf UCase(Mytable900.Fields("taxalign").Value) = "R" Then
@@ -750,9 +750,9 @@ ReportProduct: 'In Addition Label For Goto
                             ' Example: 50 × 10 = 500, 10% off is 50, tax 45, free 2 gives (500 +
                             ' 45 − 50) / 12 = 41.25.
                             NetSaleVal = ((PAmt + TaxBack) - (PDRs)) / (PQty + PFQty)
-                            TestArth = NetSaleVal
-                            TestArth = Val(TestArth)
-                            RQty_Renamed.Value = RSet(DecimalUpto24Num(TestArth), Len(RQty_Renamed.Value))
+                            NetUnitRate = NetSaleVal
+                            NetUnitRate = Val(NetUnitRate)
+                            RQty_Renamed.Value = RSet(DecimalUpto24Num(NetUnitRate), Len(RQty_Renamed.Value))
                             Count1 = Count1 + 1
                             PColPos(Count1) = Mytable900.Fields("netsaleratecol").Value
                             PColName(Count1) = RQty_Renamed.Value
@@ -789,9 +789,9 @@ ReportProduct: 'In Addition Label For Goto
                             ' column then prints (qty + free) × rate. Example: 12 × 41.25 =
                             ' 495.00.
                             TotalEffRate = ((PAmt + TaxBack) - (PDRs)) / (PQty + PFQty)
-                            TestArth = TotalEffRate
-                            TestArth = Val(TestArth)
-                            SQty_Renamed.Value = RSet(Format(Val((PQty + PFQty) * TestArth), "########0.00"), Len(SQty_Renamed.Value))
+                            NetUnitRate = TotalEffRate
+                            NetUnitRate = Val(NetUnitRate)
+                            SQty_Renamed.Value = RSet(Format(Val((PQty + PFQty) * NetUnitRate), "########0.00"), Len(SQty_Renamed.Value))
 
                             Count1 = Count1 + 1
                             PColPos(Count1) = Mytable900.Fields("netsaleamountcol").Value
@@ -799,7 +799,7 @@ ReportProduct: 'In Addition Label For Goto
                         End If
                         ' TotSale adds each row's net amount rounded to 2 places. It feeds the
                         ' nettotal footer figure.
-                        TotSale = TotSale + CDbl(Format(CDbl((PQty + PFQty) * TestArth), "########0.00"))
+                        TotSale = TotSale + CDbl(Format(CDbl((PQty + PFQty) * NetUnitRate), "########0.00"))
                         SQty_Renamed.Value = RSet(Format(Val(RepoParameter.Fields("amount").Value), "########0.00"), Len(SQty_Renamed.Value))
                         If Mytable900.Fields("amountrate").Value = (True) Then
                             Count1 = Count1 + 1
@@ -815,7 +815,7 @@ ReportProduct: 'In Addition Label For Goto
                             Total = Total + RepoParameter.Fields("amount").Value
                         Else
                             If Mytable900.Fields("pagetotal").Value = 2 Then
-                                Total = Total + Format(CDbl((PQty + PFQty) * TestArth), "########0.00")
+                                Total = Total + Format(CDbl((PQty + PFQty) * NetUnitRate), "########0.00")
                             Else
                                 If Mytable900.Fields("pagetotal").Value = 3 Then
                                     Total = Total + Format(RepoParameter.Fields("amount").Value - RepoParameter.Fields("discount").Value, "########0.00")
@@ -982,14 +982,14 @@ NoPriRecProduct: 'In Addition Label For Goto
 
                         End If
 
-                        shortagetmp = shortagetmp + 1
+                        DocRowCount = DocRowCount + 1
                         FileHead = FileHead + 1
                         Print(1, Chr(27) & "!" & Chr(0) & Chr(27) & "-0")
                         If Mytable900.Fields("vline").Value = (True) Then
                             ' With vline on, a dash line of prodlinesize characters follows every
                             ' vlinesize rows. Example: a size of 5 gives lines after rows 5, 10
                             ' and 15. The extra line counts toward FileHead.
-                            If CDbl(shortagetmp) Mod Mytable900.Fields("vlinesize").Value = 0 Then
+                            If CDbl(DocRowCount) Mod Mytable900.Fields("vlinesize").Value = 0 Then
                                 PrintLine(1, TAB(1), StrDup(Mytable900.Fields("prodlinesize").Value, "-"))
                                 FileHead = FileHead + 1
                             End If
@@ -1002,7 +1002,7 @@ NoPriRecProduct: 'In Addition Label For Goto
                         ' b/f" figure at the top of the next page. Total itself is never reset
                         ' between pages, so every carried figure covers all rows printed so far in
                         ' the document.
-                        TotalDiscountRS = Total
+                        CarriedTotal = Total
                         PullCase = 0
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Then
                             ' A page ends when FileHead + footersize + 1 reaches
@@ -1209,14 +1209,14 @@ NoPriRecProduct: 'In Addition Label For Goto
 
 
                     If Mytable900.Fields("nettotal").Value = (True) Then
-                        Dim TotalScheme As Object
-                        TotalScheme = 0
+                        Dim RoundedNetTotal As Object
+                        RoundedNetTotal = 0
                         ' The net total is rounded to a whole number before it prints as
                         ' ######0.00. Math.Round with 0 digits rounds halves to the even number,
                         ' so 1234.5 gives 1234 and 1235.5 gives 1236.
-                        TotalScheme = Math.Round(Val(CStr(TotSale)), 0)
+                        RoundedNetTotal = Math.Round(Val(CStr(TotSale)), 0)
 
-                        PQty_Renamed.Value = RSet(Format(Val(TotalScheme), "######0.00"), Len(PQty_Renamed.Value))
+                        PQty_Renamed.Value = RSet(Format(Val(RoundedNetTotal), "######0.00"), Len(PQty_Renamed.Value))
                         Temppos = Temppos + 1
                         PHColPos(Temppos) = Mytable900.Fields("netsaleamountcol").Value
                         PQty_Renamed.Value = RSet(LTrim(RTrim(PQty_Renamed.Value)), Len(PQty_Renamed.Value))
@@ -1246,42 +1246,42 @@ NoPriRecProduct: 'In Addition Label For Goto
 
                     ' Only parties with a positive net amount are listed. The arrays get 16 spare
                     ' slots beyond that count.
-                    Qty = 0
+                    GroupLineCount = 0
                     For J = 1 To mCount Step 1
                         If PartyNetAmt(J) > 0 Then
-                            Qty = Qty + 1
+                            GroupLineCount = GroupLineCount + 1
                         End If
                     Next
-                    ReDim PGname(Qty + 16)
-                    ReDim PGDisc(Qty + 16)
-                    Qty = 0
+                    ReDim PGname(GroupLineCount + 16)
+                    ReDim PGDisc(GroupLineCount + 16)
+                    GroupLineCount = 0
 
                     ' With amountontax set, each party line reads the name, " On ", and the
                     ' party's net amount. Otherwise only the name prints.
                     If Mytable900.Fields("amountontax").Value = (True) Then
                         For J = 1 To mCount Step 1
                             If PartyNetAmt(J) > 0 Then
-                                Qty = Qty + 1
+                                GroupLineCount = GroupLineCount + 1
                                 If RecGroup.State = 1 Then RecGroup.Close()
                                 RecGroup.Open("select pname from party where pcode=" & Val(PCode(J)), GlobalConnection, 3)
 
                                 ' Party names are cut to 10 characters.
-                                ProName = Mid(RecGroup.Fields("pname").Value, 1, 10)
-                                PGname(Qty) = ProName & " On " & Format(LTrim(Str(PartyNetAmt(J))), "########0.00")
-                                PGDisc(Qty) = PartyDisc(J)
+                                GroupPartyName = Mid(RecGroup.Fields("pname").Value, 1, 10)
+                                PGname(GroupLineCount) = GroupPartyName & " On " & Format(LTrim(Str(PartyNetAmt(J))), "########0.00")
+                                PGDisc(GroupLineCount) = PartyDisc(J)
                                 TotalDisc = TotalDisc + PartyDisc(J)
                             End If
                         Next
                     Else
                         For J = 1 To mCount Step 1
                             If PartyNetAmt(J) > 0 Then
-                                Qty = Qty + 1
+                                GroupLineCount = GroupLineCount + 1
                                 If RecGroup.State = 1 Then RecGroup.Close()
                                 RecGroup.Open("select pname from party where pcode=" & Val(PCode(J)), GlobalConnection, 3)
 
-                                ProName = Mid(RecGroup.Fields("pname").Value, 1, 10)
-                                PGname(Qty) = ProName
-                                PGDisc(Qty) = PartyDisc(J)
+                                GroupPartyName = Mid(RecGroup.Fields("pname").Value, 1, 10)
+                                PGname(GroupLineCount) = GroupPartyName
+                                PGDisc(GroupLineCount) = PartyDisc(J)
                                 TotalDisc = TotalDisc + PartyDisc(J)
                             End If
 
@@ -1403,7 +1403,7 @@ PageBottom: 'In Addition Label For Goto  **** For if Page Did not Start with a h
                         End If
                         ' The brought-forward figure is the total carried after the last printed
                         ' row.
-                        SQty_Renamed.Value = RSet(Format(Val(TotalDiscountRS), "########0.00"), Len(SQty_Renamed.Value))
+                        SQty_Renamed.Value = RSet(Format(Val(CarriedTotal), "########0.00"), Len(SQty_Renamed.Value))
                         Call PrintStyle()
                         If Mytable900.Fields("PageBreakStyle").Value = 2 Then Print(1, "Contd.. From " & PrintRecCount)
                         If Len(RTrim(Mytable900.Fields("PageB_FText").Value)) > 0 Then

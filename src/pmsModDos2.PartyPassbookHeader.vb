@@ -9,12 +9,12 @@ Module pmsModDos2
         ' With errors resumed, any failing step is skipped and the next line runs, so a bad
         ' template field leaves earlier values in place instead of stopping the print.
         On Error Resume Next
-        Dim FetchingLine, I, j, K, Y, COPY_, Temp12 As Object
-        Dim LoopStart As Object
+        Dim FetchingLine, I, j, K, Y, PartStart, Temp12 As Object
+        Dim FieldSpec As Object
         Dim Temp11, Temp13, Temp14, Temp9 As Object
         Dim FieldBuffer As New Microsoft.VisualBasic.Compatibility.VB6.FixedLengthString(25)
         Dim FieldSize As Short
-        Dim ParamData, RegardingData, FieldName As String
+        Dim ParamData, StyledText, FieldName As String
         Dim Temp20 As String
         Dim FetchSize As Short
         Dim TempLine As String
@@ -69,21 +69,21 @@ Module pmsModDos2
                 ' alignment, e.g. "20R" gives FieldSize 20 and keeps the rightmost 20 characters.
                 Temp12 = InStr(CInt(Temp9), CStr(FetchingLine), "~", CompareMethod.Binary)
                 If Temp12 > 0 Then
-                    LoopStart = Mid(FetchingLine, Temp9, Temp12 - Temp9)
+                    FieldSpec = Mid(FetchingLine, Temp9, Temp12 - Temp9)
                     Temp9 = Temp12 + 1
-                    I = InStr(1, CStr(LoopStart), ",")
-                    FieldName = Mid(LoopStart, 1, I - 1)
-                    COPY_ = I + 1
-                    I = InStr(CInt(COPY_), CStr(LoopStart), ",")
-                    j = Mid(LoopStart, COPY_, I - COPY_)
-                    COPY_ = I + 1
-                    I = InStr(CInt(COPY_), CStr(LoopStart), ",")
-                    Y = Mid(LoopStart, COPY_, I - COPY_)
-                    COPY_ = I + 1
-                    FieldSize = Val(Mid(LoopStart, CInt(COPY_), Len(LoopStart) - I))
-                    K = Mid(LoopStart, CInt(COPY_), Len(LoopStart) - I)
+                    I = InStr(1, CStr(FieldSpec), ",")
+                    FieldName = Mid(FieldSpec, 1, I - 1)
+                    PartStart = I + 1
+                    I = InStr(CInt(PartStart), CStr(FieldSpec), ",")
+                    j = Mid(FieldSpec, PartStart, I - PartStart)
+                    PartStart = I + 1
+                    I = InStr(CInt(PartStart), CStr(FieldSpec), ",")
+                    Y = Mid(FieldSpec, PartStart, I - PartStart)
+                    PartStart = I + 1
+                    FieldSize = Val(Mid(FieldSpec, CInt(PartStart), Len(FieldSpec) - I))
+                    K = Mid(FieldSpec, CInt(PartStart), Len(FieldSpec) - I)
                     JJJ = Right(K, 1)
-                    COPY_ = I + 1
+                    PartStart = I + 1
                     ParamData = ""
                     ParamData = ParaMeterValue(FieldName, FieldSize, MyTempSale)
                     ' Line and dash fields keep their full length and are never cut to FieldSize.
@@ -110,19 +110,19 @@ Module pmsModDos2
                                     ParamData = Mid(ParamData, 1, CInt(FieldSize))
                             End Select
                     End Select
-                    RegardingData = ""
-                    RegardingData = TextStyle(ParamData, Y, FieldSize)
+                    StyledText = ""
+                    StyledText = TextStyle(ParamData, Y, FieldSize)
                     If j > 0 Then
-                        Temp20 = Temp20 & RegardingData
+                        Temp20 = Temp20 & StyledText
                     Else
-                        Temp20 = Temp20 & RegardingData
+                        Temp20 = Temp20 & StyledText
                     End If
                 Else
                     Temp9 = Temp9 + 1
                 End If
             Loop
             ' A CR ends each template line only when the last field produced text.
-            If Asc(RegardingData) > 0 Then Temp20 = Temp20 & Chr(13)
+            If Asc(StyledText) > 0 Then Temp20 = Temp20 & Chr(13)
         Next Temp14
         ' Assigning to Short rounds half to even, so pagelength 21 gives 10, and the loop below
         ' prints 11 blank lines.

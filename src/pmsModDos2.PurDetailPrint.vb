@@ -116,25 +116,25 @@ Partial Module pmsModDos2
                       "where PurReturnDetail.creditno ='" & Replace(LTrim(invno), "'", "''") & "' AND IIF(AA.EntType IS NOT NULL,AA.EntType,2102)=(2102)"
             mytable99.Open(strSql, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         End If
-        Dim pack90 As Object
+        Dim retpno1 As Object
         Dim unittype As Object
         Dim tempstring As Object
         Dim taxname As Object
-        Dim annexgrandtotal As Object
-        Dim annexheaders As Object
+        Dim annexlinecount As Object
+        Dim annexamttotal As Object
         Dim totalheaderlines As Object
         Dim statusn As Object
-        annexgrandtotal = 0
+        annexlinecount = 0
         Dim i As Object
         ' A static cursor gives a real RecordCount, so this test reliably skips the whole section
         ' when there are no lines.
         If mytable99.State = ADODB.ObjectStateEnum.adStateOpen AndAlso mytable99.RecordCount > 0 Then
             mytable99.MoveFirst()
-            annexheaders = 0
+            annexamttotal = 0
             ' Chr(18) cancels condensed print, so this blank separator line is printed at normal
             ' width.
             PrintLine(1, TAB(1), Chr(18) & "  ")
-            annexgrandtotal = annexgrandtotal + 1
+            annexlinecount = annexlinecount + 1
             ctrcnter = ctrcnter + 1
             If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
                 For i = 1 To Mytable900.Fields("pagelength").Value - (ctrcnter + 2)
@@ -154,7 +154,7 @@ Partial Module pmsModDos2
             ' Chr(15) selects condensed print, and ESC "-1" / ESC "-0" turn underline on and off
             ' around the title. Print leaves the line open.
             Print(1, TAB(1), Chr(15) & Chr(27) & "-1" & "Breakage/Expiry/Price Diff. & Returns" & Chr(27) & "-0")
-            annexgrandtotal = annexgrandtotal + 1
+            annexlinecount = annexlinecount + 1
             ctrcnter = ctrcnter + 1
             ' Same page-break check as above, run after the title line.
             If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
@@ -196,7 +196,7 @@ Partial Module pmsModDos2
             Print(1, TAB(90), confPrinted.Value)
             Spaceinfo.Value = RSet("MRP", Len(Spaceinfo.Value))
             PrintLine(1, TAB(100), Spaceinfo.Value)
-            annexgrandtotal = annexgrandtotal + 1
+            annexlinecount = annexlinecount + 1
             ctrcnter = ctrcnter + 1
             If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
                 For i = 1 To Mytable900.Fields("pagelength").Value - (ctrcnter + 2)
@@ -225,10 +225,10 @@ Partial Module pmsModDos2
                 ElseIf mytable99.Fields("status").Value = "P" Then
                     statusn = "P:"
                 End If
-                pack90 = mytable99.Fields("pno1").Value
+                retpno1 = mytable99.Fields("pno1").Value
                 If Mytable999.State = ADODB.ObjectStateEnum.adStateOpen Then Mytable999.Close()
                 ' pno1 is concatenated without quotes, so it is read as a number.
-                Mytable999.Open("select * from product where pno1=" & pack90, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                Mytable999.Open("select * from product where pno1=" & retpno1, GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                 unittype = Mytable999.Fields("unit").Value
                 PCode = Mytable999.Fields("pno").Value
                 Company = Mytable999.Fields("company").Value
@@ -303,16 +303,16 @@ Partial Module pmsModDos2
                 Print(1, TAB(82), Spaceinfo.Value)
                 confPrinted.Value = RSet(Format(mytable99.Fields("amount").Value, "#######0.00"), Len(confPrinted.Value))
                 Print(1, TAB(90), confPrinted.Value)
-                ' annexheaders holds the running sum of line amounts, printed as the section
+                ' annexamttotal holds the running sum of line amounts, printed as the section
                 ' total.
-                annexheaders = annexheaders + mytable99.Fields("amount").Value
+                annexamttotal = annexamttotal + mytable99.Fields("amount").Value
                 Spaceinfo.Value = RSet(Format(mytable99.Fields("mrp").Value, "####0.00"), Len(Spaceinfo.Value))
                 Print(1, TAB(100), Spaceinfo.Value)
                 ' The invoice rate goes on a second line only when rate2 is positive. That line is
                 ' counted and break-checked separately from the item line.
                 If mytable99.Fields("rate2").Value > 0 Then
                     PrintLine(1, TAB(39), "Invoice Rate = " + DecimalUpto24Num(Str(mytable99.Fields("rate2").Value)))
-                    annexgrandtotal = annexgrandtotal + 1
+                    annexlinecount = annexlinecount + 1
                     ctrcnter = ctrcnter + 1
                     If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
                         For i = 1 To Mytable900.Fields("pagelength").Value - (ctrcnter + 2)
@@ -332,7 +332,7 @@ Partial Module pmsModDos2
                 End If
                 ' This counts the item line just printed, then applies the same page-break check.
                 mytable99.MoveNext()
-                annexgrandtotal = annexgrandtotal + 1
+                annexlinecount = annexlinecount + 1
                 ctrcnter = ctrcnter + 1
                 If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
                     For i = 1 To Mytable900.Fields("pagelength").Value - (ctrcnter + 2)
@@ -352,9 +352,9 @@ Partial Module pmsModDos2
             Loop
             ' The total is right-aligned in 11 characters at column 86, underlined with the
             ' legend.
-            Grandtotal.Value = RSet(Format(annexheaders, "#######0.00"), Len(Grandtotal.Value))
+            Grandtotal.Value = RSet(Format(annexamttotal, "#######0.00"), Len(Grandtotal.Value))
             Print(1, TAB(1), Chr(15) & Chr(27) & "-1" & "R:=>Sale Return  B:=>Breakage  E:=>Expired  P:=>Price Diff.   Total:=", TAB(86), Grandtotal.Value & Chr(27) & "-0")
-            annexgrandtotal = annexgrandtotal + 1
+            annexlinecount = annexlinecount + 1
             ctrcnter = ctrcnter + 1
             If ctrcnter + Mytable900.Fields("footersize").Value + 2 >= Mytable900.Fields("pagelength").Value And Mytable900.Fields("pagelength").Value > 0 Then
                 For i = 1 To Mytable900.Fields("pagelength").Value - (ctrcnter + 2)

@@ -19,7 +19,7 @@ Partial Module pmsModDos2
         On Error Resume Next
         Dim rs120 As New ADODB.Recordset
         Dim rs12 As New ADODB.Recordset
-        Dim rsreciept As New ADODB.Recordset
+        Dim rsTaxPrint As New ADODB.Recordset
         ' Assigning to a fixed-length string pads it with spaces or cuts it to its size. The
         ' widths here are: qtystr 7, ratestr 10, vsdate 9, mrpstr 6, qtystr1 5, netratestr 11,
         ' amountstr 11, tqtystr 13. These widths decide how wide each printed value can be.
@@ -34,9 +34,9 @@ Partial Module pmsModDos2
         Dim Myrs6 As New ADODB.Recordset
         Dim rsinvprintQu As New ADODB.Recordset
         Dim extraHead() As String, extraAmt1() As Double, extraAmt2() As Double
-        Dim nl25, r23, v30, hdrlines, colcount, rptr44, k1, w30, noi1, footlines, i31, j1, swapstr, vba1, page2pos, SalevatKey, SalevatKey1, SalevatKey3 As Object
+        Dim nl25, r23, v30, hdrlines, colcount, rptr44, k1, w30, noi1, footlines, i31, j1, swapstr, vba1, page2pos, SaleRatePrnSize, SaleRatePrnStyle, SaleRatePrnAlign As Object
         Dim mainrate, traderate1, vsrate, Vlm, frquantity, Str3, strstatus, strsubhead1, vz1, PCO, coun, pcodeno, compname, pn1, pn2, packstr1, companyname, batchstr1 As Object
-        Dim mrp1, rte1, expdt, vz10, rv1, Mypcode1, Mypcode2, invdt, x113, netamt23, Tqty, qtystr11, batchprintlen, invd, strval1 As Object
+        Dim mrp1, rte1, expdt, vz10, rv1, TaxTypeKey, TaxPrintLabel, invdt, x113, netamt23, Tqty, qtystr11, batchprintlen, invd, strval1 As Object
         i31 = 0
         ReDim extraHead(0 To i31), extraAmt1(0 To i31), extraAmt2(0 To i31)       'Extra
         ' nl25 starts from the lines the caller has already used on the current page, so page
@@ -587,19 +587,19 @@ abc:
                 item(k1) = Myrs6.Fields("discountratecol").Value
                 itemstr(k1) = mrpstr.Value
 
-                Mypcode1 = LTrim(RTrim(rsinvprintQu.Fields("taxtype").Value))
-                If rsreciept.State = 1 Then
-                    rsreciept.Close()
+                TaxTypeKey = LTrim(RTrim(rsinvprintQu.Fields("taxtype").Value))
+                If rsTaxPrint.State = 1 Then
+                    rsTaxPrint.Close()
                 End If
                 ' The tax text is the taxplan print name when it is not blank, otherwise the row's
                 ' taxtype, as it is when no taxplan row matches.
-                rsreciept.Open("select printname from taxplan where taxname='" & Replace(Mypcode1, "'", "''") & "'", GlobalConnection, 3, -1)
-                Mypcode2 = Mypcode1
-                If rsreciept.RecordCount > 0 Then
-                    If Len(LTrim(RTrim(rsreciept.Fields("printname").Value))) > 0 Then
-                        Mypcode2 = LTrim(RTrim(rsreciept.Fields("printname").Value))
+                rsTaxPrint.Open("select printname from taxplan where taxname='" & Replace(TaxTypeKey, "'", "''") & "'", GlobalConnection, 3, -1)
+                TaxPrintLabel = TaxTypeKey
+                If rsTaxPrint.RecordCount > 0 Then
+                    If Len(LTrim(RTrim(rsTaxPrint.Fields("printname").Value))) > 0 Then
+                        TaxPrintLabel = LTrim(RTrim(rsTaxPrint.Fields("printname").Value))
                     Else
-                        Mypcode2 = LTrim(RTrim(rsinvprintQu.Fields("taxtype").Value))
+                        TaxPrintLabel = LTrim(RTrim(rsinvprintQu.Fields("taxtype").Value))
                     End If
                 End If
 
@@ -607,7 +607,7 @@ abc:
 
                     k1 = k1 + 1
                     item(k1) = Myrs6.Fields("taxratecol").Value
-                    itemstr(k1) = ItemAlignSize(Mypcode2, Myrs6.Fields("taxprintsize").Value, Myrs6.Fields("taxalign").Value)
+                    itemstr(k1) = ItemAlignSize(TaxPrintLabel, Myrs6.Fields("taxprintsize").Value, Myrs6.Fields("taxalign").Value)
                 End If
 
                 ' A scheme is shown in brackets, and a blank scheme becomes a single space.
@@ -689,35 +689,35 @@ abc:
 
                     k1 = k1 + 1
                     item(k1) = Myrs6.Fields("saleratecol").Value
-                    ' SalevatKey is fixed at 7, so the sale rate goes into the 7-character qtystr,
+                    ' SaleRatePrnSize is fixed at 7, so the sale rate goes into the 7-character qtystr,
                     ' right-aligned.
-                    SalevatKey1 = 1
-                    SalevatKey = 7
-                    SalevatKey3 = "L"
+                    SaleRatePrnStyle = 1
+                    SaleRatePrnSize = 7
+                    SaleRatePrnAlign = "L"
                     mainrate = DecimalUpto24Num(LTrim(RTrim(Str(rsinvprintQu.Fields("rate1").Value))))
 
-                    If SalevatKey <= 5 Then
+                    If SaleRatePrnSize <= 5 Then
                         qtystr1.Value = RSet(mainrate, Len(qtystr1.Value))
                         itemstr(k1) = qtystr1.Value
-                    ElseIf SalevatKey <= 6 Then
+                    ElseIf SaleRatePrnSize <= 6 Then
                         mrpstr.Value = RSet(mainrate, Len(mrpstr.Value))
                         itemstr(k1) = mrpstr.Value
-                    ElseIf SalevatKey <= 7 Then
+                    ElseIf SaleRatePrnSize <= 7 Then
                         qtystr.Value = RSet(mainrate, Len(qtystr.Value))
                         itemstr(k1) = qtystr.Value
-                    ElseIf SalevatKey <= 8 Then
+                    ElseIf SaleRatePrnSize <= 8 Then
                         vsrate = RSet(mainrate, Len(vsrate))
                         itemstr(k1) = vsrate
-                    ElseIf SalevatKey <= 9 Then
+                    ElseIf SaleRatePrnSize <= 9 Then
                         vsdate.Value = RSet(mainrate, Len(vsdate.Value))
                         itemstr(k1) = vsdate.Value
                     Else
                         amountstr.Value = mainrate
-                        If UCase(SalevatKey3) = "L" Then
+                        If UCase(SaleRatePrnAlign) = "L" Then
                             amountstr.Value = LSet(amountstr.Value, Len(amountstr.Value))
-                        ElseIf UCase(SalevatKey3) = "R" Then
+                        ElseIf UCase(SaleRatePrnAlign) = "R" Then
                             amountstr.Value = RSet(amountstr.Value, Len(amountstr.Value))
-                        ElseIf UCase(SalevatKey3) = "C" Then
+                        ElseIf UCase(SaleRatePrnAlign) = "C" Then
                             amountstr.Value = AlignCentre(amountstr.Value, Len(amountstr.Value))
                         End If
                         itemstr(k1) = amountstr.Value
@@ -938,7 +938,7 @@ abc:
             ' A footersize of 0 or less skips padding the footer. Otherwise padding fills
             ' footersize minus the lines the footer printed.
             If Myrs6.Fields("footersize").Value <= 0 Then
-                GoTo Arun
+                GoTo FooterPadEnd
             End If
             For k = 1 To Myrs6.Fields("footersize").Value - footlines
                 PrintLine(1, TAB(1), Chr(18) & "  ")
@@ -960,13 +960,13 @@ abc:
                     nextpage = nextpage + 1
                 End If
             Next
-Arun:
+FooterPadEnd:
         End If
         Myrs6.Close()
         rsinvprintQu.Close()
         If rs12.State = 1 Then rs12.Close()
         If rs120.State = 1 Then rs120.Close()
-        If rsreciept.State = 1 Then rsreciept.Close()
+        If rsTaxPrint.State = 1 Then rsTaxPrint.Close()
         If rsUnitName.State = 1 Then rsUnitName.Close()
         If rsstock.State = 1 Then rsstock.Close()
         ' The result is the line position on the current page after the footer, not the total

@@ -37,11 +37,11 @@ Partial Module pmsModDos2
     Private Sub DocPrintDosGeneral4444Half(ByVal Inv_No As String, ByRef RecPrintName As String, ByRef Ncopy As Short, ByVal Mtable As String, ByVal Dtable As String, ByRef PFile As String, ByVal IsCredit As Boolean)
         ' A failing statement is skipped, so a missing field leaves its cell blank.
         On Error Resume Next
-        Dim i, j, t, k, NII, Off, RDetail, UMRet, TotCol, SNo, D1, DocNo, TaxMode, Pglength As Object
+        Dim i, j, t, k, NII, Off, RDetail, UMRet, TotCol, SNo, D1, DocNo, TaxMode, PageBreakCol As Object
         Dim KeyFld, DateFld, Cols As String
         Dim PC As Short
         Dim PrnC As Short
-        Dim TotQty, TotFree, TotCases, TotNet, TotPageLen, RowAmt, QtyTotal As Double
+        Dim TotQty, TotFree, TotCases, TotNet, TotPageAmt, RowAmt, QtyTotal As Double
         Dim RRate, RMRP, RQty, RFQty, Z1, Z2, ROrgRate As Double
         Dim RDis As Single
         Dim RTax As String
@@ -101,7 +101,7 @@ Partial Module pmsModDos2
             MfgNameArr(i) = LTrim(Str(rs.Fields("pcode").Value))
             rs.MoveNext()
         Next
-        If Mytable900.Fields("pagebreakline").Value = 0 Then Pglength = 50 Else Pglength = Mytable900.Fields("pagebreakline").Value
+        If Mytable900.Fields("pagebreakline").Value = 0 Then PageBreakCol = 50 Else PageBreakCol = Mytable900.Fields("pagebreakline").Value
 
         FileOpen(1, WAreaAppPath & PFile, OpenMode.Output)
         Call TearOff()
@@ -142,7 +142,7 @@ Partial Module pmsModDos2
                 TotFree = 0
                 TotCases = 0
                 TotNet = 0
-                TotPageLen = 0
+                TotPageAmt = 0
                 SNo = 0
                 PC = 0
                 ' Each pass prints one page. With pagewithoutheader 0 every page has the company
@@ -155,7 +155,7 @@ Partial Module pmsModDos2
                             If Mytable900.Fields("customhead").Value = False Then D1 = CompanyHeadDosGeneral4Half() Else D1 = HeaderDosGeneralCustom(rsM, 0)
                         End If
                     Else
-                        D1 = PageBreake4444(DocNo, Mytable900.Fields("PageHeaderSize").Value, PC - 1, rsM.Fields("pcode").Value, rsM.Fields(DateFld).Value, TotPageLen, rsM.Fields("party_nm").Value)
+                        D1 = PageBreake4444(DocNo, Mytable900.Fields("PageHeaderSize").Value, PC - 1, rsM.Fields("pcode").Value, rsM.Fields(DateFld).Value, TotPageAmt, rsM.Fields("party_nm").Value)
                     End If
                     If Mytable900.Fields("productheader").Value = True Then
                         t = 0
@@ -372,14 +372,14 @@ Partial Module pmsModDos2
                         If SafeDosFieldDouble(rsD, "noofcase") <> 0 Then TotCases = TotCases + (SafeDosFieldDouble(rsD, "quantity") + SafeDosFieldDouble(rsD, "freequantity")) / SafeDosFieldDouble(rsD, "noofcase")
                         TotNet = TotNet + RowAmt
                         Select Case Mytable900.Fields("pagetotal").Value
-                            Case 1 : TotPageLen = TotPageLen + SafeDosFieldDouble(rsD, "amount")
-                            Case 2 : TotPageLen = TotPageLen + RowAmt
-                            Case 3 : TotPageLen = TotPageLen + SafeDosFieldDouble(rsD, "amount") - SafeDosFieldDouble(rsD, "discount")
+                            Case 1 : TotPageAmt = TotPageAmt + SafeDosFieldDouble(rsD, "amount")
+                            Case 2 : TotPageAmt = TotPageAmt + RowAmt
+                            Case 3 : TotPageAmt = TotPageAmt + SafeDosFieldDouble(rsD, "amount") - SafeDosFieldDouble(rsD, "discount")
                         End Select
                         rsD.MoveNext()
                         ' The page breaks when the rows, the footer and one line would fill it.
                         If Mytable900.Fields("pagelength").Value > 0 And SafeDosHasCurrentRecord(rsD) And D1 + Mytable900.Fields("footersize").Value + 1 >= Mytable900.Fields("pagelength").Value Then
-                            PrintLine(1, TAB(Pglength), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
+                            PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                             D1 = D1 + 1
                             Exit Do
                         End If

@@ -16,13 +16,13 @@ Partial Module pmsModDos2
         On Error Resume Next
 
         Dim InvCounter, GroupTotal, p_j, PartyIdx, KK, K, FillLine, EndPos, S3, SortIdx As Object
-        Dim TempBatchString, TaxLabel, PTax, p_bz, CountNoInv, J, p_cb, RowCount, PartyShort, incComp As Object
-        Dim TotalRow, NoMoreline, NoCopy, Nettotal_int, TotFreeQty, NoOfBSAINCRS, GTRNo1, ActualRateCol, Page2Pos, TempStr As Object
+        Dim BatchDashSize, TaxLabel, RowCellCount, p_bz, CountNoInv, J, p_cb, RowCount, PartyShort, incComp As Object
+        Dim TotalRow, NoMoreline, TaxLineCount, Nettotal_int, TotFreeQty, NoOfBSAINCRS, GTRNo1, ActualRateCol, Page2Pos, TempStr As Object
         Dim DISC, SchemeA, GRAMT, TradeA, MrpTotal, SizeField, Cnt, SizeW, sMcol, ProdCode As Object
         Dim ntrate, Rssa, TaxKey, TradeRate, DiscRate, BatchLen, PlusPos, BatchStr, sd, PackStr As Object
         Dim Mfgs, ExpDates, dtfor, Scheme, Prod34, ItemMrp, Flatrate_Int, Rate, Prsize, NoOfCases As Object
         Dim Pack2, Pack1, MfgDate, ExpDate, SubHead, TempStar, MfgStr, flat, PNo, PNO2 As Object
-        Dim PNo1, W, Z, Y, X, PageDisc, RowNo, p_ca, BatchNo, DiscPer As Object
+        Dim PNo1, W, Z, Y, X, PageDisc, RowNo, p_ca, TradePer, DiscPer As Object
         Dim Length, pos, BatchNo_In As Object
         Dim Discount_Int, PrevPageTotal_Int, AdditionalDisc_value, GrossInt, Tax_Int, D_Int, Lastline As Object
         Dim NetAmountInt, Amount_Int, TotQty_InT, Dics_InT, Rate_int As Object
@@ -33,7 +33,7 @@ Partial Module pmsModDos2
 
         Dim rst7 As New ADODB.Recordset
         Dim tx As New ADODB.Recordset
-        Dim VarNar As String
+        Dim InvNoText As String
         Dim T_In As New VB6.FixedLengthString(7)
         Dim D_In As New VB6.FixedLengthString(13)
         Dim Rate_In As New VB6.FixedLengthString(10)
@@ -50,13 +50,13 @@ Partial Module pmsModDos2
         Dim PP As New VB6.FixedLengthString(80)
         Dim BP As New VB6.FixedLengthString(21)
         Dim BPOS(20) As Short
-        Dim BATCH(20) As String
+        Dim HeadCaptions(20) As String
         Dim X1, X2, x3, x4 As Short
         Dim BOSAV(20) As Short
         Dim BSAV(20) As String
         Dim Str5(10) As Short
         Dim Str6(10) As String
-        Dim NetSaleTotal, TradeDiscount, NetSreturnAmt, NetValue, OnAcc As Double
+        Dim NetSaleTotal, DiscAmtTotal, TradeAmtTotal, RowTradeAmt, RowDiscAmt As Double
         Dim rs1 As New ADODB.Recordset
         Dim rs41 As New ADODB.Recordset
         Dim Prsll As New ADODB.Recordset
@@ -132,7 +132,7 @@ Partial Module pmsModDos2
 
         ' The returned count is how many header column positions BPOS holds. Every item row
         ' and filler line is matched against BPOS(1..NoOfCol).
-        NoOfCol = ProdColumnHeader(BPOS, BATCH, 0)
+        NoOfCol = ProdColumnHeader(BPOS, HeadCaptions, 0)
 
         PartyRs = New ADODB.Recordset
         ' Parties are taken from account group 20 and from groups whose groupunder is 20.
@@ -175,7 +175,7 @@ Partial Module pmsModDos2
         Dim TaxNameArr(20) As Double
         Dim TaxRateArr(20) As Double
         Dim AmountArr(20) As Double
-        Dim StrTaxRate As New VB6.FixedLengthString(6)
+        Dim RowSnoText As New VB6.FixedLengthString(6)
 
         ' Each copy reprints every invoice in order, so two copies of invoices 5 and 6 come
         ' out as 5, 6, 5, 6.
@@ -186,7 +186,7 @@ Partial Module pmsModDos2
 
                 Mytable3.Open("select  * from party where pcode=" & rs1.Fields("pcode").Value, GlobalConnection, 3, -1) '***** For Party Detail
 
-                VarNar = rs1.Fields("invno").Value
+                InvNoText = rs1.Fields("invno").Value
                 ' The per-party totals are cleared for each invoice so the previous invoice's
                 ' figures do not flow into this one's group amounts.
                 For CountNoInv = 1 To NoOfParty
@@ -319,13 +319,13 @@ Partial Module pmsModDos2
                 AdditionalDisc_value = 0
                 PrevPageTotal_Int = 0
                 Discount_Int = 0
-                TradeDiscount = 0
-                NetSreturnAmt = 0
+                DiscAmtTotal = 0
+                TradeAmtTotal = 0
 
                 ' In Multidiscount mode, batchtoprint holds two percentages as "disc+trade"
-                ' rather than a batch label. With amount 1000 and "10+5", OnAcc is 100 and
-                ' NetValue is (1000-100)*5/100 = 45. A non-blank value without "+" adds
-                ' nothing here. A blank value adds the row's stored discount to TradeDiscount.
+                ' rather than a batch label. With amount 1000 and "10+5", RowDiscAmt is 100 and
+                ' RowTradeAmt is (1000-100)*5/100 = 45. A non-blank value without "+" adds
+                ' nothing here. A blank value adds the row's stored discount to DiscAmtTotal.
                 If Mytable328.Fields("Multidiscount").Value = True Then
                     If Prsll.State = 1 Then Prsll.Close()
 
@@ -341,20 +341,20 @@ Partial Module pmsModDos2
                                 If pos > 0 Then
                                     Length = Len(LTrim(RTrim(BatchNo_In)))
                                     DiscPer = Val(Mid(BatchNo_In, 1, pos - 1))
-                                    BatchNo = Val(Mid(BatchNo_In, pos + 1, Length))
-                                    OnAcc = Prsll.Fields("amount").Value * DiscPer / 100
-                                    NetValue = (Prsll.Fields("amount").Value - OnAcc) * BatchNo / 100
+                                    TradePer = Val(Mid(BatchNo_In, pos + 1, Length))
+                                    RowDiscAmt = Prsll.Fields("amount").Value * DiscPer / 100
+                                    RowTradeAmt = (Prsll.Fields("amount").Value - RowDiscAmt) * TradePer / 100
 
                                     ' Format returns text, and adding it to a Double under
                                     ' Option Strict Off converts it back to a number. Each row
                                     ' is therefore rounded to two decimals before it is
                                     ' summed.
-                                    TradeDiscount = TradeDiscount + Format(OnAcc, "########0.00")
-                                    NetSreturnAmt = NetSreturnAmt + Format(NetValue, "########0.00")
+                                    DiscAmtTotal = DiscAmtTotal + Format(RowDiscAmt, "########0.00")
+                                    TradeAmtTotal = TradeAmtTotal + Format(RowTradeAmt, "########0.00")
                                 End If
 
                             Else
-                                TradeDiscount = TradeDiscount + Prsll.Fields("discount").Value
+                                DiscAmtTotal = DiscAmtTotal + Prsll.Fields("discount").Value
                             End If
                             Prsll.MoveNext()
                         Loop
@@ -385,9 +385,9 @@ Line1:
                     Else
 
                         If Mytable900.Fields("pheadertype").Value = 1 Then
-                            p_bz = CreditPrintDosGeneral4444HalfPageHead(rs1.Fields("invno").Value, BPOS, BATCH)
+                            p_bz = CreditPrintDosGeneral4444HalfPageHead(rs1.Fields("invno").Value, BPOS, HeadCaptions)
                         ElseIf Mytable900.Fields("pheadertype").Value = 2 Then
-                            p_bz = HalfPageHeadGraphics(rs1.Fields("invno").Value, BPOS, BATCH)
+                            p_bz = HalfPageHeadGraphics(rs1.Fields("invno").Value, BPOS, HeadCaptions)
                         End If
 
                         LineCount = LineCount + p_bz
@@ -440,34 +440,34 @@ Line1:
 
                         SubHead = rs41.Fields("subhead1").Value
 
-                        StrTaxRate.Value = RSet(LTrim(Str(RowNo + 1)), Len(StrTaxRate.Value))
+                        RowSnoText.Value = RSet(LTrim(Str(RowNo + 1)), Len(RowSnoText.Value))
 
-                        ' PTax counts the cells of the current row. BOSAV(n) holds a cell's
+                        ' RowCellCount counts the cells of the current row. BOSAV(n) holds a cell's
                         ' column and BSAV(n) its text, and both arrays have room for 20 cells.
-                        PTax = 0
+                        RowCellCount = 0
 
                         If Mytable900.Fields("sno").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("snocol").Value
-                            BSAV(PTax) = LTrim(Str(RowNo + 1)) & "."
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("snocol").Value
+                            BSAV(RowCellCount) = LTrim(Str(RowNo + 1)) & "."
                         End If
 
                         X2 = Mytable900.Fields("productprintsize").Value
 
                         If Mytable900.Fields("product").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("productcol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("productcol").Value
                             If Mytable328.Fields("productprintname").Value = False Then
                                 ' The name is cut to productprintsize-1 characters so that,
                                 ' with the marker in front, the cell is exactly
                                 ' productprintsize wide.
-                                BSAV(PTax) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("product_nm").Value), 1, X2 - 1), X2)
+                                BSAV(RowCellCount) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("product_nm").Value), 1, X2 - 1), X2)
                             Else
 
                                 If Len(RTrim(LTrim(rs41.Fields("ProductPrintName").Value))) > 0 Then
-                                    BSAV(PTax) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("ProductPrintName").Value), 1, X2 - 1), X2)
+                                    BSAV(RowCellCount) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("ProductPrintName").Value), 1, X2 - 1), X2)
                                 Else
-                                    BSAV(PTax) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("product_nm").Value), 1, X2 - 1), X2)
+                                    BSAV(RowCellCount) = AlignLeft(TempStar + Mid(RTrim(rs41.Fields("product_nm").Value), 1, X2 - 1), X2)
                                 End If
 
                             End If
@@ -504,9 +504,9 @@ Line1:
                         ItemMrp = rs41.Fields("mrp").Value
 
                         If Mytable900.Fields("mfg").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("mfgcol").Value
-                            BSAV(PTax) = MfgStr
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("mfgcol").Value
+                            BSAV(RowCellCount) = MfgStr
                         End If
                         ' Pack text examples with subhead "TABLETS": pack1 10 alone gives
                         ' "10TABLE", and 10 and 2 give "10x2TAB". When both are 0, the full
@@ -522,29 +522,29 @@ Line1:
                         End If
 
                         If Mytable900.Fields("pack").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("packcol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("packcol").Value
                             x3 = Mytable900.Fields("packprintsize").Value
-                            BSAV(PTax) = AlignLeft(Mid(Prod34, 1, Mytable900.Fields("packprintsize").Value), x3)
+                            BSAV(RowCellCount) = AlignLeft(Mid(Prod34, 1, Mytable900.Fields("packprintsize").Value), x3)
                         End If
 
                         If Mytable900.Fields("cases").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("casescol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("casescol").Value
                             ' The cases cell shows (quantity+free+replaced)/noofcase rounded
                             ' to two decimals, so 30 pieces at 12 per case show 2.5. The
                             ' running Cases total keeps the unrounded value.
-                            BSAV(PTax) = LTrim(RTrim(Str(CDbl(Format((rs41.Fields("quantity").Value + rs41.Fields("freequantity").Value + rs41.Fields("repqty").Value) / NoOfCases, "########0.00")))))
+                            BSAV(RowCellCount) = LTrim(RTrim(Str(CDbl(Format((rs41.Fields("quantity").Value + rs41.Fields("freequantity").Value + rs41.Fields("repqty").Value) / NoOfCases, "########0.00")))))
                             Cases = Cases + (rs41.Fields("quantity").Value + rs41.Fields("freequantity").Value + rs41.Fields("repqty").Value) / NoOfCases
 
                         End If
 
                         If Mytable900.Fields("batch").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("batchcol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("batchcol").Value
                             x4 = Mytable900.Fields("batchprintsize").Value
 
-                            BSAV(PTax) = AlignLeft(Mid(Batch_In, 1, x4), x4)
+                            BSAV(RowCellCount) = AlignLeft(Mid(Batch_In, 1, x4), x4)
                         End If
 
                         ' The scheme is shown in brackets, and an empty scheme leaves a
@@ -556,9 +556,9 @@ Line1:
                         End If
 
                         If Mytable900.Fields("leakage").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("leakagecol").Value
-                            BSAV(PTax) = Scheme
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("leakagecol").Value
+                            BSAV(RowCellCount) = Scheme
                         End If
 
                         ' Date layouts are stored in mixed case. In .NET date formats "mm"
@@ -572,10 +572,10 @@ Line1:
                         If Mytable900.Fields("expdate").Value = True Then
                             ExpDates = Format(ExpDate, dtfor)
 
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("expdatecol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("expdatecol").Value
 
-                            BSAV(PTax) = ExpDates
+                            BSAV(RowCellCount) = ExpDates
 
                         End If
 
@@ -583,10 +583,10 @@ Line1:
 
                             Mfgs = Format(MfgDate, dtfor)
 
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("mfgdatecol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("mfgdatecol").Value
 
-                            BSAV(PTax) = Mfgs
+                            BSAV(RowCellCount) = Mfgs
 
                         End If
 
@@ -594,19 +594,19 @@ Line1:
 
                             T_In.Value = RSet(Format(Val(ItemMrp), "######0.00"), Len(T_In.Value))
 
-                            PTax = PTax + 1
+                            RowCellCount = RowCellCount + 1
 
-                            BOSAV(PTax) = Mytable900.Fields("mrpcol").Value
-                            BSAV(PTax) = T_In.Value
+                            BOSAV(RowCellCount) = Mytable900.Fields("mrpcol").Value
+                            BSAV(RowCellCount) = T_In.Value
 
                         End If
 
                         If Mytable900.Fields("traderate").Value = True Then
 
                             T_In.Value = RSet(DecimalUpto24Num(rs41.Fields("traderate").Value), Len(T_In.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("traderatecol").Value
-                            BSAV(PTax) = T_In.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("traderatecol").Value
+                            BSAV(RowCellCount) = T_In.Value
 
                         End If
 
@@ -619,8 +619,8 @@ Line1:
                             Rate_In.Value = RSet(LTrim(RTrim(Str(rs41.Fields("quantity").Value))), Len(Rate_In.Value))
 
                             If Mytable900.Fields("qty").Value = True Then
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("qtycol").Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("qtycol").Value
                             End If
                             ' The quantity total grows whether or not the quantity column is
                             ' printed. Free goods are counted only when the free column is on,
@@ -666,9 +666,9 @@ Line1:
 
                             If Mytable900.Fields("qty").Value = False Then
                             ElseIf Mytable900.Fields("qtywithpack").Value = False Then
-                                BSAV(PTax) = Rate_In.Value
+                                BSAV(RowCellCount) = Rate_In.Value
                             Else
-                                BSAV(PTax) = LTrim(RTrim(Rate_In.Value)) + PackStr
+                                BSAV(RowCellCount) = LTrim(RTrim(Rate_In.Value)) + PackStr
                             End If
                         ElseIf Mytable900.Fields("qtyfreelot").Value = 2 Then
                             Disc_In.Value = ""
@@ -679,8 +679,8 @@ Line1:
                             Disc_In.Value = RSet(LTrim(RTrim(Str(rs41.Fields("quantity").Value))), Len(Disc_In.Value))
 
                             If Mytable900.Fields("qty").Value = True Then
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("qtycol").Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("qtycol").Value
 
                                 If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
                                     Disc_In.Value = LSet(LTrim(RTrim(Str(rs41.Fields("quantity").Value))), Len(Disc_In.Value))
@@ -690,13 +690,13 @@ Line1:
                                     Disc_In.Value = RSet(LTrim(RTrim(Str(rs41.Fields("quantity").Value))), Len(Disc_In.Value))
                                 End If
 
-                                BSAV(PTax) = Disc_In.Value
+                                BSAV(RowCellCount) = Disc_In.Value
                             End If
                             Qty_int = Qty_int + rs41.Fields("quantity").Value
 
                             If Mytable900.Fields("free").Value = True Then
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("freecol").Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("freecol").Value
 
                                 Disc_In.Value = ""
                                 Disc_In.Value = RSet(LTrim(RTrim(Str(rs41.Fields("freequantity").Value))), Len(Disc_In.Value))
@@ -715,7 +715,7 @@ Line1:
                                 Else
                                     Disc_In.Value = RSet(LTrim(RTrim(Disc_In.Value)), Len(Disc_In.Value))
                                 End If
-                                BSAV(PTax) = Disc_In.Value
+                                BSAV(RowCellCount) = Disc_In.Value
 
                             End If
 
@@ -761,8 +761,8 @@ Line1:
                             End If
 
                             If Mytable900.Fields("qty").Value = True Then
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("qtycol").Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("qtycol").Value
                             End If
 
                             ' The second unit count is joined according to the mode. With UV1
@@ -781,7 +781,7 @@ Line1:
 
                             If Mytable900.Fields("qtysize").Value = 13 Then
                                 If rs41.Fields("UV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("UV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
-                                BSAV(PTax) = D_In.Value
+                                BSAV(RowCellCount) = D_In.Value
                             Else
 
                                 If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -793,7 +793,7 @@ Line1:
 
                                 End If
 
-                                BSAV(PTax) = T_In.Value
+                                BSAV(RowCellCount) = T_In.Value
                             End If
 
                             If Mytable900.Fields("free").Value = True Then
@@ -806,8 +806,8 @@ Line1:
                                     T_In.Value = RSet(LTrim(RTrim(Str(rs41.Fields("FUV1").Value))), Len(T_In.Value))
                                 End If
 
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("freecol").Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("freecol").Value
 
                                 Disc_In.Value = ""
 
@@ -825,7 +825,7 @@ Line1:
 
                                 If Mytable900.Fields("qtysize").Value = 13 Then
                                     If rs41.Fields("FUV2").Value <> 0 Then D_In.Value = RSet(LTrim(D_In.Value) & IIf(Mytable900.Fields("qtyfreelot").Value = 7, "/", IIf(Mytable900.Fields("qtyfreelot").Value = 8, Unit1 & ",", "-")) & LTrim(Str(rs41.Fields("FUV2").Value)) & IIf(Mytable900.Fields("qtyfreelot").Value = 8, unit2, ""), Len(D_In.Value))
-                                    BSAV(PTax) = D_In.Value
+                                    BSAV(RowCellCount) = D_In.Value
                                 Else
 
                                     If UCase(LTrim(RTrim(Mytable900.Fields("qtyalign").Value))) = "L" Then
@@ -836,7 +836,7 @@ Line1:
                                         T_In.Value = RSet(LTrim(RTrim(T_In.Value)), Len(T_In.Value))
                                     End If
 
-                                    BSAV(PTax) = T_In.Value
+                                    BSAV(RowCellCount) = T_In.Value
                                 End If
                             End If
 
@@ -858,21 +858,21 @@ Line1:
                                     TradeRate = Val(Mid(BatchStr, PlusPos + 1, BatchLen))
 
                                     Disc_In.Value = RSet(Format(Val(DiscRate), "#####0.00"), Len(Disc_In.Value))
-                                    PTax = PTax + 1
-                                    BOSAV(PTax) = Mytable900.Fields("discountratecol").Value
-                                    BSAV(PTax) = Disc_In.Value
+                                    RowCellCount = RowCellCount + 1
+                                    BOSAV(RowCellCount) = Mytable900.Fields("discountratecol").Value
+                                    BSAV(RowCellCount) = Disc_In.Value
 
                                     Disc_In.Value = RSet(Format(Val(TradeRate), "#####0.00"), Len(Disc_In.Value))
-                                    PTax = PTax + 1
-                                    BOSAV(PTax) = Mytable900.Fields("tradediscountcol").Value
-                                    BSAV(PTax) = Disc_In.Value
+                                    RowCellCount = RowCellCount + 1
+                                    BOSAV(RowCellCount) = Mytable900.Fields("tradediscountcol").Value
+                                    BSAV(RowCellCount) = Disc_In.Value
 
                                 Else
 
                                     Disc_In.Value = RSet(Format(rs41.Fields("batchtoprint").Value, "####0.00"), Len(Disc_In.Value))
-                                    PTax = PTax + 1
-                                    BOSAV(PTax) = Mytable900.Fields("discountratecol").Value
-                                    BSAV(PTax) = Disc_In.Value
+                                    RowCellCount = RowCellCount + 1
+                                    BOSAV(RowCellCount) = Mytable900.Fields("discountratecol").Value
+                                    BSAV(RowCellCount) = Disc_In.Value
 
                                 End If
 
@@ -988,9 +988,9 @@ Line1:
 
                                 End If
 
-                                PTax = PTax + 1
-                                BOSAV(PTax) = Mytable900.Fields("discountratecol").Value
-                                BSAV(PTax) = Tax_In.Value
+                                RowCellCount = RowCellCount + 1
+                                BOSAV(RowCellCount) = Mytable900.Fields("discountratecol").Value
+                                BSAV(RowCellCount) = Tax_In.Value
                             End If
 
                         End If
@@ -1014,8 +1014,8 @@ Line1:
 
                         If Mytable900.Fields("taxrate").Value = True Then
 
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("taxratecol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("taxratecol").Value
 
                             ' taxprintsize chooses the buffer width (5, 6, 7, or 9 for any
                             ' other size), and longer labels are cut to it.
@@ -1030,7 +1030,7 @@ Line1:
                                     Disc_In.Value = AlignCentre(Disc_In.Value, Len(Disc_In.Value))
                                 End If
 
-                                BSAV(PTax) = Disc_In.Value
+                                BSAV(RowCellCount) = Disc_In.Value
 
                             ElseIf Mytable900.Fields("taxprintsize").Value = 6 Then
 
@@ -1044,7 +1044,7 @@ Line1:
                                     Tax_In.Value = AlignCentre(Tax_In.Value, Len(Tax_In.Value))
                                 End If
 
-                                BSAV(PTax) = Tax_In.Value
+                                BSAV(RowCellCount) = Tax_In.Value
 
                             ElseIf Mytable900.Fields("taxprintsize").Value = 7 Then
 
@@ -1058,7 +1058,7 @@ Line1:
                                     T_In.Value = AlignCentre(T_In.Value, Len(T_In.Value))
                                 End If
 
-                                BSAV(PTax) = LTrim(RTrim(T_In.Value))
+                                BSAV(RowCellCount) = LTrim(RTrim(T_In.Value))
                             Else
                                 NetAmount.Value = TaxLabel
 
@@ -1070,7 +1070,7 @@ Line1:
                                     NetAmount.Value = AlignCentre(NetAmount.Value, Len(NetAmount.Value))
                                 End If
 
-                                BSAV(PTax) = LTrim(RTrim(NetAmount.Value))
+                                BSAV(RowCellCount) = LTrim(RTrim(NetAmount.Value))
                             End If
 
                         End If
@@ -1078,9 +1078,9 @@ Line1:
                         '=======================================
 
                         If Mytable900.Fields("salerate").Value = True Then
-                            PTax = PTax + 1
+                            RowCellCount = RowCellCount + 1
 
-                            BOSAV(PTax) = Mytable900.Fields("saleratecol").Value
+                            BOSAV(RowCellCount) = Mytable900.Fields("saleratecol").Value
 
                             ' A sale rate style is applied only when a distributionpara row
                             ' exists with the same record name as the layout. Otherwise the
@@ -1127,21 +1127,21 @@ Line1:
                                     ' unpadded.
                                     If Mytable901.Fields("SaleRateprintsize").Value <= 5 Then
                                         Disc_In.Value = RSet(Rssa, Len(Disc_In.Value))
-                                        BSAV(PTax) = Disc_In.Value
+                                        BSAV(RowCellCount) = Disc_In.Value
                                     ElseIf Mytable901.Fields("SaleRateprintsize").Value = 6 Then
                                         Tax_In.Value = RSet(Rssa, Len(Tax_In.Value))
-                                        BSAV(PTax) = Tax_In.Value
+                                        BSAV(RowCellCount) = Tax_In.Value
                                     ElseIf Mytable901.Fields("SaleRateprintsize").Value = 7 Then
                                         T_In.Value = RSet(Rssa, Len(T_In.Value))
-                                        BSAV(PTax) = T_In.Value
+                                        BSAV(RowCellCount) = T_In.Value
                                     ElseIf Mytable901.Fields("SaleRateprintsize").Value = 8 Then
                                         Amt_In.Value = RSet(Rssa, Len(Amt_In.Value))
-                                        BSAV(PTax) = Amt_In.Value
+                                        BSAV(RowCellCount) = Amt_In.Value
                                     ElseIf Mytable901.Fields("SaleRateprintsize").Value = 9 Then
                                         NetAmount.Value = RSet(Rssa, Len(NetAmount.Value))
-                                        BSAV(PTax) = NetAmount.Value
+                                        BSAV(RowCellCount) = NetAmount.Value
                                     Else
-                                        BSAV(PTax) = Rssa
+                                        BSAV(RowCellCount) = Rssa
                                     End If
                                 End If
 
@@ -1153,7 +1153,7 @@ Line1:
                                 Else
                                     T_In.Value = RSet(DecimalUpto24Num(LTrim(RTrim(Str(rs41.Fields("rate").Value)))), Len(T_In.Value))
                                 End If
-                                BSAV(PTax) = T_In.Value
+                                BSAV(RowCellCount) = T_In.Value
                             End If
 
                         End If
@@ -1162,9 +1162,9 @@ Line1:
                             ntrate = rs41.Fields("netrate").Value
 
                             T_In.Value = RSet(DecimalUpto24Num(Val(ntrate)), Len(T_In.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("netsaleratecol").Value
-                            BSAV(PTax) = T_In.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("netsaleratecol").Value
+                            BSAV(RowCellCount) = T_In.Value
 
                         End If
 
@@ -1177,9 +1177,9 @@ Line1:
 
                             ntrate = rs41.Fields("NetAmount").Value
                             NetAmount.Value = RSet(Format(Val(ntrate), "########0.00"), Len(NetAmount.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("netsaleamountcol").Value
-                            BSAV(PTax) = NetAmount.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("netsaleamountcol").Value
+                            BSAV(RowCellCount) = NetAmount.Value
 
                         End If
 
@@ -1190,9 +1190,9 @@ Line1:
                         NetAmount.Value = RSet(Format(rs41.Fields("amount").Value, "########0.00"), Len(NetAmount.Value))
 
                         If Mytable900.Fields("amountrate").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("amountratecol").Value
-                            BSAV(PTax) = NetAmount.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("amountratecol").Value
+                            BSAV(RowCellCount) = NetAmount.Value
                         End If
                         ' The gross amount total always grows, whether or not the amount
                         ' column is printed.
@@ -1202,43 +1202,43 @@ Line1:
 
                             ' This column shows the row amount less its discount.
                             NetAmount.Value = RSet(Format(rs41.Fields("amount").Value - rs41.Fields("discount").Value, "########0.00"), Len(NetAmount.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("shortcol").Value
-                            BSAV(PTax) = NetAmount.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("shortcol").Value
+                            BSAV(RowCellCount) = NetAmount.Value
                         End If
 
                         If Mytable900.Fields("discountamount").Value = True Then
 
                             T_In.Value = RSet(Format(rs41.Fields("discount").Value, "####0.00"), Len(T_In.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("discountamountcol").Value
-                            BSAV(PTax) = T_In.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("discountamountcol").Value
+                            BSAV(RowCellCount) = T_In.Value
                         End If
 
                         If Mytable900.Fields("taxamount").Value = True Then
 
                             T_In.Value = RSet(Format(rs41.Fields("tax").Value, "####0.00"), Len(T_In.Value))
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("taxamountcol").Value
-                            BSAV(PTax) = T_In.Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("taxamountcol").Value
+                            BSAV(RowCellCount) = T_In.Value
                         End If
 
                         If Mytable900.Fields("batchtoprint").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("batchtoprintcol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("batchtoprintcol").Value
 
                             ' Alignment "U" prints a run of dashes BatchToPrintNameSize long
                             ' instead of the text.
                             If UCase(Mytable900.Fields("BatchToPrintalign").Value) = "U" Then
 
-                                TempBatchString = Mytable900.Fields("BatchToPrintNameSize").Value
-                                BSAV(PTax) = New String("-"c, TempBatchString)
+                                BatchDashSize = Mytable900.Fields("BatchToPrintNameSize").Value
+                                BSAV(RowCellCount) = New String("-"c, BatchDashSize)
 
                             ElseIf Len(LTrim(RTrim(rs41.Fields("batchtoprint").Value))) > 0 Then
 
-                                BSAV(PTax) = Mid(LTrim(RTrim(rs41.Fields("batchtoprint").Value)), 1, Mytable900.Fields("BatchToPrintNameSize").Value)
+                                BSAV(RowCellCount) = Mid(LTrim(RTrim(rs41.Fields("batchtoprint").Value)), 1, Mytable900.Fields("BatchToPrintNameSize").Value)
                             Else
-                                BSAV(PTax) = " "
+                                BSAV(RowCellCount) = " "
                             End If
 
                         End If
@@ -1247,8 +1247,8 @@ Line1:
 
                         If Mytable900.Fields("productcode").Value = True Then
 
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("ProductCodecol").Value
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("ProductCodecol").Value
 
                             ' ProductCodeprintsize chooses the buffer width in the same way as
                             ' the tax label above.
@@ -1263,7 +1263,7 @@ Line1:
                                     Disc_In.Value = AlignCentre(Disc_In.Value, Len(Disc_In.Value))
                                 End If
 
-                                BSAV(PTax) = Disc_In.Value
+                                BSAV(RowCellCount) = Disc_In.Value
 
                             ElseIf Mytable900.Fields("ProductCodeprintsize").Value = 6 Then
 
@@ -1277,7 +1277,7 @@ Line1:
                                     Tax_In.Value = AlignCentre(Tax_In.Value, Len(Tax_In.Value))
                                 End If
 
-                                BSAV(PTax) = Tax_In.Value
+                                BSAV(RowCellCount) = Tax_In.Value
 
                             ElseIf Mytable900.Fields("ProductCodeprintsize").Value = 7 Then
 
@@ -1291,7 +1291,7 @@ Line1:
                                     T_In.Value = AlignCentre(T_In.Value, Len(T_In.Value))
                                 End If
 
-                                BSAV(PTax) = LTrim(RTrim(T_In.Value))
+                                BSAV(RowCellCount) = LTrim(RTrim(T_In.Value))
                             Else
                                 NetAmount.Value = ProdCode
 
@@ -1303,14 +1303,14 @@ Line1:
                                     NetAmount.Value = AlignCentre(NetAmount.Value, Len(NetAmount.Value))
                                 End If
 
-                                BSAV(PTax) = LTrim(RTrim(NetAmount.Value))
+                                BSAV(RowCellCount) = LTrim(RTrim(NetAmount.Value))
                             End If
                         End If
 
                         If Mytable900.Fields("packinv").Value = True Then
-                            PTax = PTax + 1
-                            BOSAV(PTax) = Mytable900.Fields("packinvcol").Value
-                            BSAV(PTax) = LTrim(RTrim(rs41.Fields("packno").Value))
+                            RowCellCount = RowCellCount + 1
+                            BOSAV(RowCellCount) = Mytable900.Fields("packinvcol").Value
+                            BSAV(RowCellCount) = LTrim(RTrim(rs41.Fields("packno").Value))
 
                         End If
 
@@ -1347,10 +1347,10 @@ Line1:
                                         End If
                                         Cnt = 1
                                         Do While rst7.EOF = False
-                                            PTax = PTax + 1
-                                            BOSAV(PTax) = sMcol
+                                            RowCellCount = RowCellCount + 1
+                                            BOSAV(RowCellCount) = sMcol
                                             SizeField = "s" & LTrim(Str(Cnt))
-                                            BSAV(PTax) = rs12.Fields(SizeField).Value
+                                            BSAV(RowCellCount) = rs12.Fields(SizeField).Value
                                             Cnt = Cnt + 1
                                             sMcol = sMcol + SizeW
                                             rst7.MoveNext()
@@ -1365,9 +1365,9 @@ Line1:
                                     ' The total quantity cell includes free and replaced
                                     ' goods.
                                     T_In.Value = RSet(rs41.Fields("quantity").Value + rs41.Fields("freequantity").Value + rs41.Fields("repqty").Value, Len(T_In.Value))
-                                    PTax = PTax + 1
-                                    BOSAV(PTax) = Mytable901.Fields("totqtycol").Value
-                                    BSAV(PTax) = T_In.Value
+                                    RowCellCount = RowCellCount + 1
+                                    BOSAV(RowCellCount) = Mytable901.Fields("totqtycol").Value
+                                    BSAV(RowCellCount) = T_In.Value
                                 End If
 
                                 ' Replaced goods are never part of the MRP total. With MRP
@@ -1384,11 +1384,11 @@ Line1:
 
                                 If Mytable901.Fields("MrpTotal").Value = True Then
                                     Amt_In.Value = " "
-                                    PTax = PTax + 1
-                                    BOSAV(PTax) = Mytable901.Fields("MrpTotalcol").Value
+                                    RowCellCount = RowCellCount + 1
+                                    BOSAV(RowCellCount) = Mytable901.Fields("MrpTotalcol").Value
 
                                     Amt_In.Value = RSet(Format(Val(MrpTotal), "#####0.00"), Len(Amt_In.Value))
-                                    BSAV(PTax) = Amt_In.Value
+                                    BSAV(RowCellCount) = Amt_In.Value
 
                                 End If
                             End If
@@ -1405,7 +1405,7 @@ Line1:
                         ' line break by itself, and a TAB to a column left of the current
                         ' print position moves output to the next line. Unsorted cells would
                         ' therefore split one item across lines.
-                        For ColIdx = 1 To PTax
+                        For ColIdx = 1 To RowCellCount
                             For SortIdx = 1 To ColIdx - 1
                                 If BOSAV(ColIdx) < BOSAV(SortIdx) Then
                                     TempS = BOSAV(ColIdx)
@@ -1427,7 +1427,7 @@ Line1:
                         ' is silently dropped. When two cells share a column, only the first
                         ' one after sorting is printed (Exit For).
                         For ColIdx = 1 To NoOfCol
-                            For S3 = 1 To PTax
+                            For S3 = 1 To RowCellCount
                                 If BPOS(ColIdx) = BOSAV(S3) Then
 
                                     If Mytable900.Fields("hline").Value = False Then
@@ -1457,7 +1457,7 @@ Line1:
                             Page2Pos = Mytable900.Fields("page2pos").Value
 
                             For ColIdx = 1 To NoOfCol
-                                For S3 = 1 To PTax
+                                For S3 = 1 To RowCellCount
                                     If BPOS(ColIdx) = BOSAV(S3) Then
                                         If Mytable900.Fields("hline").Value = False Then
                                             Print(1, TAB(Page2Pos + BPOS(ColIdx)), BSAV(S3))
@@ -1554,7 +1554,7 @@ Line1:
                             If Mytable900.Fields("hlinestyle").Value = 1 Then
 
                                 For ColIdx = 1 To NoOfCol
-                                    For S3 = 1 To PTax
+                                    For S3 = 1 To RowCellCount
 
                                         If BPOS(ColIdx) = BOSAV(S3) Then
                                             Print(1, TAB(BPOS(ColIdx)), "|")
@@ -1586,7 +1586,7 @@ Line1:
                                 If Mytable900.Fields("hlinestyle").Value = 1 Then
                                     For ColIdx = 1 To NoOfCol
 
-                                        For S3 = 1 To PTax
+                                        For S3 = 1 To RowCellCount
 
                                             If BPOS(ColIdx) = BOSAV(S3) Then
                                                 Print(1, TAB(Page2Pos + BPOS(ColIdx)), "|")
@@ -1736,36 +1736,36 @@ Line1:
 
                     ' This counts the parties with an on-account amount on this invoice, which
                     ' sizes the group arrays below.
-                    NoCopy = 0
+                    TaxLineCount = 0
                     For PartyIdx = 1 To NoOfParty
                         If OnAccArr(PartyIdx) > 0 Then
-                            NoCopy = NoCopy + 1
+                            TaxLineCount = TaxLineCount + 1
                         End If
                     Next
 
-                    Dim TaxName(NoCopy + 16) As String
-                    Dim TaxRate(NoCopy + 16) As Double
-                    Dim Amount(NoCopy + 16) As String
+                    Dim TaxName(TaxLineCount + 16) As String
+                    Dim TaxRate(TaxLineCount + 16) As Double
+                    Dim Amount(TaxLineCount + 16) As String
 
                     NoMoreline = 0
-                    TotalRow = NoCopy
+                    TotalRow = TaxLineCount
                     incComp = 0
-                    NoCopy = 0
+                    TaxLineCount = 0
                     ' With amountontax, each group line shows the first 10 characters of the
                     ' party name followed by " On " and the amount. Otherwise only the name is
                     ' shown.
                     If Mytable900.Fields("amountontax").Value = True Then
                         For PartyIdx = 1 To NoOfParty
                             If OnAccArr(PartyIdx) > 0 Then
-                                NoCopy = NoCopy + 1
+                                TaxLineCount = TaxLineCount + 1
 
                                 If tx.State = 1 Then tx.Close()
 
                                 tx.Open("select  pname from party where pcode=" & Val(PartyArr(PartyIdx)), GlobalConnection, 3, -1)
 
                                 PartyShort = Mid(tx.Fields("pname").Value, 1, 10)
-                                TaxName(NoCopy) = PartyShort + " On " + Format(LTrim(Str(OnAccArr(PartyIdx))), "########0.00")
-                                TaxRate(NoCopy) = NetAmountArr(PartyIdx)
+                                TaxName(TaxLineCount) = PartyShort + " On " + Format(LTrim(Str(OnAccArr(PartyIdx))), "########0.00")
+                                TaxRate(TaxLineCount) = NetAmountArr(PartyIdx)
 
                                 GrpAcc = GrpAcc + NetAmountArr(PartyIdx)
 
@@ -1775,14 +1775,14 @@ Line1:
 
                         For PartyIdx = 1 To NoOfParty
                             If OnAccArr(PartyIdx) > 0 Then
-                                NoCopy = NoCopy + 1
+                                TaxLineCount = TaxLineCount + 1
 
                                 If tx.State = 1 Then tx.Close()
                                 tx.Open("select  pname from party where pcode=" & Val(PartyArr(PartyIdx)), GlobalConnection, 3, -1)
 
                                 PartyShort = Mid(tx.Fields("pname").Value, 1, 10)
-                                TaxName(NoCopy) = PartyShort
-                                TaxRate(NoCopy) = NetAmountArr(PartyIdx)
+                                TaxName(TaxLineCount) = PartyShort
+                                TaxRate(TaxLineCount) = NetAmountArr(PartyIdx)
 
                                 GrpAcc = GrpAcc + NetAmountArr(PartyIdx)
                             End If
@@ -1798,7 +1798,7 @@ LINE2:
 
                         ' The footer receives the party arrays, the trade discount and the net
                         ' value computed in Multidiscount mode, and the "RPLOUT" record type.
-                        p_ca = FooterDosGeneralCustom(PartyArr, OnAccArr, NetAmountArr, VarNar, TaxNameArr, TaxRateArr, AmountArr, Val(PageDisc), TradeDiscount, NetSreturnAmt, rs1, 0, 0, "RPLOUT")
+                        p_ca = FooterDosGeneralCustom(PartyArr, OnAccArr, NetAmountArr, InvNoText, TaxNameArr, TaxRateArr, AmountArr, Val(PageDisc), DiscAmtTotal, TradeAmtTotal, rs1, 0, 0, "RPLOUT")
 
                         LineCount = LineCount + p_ca
                     End If
