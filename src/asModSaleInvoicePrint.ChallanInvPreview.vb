@@ -26,7 +26,7 @@ Partial Module asModSaleInvoicePrint
         Dim rsWPriceTable As ADODB.Recordset
 
         Dim dFSO As Object
-        Dim DestinationFile As String, SourceFile As String
+        Dim TempRptFile As String, LayoutFile As String
         Dim Fstr As String = String.Empty
         Dim PartyStr As String = String.Empty
         Dim DetailStr As String = String.Empty
@@ -347,10 +347,10 @@ Partial Module asModSaleInvoicePrint
             ' P_RptName and then deleted.
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 dFSO = CreateObject("Scripting.FilesystemObject")
-                DestinationFile = WArea & "\Sk_TempReport.rpt"
-                SourceFile = WArea & "\" & P_RptName
-                dFSO.CopyFile(DestinationFile, SourceFile)
-                dFSO.DeleteFile(DestinationFile)
+                TempRptFile = WArea & "\Sk_TempReport.rpt"
+                LayoutFile = WArea & "\" & P_RptName
+                dFSO.CopyFile(TempRptFile, LayoutFile)
+                dFSO.DeleteFile(TempRptFile)
             End If
             frm = Nothing
         End If

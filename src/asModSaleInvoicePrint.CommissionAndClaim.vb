@@ -13,7 +13,7 @@ Partial Module asModSaleInvoicePrint
         Dim CommandQuery3 As String = String.Empty, CommandQuery4 As String = String.Empty, CommandQuery5 As String = String.Empty
         Dim CommandQuery6 As String = String.Empty, CommandQuery7 As String = String.Empty, CommandQuery8 As String = String.Empty
         Dim CommandQuery9 As String = String.Empty, CommandQuery10 As String = String.Empty, CommandQuery11 As String = String.Empty
-        Dim i As Integer, k As Object, DestinationFilename As String, SourceFileName As String, RegId As String, tmppath As String
+        Dim i As Integer, k As Object, DestinationFilename As String, SourceFileName As String, ExportDocName As String, tmppath As String
         Dim cn As New ADODB.Connection
         Dim Rs As New ADODB.Recordset
         Dim str() As String, ReportPath As String
@@ -80,8 +80,8 @@ Partial Module asModSaleInvoicePrint
             ff.ShowDialog()
             rptDoc.Close()
         Else
-            RegId = "COMMISSION" & "-" & P_Invno
-            tmppath = Sk_ExportCrystalReport(rptDoc, P_Type, RegId, 1)
+            ExportDocName = "COMMISSION" & "-" & P_Invno
+            tmppath = Sk_ExportCrystalReport(rptDoc, P_Type, ExportDocName, 1)
             If LTrim(RTrim(tmppath)) <> "" Then
                 ShellExecute(Frm4.Handle.ToInt32, "Open", tmppath, vbNullString, vbNullString, 3)
             End If
@@ -105,7 +105,7 @@ Partial Module asModSaleInvoicePrint
         Dim CommandQuery3 As String = String.Empty, CommandQuery4 As String = String.Empty, CommandQuery5 As String = String.Empty
         Dim CommandQuery6 As String = String.Empty, CommandQuery7 As String = String.Empty, CommandQuery8 As String = String.Empty
         Dim CommandQuery9 As String = String.Empty, CommandQuery10 As String = String.Empty
-        Dim i As Integer, k As Object, DestinationFilename As String, SourceFileName As String, RegId As String, tmppath As String
+        Dim i As Integer, k As Object, DestinationFilename As String, SourceFileName As String, ExportDocName As String, tmppath As String
         Dim cn As New ADODB.Connection
         Dim Rs As New ADODB.Recordset
         Dim str() As String, ReportPath As String
@@ -170,8 +170,8 @@ Partial Module asModSaleInvoicePrint
             ff.ShowDialog()
             rptDoc.Close()
         Else
-            RegId = "CLAIM" & "-" & P_Invno
-            tmppath = Sk_ExportCrystalReport(rptDoc, P_Type, RegId, 1)
+            ExportDocName = "CLAIM" & "-" & P_Invno
+            tmppath = Sk_ExportCrystalReport(rptDoc, P_Type, ExportDocName, 1)
             If LTrim(RTrim(tmppath)) <> "" Then
                 ShellExecute(Frm4.Handle.ToInt32, "Open", tmppath, vbNullString, vbNullString, 3)
             End If

@@ -16,15 +16,15 @@ Partial Module asModSaleInvoicePrint
         ' Errors do not stop the routine; every later step still runs, whatever an earlier one
         ' left behind.
         On Error Resume Next
-        Dim Exefilename As Object
+        Dim FsoObject As Object
         Dim DestRptName As String, SrcRptName As String
-        Dim TP As Integer, TRptName As String
-        Dim TCompCode As Integer
+        Dim TP As Integer, QuotedInvList As String
+        Dim TaxRowCnt As Integer
         Dim I As Integer
         Dim Shortpath As String
         Dim GetPos As Integer
         Dim tAccname As String
-        Dim tAccBalAmt As Double, tAccTaxAmt As Double
+        Dim tAccOnAmt As Double, tAccTaxAmt As Double
         Dim tTaxAmt As Double, tTaxOnAmt As Double
         Dim tPcode As Integer, tCurbal As Integer
         Dim tAdjBno As String, tAdjBDate As String, TAdjGross As String
@@ -34,7 +34,7 @@ Partial Module asModSaleInvoicePrint
         Dim Rs_Credit As ADODB.Recordset, RsInvDetail As ADODB.Recordset, Rs_Party As ADODB.Recordset, Rs_Product As ADODB.Recordset
         Dim Rs_Stock As ADODB.Recordset, Rs_Company As ADODB.Recordset, Rs_Temp As ADODB.Recordset, Rs_pcopyName As ADODB.Recordset, Rs_SizeData As ADODB.Recordset, Rs_owner As ADODB.Recordset
         Dim arrData() As String, RetrInvoice As String
-        Dim tBillNoOnAmt As String, tBillNoID As String, tBillNoAmt As String
+        Dim tAccNameList As String, tAccOnAmtList As String, tAccTaxList As String
         Dim Report As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim Tbl_Credit As CrystalDecisions.CrystalReports.Engine.Table, Tbl_InvDetail As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Party As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Product As CrystalDecisions.CrystalReports.Engine.Table
         Dim Tbl_Stock As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Company As CrystalDecisions.CrystalReports.Engine.Table, Tbl_pcopyName As CrystalDecisions.CrystalReports.Engine.Table, Tbl_SizeData As CrystalDecisions.CrystalReports.Engine.Table, Tbl_owner As CrystalDecisions.CrystalReports.Engine.Table
@@ -76,13 +76,13 @@ Partial Module asModSaleInvoicePrint
         ' are not trimmed, so "C1, C2" yields "' C2'".
         arrData = Split(RetrInvoice, ",")
         For I = LBound(arrData) To UBound(arrData)
-            If TRptName = "" Then
-                TRptName = "'" & Replace(arrData(I), "'", "''") & "'"
+            If QuotedInvList = "" Then
+                QuotedInvList = "'" & Replace(arrData(I), "'", "''") & "'"
             Else
-                TRptName = TRptName & "," & "'" & Replace(arrData(I), "'", "''") & "'"
+                QuotedInvList = QuotedInvList & "," & "'" & Replace(arrData(I), "'", "''") & "'"
             End If
         Next I
-        P_Invno = TRptName
+        P_Invno = QuotedInvList
 
         If Rs_Credit.State = 1 Then Rs_Credit.Close()
         ' temp3 is emptied once, before the loop, so it holds exactly one row for each note in
@@ -99,8 +99,8 @@ Partial Module asModSaleInvoicePrint
             If Rs_Credit.State = 1 Then Rs_Credit.Close()
             ' This is read after SK_InvTaxDetail has run for the same note.
             Rs_Credit.Open("Select * From Invtaxdetail Where Invno = '" & Replace(arrData(I), "'", "''") & "' And Val(Type) = '" & TP & "'", Cn, 3, -1)
-            TCompCode = Rs_Credit.RecordCount
-            tBillNoOnAmt = "" : tBillNoID = "" : tBillNoAmt = "" : tTaxOnAmt = 0.0 : tTaxAmt = 0.0
+            TaxRowCnt = Rs_Credit.RecordCount
+            tAccNameList = "" : tAccOnAmtList = "" : tAccTaxList = "" : tTaxOnAmt = 0.0 : tTaxAmt = 0.0
             Do While Not Rs_Credit.EOF
                 ' A blank account name becomes "BLANK". Every tax row must add one line to
                 ' each of the three vbCr lists, so line k of AccName, AccOnAmt and AccTax all
@@ -114,32 +114,32 @@ Partial Module asModSaleInvoicePrint
                     ' The target is a Double, so this only rounds to two decimals. The text
                     ' later added to the lists has no trailing zeros: 12.30 is stored as
                     ' "12.3".
-                    tAccBalAmt = Format(Rs_Credit.Fields("TaxOnAmt").Value, "########0.00")
+                    tAccOnAmt = Format(Rs_Credit.Fields("TaxOnAmt").Value, "########0.00")
                 Else
-                    tAccBalAmt = "0.00"
+                    tAccOnAmt = "0.00"
                 End If
                 If Rs_Credit.Fields("TaxAmt").Value.ToString <> "" Then
                     tAccTaxAmt = Format(Rs_Credit.Fields("TaxAmt").Value, "########0.00")
                 Else
                     tAccTaxAmt = "0.00"
                 End If
-                If tBillNoOnAmt = "" Then
-                    tBillNoOnAmt = tAccname
+                If tAccNameList = "" Then
+                    tAccNameList = tAccname
                 Else
-                    tBillNoOnAmt = tBillNoOnAmt & vbCr & tAccname
+                    tAccNameList = tAccNameList & vbCr & tAccname
                 End If
-                If tBillNoID = "" Then
-                    tBillNoID = tAccBalAmt
+                If tAccOnAmtList = "" Then
+                    tAccOnAmtList = tAccOnAmt
                 Else
-                    tBillNoID = tBillNoID & vbCr & tAccBalAmt
+                    tAccOnAmtList = tAccOnAmtList & vbCr & tAccOnAmt
                 End If
-                If tBillNoAmt = "" Then
-                    tBillNoAmt = tAccTaxAmt
+                If tAccTaxList = "" Then
+                    tAccTaxList = tAccTaxAmt
                 Else
-                    tBillNoAmt = tBillNoAmt & vbCr & tAccTaxAmt
+                    tAccTaxList = tAccTaxList & vbCr & tAccTaxAmt
                 End If
                 ' The totals add up the rounded values, not the raw field values.
-                tTaxOnAmt = Val(tTaxOnAmt) + Val(tAccBalAmt)
+                tTaxOnAmt = Val(tTaxOnAmt) + Val(tAccOnAmt)
                 tTaxAmt = Val(tTaxAmt) + Val(tAccTaxAmt)
                 Rs_Credit.MoveNext()
             Loop
@@ -148,9 +148,9 @@ Partial Module asModSaleInvoicePrint
             Rs_Credit.Open("select * from temp3", Cn, 3, 3)
             Rs_Credit.AddNew()
             Rs_Credit.Fields("InvNo").Value = arrData(I)
-            Rs_Credit.Fields("AccName").Value = tBillNoOnAmt
-            Rs_Credit.Fields("AccOnAmt").Value = tBillNoID
-            Rs_Credit.Fields("AccTax").Value = tBillNoAmt
+            Rs_Credit.Fields("AccName").Value = tAccNameList
+            Rs_Credit.Fields("AccOnAmt").Value = tAccOnAmtList
+            Rs_Credit.Fields("AccTax").Value = tAccTaxList
             ' This keeps at least two and at most four decimals: 150.5 gives "150.50" and
             ' 1.23456 gives "1.2346".
             Rs_Credit.Fields("TotalOnTaxAmt").Value = Format(Val(tTaxOnAmt), "########0.00##")
@@ -395,11 +395,11 @@ Partial Module asModSaleInvoicePrint
             ' When Sk_TempReport.rpt exists, it is copied over P_RptName in WArea and then
             ' deleted.
             If Sk_FileExists("Sk_TempReport.rpt") Then
-                Exefilename = CreateObject("Scripting.FilesystemObject")
+                FsoObject = CreateObject("Scripting.FilesystemObject")
                 SrcRptName = WArea & "\Sk_TempReport.rpt"
                 DestRptName = WArea & "\" & P_RptName
-                Exefilename.CopyFile(SrcRptName, DestRptName)
-                Exefilename.DeleteFile(SrcRptName)
+                FsoObject.CopyFile(SrcRptName, DestRptName)
+                FsoObject.DeleteFile(SrcRptName)
             End If
             currentformx = Nothing
         End If

@@ -12,7 +12,7 @@ Partial Module asModSaleInvoicePrint
         ' Any failing step is skipped and the function carries on, so the recordsets and
         ' connection are still closed at the end.
         On Error Resume Next
-        Dim Ord As Object
+        Dim FsoObj As Object
         Dim FileName1, FileName2 As String
         Dim Rs, Rs3, Rs4, Rs5, Rs6, Rs7, Rs8, Rs9, Rs1 As CI.Recordset
         Dim sqlstr1, sqlstr2 As String
@@ -20,9 +20,9 @@ Partial Module asModSaleInvoicePrint
         Dim T1, T2, T3, T4, T5, T6, T7, T8 As CrystalDecisions.CrystalReports.Engine.Table
         Dim J, m As Integer
         Dim Rptpath, R1, R2, R3 As String
-        Dim PrintAccname, PrintOndisc, PrintTaxAmt As String
-        Dim TotOndisc, TotTaxAmt As Double
-        Dim STaxType As Integer
+        Dim PrintAccname, PrintOnAmt, PrintTaxAmt As String
+        Dim TotTaxOnAmt, TotTaxAmt As Double
+        Dim TaxRowCnt As Integer
         Dim LTaxType As String
         Dim PrtStr As String
         Dim NoofCopiesVal As Integer
@@ -101,11 +101,11 @@ Partial Module asModSaleInvoicePrint
             ' Reads the tax rows for the same type 6 that SK_InvTaxDetail was just called with for
             ' this invoice.
             Rs.Open("Select * From Invtaxdetail Where Invno = '" & Replace(arrItems(k), "'", "''") & "' And Val(Type) = '" & LTaxType & "'", cn, 3, -1)
-            STaxType = Rs.RecordCount
+            TaxRowCnt = Rs.RecordCount
             PrintAccname = ""
-            PrintOndisc = ""
+            PrintOnAmt = ""
             PrintTaxAmt = ""
-            TotOndisc = 0 : TotTaxAmt = 0
+            TotTaxOnAmt = 0 : TotTaxAmt = 0
             ' Builds three parallel strings joined by Chr(13), so line i of the name, base and tax
             ' strings all come from the same tax row. A blank name prints as BLANK and a missing
             ' amount prints as 0.00.
@@ -130,10 +130,10 @@ Partial Module asModSaleInvoicePrint
                 Else
                     PrintAccname = PrintAccname & Chr(13) & R1
                 End If
-                If PrintOndisc = "" Then
-                    PrintOndisc = R2
+                If PrintOnAmt = "" Then
+                    PrintOnAmt = R2
                 Else
-                    PrintOndisc = PrintOndisc & Chr(13) & R2
+                    PrintOnAmt = PrintOnAmt & Chr(13) & R2
                 End If
                 If PrintTaxAmt = "" Then
                     PrintTaxAmt = R3
@@ -142,7 +142,7 @@ Partial Module asModSaleInvoicePrint
                 End If
                 ' Totals add the already formatted strings, so each amount is rounded to two
                 ' decimals before summing. For example, 100 and 50.5 give 150.5.
-                TotOndisc = Val(TotOndisc) + Val(R2)
+                TotTaxOnAmt = Val(TotTaxOnAmt) + Val(R2)
                 TotTaxAmt = Val(TotTaxAmt) + Val(R3)
                 Rs.MoveNext()
             Loop
@@ -153,10 +153,10 @@ Partial Module asModSaleInvoicePrint
             Rs.AddNew()
             Rs.Fields("InvNo").Value = arrItems(k)
             Rs.Fields("AccName").Value = PrintAccname
-            Rs.Fields("AccOnAmt").Value = PrintOndisc
+            Rs.Fields("AccOnAmt").Value = PrintOnAmt
             Rs.Fields("AccTax").Value = PrintTaxAmt
             ' This format keeps two to four decimals, so 150.5 is stored as 150.50.
-            Rs.Fields("TotalOnTaxAmt").Value = Format(Val(TotOndisc), "########0.00##")
+            Rs.Fields("TotalOnTaxAmt").Value = Format(Val(TotTaxOnAmt), "########0.00##")
             Rs.Fields("TotalTaxAmt").Value = Format(Val(TotTaxAmt), "########0.00##")
             Rs.Fields("AdjBillno").Value = BillAdjno
             ' An empty adjustment date is stored as DBNull rather than an empty string.
@@ -350,22 +350,22 @@ Partial Module asModSaleInvoicePrint
         If P_Orientation = 2 Then
             MyRpt.PrintOptions.PaperOrientation = CrystalDecisions.Shared.PaperOrientation.Landscape
         End If
-        Dim MyDblPgnoMargin As PageMargins
-        MyDblPgnoMargin = MyRpt.PrintOptions.PageMargins
+        Dim MyPageMargins As PageMargins
+        MyPageMargins = MyRpt.PrintOptions.PageMargins
         ' Only a positive value replaces a margin. Zero keeps the margin stored in the report.
         If P_Top > 0 Then
-            MyDblPgnoMargin.topMargin = Sk_ConvInchtoPixel(P_Top)
+            MyPageMargins.topMargin = Sk_ConvInchtoPixel(P_Top)
         End If
         If P_Bottom > 0 Then
-            MyDblPgnoMargin.bottomMargin = Sk_ConvInchtoPixel(P_Bottom)
+            MyPageMargins.bottomMargin = Sk_ConvInchtoPixel(P_Bottom)
         End If
         If P_Left > 0 Then
-            MyDblPgnoMargin.leftMargin = Sk_ConvInchtoPixel(P_Left)
+            MyPageMargins.leftMargin = Sk_ConvInchtoPixel(P_Left)
         End If
         If P_Right > 0 Then
-            MyDblPgnoMargin.rightMargin = Sk_ConvInchtoPixel(P_Right)
+            MyPageMargins.rightMargin = Sk_ConvInchtoPixel(P_Right)
         End If
-        MyRpt.PrintOptions.ApplyPageMargins(MyDblPgnoMargin)
+        MyRpt.PrintOptions.ApplyPageMargins(MyPageMargins)
         MyRpt.PrintOptions.PrinterName = PrinterNamejk
         ' 0 shows a modal preview. Any other type exports through Sk_ExportCrystalReport and opens
         ' the returned path. If the path is empty, nothing is opened.
@@ -395,11 +395,11 @@ Partial Module asModSaleInvoicePrint
         cn.Close()
         ' When Sk_TempReport.rpt exists, it is copied over P_RptName in WArea and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
-            Ord = CreateObject("Scripting.FilesystemObject")
+            FsoObj = CreateObject("Scripting.FilesystemObject")
             FileName1 = WArea & "\" & "Sk_TempReport.rpt"
             FileName2 = WArea & "\" & P_RptName
-            Ord.CopyFile(FileName1, FileName2)
-            Ord.DeleteFile(FileName1)
+            FsoObj.CopyFile(FileName1, FileName2)
+            FsoObj.DeleteFile(FileName1)
         End If
 
 

@@ -45,14 +45,14 @@ Partial Module asModSaleInvoicePrint
         Exit Function
     End Function
     Public Function RG_ReturnMfgByQuery(ByRef inv, ByRef constring)
-        Dim FromTableName As String = String.Empty
+        Dim strTransferInQuery As String = String.Empty
         Dim stringSELECT As Object
 
         On Error GoTo L1
         Dim strMufactureBy, strSupplier, strAddress1, strfaxno, stremail, strcstno, strbstno, strtransport, strbankname, strphone1, strphone3, strcontactperson As Object
         Dim strQuery As String
-        Dim profitcenter As Object
-        Dim rNAME As Object
+        Dim prodNo As Object
+        Dim prodBatch As Object
 
         Dim MyConn As New Connection
         Dim myCmd11 As String
@@ -67,9 +67,9 @@ Partial Module asModSaleInvoicePrint
         myTable2.Open("select distinct pno1,batchno,invno from saledetail where invno in (" & inv & ") ", MyConn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Do Until myTable2.EOF
             myTable.AddNew()
-            profitcenter = myTable2.Fields("pno1").Value
-            rNAME = myTable2.Fields("batchno").Value
-            myTable.Fields("dinteger1").Value = profitcenter
+            prodNo = myTable2.Fields("pno1").Value
+            prodBatch = myTable2.Fields("batchno").Value
+            myTable.Fields("dinteger1").Value = prodNo
             strMufactureBy = ""
             strSupplier = ""
             strAddress1 = ""
@@ -84,10 +84,10 @@ Partial Module asModSaleInvoicePrint
             strphone3 = ""
             strcontactperson = ""
 
-            strQuery = "select top 1 purchasedetail.mfgby,purchase.sdate,party.pname, party.address1, party.faxno, party.email, party.cstno, party.bstno, party.transport, party.bname, party.phone1, party.phone3, party.contactperson FROM (purchasedetail INNER JOIN purchase ON purchasedetail.sno = purchase.sno) LEFT JOIN party ON purchase.pcode = party.pcode where pno1 = " & LTrim(Str(profitcenter)) & " and batchno='" & LTrim(Replace(rNAME, "'", "''")) & "' "
-            FromTableName = "select top 1 transferindetail.mfgby,transferin.sdate,party.pname, party.address1, party.faxno, party.email, party.cstno, party.bstno, party.transport, party.bname, party.phone1, party.phone3, party.contactperson FROM (transferindetail INNER JOIN transferin ON transferindetail.sno = transferin.sno) LEFT JOIN party ON transferin.pcode = party.pcode where pno1 = " & LTrim(Str(profitcenter)) & " and batchno='" & LTrim(Replace(rNAME, "'", "''")) & "' "
+            strQuery = "select top 1 purchasedetail.mfgby,purchase.sdate,party.pname, party.address1, party.faxno, party.email, party.cstno, party.bstno, party.transport, party.bname, party.phone1, party.phone3, party.contactperson FROM (purchasedetail INNER JOIN purchase ON purchasedetail.sno = purchase.sno) LEFT JOIN party ON purchase.pcode = party.pcode where pno1 = " & LTrim(Str(prodNo)) & " and batchno='" & LTrim(Replace(prodBatch, "'", "''")) & "' "
+            strTransferInQuery = "select top 1 transferindetail.mfgby,transferin.sdate,party.pname, party.address1, party.faxno, party.email, party.cstno, party.bstno, party.transport, party.bname, party.phone1, party.phone3, party.contactperson FROM (transferindetail INNER JOIN transferin ON transferindetail.sno = transferin.sno) LEFT JOIN party ON transferin.pcode = party.pcode where pno1 = " & LTrim(Str(prodNo)) & " and batchno='" & LTrim(Replace(prodBatch, "'", "''")) & "' "
 
-            strQuery = strQuery & " UNION " & FromTableName & " ORDER BY sdate desc"
+            strQuery = strQuery & " UNION " & strTransferInQuery & " ORDER BY sdate desc"
             If myTable1.State = 1 Then myTable1.Close()
             myTable1.Open(strQuery, MyConn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             If myTable1.RecordCount > 0 Then
@@ -123,7 +123,7 @@ Partial Module asModSaleInvoicePrint
             myTable.Fields("dstring10").Value = strphone1
             myTable.Fields("dstring11").Value = strphone3
             myTable.Fields("dstring12").Value = strcontactperson
-            myTable.Fields("dstring13").Value = rNAME
+            myTable.Fields("dstring13").Value = prodBatch
             myTable.Update()
             myTable2.MoveNext()
 

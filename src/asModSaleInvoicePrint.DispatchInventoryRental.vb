@@ -42,13 +42,13 @@ Partial Module asModSaleInvoicePrint
         Dim CopyNo As Integer
         Dim CopyNos As String
         Dim TotalCopies As Integer
-        Dim rsOpen As New ADODB.Connection
+        Dim rptConn As New ADODB.Connection
         Dim rstemp1 As New ADODB.Recordset
         Dim reportstr() As String
         Dim P_ReportPath As String
         Dim ReportCD As New ReportDocument
-        Dim RepsetupOBJ As Object
-        Dim frminfo() As Recordset
+        Dim DispFso As Object
+        Dim rsTables() As Recordset
         Dim frmReport As New Sk_FrmReport
         Dim frmreport1 As Sk_FrmReport = frmReport
 
@@ -73,7 +73,7 @@ Partial Module asModSaleInvoicePrint
         End If
         ' ConnectionString, WArea and PrinterNamejk are module fields and must be set before any
         ' report function is called.
-        rsOpen.Open(ConnectionString)
+        rptConn.Open(ConnectionString)
 
         ' SqlInList escapes each item, so sno values from the caller are not placed into the SQL
         ' unchanged.
@@ -94,10 +94,10 @@ Partial Module asModSaleInvoicePrint
         ' because that is the split marker.
         StrSql = StrSql10 & "::" & StrSql8 & "::" & StrSql7 & "::" & StrSql6 & "::" & StrSql5 & "::" & StrSql4 & "::" & StrSql3 & "::" & StrSql2 & "::" & StrSql1
         reportstr = Split(StrSql, "::")
-        ReDim frminfo(UBound(reportstr))
+        ReDim rsTables(UBound(reportstr))
         For i = LBound(reportstr) To UBound(reportstr)
-            frminfo(i) = New Recordset
-            frminfo(i).Open(reportstr(i), rsOpen, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsTables(i) = New Recordset
+            rsTables(i).Open(reportstr(i), rptConn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Next
 
 
@@ -110,7 +110,7 @@ Partial Module asModSaleInvoicePrint
         ' Tables are bound by position only. If the report has more tables than recordsets, the
         ' extra ones get an empty array slot.
         For i = 0 To ReportCD.Database.Tables.Count - 1
-            ReportCD.Database.Tables(i).SetDataSource(frminfo(i))
+            ReportCD.Database.Tables(i).SetDataSource(rsTables(i))
         Next
 
         ReportCD.VerifyDatabase()
@@ -139,15 +139,15 @@ Partial Module asModSaleInvoicePrint
                 ShellExecute(frmReport.Handle.ToInt32, "Open", RSTemp, Nothing, Nothing, 3)
             End If
         End If
-        rsOpen.Close()
+        rptConn.Close()
         ' A leftover Sk_TempReport.rpt is copied over the report template in WArea and then
         ' deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            RepsetupOBJ = CreateObject("Scripting.FilesystemObject")
+            DispFso = CreateObject("Scripting.FilesystemObject")
             RSTemp = WArea & "\Sk_TempReport.rpt"
             RSOrg = WArea & "\" & P_RptName
-            Call RepsetupOBJ.CopyFile(RSTemp, RSOrg)
-            Call RepsetupOBJ.DeleteFile(RSTemp)
+            Call DispFso.CopyFile(RSTemp, RSOrg)
+            Call DispFso.DeleteFile(RSTemp)
         End If
         frmreport1 = Nothing
         frmReport.Close()
@@ -183,13 +183,13 @@ Partial Module asModSaleInvoicePrint
         Dim CopyNo As Integer
         Dim CopyNos As String
         Dim TotalCopies As Integer
-        Dim rsOpen As New ADODB.Connection
+        Dim rptConn As New ADODB.Connection
         Dim rstemp1 As New ADODB.Recordset
         Dim reportstr() As String
         Dim P_ReportPath As String
         Dim ReportCD As New ReportDocument
-        Dim RepsetupOBJ As Object
-        Dim frminfo() As Recordset
+        Dim DispFso As Object
+        Dim rsTables() As Recordset
         Dim frmReport As New Sk_FrmReport
         Dim frmreport1 As Sk_FrmReport = frmReport
 
@@ -209,7 +209,7 @@ Partial Module asModSaleInvoicePrint
         Else
             CopyNos = "'1'"
         End If
-        rsOpen.Open(ConnectionString)
+        rptConn.Open(ConnectionString)
 
         StrSql10 = "Select * From Inventory Where Inventoryno = " & "(" & Val(P_Invno) & ")"
         StrSql8 = "Select * From Inventorydetail Where Inventoryno = " & "(" & Val(P_Invno) & ")"
@@ -227,10 +227,10 @@ Partial Module asModSaleInvoicePrint
         ' Nine recordsets, bound to report tables in this order.
         StrSql = StrSql10 & "::" & StrSql8 & "::" & StrSql7 & "::" & StrSql6 & "::" & StrSql5 & "::" & StrSql4 & "::" & StrSql3 & "::" & StrSql2 & "::" & StrSql1
         reportstr = Split(StrSql, "::")
-        ReDim frminfo(UBound(reportstr))
+        ReDim rsTables(UBound(reportstr))
         For i = LBound(reportstr) To UBound(reportstr)
-            frminfo(i) = New Recordset
-            frminfo(i).Open(reportstr(i), rsOpen, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsTables(i) = New Recordset
+            rsTables(i).Open(reportstr(i), rptConn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Next
 
         Dim frmcnt As Integer
@@ -240,14 +240,14 @@ Partial Module asModSaleInvoicePrint
         P_ReportPath = WArea & "\" & P_RptName
         ReportCD.FileName = P_ReportPath
         For i = 0 To ReportCD.Database.Tables.Count - 1
-            ReportCD.Database.Tables(i).SetDataSource(frminfo(i))
+            ReportCD.Database.Tables(i).SetDataSource(rsTables(i))
         Next
         ' Subreport tables are also bound from index 0. Subreport table i gets the same recordset
         ' as main table i, so a subreport's tables must match the first entries of this list.
         If ReportCD.Subreports.Count > 0 Then
             For frmcnt = 0 To ReportCD.Subreports.Count - 1
                 For i = 0 To ReportCD.Subreports(frmcnt).Database.Tables.Count - 1
-                    ReportCD.Subreports(frmcnt).Database.Tables(i).SetDataSource(frminfo(i))
+                    ReportCD.Subreports(frmcnt).Database.Tables(i).SetDataSource(rsTables(i))
                 Next
             Next
         End If
@@ -271,13 +271,13 @@ Partial Module asModSaleInvoicePrint
                 ShellExecute(frmReport.Handle.ToInt32, "Open", RSTemp, Nothing, Nothing, 3)
             End If
         End If
-        rsOpen.Close()
+        rptConn.Close()
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            RepsetupOBJ = CreateObject("Scripting.FilesystemObject")
+            DispFso = CreateObject("Scripting.FilesystemObject")
             RSTemp = WArea & "\Sk_TempReport.rpt"
             RSOrg = WArea & "\" & P_RptName
-            Call RepsetupOBJ.CopyFile(RSTemp, RSOrg)
-            Call RepsetupOBJ.DeleteFile(RSTemp)
+            Call DispFso.CopyFile(RSTemp, RSOrg)
+            Call DispFso.DeleteFile(RSTemp)
         End If
         frmreport1 = Nothing
         frmReport.Close()
@@ -317,13 +317,13 @@ Partial Module asModSaleInvoicePrint
         Dim CopyNo As Integer
         Dim CopyNos As String
         Dim TotalCopies As Integer
-        Dim rsOpen As New ADODB.Connection
+        Dim rptConn As New ADODB.Connection
         Dim rstemp1 As New ADODB.Recordset
         Dim reportstr() As String
         Dim P_ReportPath As String
         Dim ReportCD As New ReportDocument
-        Dim RepsetupOBJ As Object
-        Dim frminfo() As Recordset
+        Dim DispFso As Object
+        Dim rsTables() As Recordset
         Dim frmReport As New Sk_FrmReport
         Dim frmreport1 As Sk_FrmReport = frmReport
 
@@ -343,7 +343,7 @@ Partial Module asModSaleInvoicePrint
         Else
             CopyNos = "'1'"
         End If
-        rsOpen.Open(ConnectionString)
+        rptConn.Open(ConnectionString)
 
         StrSql14 = "Select * From PropertyBill Where sno = " & "(" & Val(P_Invno) & ")"
 
@@ -382,10 +382,10 @@ Partial Module asModSaleInvoicePrint
 
 
         reportstr = Split(StrSql, "::")
-        ReDim frminfo(UBound(reportstr))
+        ReDim rsTables(UBound(reportstr))
         For i = LBound(reportstr) To UBound(reportstr)
-            frminfo(i) = New Recordset
-            frminfo(i).Open(reportstr(i), rsOpen, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsTables(i) = New Recordset
+            rsTables(i).Open(reportstr(i), rptConn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Next
 
         Dim frmcnt As Integer
@@ -395,13 +395,13 @@ Partial Module asModSaleInvoicePrint
         P_ReportPath = WArea & "\" & P_RptName
         ReportCD.FileName = P_ReportPath
         For i = 0 To ReportCD.Database.Tables.Count - 1
-            ReportCD.Database.Tables(i).SetDataSource(frminfo(i))
+            ReportCD.Database.Tables(i).SetDataSource(rsTables(i))
         Next
         ' As in the inventory report, subreport tables are bound to recordsets from index 0.
         If ReportCD.Subreports.Count > 0 Then
             For frmcnt = 0 To ReportCD.Subreports.Count - 1
                 For i = 0 To ReportCD.Subreports(frmcnt).Database.Tables.Count - 1
-                    ReportCD.Subreports(frmcnt).Database.Tables(i).SetDataSource(frminfo(i))
+                    ReportCD.Subreports(frmcnt).Database.Tables(i).SetDataSource(rsTables(i))
                 Next
             Next
         End If
@@ -425,13 +425,13 @@ Partial Module asModSaleInvoicePrint
                 ShellExecute(frmReport.Handle.ToInt32, "Open", RSTemp, Nothing, Nothing, 3)
             End If
         End If
-        rsOpen.Close()
+        rptConn.Close()
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            RepsetupOBJ = CreateObject("Scripting.FilesystemObject")
+            DispFso = CreateObject("Scripting.FilesystemObject")
             RSTemp = WArea & "\Sk_TempReport.rpt"
             RSOrg = WArea & "\" & P_RptName
-            Call RepsetupOBJ.CopyFile(RSTemp, RSOrg)
-            Call RepsetupOBJ.DeleteFile(RSTemp)
+            Call DispFso.CopyFile(RSTemp, RSOrg)
+            Call DispFso.DeleteFile(RSTemp)
         End If
         frmreport1 = Nothing
         frmReport.Close()

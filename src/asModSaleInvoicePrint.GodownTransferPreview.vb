@@ -11,27 +11,27 @@ Partial Module asModSaleInvoicePrint
         Dim sk_frmreports As New Sk_FrmReport
         With sk_frmreports
             '---NO OF COPIES
-            Dim SpcId As Integer
-            Dim NoOfSpcls As Integer
-            Dim SpclIndices As String
-            SpclIndices = ""
-            NoOfSpcls = NoofCopies
-            If Val(NoOfSpcls) > 0 Then
-                SpcId = 1
-                Do While Val(SpcId) <= Val(NoOfSpcls)
-                    If SpclIndices = "" Then
-                        SpclIndices = "'" & SpcId & "'"
+            Dim CopyIdx As Integer
+            Dim CopyTotal As Integer
+            Dim CopyNoList As String
+            CopyNoList = ""
+            CopyTotal = NoofCopies
+            If Val(CopyTotal) > 0 Then
+                CopyIdx = 1
+                Do While Val(CopyIdx) <= Val(CopyTotal)
+                    If CopyNoList = "" Then
+                        CopyNoList = "'" & CopyIdx & "'"
                     Else
-                        SpclIndices = SpclIndices & ",'" & SpcId & "'"
+                        CopyNoList = CopyNoList & ",'" & CopyIdx & "'"
                     End If
-                    SpcId = SpcId + 1
+                    CopyIdx = CopyIdx + 1
                 Loop
             Else
-                SpclIndices = "'1'"
+                CopyNoList = "'1'"
             End If
             Dim cn As New ADODB.Connection
             Dim rsRec As New ADODB.Recordset
-            Dim rsMainRec As New ADODB.Recordset
+            Dim rsPartyRec As New ADODB.Recordset
             Dim rsProductRec As New ADODB.Recordset
             Dim rsStockRec As New ADODB.Recordset
             Dim rsCompanyRec As New ADODB.Recordset
@@ -43,10 +43,10 @@ Partial Module asModSaleInvoicePrint
             Dim r As ReportDocument
             r = Nothing
             r = New ReportDocument
-            Dim StartupPath As String
+            Dim ReportFilePath As String
             'Write data from dataset to report
-            StartupPath = WArea & "\" & P_RptName
-            r.FileName = StartupPath
+            ReportFilePath = WArea & "\" & P_RptName
+            r.FileName = ReportFilePath
             Dim Mtable As CrystalDecisions.CrystalReports.Engine.Table
             Dim PTable As CrystalDecisions.CrystalReports.Engine.Table
             Dim PRTable As CrystalDecisions.CrystalReports.Engine.Table
@@ -62,15 +62,15 @@ Partial Module asModSaleInvoicePrint
             CopyTable = r.Database.Tables(5)
 
             rsRec.Open("Select * From " & P_MTable & " Where transferno IN( " & LTrim(RTrim(P_Invno)) & ")", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rsMainRec.Open("Select * From Party", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsPartyRec.Open("Select * From Party", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             rsProductRec.Open("Select * From Product", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             rsStockRec.Open("Select * From Stock", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             rsCompanyRec.Open("Select * From Company", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rsCopyRec.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & SpclIndices & ")", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsCopyRec.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & CopyNoList & ")", cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
 
             Mtable.SetDataSource(rsRec)
-            PTable.SetDataSource(rsMainRec)
+            PTable.SetDataSource(rsPartyRec)
             PRTable.SetDataSource(rsProductRec)
             STable.SetDataSource(rsStockRec)
             CTable.SetDataSource(rsCompanyRec)
@@ -117,7 +117,7 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             rsRec.Close()
-            rsMainRec.Close()
+            rsPartyRec.Close()
             rsProductRec.Close()
             rsStockRec.Close()
             rsCompanyRec.Close()

@@ -196,38 +196,38 @@ Partial Module asModSaleInvoicePrint
         ' the margin stored in the report.
         Dim objPageMargins As PageMargins
         objPageMargins = rpt.PrintOptions.PageMargins
-        Dim MyM100 As Integer
+        Dim MarginPixels As Integer
         If P_Top > 0 Then
-            MyM100 = Sk_ConvInchtoPixel(P_Top)
+            MarginPixels = Sk_ConvInchtoPixel(P_Top)
 
 
-            objPageMargins.topMargin = MyM100
+            objPageMargins.topMargin = MarginPixels
 
         End If
 
         If P_Bottom > 0 Then
-            MyM100 = Sk_ConvInchtoPixel(P_Bottom)
+            MarginPixels = Sk_ConvInchtoPixel(P_Bottom)
 
 
-            objPageMargins.bottomMargin = MyM100
+            objPageMargins.bottomMargin = MarginPixels
 
         End If
 
 
         If P_Left > 0 Then
-            MyM100 = Sk_ConvInchtoPixel(P_Left)
+            MarginPixels = Sk_ConvInchtoPixel(P_Left)
 
 
-            objPageMargins.leftMargin = MyM100
+            objPageMargins.leftMargin = MarginPixels
 
         End If
 
 
         If P_Right > 0 Then
-            MyM100 = Sk_ConvInchtoPixel(P_Right)
+            MarginPixels = Sk_ConvInchtoPixel(P_Right)
 
 
-            objPageMargins.rightMargin = MyM100
+            objPageMargins.rightMargin = MarginPixels
 
 
 

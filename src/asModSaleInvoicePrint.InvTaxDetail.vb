@@ -18,7 +18,7 @@ Partial Module asModSaleInvoicePrint
         On Error Resume Next
         Dim LessPer, LessAmt, TotalTaxamt, ExcisePercent, OnAmt, ExciseAmt, taxableAmt, Taxamt1, taxOnAmt As Double
         Dim SaleAmt, TaxAmt As Double
-        Dim SaleaccDetail As String
+        Dim AccNoKey As String
         Dim TaxaccDetail As Object
         Dim taxper, Accname As String
         Dim mrp As Double
@@ -29,7 +29,7 @@ Partial Module asModSaleInvoicePrint
         Dim taxPer1 As Double
         Dim Discount As Double
         Dim CalOnamtorg, TotalCalOnAmt, TaxOnRatePer, TaxOnRate1 As Double
-        Dim sortbataches As String = String.Empty
+        Dim taxRowsSql As String = String.Empty
         Dim RecorSet1 As New ADODB.Recordset
         Dim OnAmount, preRecPos As Double
         Dim Pno1 As Integer
@@ -40,13 +40,13 @@ Partial Module asModSaleInvoicePrint
         Dim Ary() As String
         Dim InclTax As Double
         Dim TaxTable As Object
-        Dim SaleAcNum As Object
+        Dim AccTotals As Object
         Dim ItemAmt As Object
         Dim AccKey As Object
         Dim SafeInvno As String
 
         TaxTable = CreateObject("Scripting.Dictionary")
-        SaleAcNum = CreateObject("Scripting.Dictionary")
+        AccTotals = CreateObject("Scripting.Dictionary")
         ' The numbered time stamps are appended to txx, which is passed ByRef, so the caller
         ' receives the timing trace.
         txx += vbCrLf & "6-1-1: " & Format(Now(), "dd/MM/yyyy hh:mm:ss am/pm")
@@ -61,7 +61,7 @@ Partial Module asModSaleInvoicePrint
             ' any line whose tax name has no Taxplan row, or whose plan account has no party; such
             ' lines add no tax. Quantity, free and discount are summed over detail rows that match
             ' on every grouped field.
-            sortbataches = "SELECT Saledetail.discountper,Saledetail.discountrs, " &
+            taxRowsSql = "SELECT Saledetail.discountper,Saledetail.discountrs, " &
                              "Saledetail.RecPos As RecPos," &
                              "Saledetail.Pno1 As Pno1," &
                              "Saledetail.Batchno As Batchno, " &
@@ -86,7 +86,7 @@ Partial Module asModSaleInvoicePrint
         ElseIf P_Type = 2 Then
             ' RecPos is aliased to Pno1 here. Adjacent lines of the same product are treated as
             ' one line for the carried tax totals.
-            sortbataches = "SELECT TAXINQTY, " &
+            taxRowsSql = "SELECT TAXINQTY, " &
                             "Transferoutdetail.discountper,Transferoutdetail.discountrs," &
                             "Transferoutdetail.Pno1 As RecPos," &
                             "Transferoutdetail.Pno1 As Pno1," &
@@ -126,7 +126,7 @@ Partial Module asModSaleInvoicePrint
             ' reverse_Chg is read only for type 3. It switches to the reverse charge rows tagged
             ' with invtype PUR, with lines ordered by ProductPos.
             If reverse_Chg = 1 Then
-                sortbataches = "SELECT TAXINQTY,purrevchargedetail.discountper,0 AS discountrs,purrevchargedetail.ProductPos As RecPos ,purrevchargedetail.Pno1 As Pno1," &
+                taxRowsSql = "SELECT TAXINQTY,purrevchargedetail.discountper,0 AS discountrs,purrevchargedetail.ProductPos As RecPos ,purrevchargedetail.Pno1 As Pno1," &
                                     "purrevchargedetail.Batchno As Batchno,purrevchargedetail.Taxplan As Taxper ," &
                                     "Taxplan.Account As Accno, party_1.pname As Accname, " &
                                     "Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(purrevchargedetail.quantity) AS Qty, Sum(purrevchargedetail.freequantity) AS Free, " &
@@ -137,7 +137,7 @@ Partial Module asModSaleInvoicePrint
                                     "purrevchargedetail.Pno1,purrevchargedetail.Batchno,purrevchargedetail.Taxplan,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, purrevchargedetail.purchaserate, " & _
                                     "purrevchargedetail.mrp, Taxplan.percent, Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By purrevchargedetail.ProductPos,purrevchargedetail.taxplan,Taxplan.orderby"
             Else
-                sortbataches = "SELECT TAXINQTY, Purchasedetail.discountper,0 AS discountrs,Purchasedetail.AutoInc As RecPos,Purchasedetail.Pno1 As Pno1," &
+                taxRowsSql = "SELECT TAXINQTY, Purchasedetail.discountper,0 AS discountrs,Purchasedetail.AutoInc As RecPos,Purchasedetail.Pno1 As Pno1," &
                                     "Purchasedetail.Batchno As Batchno,purchasedetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname, " &
                                     "Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(purchasedetail.qtybilled) AS Qty, Sum(purchasedetail.qtyfree) AS Free, " &
                                     "purchasedetail.purchaserate As Rate, purchasedetail.mrp As Mrp, Sum(purchasedetail.discountamount) AS Discount, Taxplan.[percent] As [Percent], " &
@@ -147,7 +147,7 @@ Partial Module asModSaleInvoicePrint
             End If
 
         ElseIf P_Type = 4 Then
-            sortbataches = "SELECT TAXINQTY, Transferindetail.discountper,0 AS discountrs, Transferindetail.AutoInc As RecPos,Transferindetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY, Transferindetail.discountper,0 AS discountrs, Transferindetail.AutoInc As RecPos,Transferindetail.Pno1 As Pno1," &
                              "Transferindetail.Batchno As Batchno,Transferindetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname, " &
                              "Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(Transferindetail.qtybilled) AS Qty, Sum(Transferindetail.qtyfree) AS Free, " &
                              "Transferindetail.purchaserate As Rate, Transferindetail.mrp As Mrp, " &
@@ -157,14 +157,14 @@ Partial Module asModSaleInvoicePrint
         ElseIf P_Type = 5 Then
             ' status, scheme and rate2 are selected only for credit and debit notes, and they feed
             ' the rate rules below.
-            sortbataches = "SELECT TAXINQTY,Creditdetail.discountper,0 AS discountrs,Creditdetail.AutoInc As RecPos,creditdetail.status as status,creditdetail.scheme as scheme,Creditdetail.Pno1 As Pno1,Creditdetail.Batchno As Batchno,Creditdetail.taxtype As Taxper,Taxplan.Account As Accno," & _
+            taxRowsSql = "SELECT TAXINQTY,Creditdetail.discountper,0 AS discountrs,Creditdetail.AutoInc As RecPos,creditdetail.status as status,creditdetail.scheme as scheme,Creditdetail.Pno1 As Pno1,Creditdetail.Batchno As Batchno,Creditdetail.taxtype As Taxper,Taxplan.Account As Accno," & _
                          " party_1.pname As Accname, Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(Creditdetail.Quantity) AS Qty, Sum(Creditdetail.quantityfree) AS Free, Creditdetail.rate1 As Rate,Creditdetail.rate2 as rate2," & _
                          " Creditdetail.mrp As Mrp, Sum(Creditdetail.discount) AS Discount, Taxplan.[percent] As [percent], Taxplan.afterbefore As afterbefore, Taxplan.LessPerOnAmt As LessPerOnAmt," & _
                          " Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno,Creditdetail.OrgRate as OrgRate " & _
                          " FROM (((Credit INNER JOIN party ON Credit.pcode = party.pcode) INNER JOIN Creditdetail ON Credit.Creditno = Creditdetail.Creditno) INNER JOIN Taxplan ON Creditdetail.taxtype = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where Credit.Creditno = '" & SafeInvno & "' GROUP BY TAXINQTY,Creditdetail.discountper, Creditdetail.AutoInc,creditdetail.status,creditdetail.scheme,Creditdetail.Pno1,Creditdetail.Batchno,Creditdetail.taxtype,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, Creditdetail.rate1,Creditdetail.rate2, Creditdetail.mrp, Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno,Creditdetail.OrgRate Order By Creditdetail.AutoInc,Creditdetail.taxtype,Taxplan.orderby"
 
         ElseIf P_Type = 6 Then
-            sortbataches = "SELECT TAXINQTY, debitdetail.discountper,0 AS discountrs, debitdetail.AutoInc As RecPos,debitdetail.status as status,debitdetail.scheme as scheme,debitdetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY, debitdetail.discountper,0 AS discountrs, debitdetail.AutoInc As RecPos,debitdetail.status as status,debitdetail.scheme as scheme,debitdetail.Pno1 As Pno1," &
                         "debitdetail.Batchno As Batchno,debitdetail.taxtype As Taxper," &
                         "Taxplan.Account As Accno, party_1.pname As Accname, Taxplan.orderby As Slno, " &
                         "Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree," &
@@ -177,10 +177,10 @@ Partial Module asModSaleInvoicePrint
                         " party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, debitdetail.rate1,debitdetail.rate2, debitdetail.mrp, Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno,debitdetail.OrgRate Order By debitdetail.AutoInc,debitdetail.taxtype,Taxplan.orderby"
 
         ElseIf P_Type = 7 Then
-            sortbataches = "SELECT TAXINQTY, Sampledetail.discountper,0 AS discountrs, Sampledetail.RecPos As RecPos,Sampledetail.Pno1 As Pno1,Sampledetail.Batchno As Batchno,Sampledetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname, Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(Sampledetail.Quantity) AS Qty, Sum(Sampledetail.freequantity) AS Free, Sampledetail.rate As Rate, Sampledetail.mrp As Mrp, Sum(Sampledetail.discount) AS Discount, Taxplan.[percent] As [percent], Taxplan.afterbefore As afterbefore, Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno  FROM (((Sample INNER JOIN party ON Sample.pcode = party.pcode) INNER JOIN Sampledetail ON Sample.Invno = Sampledetail.Invno) INNER JOIN Taxplan ON Sampledetail.taxper = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where Sample.Invno = '" & SafeInvno & "' GROUP BY TAXINQTY, Sampledetail.discountper, Sampledetail.RecPos,Sampledetail.Pno1,Sampledetail.Batchno,Sampledetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, Sampledetail.rate, Sampledetail.mrp, Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By Sampledetail.RecPos,Sampledetail.taxper,Taxplan.orderby"
+            taxRowsSql = "SELECT TAXINQTY, Sampledetail.discountper,0 AS discountrs, Sampledetail.RecPos As RecPos,Sampledetail.Pno1 As Pno1,Sampledetail.Batchno As Batchno,Sampledetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname, Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, Sum(Sampledetail.Quantity) AS Qty, Sum(Sampledetail.freequantity) AS Free, Sampledetail.rate As Rate, Sampledetail.mrp As Mrp, Sum(Sampledetail.discount) AS Discount, Taxplan.[percent] As [percent], Taxplan.afterbefore As afterbefore, Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno  FROM (((Sample INNER JOIN party ON Sample.pcode = party.pcode) INNER JOIN Sampledetail ON Sample.Invno = Sampledetail.Invno) INNER JOIN Taxplan ON Sampledetail.taxper = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where Sample.Invno = '" & SafeInvno & "' GROUP BY TAXINQTY, Sampledetail.discountper, Sampledetail.RecPos,Sampledetail.Pno1,Sampledetail.Batchno,Sampledetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, Sampledetail.rate, Sampledetail.mrp, Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By Sampledetail.RecPos,Sampledetail.taxper,Taxplan.orderby"
 
         ElseIf P_Type = 8 Then
-            sortbataches = "SELECT TAXINQTY, Challandetail.discountper,0 AS discountrs, Challandetail.AutoInc As RecPos,Challandetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY, Challandetail.discountper,0 AS discountrs, Challandetail.AutoInc As RecPos,Challandetail.Pno1 As Pno1," &
                             "Challandetail.Batchno As Batchno,Challandetail.taxper As Taxper,Taxplan.Account As Accno, " &
                             "party_1.pname As Accname, Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree," &
                             " Sum(Challandetail.qtybilled) AS Qty, Sum(Challandetail.qtyfree) AS Free, Challandetail.Purchaserate As Rate, Challandetail.mrp As Mrp," &
@@ -189,7 +189,7 @@ Partial Module asModSaleInvoicePrint
                             " FROM (((Challan INNER JOIN party ON Challan.pcode = party.pcode) INNER JOIN Challandetail ON Challan.sno = Challandetail.sno) INNER JOIN Taxplan ON Challandetail.taxper = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where Challan.Sno = '" & SafeInvno & "' GROUP BY TAXINQTY, Challandetail.discountper,Challandetail.AutoInc,Challandetail.Pno1,Challandetail.Batchno,Challandetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, Challandetail.purchaserate, Challandetail.Excise, Challandetail.mrp, Taxplan.percent, Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By Challandetail.AutoInc,Challandetail.taxper,Taxplan.orderby"
 
         ElseIf P_Type = 9 Then
-            sortbataches = "SELECT TAXINQTY, Packdetail.discountper,0 AS discountrs, Packdetail.RecPos As RecPos,Packdetail.Pno1 As Pno1,Packdetail.Batchno As Batchno," &
+            taxRowsSql = "SELECT TAXINQTY, Packdetail.discountper,0 AS discountrs, Packdetail.RecPos As RecPos,Packdetail.Pno1 As Pno1,Packdetail.Batchno As Batchno," &
                             "Packdetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname, Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree," &
                             " Sum(Packdetail.Quantity) AS Qty, Sum(Packdetail.freequantity) AS Free, Packdetail.rate As Rate, Packdetail.mrp As Mrp, Sum(Packdetail.discount) AS Discount," &
                             " Taxplan.[percent] As [percent], Taxplan.afterbefore As afterbefore, Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, " &
@@ -198,7 +198,7 @@ Partial Module asModSaleInvoicePrint
                             SafeInvno & "' GROUP BY TAXINQTY,Packdetail.discountper, Packdetail.RecPos,Packdetail.Pno1,Packdetail.Batchno,Packdetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, Packdetail.rate, Packdetail.mrp, Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno,Packdetail.orgrate Order By Packdetail.RecPos,Packdetail.taxper,Taxplan.orderby"
 
         ElseIf P_Type = 10 Then
-            sortbataches = "SELECT TAXINQTY, Quotationdetail.discountper,0 AS discountrs, Quotationdetail.AutoInc As RecPos,Quotationdetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY, Quotationdetail.discountper,0 AS discountrs, Quotationdetail.AutoInc As RecPos,Quotationdetail.Pno1 As Pno1," &
                             "Quotationdetail.Batchno As Batchno,Quotationdetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                             " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, " &
                             "Sum(Quotationdetail.Quantity) AS Qty, Sum(Quotationdetail.freequantity) AS Free, Quotationdetail.rate As Rate, Quotationdetail.mrp As Mrp, " &
@@ -207,7 +207,7 @@ Partial Module asModSaleInvoicePrint
         ElseIf P_Type = 11 Then
             ' Types 11 to 15 match the document number as a number through Val(P_Invno). The
             ' delete and insert still use the quoted text form.
-            sortbataches = "SELECT TAXINQTY, orderindetail.discountper,0 AS discountrs, orderindetail.AutoInc As RecPos,orderindetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY, orderindetail.discountper,0 AS discountrs, orderindetail.AutoInc As RecPos,orderindetail.Pno1 As Pno1," &
                             "orderindetail.Batchno As Batchno,orderindetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                             " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, " &
                             "Sum(orderindetail.Quantity) AS Qty, Sum(orderindetail.free) AS Free, orderindetail.rate As Rate, orderindetail.mrp As Mrp, " &
@@ -216,7 +216,7 @@ Partial Module asModSaleInvoicePrint
 
         ElseIf P_Type = 12 Then
             ' Mrp is selected as 0 here, so TaxOnRate 2 and 3 plans get a zero base for this type.
-            sortbataches = "SELECT TAXINQTY,0 AS discountrs, companyorderdetail.discountper, companyorderdetail.AutoInc As RecPos,companyorderdetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY,0 AS discountrs, companyorderdetail.discountper, companyorderdetail.AutoInc As RecPos,companyorderdetail.Pno1 As Pno1," &
                             "companyorderdetail.Batchno As Batchno,companyorderdetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                             " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, " &
                             "Sum(companyorderdetail.Quantity) AS Qty, Sum(companyorderdetail.free) AS Free, companyorderdetail.rate As Rate,  0  As Mrp, " &
@@ -224,7 +224,7 @@ Partial Module asModSaleInvoicePrint
                             "Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno,0 as orgrate FROM (((companyorder INNER JOIN party ON companyorder.pcode = party.pcode) INNER JOIN companyorderdetail ON companyorder.sno = companyorderdetail.sno) INNER JOIN Taxplan ON companyorderdetail.taxper = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where companyorder.sno = " & Val(P_Invno) & " GROUP BY TAXINQTY,companyorderdetail.discountper, companyorderdetail.AutoInc,companyorderdetail.Pno1,companyorderdetail.Batchno,companyorderdetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, companyorderdetail.rate,  Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By companyorderdetail.AutoInc,companyorderdetail.taxper,Taxplan.orderby"
 
         ElseIf P_Type = 13 Then
-            sortbataches = "SELECT TAXINQTY,0 AS discountrs, replaceindetail.discountper, replaceindetail.AutoInc As RecPos,replaceindetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY,0 AS discountrs, replaceindetail.discountper, replaceindetail.AutoInc As RecPos,replaceindetail.Pno1 As Pno1," &
                             "replaceindetail.Batchno As Batchno,replaceindetail.taxtype As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                             " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnFree As TaxonFree, " &
                             "Sum(replaceindetail.Quantity) AS Qty, Sum(replaceindetail.quantityfree) AS Free, replaceindetail.rate1 As Rate,  replaceindetail.Mrp, " &
@@ -232,14 +232,14 @@ Partial Module asModSaleInvoicePrint
                             "Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno,0 as orgrate FROM (((replacein INNER JOIN party ON replacein.pcode = party.pcode) INNER JOIN replaceindetail ON replacein.creditno = replaceindetail.creditno) INNER JOIN Taxplan ON replaceindetail.taxtype = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where replacein.creditno = " & Val(P_Invno) & " GROUP BY TAXINQTY,replaceindetail.discountper, replaceindetail.AutoInc,replaceindetail.Pno1,replaceindetail.Mrp,replaceindetail.Batchno,replaceindetail.taxtype,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnFree, replaceindetail.rate1,  Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By replaceindetail.AutoInc,replaceindetail.taxtype,Taxplan.orderby"
 
         ElseIf P_Type = 14 Then
-            sortbataches = "SELECT TAXINQTY,0 AS discountrs,replaceoutdetail.discountper, replaceoutdetail.AutoInc As RecPos,replaceoutdetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY,0 AS discountrs,replaceoutdetail.discountper, replaceoutdetail.AutoInc As RecPos,replaceoutdetail.Pno1 As Pno1," &
                               "replaceoutdetail.Batchno As Batchno,replaceoutdetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                               " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnfree As Taxonfree, " &
                               "Sum(replaceoutdetail.Quantity) AS Qty, Sum(replaceoutdetail.freequantity) AS Free, replaceoutdetail.rate As Rate,  replaceoutdetail.Mrp, " &
                               "Sum(replaceoutdetail.discount) AS Discount, Taxplan.[percent] As [percent], Taxplan.afterbefore As afterbefore, " &
                               "Taxplan.LessPerOnAmt As LessPerOnAmt, Taxplan.CalculateOn As CalculateOn,TaxPlan.reimbursable As reimbursable,Taxplan.taxsur As taxsur, party.bstno,0 as orgrate FROM (((replaceout INNER JOIN party ON replaceout.pcode = party.pcode) INNER JOIN replaceoutdetail ON replaceout.invno = replaceoutdetail.invno) INNER JOIN Taxplan ON replaceoutdetail.taxper = Taxplan.taxname) INNER JOIN party AS party_1 ON Taxplan.account = party_1.pcode Where replaceout.invno = " & Val(P_Invno) & " GROUP BY TAXINQTY,replaceoutdetail.discountper, replaceoutdetail.AutoInc,replaceoutdetail.Pno1,replaceoutdetail.Mrp,replaceoutdetail.Batchno,replaceoutdetail.taxper,Taxplan.Account, party_1.pname, Taxplan.orderby, Taxplan.TaxOnRate, Taxplan.TaxOnfree, replaceoutdetail.rate,  Taxplan.[percent], Taxplan.afterbefore, Taxplan.CalculateOn, Taxplan.LessPerOnAmt,TaxPlan.reimbursable,Taxplan.taxsur, party.bstno Order By replaceoutdetail.AutoInc,replaceoutdetail.taxper,Taxplan.orderby"
         ElseIf P_Type = 15 Then
-            sortbataches = "SELECT TAXINQTY,0 AS discountrs,Quotationdetail.discountper, Quotationdetail.AutoInc As RecPos,Quotationdetail.Pno1 As Pno1," &
+            taxRowsSql = "SELECT TAXINQTY,0 AS discountrs,Quotationdetail.discountper, Quotationdetail.AutoInc As RecPos,Quotationdetail.Pno1 As Pno1," &
                               "Quotationdetail.Batchno As Batchno,Quotationdetail.taxper As Taxper,Taxplan.Account As Accno, party_1.pname As Accname," &
                               " Taxplan.orderby As Slno, Taxplan.TaxOnRate As TaxOnRate, Taxplan.TaxOnfree As Taxonfree, " &
                               "Sum(Quotationdetail.Quantity) AS Qty, Sum(Quotationdetail.freequantity) AS Free, Quotationdetail.rate As Rate,  Quotationdetail.Mrp, " &
@@ -261,7 +261,7 @@ Partial Module asModSaleInvoicePrint
 
         ' A static cursor gives a real RecordCount and allows MoveFirst after the pre-scan. A
         ' forward-only cursor would break both.
-        RecorSet.Open(sortbataches, P_Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        RecorSet.Open(taxRowsSql, P_Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         If Err.Number <> 0 Then
             Dim OpenErr As Exception = Err.GetException()
             On Error GoTo 0
@@ -608,18 +608,18 @@ Partial Module asModSaleInvoicePrint
                 ' Val reads only the leading number of the account code, and the key is that
                 ' number as text. Codes with no leading digit all become key 0 and share one
                 ' total.
-                SaleaccDetail = Val(acccno)
+                AccNoKey = Val(acccno)
 
-                If SaleAcNum.Exists(SaleaccDetail) = False Then
+                If AccTotals.Exists(AccNoKey) = False Then
                     ' Each entry holds the account name, the total base and the total tax. The
                     ' name comes from the first row met for that key.
-                    SaleAcNum.Add(SaleaccDetail, New Object() {Accname, 0.0, 0.0})
+                    AccTotals.Add(AccNoKey, New Object() {Accname, 0.0, 0.0})
                 End If
 
-                ItemAmt = SaleAcNum(SaleaccDetail)
+                ItemAmt = AccTotals(AccNoKey)
                 ItemAmt(1) = CDbl(ItemAmt(1)) + Val(TaxOnRate1)
                 ItemAmt(2) = CDbl(ItemAmt(2)) + Val(Taxamt1)
-                SaleAcNum(SaleaccDetail) = ItemAmt
+                AccTotals(AccNoKey) = ItemAmt
 
                 RecorSet.MoveNext()
 
@@ -630,8 +630,8 @@ Partial Module asModSaleInvoicePrint
         Err.Clear()
         ' One row is written per account key, carrying the summed base and tax. The document
         ' number is upper-cased, the type is written as text and the account as a number.
-        For Each AccKey In SaleAcNum.Keys
-            TaxaccDetail = SaleAcNum(AccKey)
+        For Each AccKey In AccTotals.Keys
+            TaxaccDetail = AccTotals(AccKey)
             SaleAmt = TaxaccDetail(1)
             TaxAmt = TaxaccDetail(2)
 

@@ -9,7 +9,7 @@ Partial Module asModSaleInvoicePrint
     Public Function SK_InvTaxDetail_PMSR(ByRef P_Invno As Object, ByRef P_Con As ADODB.Connection, Optional ByRef P_Type As Integer = 0, Optional ByRef reverse_Chg As Short = 0) As Object
         Dim rs As ADODB.Recordset
         Dim Rs1 As ADODB.Recordset
-        Dim Invtax As Object
+        Dim SumTaxOnAmt As Object
         Dim TotTaxAmt As Double
         Dim TaxAmt As Double
 
@@ -38,7 +38,7 @@ Partial Module asModSaleInvoicePrint
 
         Dim TaxAmt1 As Double
         Dim TaxOnAmt1 As Double
-        Dim Bstno As String
+        Dim BatchNum As String
         Dim sql As String = String.Empty
         Dim InvnoSql As String
         Dim TaxAmtBfrLess As Double
@@ -241,7 +241,7 @@ Partial Module asModSaleInvoicePrint
         ' tax rows for it.
         If Num > 0 Then
             Do While Not rs.EOF
-                Code = 0 : Bstno = "" : Accname = "" : Accno = ""
+                Code = 0 : BatchNum = "" : Accname = "" : Accno = ""
                 Qty = 0 : Free = 0 : Rate = 0 : Mrp = 0 : TaxPercent = 0 : LessPerOnAmt = 0
                 DisAmt = 0
                 TaxAmt = 0
@@ -260,9 +260,9 @@ Partial Module asModSaleInvoicePrint
                 End If
 
                 If rs.Fields("Batchno").Value <> "" Then
-                    Bstno = rs.Fields("Batchno").Value
+                    BatchNum = rs.Fields("Batchno").Value
                 Else
-                    Bstno = ""
+                    BatchNum = ""
                 End If
 
                 ' Rate and MRP are read here to build the item key. They are rounded to 2
@@ -283,13 +283,13 @@ Partial Module asModSaleInvoicePrint
                 ' An item is identified by product, batch, rate and MRP together. When any of
                 ' these changes, the carried tax is cleared so one item's taxes never add to the
                 ' next item's base.
-                Temp = Code & Bstno & Rate & Mrp
+                Temp = Code & BatchNum & Rate & Mrp
 
                 If Temp <> Temp1 Then
                     TempSur = 0
                     OBtax = 0
                 End If
-                Temp1 = Code & Bstno & Rate & Mrp
+                Temp1 = Code & BatchNum & Rate & Mrp
 
                 Per1 = rs.Fields("Taxper").Value
 
@@ -445,7 +445,7 @@ Partial Module asModSaleInvoicePrint
                 End If
                 ' The new amounts are added to what earlier rows of this run already stored for
                 ' the account.
-                Invtax = Val(TaxOnAmt1) + Val(TaxOnAmt)
+                SumTaxOnAmt = Val(TaxOnAmt1) + Val(TaxOnAmt)
                 TotTaxAmt = Val(TaxAmt1) + Val(TaxAmt)
                 ' A new account row gets the document number in upper case. The account name is
                 ' written only when it is not blank.
@@ -458,7 +458,7 @@ Partial Module asModSaleInvoicePrint
                         Rs1.Fields("Accountname").Value = Accname
                     End If
                 End If
-                Rs1.Fields("TaxOnAmt").Value = Val(Invtax)
+                Rs1.Fields("TaxOnAmt").Value = Val(SumTaxOnAmt)
                 Rs1.Fields("TaxAmt").Value = Val(TotTaxAmt)
                 ' A new row is saved with Update. An existing row is saved with UpdateBatch for
                 ' the current record only.

@@ -55,7 +55,7 @@ Partial Module asModSaleInvoicePrint
         Dim TcN_CreditBalance As Double
         Dim tpcode As Integer, tmdate As Date
         Dim tmno As String
-        Dim CreditBalancePrint As String
+        Dim DrPartyBalancePrint As String
         Dim debitbalance As Double
         Dim tempdebitbalance As Double
         Dim tempcreditbalance
@@ -169,9 +169,9 @@ Partial Module asModSaleInvoicePrint
                     End If
                 End If
                 If TcN_Party_CurrentBalance < 0 Then
-                    CreditBalancePrint = Format(TcN_Party_CurrentBalance * -1, "######0.00") & " Cr."
+                    DrPartyBalancePrint = Format(TcN_Party_CurrentBalance * -1, "######0.00") & " Cr."
                 Else
-                    CreditBalancePrint = Format(TcN_Party_CurrentBalance, "#######0.00") & " Dr."
+                    DrPartyBalancePrint = Format(TcN_Party_CurrentBalance, "#######0.00") & " Dr."
                 End If
                 If Tbl_Rs1.State = 1 Then Tbl_Rs1.Close()
                 Tbl_Rs1.Open("select * from temp3", Tbl_Cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
@@ -192,7 +192,7 @@ Partial Module asModSaleInvoicePrint
                 Tbl_Rs1.Fields("curbal").Value = tempcreditbalance
                 ' This column holds the debit party's balance, not a bill serial; the report query
                 ' reads it back as DrCurBal, while curbal holds the credit party's balance.
-                Tbl_Rs1.Fields("AdjBillSno").Value = CreditBalancePrint
+                Tbl_Rs1.Fields("AdjBillSno").Value = DrPartyBalancePrint
                 Tbl_Rs1.UpdateBatch(ADODB.AffectEnum.adAffectCurrent)
             Next I
             '**********************************************
@@ -315,18 +315,18 @@ Partial Module asModSaleInvoicePrint
         Dim sqm As String
         Dim tstring As String
         Dim temparr(), i As Object
-        Dim partyPno As Object
-        Dim companyPno As Object
-        Dim productPno As Object
+        Dim partySelect As Object
+        Dim companySelect As Object
+        Dim productSelect As Object
         cn.Open(ConnectionString)
         sqm = "SELECT * FROM processing WHERE sno in (" & RG_SqlInList(Convert.ToString(sno)) & ")"
-        companyPno = "SELECT * FROM company"
+        companySelect = "SELECT * FROM company"
         ' Only parties with account type 30 are loaded.
-        partyPno = "select * from party where accounttype=30" 'TO GET THE PROCESSOR
-        productPno = "SELECT * FROM product"
+        partySelect = "select * from party where accounttype=30" 'TO GET THE PROCESSOR
+        productSelect = "SELECT * FROM product"
         ' The four queries are joined with "::" and split again so one recordset is opened per
         ' query in this order, which must match the main report's table order.
-        tstring = sqm & "::" & companyPno & "::" & partyPno & "::" & productPno
+        tstring = sqm & "::" & companySelect & "::" & partySelect & "::" & productSelect
         temparr = Split(tstring, "::")
         '''''''''''''''''''''''''''''''''''''''''''
 

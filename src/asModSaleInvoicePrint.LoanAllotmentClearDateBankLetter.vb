@@ -18,8 +18,8 @@ Partial Module asModSaleInvoicePrint
         Dim D3 As String
         Dim D6 As String
         Dim Sql As String = String.Empty
-        Dim StrSql As String = String.Empty
-        Dim StrClose As String = String.Empty
+        Dim ExportFilePath As String = String.Empty
+        Dim ExportDocName As String = String.Empty
         Dim Cnt As Integer
         Dim seqstr As String
         Dim Copies As Integer
@@ -122,14 +122,14 @@ Partial Module asModSaleInvoicePrint
             Else
                 ' The export is named from the report type and the number, e.g.
                 ' "LoanAllotment-42".
-                StrClose = "LoanAllotment" & "-" & P_Invno
-                StrSql = Sk_ExportCrystalReport(CR, P_Type, StrClose, 1)
+                ExportDocName = "LoanAllotment" & "-" & P_Invno
+                ExportFilePath = Sk_ExportCrystalReport(CR, P_Type, ExportDocName, 1)
                 ' An empty or blank path from the export means there is nothing to open, so no
                 ' file is launched.
-                If LTrim(RTrim(StrSql)) <> "" Then
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
                     ' The show value 3 is SW_SHOWMAXIMIZED, so the exported file opens in a
                     ' maximized window of its associated program.
-                    ShellExecute(Crp.Handle.ToInt32, "Open", StrSql, vbNullString, vbNullString, 3)
+                    ShellExecute(Crp.Handle.ToInt32, "Open", ExportFilePath, vbNullString, vbNullString, 3)
                 End If
             End If
             Cndb.Close()
@@ -165,8 +165,8 @@ Partial Module asModSaleInvoicePrint
         Dim D8 As String
         Dim D9 As String
         Dim Sql As String = String.Empty
-        Dim StrSql As String = String.Empty
-        Dim StrClose As String = String.Empty
+        Dim ExportFilePath As String = String.Empty
+        Dim ExportDocName As String = String.Empty
         Dim Cnt As Integer
         Dim seqstr As String
         Dim Copies As Integer
@@ -259,10 +259,10 @@ Partial Module asModSaleInvoicePrint
                 Crp.ShowDialog()
                 Crp.Close()
             Else
-                StrClose = "VoucherClearDate" & "-" & P_Invno
-                StrSql = Sk_ExportCrystalReport(CR, P_Type, StrClose, 1)
-                If LTrim(RTrim(StrSql)) <> "" Then
-                    ShellExecute(Crp.Handle.ToInt32, "Open", StrSql, vbNullString, vbNullString, 3)
+                ExportDocName = "VoucherClearDate" & "-" & P_Invno
+                ExportFilePath = Sk_ExportCrystalReport(CR, P_Type, ExportDocName, 1)
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
+                    ShellExecute(Crp.Handle.ToInt32, "Open", ExportFilePath, vbNullString, vbNullString, 3)
                 End If
             End If
             Cndb.Close()
@@ -292,8 +292,8 @@ Partial Module asModSaleInvoicePrint
         Dim D6 As String
         Dim D7 As String
         Dim Sql As String = String.Empty
-        Dim StrSql As String = String.Empty
-        Dim StrClose As String = String.Empty
+        Dim ExportFilePath As String = String.Empty
+        Dim ExportDocName As String = String.Empty
         Dim Cnt As Integer
         Dim seqstr As String
         Dim Copies As Integer
@@ -382,10 +382,10 @@ Partial Module asModSaleInvoicePrint
                 Crp.ShowDialog()
                 Crp.Close()
             Else
-                StrClose = "LetterToBank" & "-" & P_Invno
-                StrSql = Sk_ExportCrystalReport(CR, P_Type, StrClose, 1)
-                If LTrim(RTrim(StrSql)) <> "" Then
-                    ShellExecute(Crp.Handle.ToInt32, "Open", StrSql, vbNullString, vbNullString, 3)
+                ExportDocName = "LetterToBank" & "-" & P_Invno
+                ExportFilePath = Sk_ExportCrystalReport(CR, P_Type, ExportDocName, 1)
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
+                    ShellExecute(Crp.Handle.ToInt32, "Open", ExportFilePath, vbNullString, vbNullString, 3)
                 End If
             End If
             Cndb.Close()

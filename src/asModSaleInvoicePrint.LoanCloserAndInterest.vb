@@ -41,7 +41,7 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_Query13 As String = String.Empty
         Dim Sk_Query14 As String = String.Empty
         Dim Sk_Query15 As String = String.Empty
-        Dim SendtoPrinter As String
+        Dim CopyNosList As String
         Dim NoofPrints As Integer
         Dim cnt As Integer
 
@@ -49,10 +49,10 @@ Partial Module asModSaleInvoicePrint
         Dim adoRecordset As New ADODB.Recordset
         Dim Sk_SlctArr() As String
         Dim Sk_Report As String
-        Dim CRViewer As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Dim CRReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim Sk_AdoRs() As ADODB.Recordset
         Dim ObjFSO As Object
-        Dim Target As String
+        Dim TempRptFile As String
         Dim Destination As String
         Dim Sk_PgmFrm As New Sk_FrmReport
         Dim frm As Sk_FrmReport = Sk_PgmFrm
@@ -62,18 +62,18 @@ Partial Module asModSaleInvoicePrint
         If Val(NoofCopies) = 0 Then NoofCopies = 1
 
         NoofPrints = NoofCopies
-        SendtoPrinter = ""
+        CopyNosList = ""
 
         If Val(NoofPrints) > 0 Then
             For cnt = 1 To Val(NoofPrints)
-                If SendtoPrinter = "" Then
-                    SendtoPrinter = "'" & cnt & "'"
+                If CopyNosList = "" Then
+                    CopyNosList = "'" & cnt & "'"
                 Else
-                    SendtoPrinter = SendtoPrinter & ",'" & cnt & "'"
+                    CopyNosList = CopyNosList & ",'" & cnt & "'"
                 End If
             Next cnt
         Else
-            SendtoPrinter = "'1'"
+            CopyNosList = "'1'"
         End If
 
         adoConnection.Open(ConnectionString)
@@ -86,7 +86,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query6 = "Select * From Party"
         Sk_Query5 = "Select * From district"
         Sk_Query10 = "SELECT * FROM company"
-        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
+        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & CopyNosList & ")"
         Sk_Query13 = "Select * From Party"
 
 
@@ -103,55 +103,55 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
-        CRViewer.Dispose()
-        CRViewer = Nothing
-        CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        CRReport.Dispose()
+        CRReport = Nothing
+        CRReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
         Sk_Report = WArea & "\" & P_RptName
 
-        CRViewer.FileName = Sk_Report
+        CRReport.FileName = Sk_Report
 
 
         ' Template table i is bound to recordset i by position, not by name. The order of the
         ' joined queries above must match the table order in the template.
-        For i = 0 To CRViewer.Database.Tables.Count - 1
-            CRViewer.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
+        For i = 0 To CRReport.Database.Tables.Count - 1
+            CRReport.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
         Next i
 
         Dim Ctr1 As Integer
         Dim Ctr2 As Integer
 
-        If CRViewer.Subreports.Count > 0 Then
-            For Ctr1 = 0 To CRViewer.Subreports.Count - 1
-                For Ctr2 = 0 To CRViewer.Subreports.Item(Ctr1).Database.Tables.Count - 1
+        If CRReport.Subreports.Count > 0 Then
+            For Ctr1 = 0 To CRReport.Subreports.Count - 1
+                For Ctr2 = 0 To CRReport.Subreports.Item(Ctr1).Database.Tables.Count - 1
                     ' Table k of every subreport is bound to the k-th main query, not to a query
                     ' of its own. Subreport tables must therefore follow the same order as the
                     ' main report's tables.
-                    CRViewer.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
+                    CRReport.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
                 Next
             Next
         End If
 
-        CRViewer.VerifyDatabase()
-        CRViewer.Refresh()
+        CRReport.VerifyDatabase()
+        CRReport.Refresh()
         ' Paper is always A4 here, whatever P_Papersize holds.
-        CRViewer.PrintOptions.PaperSize = PaperSize.PaperA4
+        CRReport.PrintOptions.PaperSize = PaperSize.PaperA4
         Dim margins As PageMargins
         ' PageMargins is a structure, so this is a copy. Changing it has no effect until
         ' ApplyPageMargins is called.
-        margins = CRViewer.PrintOptions.PageMargins
+        margins = CRReport.PrintOptions.PageMargins
         ' The right margin is made equal to the left. Top and bottom keep the values from the
         ' template.
         margins.rightMargin = margins.leftMargin
 
-        CRViewer.PrintOptions.ApplyPageMargins(margins)
+        CRReport.PrintOptions.ApplyPageMargins(margins)
 
-        CRViewer.PrintOptions.PrinterName = PrinterNamejk
+        CRReport.PrintOptions.PrinterName = PrinterNamejk
 
         ' P_Type 0 shows the viewer. Any other value is handed to Sk_ExportCrystalReport as the
         ' export type.
         If P_Type = 0 Then
-            frm.Sk_CViewer.ReportSource = CRViewer
+            frm.Sk_CViewer.ReportSource = CRReport
             frm.Sk_CViewer.Zoom(100)
             ' ShowDialog blocks until the user closes the viewer, so the connection stays open
             ' while the report is on screen.
@@ -162,7 +162,7 @@ Partial Module asModSaleInvoicePrint
             Dim RptName As String
             ' The file name uses P_Invno as given, not the Val result.
             RptName = "LoanCloser-" & P_Invno
-            Path = Sk_ExportCrystalReport(CRViewer, P_Type, RptName, 1)
+            Path = Sk_ExportCrystalReport(CRReport, P_Type, RptName, 1)
             ' An empty path means nothing was exported, so nothing is opened.
             If LTrim(RTrim(Path)) <> "" Then
                 ' The file is opened with its associated program. 3 is SW_SHOWMAXIMIZED.
@@ -172,19 +172,19 @@ Partial Module asModSaleInvoicePrint
 
         ' The connection is closed only after viewing or exporting, because the report reads from
         ' the recordsets until then.
-        CRViewer.Close()
-        CRViewer.Dispose()
+        CRReport.Close()
+        CRReport.Dispose()
         adoConnection.Close()
 
         ' When Sk_TempReport.rpt exists, it replaces the template P_RptName.
         ' FileSystemObject.CopyFile overwrites by default, and the temporary file is then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
             ObjFSO = CreateObject("Scripting.FilesystemObject")
-            Target = WArea & "\Sk_TempReport.rpt"
+            TempRptFile = WArea & "\Sk_TempReport.rpt"
             Destination = WArea & "\" & P_RptName
 
-            Call ObjFSO.CopyFile(Target, Destination)
-            Call ObjFSO.DeleteFile(Target)
+            Call ObjFSO.CopyFile(TempRptFile, Destination)
+            Call ObjFSO.DeleteFile(TempRptFile)
         End If
         frm = Nothing
         Sk_PgmFrm.Close()
@@ -213,7 +213,7 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_Query13 As String = String.Empty
         Dim Sk_Query14 As String = String.Empty
         Dim Sk_Query15 As String = String.Empty
-        Dim SendtoPrinter As String
+        Dim CopyNosList As String
         Dim NoofPrints As Integer
         Dim cnt As Integer
 
@@ -221,10 +221,10 @@ Partial Module asModSaleInvoicePrint
         Dim adoRecordset As New ADODB.Recordset
         Dim Sk_SlctArr() As String
         Dim Sk_Report As String
-        Dim CRViewer As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Dim CRReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim Sk_AdoRs() As ADODB.Recordset
         Dim ObjFSO As Object
-        Dim Target As String
+        Dim TempRptFile As String
         Dim Destination As String
         Dim Sk_PgmFrm As New Sk_FrmReport
         Dim frm As Sk_FrmReport = Sk_PgmFrm
@@ -233,18 +233,18 @@ Partial Module asModSaleInvoicePrint
         If Val(NoofCopies) = 0 Then NoofCopies = 1
 
         NoofPrints = NoofCopies
-        SendtoPrinter = ""
+        CopyNosList = ""
 
         If Val(NoofPrints) > 0 Then
             For cnt = 1 To Val(NoofPrints)
-                If SendtoPrinter = "" Then
-                    SendtoPrinter = "'" & cnt & "'"
+                If CopyNosList = "" Then
+                    CopyNosList = "'" & cnt & "'"
                 Else
-                    SendtoPrinter = SendtoPrinter & ",'" & cnt & "'"
+                    CopyNosList = CopyNosList & ",'" & cnt & "'"
                 End If
             Next cnt
         Else
-            SendtoPrinter = "'1'"
+            CopyNosList = "'1'"
         End If
 
         adoConnection.Open(ConnectionString)
@@ -260,7 +260,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query5 = "Select * From district"
         Sk_Query10 = "Select * From Party"
         Sk_Query4 = "SELECT * FROM company"
-        Sk_Query3 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
+        Sk_Query3 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & CopyNosList & ")"
         ' These ten recordsets are bound to the template tables by position. Party appears twice,
         ' at positions six and eight.
         Sk_Query = Sk_Query14 & "::" & Sk_Query15 & "::" & Sk_Query7 & "::" & Sk_Query1 & "::" & Sk_Query9 & "::" & Sk_Query13 & "::" & Sk_Query5 & "::" & Sk_Query10 & "::" & Sk_Query4 & "::" & Sk_Query3
@@ -273,49 +273,49 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
-        CRViewer.Dispose()
-        CRViewer = Nothing
-        CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        CRReport.Dispose()
+        CRReport = Nothing
+        CRReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
         Sk_Report = WArea & "\" & P_RptName
 
-        CRViewer.FileName = Sk_Report
+        CRReport.FileName = Sk_Report
 
 
         ' Table i is bound to recordset i, so the template's table order must match the query
         ' order above.
-        For i = 0 To CRViewer.Database.Tables.Count - 1
-            CRViewer.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
+        For i = 0 To CRReport.Database.Tables.Count - 1
+            CRReport.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
         Next i
 
         Dim Ctr1 As Integer
         Dim Ctr2 As Integer
 
-        If CRViewer.Subreports.Count > 0 Then
-            For Ctr1 = 0 To CRViewer.Subreports.Count - 1
-                For Ctr2 = 0 To CRViewer.Subreports.Item(Ctr1).Database.Tables.Count - 1
+        If CRReport.Subreports.Count > 0 Then
+            For Ctr1 = 0 To CRReport.Subreports.Count - 1
+                For Ctr2 = 0 To CRReport.Subreports.Item(Ctr1).Database.Tables.Count - 1
                     ' Subreport tables take the main queries by position, in the same order as the
                     ' main report.
-                    CRViewer.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
+                    CRReport.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
                 Next
             Next
         End If
 
-        CRViewer.VerifyDatabase()
-        CRViewer.Refresh()
-        CRViewer.PrintOptions.PaperSize = PaperSize.PaperA4
+        CRReport.VerifyDatabase()
+        CRReport.Refresh()
+        CRReport.PrintOptions.PaperSize = PaperSize.PaperA4
         Dim margins As PageMargins
-        margins = CRViewer.PrintOptions.PageMargins
+        margins = CRReport.PrintOptions.PageMargins
         ' Only the right margin is changed, and it is set to the left one. ApplyPageMargins is
         ' required because this is a copy.
         margins.rightMargin = margins.leftMargin
 
-        CRViewer.PrintOptions.ApplyPageMargins(margins)
+        CRReport.PrintOptions.ApplyPageMargins(margins)
 
-        CRViewer.PrintOptions.PrinterName = PrinterNamejk
+        CRReport.PrintOptions.PrinterName = PrinterNamejk
 
         If P_Type = 0 Then
-            frm.Sk_CViewer.ReportSource = CRViewer
+            frm.Sk_CViewer.ReportSource = CRReport
             frm.Sk_CViewer.Zoom(100)
             frm.ShowDialog()
             frm.Close()
@@ -324,24 +324,24 @@ Partial Module asModSaleInvoicePrint
             Dim RptName As String
             ' P_Invno is used raw, so a list gives a name such as "LoanClub-3,4".
             RptName = "LoanClub-" & P_Invno
-            Path = Sk_ExportCrystalReport(CRViewer, P_Type, RptName, 1)
+            Path = Sk_ExportCrystalReport(CRReport, P_Type, RptName, 1)
             If LTrim(RTrim(Path)) <> "" Then
                 Call ShellExecute(frm.Handle.ToInt32, "Open", Path, vbNullString, vbNullString, 3)
             End If
         End If
 
-        CRViewer.Close()
-        CRViewer.Dispose()
+        CRReport.Close()
+        CRReport.Dispose()
         adoConnection.Close()
 
         ' The temporary template overwrites P_RptName and is then removed.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
             ObjFSO = CreateObject("Scripting.FilesystemObject")
-            Target = WArea & "\Sk_TempReport.rpt"
+            TempRptFile = WArea & "\Sk_TempReport.rpt"
             Destination = WArea & "\" & P_RptName
 
-            Call ObjFSO.CopyFile(Target, Destination)
-            Call ObjFSO.DeleteFile(Target)
+            Call ObjFSO.CopyFile(TempRptFile, Destination)
+            Call ObjFSO.DeleteFile(TempRptFile)
         End If
         frm = Nothing
         Sk_PgmFrm.Close()
@@ -370,7 +370,7 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_Query13 As String = String.Empty
         Dim Sk_Query14 As String = String.Empty
         Dim Sk_Query15 As String = String.Empty
-        Dim SendtoPrinter As String
+        Dim CopyNosList As String
         Dim NoofPrints As Integer
         Dim cnt As Integer
 
@@ -378,10 +378,10 @@ Partial Module asModSaleInvoicePrint
         Dim adoRecordset As New ADODB.Recordset
         Dim Sk_SlctArr() As String
         Dim Sk_Report As String
-        Dim CRViewer As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Dim CRReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim Sk_AdoRs() As ADODB.Recordset
         Dim ObjFSO As Object
-        Dim Target As String
+        Dim TempRptFile As String
         Dim Destination As String
         Dim Sk_PgmFrm As New Sk_FrmReport
         Dim frm As Sk_FrmReport = Sk_PgmFrm
@@ -390,18 +390,18 @@ Partial Module asModSaleInvoicePrint
         If Val(NoofCopies) = 0 Then NoofCopies = 1
 
         NoofPrints = NoofCopies
-        SendtoPrinter = ""
+        CopyNosList = ""
 
         If Val(NoofPrints) > 0 Then
             For cnt = 1 To Val(NoofPrints)
-                If SendtoPrinter = "" Then
-                    SendtoPrinter = "'" & cnt & "'"
+                If CopyNosList = "" Then
+                    CopyNosList = "'" & cnt & "'"
                 Else
-                    SendtoPrinter = SendtoPrinter & ",'" & cnt & "'"
+                    CopyNosList = CopyNosList & ",'" & cnt & "'"
                 End If
             Next cnt
         Else
-            SendtoPrinter = "'1'"
+            CopyNosList = "'1'"
         End If
 
         adoConnection.Open(ConnectionString)
@@ -416,7 +416,7 @@ Partial Module asModSaleInvoicePrint
         Sk_Query12 = "SELECT * FROM journal"
         Sk_Query11 = "SELECT * FROM journaldetail"
         Sk_Query10 = "SELECT * FROM company"
-        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & SendtoPrinter & ")"
+        Sk_Query4 = "SELECT * FROM Pcopymaster where val(Pcopyno) in (" & CopyNosList & ")"
         ' These nine recordsets are bound to the template tables by position. Reordering them
         ' changes which data each table shows.
         Sk_Query = Sk_Query14 & "::" & Sk_Query15 & "::" & Sk_Query8 & "::" & Sk_Query6 & "::" & Sk_Query5 & "::" & _
@@ -430,48 +430,48 @@ Partial Module asModSaleInvoicePrint
             Sk_AdoRs(i).Open(Sk_SlctArr(i), adoConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         Next i
 
-        CRViewer.Dispose()
-        CRViewer = Nothing
-        CRViewer = New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        CRReport.Dispose()
+        CRReport = Nothing
+        CRReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
         Sk_Report = WArea & "\" & P_RptName
 
-        CRViewer.FileName = Sk_Report
+        CRReport.FileName = Sk_Report
 
 
         ' Binding is by index, so the template must list its tables in the order of the queries
         ' above.
-        For i = 0 To CRViewer.Database.Tables.Count - 1
-            CRViewer.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
+        For i = 0 To CRReport.Database.Tables.Count - 1
+            CRReport.Database.Tables.Item(i).SetDataSource(Sk_AdoRs(i))
         Next i
 
         Dim Ctr1 As Integer
         Dim Ctr2 As Integer
 
-        If CRViewer.Subreports.Count > 0 Then
-            For Ctr1 = 0 To CRViewer.Subreports.Count - 1
-                For Ctr2 = 0 To CRViewer.Subreports.Item(Ctr1).Database.Tables.Count - 1
+        If CRReport.Subreports.Count > 0 Then
+            For Ctr1 = 0 To CRReport.Subreports.Count - 1
+                For Ctr2 = 0 To CRReport.Subreports.Item(Ctr1).Database.Tables.Count - 1
                     ' Each subreport's table k receives main recordset k.
-                    CRViewer.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
+                    CRReport.Subreports.Item(Ctr1).Database.Tables.Item(Ctr2).SetDataSource(Sk_AdoRs(Ctr2))
                 Next
             Next
         End If
 
-        CRViewer.VerifyDatabase()
-        CRViewer.Refresh()
-        CRViewer.PrintOptions.PaperSize = PaperSize.PaperA4
+        CRReport.VerifyDatabase()
+        CRReport.Refresh()
+        CRReport.PrintOptions.PaperSize = PaperSize.PaperA4
         Dim margins As PageMargins
-        margins = CRViewer.PrintOptions.PageMargins
+        margins = CRReport.PrintOptions.PageMargins
         ' The right margin is set equal to the left. The copy takes effect only through
         ' ApplyPageMargins.
         margins.rightMargin = margins.leftMargin
 
-        CRViewer.PrintOptions.ApplyPageMargins(margins)
+        CRReport.PrintOptions.ApplyPageMargins(margins)
 
-        CRViewer.PrintOptions.PrinterName = PrinterNamejk
+        CRReport.PrintOptions.PrinterName = PrinterNamejk
 
         If P_Type = 0 Then
-            frm.Sk_CViewer.ReportSource = CRViewer
+            frm.Sk_CViewer.ReportSource = CRReport
             frm.Sk_CViewer.Zoom(100)
             frm.ShowDialog()
             frm.Close()
@@ -480,24 +480,24 @@ Partial Module asModSaleInvoicePrint
             Dim RptName As String
             ' The raw P_Invno goes into the file name, commas included.
             RptName = "LoanInterestRaise-" & P_Invno
-            Path = Sk_ExportCrystalReport(CRViewer, P_Type, RptName, 1)
+            Path = Sk_ExportCrystalReport(CRReport, P_Type, RptName, 1)
             If LTrim(RTrim(Path)) <> "" Then
                 Call ShellExecute(frm.Handle.ToInt32, "Open", Path, vbNullString, vbNullString, 3)
             End If
         End If
 
-        CRViewer.Close()
-        CRViewer.Dispose()
+        CRReport.Close()
+        CRReport.Dispose()
         adoConnection.Close()
 
         ' The temporary template replaces P_RptName and is then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
             ObjFSO = CreateObject("Scripting.FilesystemObject")
-            Target = WArea & "\Sk_TempReport.rpt"
+            TempRptFile = WArea & "\Sk_TempReport.rpt"
             Destination = WArea & "\" & P_RptName
 
-            Call ObjFSO.CopyFile(Target, Destination)
-            Call ObjFSO.DeleteFile(Target)
+            Call ObjFSO.CopyFile(TempRptFile, Destination)
+            Call ObjFSO.DeleteFile(TempRptFile)
         End If
         frm = Nothing
         Sk_PgmFrm.Close()

@@ -86,15 +86,15 @@ Partial Module asModSaleInvoicePrint
         ConnectionString = TmpPath(10)
         cmdFileLocation = TmpPath(11)
         PrinterNamejk = TmpPath(12)
-        Dim quotationType As Short = 0
+        Dim mailInvoiceFlag As Short = 0
         ' A missing or non-numeric field gives 0.
-        quotationType = Val(GetOptionalCommandPart(TmpPath, 13, ""))
-        Dim waName As String = GetOptionalCommandPart(TmpPath, 14, "")
-        Dim waTemplate As String = GetOptionalCommandPart(TmpPath, 15, "")
-        ' If a mobile-number parameter lands in the name or template position, that position is
+        mailInvoiceFlag = Val(GetOptionalCommandPart(TmpPath, 13, ""))
+        Dim pdfName As String = GetOptionalCommandPart(TmpPath, 14, "")
+        Dim pdfFolder As String = GetOptionalCommandPart(TmpPath, 15, "")
+        ' If a mobile-number parameter lands in the PDF name or folder position, that position is
         ' treated as empty.
-        If WA_IsCommandMobileParam(waName) Then waName = ""
-        If WA_IsCommandMobileParam(waTemplate) Then waTemplate = ""
+        If WA_IsCommandMobileParam(pdfName) Then pdfName = ""
+        If WA_IsCommandMobileParam(pdfFolder) Then pdfFolder = ""
         Dim onePrintFlag As String = GetOptionalCommandPart(TmpPath, 16, "False")
         oneByOnePrint = False
         ' Both "True"/"False" and numbers are accepted. "1" turns one-by-one printing on, while
@@ -259,7 +259,7 @@ Partial Module asModSaleInvoicePrint
         Else
             ' Any unrecognised first field is handled as a Windows print job using "|PMS|" fields
             ' 0 to 7.
-            WindowsPrintingCustom(TmpPath(0), TmpPath(1), TmpPath(2), Val(TmpPath(3)), TmpPath(4), TmpPath(5), TmpPath(6), TmpPath(7), quotationType, waName, waTemplate)
+            WindowsPrintingCustom(TmpPath(0), TmpPath(1), TmpPath(2), Val(TmpPath(3)), TmpPath(4), TmpPath(5), TmpPath(6), TmpPath(7), mailInvoiceFlag, pdfName, pdfFolder)
         End If
         Exit Sub
 ErrLoop:

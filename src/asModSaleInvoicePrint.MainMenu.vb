@@ -12,12 +12,12 @@ Sub Main_menu(get_val As String)
     File_Flg = 0
     ConnectionString = sp(10)
     PrinterNamejk = sp(12)
-    Dim Prt_Wdth As Short = 0
-    Prt_Wdth = Val(GetOptionalCommandPart(sp, 13, ""))
-    Dim reprintedBy As String = GetOptionalCommandPart(sp, 14, "")
-    Dim reprintedPhoneNumber As String = GetOptionalCommandPart(sp, 15, "")
-    If WA_IsCommandMobileParam(reprintedBy) Then reprintedBy = ""
-    If WA_IsCommandMobileParam(reprintedPhoneNumber) Then reprintedPhoneNumber = ""
+    Dim Mail_Flag As Short = 0
+    Mail_Flag = Val(GetOptionalCommandPart(sp, 13, ""))
+    Dim Pdf_Name As String = GetOptionalCommandPart(sp, 14, "")
+    Dim Pdf_Folder As String = GetOptionalCommandPart(sp, 15, "")
+    If WA_IsCommandMobileParam(Pdf_Name) Then Pdf_Name = ""
+    If WA_IsCommandMobileParam(Pdf_Folder) Then Pdf_Folder = ""
     Dim local_conn_file As String = My.Application.Info.DirectoryPath & "\local.accdb"
     Dim connstr As String
     Dim LConn As New Connection
@@ -47,18 +47,18 @@ Sub Main_menu(get_val As String)
         Dim getval1() As String = Split(get_val, "@")
         Dim Sub_Process As String
         Dim sub_Process1 As String
-        Dim Buid_val As String
+        Dim Report_Title As String
         Dim Report_Name As String
         Sub_Process = getval1(1)
         sub_Process1 = getval1(2)
         Report_Name = getval1(3)
         ReportFromDate = getval1(4)
         ReportToDate = getval1(5)
-        Buid_val = getval1(6)
+        Report_Title = getval1(6)
         If Sub_Process = "DAYBOOK" Then
             RG_DayBookPrint(Report_Name, sub_Process1)
         ElseIf Sub_Process = "REPORT" Then
-            RG_ShowCustomPreview(Report_Name, sub_Process1, Buid_val)
+            RG_ShowCustomPreview(Report_Name, sub_Process1, Report_Title)
         ElseIf Sub_Process = "PASSBOOK" Then
             Dim passbookParts() As String = Split(sub_Process1, "#")
             RG_PassBookLedger(Report_Name, passbookParts(0), passbookParts(1), passbookParts(2))
@@ -73,17 +73,17 @@ Sub Main_menu(get_val As String)
         Dim getval1() As String = Split(get_val, "@")
         Dim Sub_Process As String
         Dim sub_Process1 As String
-        Dim sale_Wdth As Short
-        Dim Remark1 As String
-        Dim Remark2 As String
+        Dim Print_Copies As Short
+        Dim Master_Table As String
+        Dim Detail_Table As String
         Dim savePath As String
         Dim Report_Name As String
         Sub_Process = getval1(1)
         sub_Process1 = getval1(2)
         Report_Name = getval1(3)
-        sale_Wdth = Val(getval1(4))
-        Remark1 = getval1(5)
-        Remark2 = getval1(6)
+        Print_Copies = Val(getval1(4))
+        Master_Table = getval1(5)
+        Detail_Table = getval1(6)
         savePath = getval1(7)
         Dim dosconn As New Connection
         Dim stroos As String
@@ -107,19 +107,19 @@ Sub Main_menu(get_val As String)
         WArea = My.Application.Info.DirectoryPath
         WAreaAppPath = My.Application.Info.DirectoryPath
         If Sub_Process = "DISTRIBUTION" Or Sub_Process = "TRANSFEROUT" Or Sub_Process = "SAMPLE" Or Sub_Process = "PACKINGSLIP" Or Sub_Process = "QUOTATION" Then
-            InvoicePrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            InvoicePrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "PURCHASE" Or Sub_Process = "TRANSFERIN" Or Sub_Process = "CHALLAN" Then
-            PurchasePrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            PurchasePrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "MJOURNAL" Or Sub_Process = "MONEYRECEIPT" Or Sub_Process = "VOUCHER" Or Sub_Process = "JOURNAL" Then
-            MoneyPrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            MoneyPrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "CREDITNOTE" Or Sub_Process = "DEBITNOTE" Or Sub_Process = "REPLACEIN" Then
-            CreditPrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            CreditPrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "REPLACEOUT" Then
-            ReplaceOutPrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            ReplaceOutPrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "SALEORDER" Or Sub_Process = "ORDERFORM" Then
-            OrderInPrintDosGeneral203Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            OrderInPrintDosGeneral203Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "GODOWNTRANSFER" Or Sub_Process = "HOLD" Or Sub_Process = "BREAKAGE" Or Sub_Process = "SURPLUS" Or Sub_Process = "SHORTAGE" Or Sub_Process = "RELEASE" Then
-            PrintDosGeneral4444Half(sub_Process1, Report_Name, sale_Wdth, Remark1, Remark2, savePath)
+            PrintDosGeneral4444Half(sub_Process1, Report_Name, Print_Copies, Master_Table, Detail_Table, savePath)
         ElseIf Sub_Process = "SCHEMECIRCULAR" Then
             CompanySchemePrint(sub_Process1)
         End If
@@ -143,7 +143,7 @@ Sub Main_menu(get_val As String)
         Dim getval1() As String = Split(get_val, "@")
         pmsShowPrintDialog(getval1(1), sp(2))
     Else
-        WindowsPrintingCustom(sp(0), sp(1), sp(2), Val(sp(3)), sp(4), sp(5), sp(6), sp(7), Prt_Wdth, reprintedBy, reprintedPhoneNumber)
+        WindowsPrintingCustom(sp(0), sp(1), sp(2), Val(sp(3)), sp(4), sp(5), sp(6), sp(7), Mail_Flag, Pdf_Name, Pdf_Folder)
     End If
     Exit Sub 'Error handling
 PmsErr:
@@ -225,7 +225,7 @@ Sub RG_QuotationVanLoadingOnCrystal(ByRef P_RptName As String, ByRef R_Query As 
     Dim SC_Con As New Connection
     Dim rpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
     Dim rs() As Recordset
-    Dim rptsource As String, wppath As String, backpath As Object
+    Dim rptsource As String, wppath As String, TempFso As Object
     Dim ri, Count_Tbl, rj, rk As Integer
     Dim R_Query1() As String
     Dim s As New Sk_FrmReport
@@ -267,11 +267,11 @@ Sub RG_QuotationVanLoadingOnCrystal(ByRef P_RptName As String, ByRef R_Query As 
     Next
     SC_Con.Close()
     If Sk_FileExists("Sk_TempReport.rpt") Then
-        backpath = CreateObject("Scripting.FilesystemObject")
+        TempFso = CreateObject("Scripting.FilesystemObject")
         rptsource = WArea & "\Sk_TempReport.rpt"
         wppath = WArea & "\" & P_RptName
-        backpath.CopyFile(rptsource, wppath)
-        backpath.DeleteFile(rptsource)
+        TempFso.CopyFile(rptsource, wppath)
+        TempFso.DeleteFile(rptsource)
     End If
     s1 = Nothing
     s.Close()
@@ -283,7 +283,7 @@ Sub RG_VanLoad(ByRef P_RptName As String, ByRef R_Query As String)
     Dim SC_Con As New Connection
     Dim rpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
     Dim rs() As Recordset
-    Dim rptsource As String, wppath As String, backpath As Object
+    Dim rptsource As String, wppath As String, TempFso As Object
     Dim ri, Count_Tbl, rj, rk As Integer
     Dim R_Query1() As String
 
@@ -310,15 +310,15 @@ Sub RG_VanLoad(ByRef P_RptName As String, ByRef R_Query As String)
         Next
     End If
 
-    Dim Poi As New Sk_FrmReport
-    Dim Poi1 As Sk_FrmReport = Poi
+    Dim VanFrm As New Sk_FrmReport
+    Dim VanFrm1 As Sk_FrmReport = VanFrm
     rpt.VerifyDatabase()
     rpt.Refresh()
     rpt.SummaryInfo.ReportTitle = "Van Loading Report From " & Format(ReportFromDate, "dd/MM/yy") & " To " & Format(ReportToDate, "dd/MM/yy")
-    Poi1.Sk_CViewer.ReportSource = rpt
-    Poi1.Sk_CViewer.Zoom(100)
-    Poi1.ShowDialog()
-    Poi1.Close()
+    VanFrm1.Sk_CViewer.ReportSource = rpt
+    VanFrm1.Sk_CViewer.Zoom(100)
+    VanFrm1.ShowDialog()
+    VanFrm1.Close()
     rpt.Close()
     rpt.Dispose()
 
@@ -327,13 +327,13 @@ Sub RG_VanLoad(ByRef P_RptName As String, ByRef R_Query As String)
     Next
     SC_Con.Close()
     If Sk_FileExists("Sk_TempReport.rpt") Then
-        backpath = CreateObject("Scripting.FilesystemObject")
+        TempFso = CreateObject("Scripting.FilesystemObject")
         rptsource = WArea & "\Sk_TempReport.rpt"
         wppath = WArea & "\" & P_RptName
-        backpath.CopyFile(rptsource, wppath)
-        backpath.DeleteFile(rptsource)
+        TempFso.CopyFile(rptsource, wppath)
+        TempFso.DeleteFile(rptsource)
     End If
-    Poi1 = Nothing
+    VanFrm1 = Nothing
 End Sub
 
 

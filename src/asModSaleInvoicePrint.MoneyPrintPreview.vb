@@ -12,21 +12,21 @@ Partial Module asModSaleInvoicePrint
         ' Errors do not stop the function. A failing step is skipped and the next line runs
         ' anyway, so later steps can work on recordsets that never opened.
         On Error Resume Next
-        Dim Filenameis As Object
+        Dim WFso As Object
         Dim Pdfreportfilename, WDestfilename, WSourcefilename, WCrpname As String
         Dim I, Z As Integer
-        Dim WPrepTaxCal, WHere As String
+        Dim WMoneySql, WHere As String
         Dim con As ADODB.Connection
         Dim Rs, Rs1, Rs2, Rs3, Rs4, Rs5 As ADODB.Recordset
         Dim LevDate As Date
         Dim CurBal As String
         Dim Curbalamt As Double
-        Dim RanumMno() As String
+        Dim MnoArr() As String
         Dim Mno, MnoWhere As String
 
         Dim report As ReportDocument
-        Dim Moneytable, MoneyDetailtable, Accounttable, Pcopymastertable As Table
-        Dim Monetable2, MoneyDetailtable2 As Table
+        Dim Moneytable, MoneyDetailtable, DistrictTbl, PartyTbl As Table
+        Dim CompanyTbl, CopyMasterTbl As Table
         Dim Frm As New Sk_FrmReport
         Dim NewForm As Sk_FrmReport
         Dim CopyNoWhere As String
@@ -64,12 +64,12 @@ Partial Module asModSaleInvoicePrint
 
         ' Receipt numbers arrive comma-separated. Each one is quoted with any apostrophes doubled,
         ' so "12,13" becomes '12','13'. Spaces around numbers are kept inside the quotes.
-        RanumMno = Split(Mno, ",")
-        For I = LBound(RanumMno) To UBound(RanumMno)
+        MnoArr = Split(Mno, ",")
+        For I = LBound(MnoArr) To UBound(MnoArr)
             If MnoWhere = "" Then
-                MnoWhere = "'" & Replace(RanumMno(I), "'", "''") & "'"
+                MnoWhere = "'" & Replace(MnoArr(I), "'", "''") & "'"
             Else
-                MnoWhere = MnoWhere & "," & "'" & Replace(RanumMno(I), "'", "''") & "'"
+                MnoWhere = MnoWhere & "," & "'" & Replace(MnoArr(I), "'", "''") & "'"
             End If
         Next
         WHere = MnoWhere
@@ -80,17 +80,17 @@ Partial Module asModSaleInvoicePrint
         ' temp3 on invno.
         Rs.Open("delete from temp3", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Dim StNo, StDate, StGross, StAdjAmt, AdjBalance As String
-        For I = LBound(RanumMno) To UBound(RanumMno)
+        For I = LBound(MnoArr) To UBound(MnoArr)
             StNo = ""
             StDate = ""
             StGross = ""
             StAdjAmt = ""
             AdjBalance = ""
             Curbalamt = 0
-            Sk_BillAdjustmentDetail(RanumMno(I), 4, con, StNo, StDate, StGross, StAdjAmt, AdjBalance, Nothing, Nothing)
+            Sk_BillAdjustmentDetail(MnoArr(I), 4, con, StNo, StDate, StGross, StAdjAmt, AdjBalance, Nothing, Nothing)
             If Rs.State = 1 Then Rs.Close()
             Rs.Open("select top 1  mdate,pcode from moneydetail " & _
-                    "where mno = '" & Replace(RanumMno(I), "'", "''") & "'" & _
+                    "where mno = '" & Replace(MnoArr(I), "'", "''") & "'" & _
                     " and acctype='Cr'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
             ' When no Cr detail row exists, Z and LevDate keep the previous receipt's
             ' values, and Curbalamt is 0.
@@ -117,7 +117,7 @@ Partial Module asModSaleInvoicePrint
             If Rs.State = 1 Then Rs.Close()
             Rs.Open("select * from temp3", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             Rs.AddNew()
-            Rs.Fields("InvNo").Value = RanumMno(I)
+            Rs.Fields("InvNo").Value = MnoArr(I)
             Rs.Fields("AdjBillno").Value = StNo
             ' An empty adjustment date is stored as NULL rather than an empty string.
             If StDate <> "" Then
@@ -142,20 +142,20 @@ Partial Module asModSaleInvoicePrint
         ' file.
         Moneytable = report.Database.Tables(0)
         MoneyDetailtable = report.Database.Tables(1)
-        Accounttable = report.Database.Tables(2)
-        Pcopymastertable = report.Database.Tables(3)
-        Monetable2 = report.Database.Tables(4)
-        MoneyDetailtable2 = report.Database.Tables(5)
+        DistrictTbl = report.Database.Tables(2)
+        PartyTbl = report.Database.Tables(3)
+        CompanyTbl = report.Database.Tables(4)
+        CopyMasterTbl = report.Database.Tables(5)
         RG_PrepareTaxCalProductWise(WHere, 6, 0, "")
 
         If Rs.State = 1 Then Rs.Close()
-        WPrepTaxCal = "Select [Money].*,temp3.AdjBillno As AdjBillno, " & _
+        WMoneySql = "Select [Money].*,temp3.AdjBillno As AdjBillno, " & _
                        "temp3.AdjBillDate As AdjBillDate,temp3.AdjBillGross As AdjBillGross," & _
                        "temp3.AdjAmt As AdjAmt, temp3.AdjBalance As AdjBalance,temp3.curbal As CurBal," & _
                        "temp4.string1,temp4.string2,temp4.string3, temp4.string4,temp4.string5,temp4.double1,temp4.string6 as HSNCODE" & _
                        " From ([Money] LEFT JOIN temp3 on [Money].mno=temp3.invno) left join temp4 on [money].mno=temp4.invno" & _
                        " Where Ltrim(Rtrim(Mno)) in (" & WHere & ") "
-        Rs.Open(WPrepTaxCal, con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        Rs.Open(WMoneySql, con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         Rs1.Open("Select * From Moneydetail " & _
         "Where Ltrim(Rtrim(Mno)) IN (" & WHere & ")", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
@@ -170,10 +170,10 @@ Partial Module asModSaleInvoicePrint
         "Where Val(Pcopyno) In (" & CopyNoWhere & ")", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Moneytable.SetDataSource(Rs)
         MoneyDetailtable.SetDataSource(Rs1)
-        Accounttable.SetDataSource(Rs2)
-        Pcopymastertable.SetDataSource(Rs3)
-        Monetable2.SetDataSource(Rs4)
-        MoneyDetailtable2.SetDataSource(Rs5)
+        DistrictTbl.SetDataSource(Rs2)
+        PartyTbl.SetDataSource(Rs3)
+        CompanyTbl.SetDataSource(Rs4)
+        CopyMasterTbl.SetDataSource(Rs5)
         report.VerifyDatabase()
         report.Refresh()
         report.PrintOptions.PaperSize = P_Papersize
@@ -254,11 +254,11 @@ SkipPrint:
         ' A leftover Sk_TempReport.rpt in WArea replaces the named report file and is then
         ' deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            Filenameis = CreateObject("Scripting.FilesystemObject")
+            WFso = CreateObject("Scripting.FilesystemObject")
             WSourcefilename = WArea & "\Sk_TempReport.rpt"
             WDestfilename = WArea & "\" & P_RptName
-            Filenameis.CopyFile(WSourcefilename, WDestfilename)
-            Filenameis.DeleteFile(WSourcefilename)
+            WFso.CopyFile(WSourcefilename, WDestfilename)
+            WFso.DeleteFile(WSourcefilename)
         End If
 SkipClose:
         NewForm = Nothing

@@ -13,20 +13,20 @@ Partial Module asModSaleInvoicePrint
         ' On Error Resume Next makes every failing statement fall through to the next line. A
         ' failed open or query leaves earlier values in place, and no message is shown.
         On Error Resume Next
-        Dim FilePath As String = String.Empty
-        Dim FileErase As String = String.Empty
-        Dim PrintFooter As String = String.Empty
-        Dim PrintFooter1 As String = String.Empty
-        Dim PrintFooter2 As String = String.Empty
-        Dim PrintFooter3 As String = String.Empty
-        Dim PrintFooter4 As String = String.Empty
-        Dim ProdSizeData1 As String = String.Empty
-        Dim ProdSizeData2 As String = String.Empty
-        Dim ProdSizeData3 As String = String.Empty
-        Dim mainsizedatano As String = String.Empty
-        Dim detailsizedatano As String = String.Empty
+        Dim DtlCountSql As String = String.Empty
+        Dim RetCountSql As String = String.Empty
+        Dim PackVarietySql As String = String.Empty
+        Dim PackReturnSql As String = String.Empty
+        Dim PackDoctorSql As String = String.Empty
+        Dim PackUnitSql As String = String.Empty
+        Dim PackReturnTable As String = String.Empty
+        Dim PackPartySql As String = String.Empty
+        Dim PackProductSql As String = String.Empty
+        Dim PackStockSql As String = String.Empty
+        Dim PackCompanySql As String = String.Empty
+        Dim PackCopyMasterSql As String = String.Empty
         Dim excutequery As String = String.Empty
-        Dim TotalOnAmt As String, TaxOnAmtList As String, TotaltAxAmt As String, TaxAmt As String, Taxonamt As String, taxgroup As String, Totaltax As Double, TotalTaxOnAmt As Double, reccount As Integer, TaxInARow As String
+        Dim TaxAccNameList As String, TaxOnAmtList As String, RowTaxOnAmt As String, TaxAmt As String, TaxAccName As String, taxgroup As String, Totaltax As Double, TotalTaxOnAmt As Double, reccount As Integer, TaxInARow As String
         Dim i As Integer
         Dim querystr As String, newwhc As String, whc As String
         Dim Invdate As Date
@@ -66,18 +66,18 @@ Partial Module asModSaleInvoicePrint
         ' Invoice numbers arrive comma separated. Each one has its quotes doubled and is wrapped
         ' in quotes for the IN (...) filters. For example, A1,B'2 becomes 'A1','B''2'.
         Dim tempString() As String = Split(originalString, ",")
-        Dim newwhclistForCopies As String
+        Dim QuotedInvNos As String
         Dim i1 As Integer
         For i1 = LBound(tempString) To UBound(tempString)
-            If newwhclistForCopies = "" Then
-                newwhclistForCopies = "'" & Replace(tempString(i1), "'", "''") & "'"
+            If QuotedInvNos = "" Then
+                QuotedInvNos = "'" & Replace(tempString(i1), "'", "''") & "'"
             Else
-                newwhclistForCopies = newwhclistForCopies & "," & "'" & Replace(tempString(i1), "'", "''") & "'"
+                QuotedInvNos = QuotedInvNos & "," & "'" & Replace(tempString(i1), "'", "''") & "'"
             End If
         Next
 
         ' P_Invno is ByRef, so the caller also receives the quoted list from here on.
-        P_Invno = newwhclistForCopies
+        P_Invno = QuotedInvNos
         'Copy condition End
         ADOcn = New ADODB.Connection
         Rs = New ADODB.Recordset
@@ -121,7 +121,7 @@ Partial Module asModSaleInvoicePrint
             If Rs.State = 1 Then Rs.Close()
             Rs.Open("Select * From Invtaxdetail Where Invno = '" & Replace(tempString(i1), "'", "''") & "' And Val(Type) = '" & taxgroup & "'", ADOcn, 3, -1)
             reccount = Rs.RecordCount
-            TotalOnAmt = ""
+            TaxAccNameList = ""
             TaxOnAmtList = ""
             TaxInARow = ""
             TotalTaxOnAmt = 0
@@ -129,21 +129,21 @@ Partial Module asModSaleInvoicePrint
             While Not Rs.EOF
                 ' A blank account name shows as "BLANK", and blank amounts show as "0.00". This
                 ' keeps the three lists the same length.
-                If Not ((Rs.Fields("Accountname").Value).ToString = "") Then Taxonamt = (Rs.Fields("Accountname").Value) Else Taxonamt = "BLANK"
-                If Not ((Rs.Fields("TaxOnAmt").Value).ToString = "") Then TotaltAxAmt = Format(Rs.Fields("TaxOnAmt").Value, "########0.00") Else TotaltAxAmt = "0.00"
+                If Not ((Rs.Fields("Accountname").Value).ToString = "") Then TaxAccName = (Rs.Fields("Accountname").Value) Else TaxAccName = "BLANK"
+                If Not ((Rs.Fields("TaxOnAmt").Value).ToString = "") Then RowTaxOnAmt = Format(Rs.Fields("TaxOnAmt").Value, "########0.00") Else RowTaxOnAmt = "0.00"
                 If Not ((Rs.Fields("TaxAmt").Value).ToString = "") Then TaxAmt = Format(Rs.Fields("TaxAmt").Value, "########0.00") Else TaxAmt = "0.00"
 
                 ' The three lists are joined with vbCr so that a single report field prints one
                 ' tax line per row. Item n of each list belongs to the same Invtaxdetail row.
-                If TotalOnAmt = "" Then
-                    TotalOnAmt = Taxonamt
+                If TaxAccNameList = "" Then
+                    TaxAccNameList = TaxAccName
                 Else
-                    TotalOnAmt = TotalOnAmt & vbCr & Taxonamt
+                    TaxAccNameList = TaxAccNameList & vbCr & TaxAccName
                 End If
                 If TaxOnAmtList = "" Then
-                    TaxOnAmtList = TotaltAxAmt
+                    TaxOnAmtList = RowTaxOnAmt
                 Else
-                    TaxOnAmtList = TaxOnAmtList & vbCr & TotaltAxAmt
+                    TaxOnAmtList = TaxOnAmtList & vbCr & RowTaxOnAmt
                 End If
                 If TaxInARow = "" Then
                     TaxInARow = TaxAmt
@@ -153,7 +153,7 @@ Partial Module asModSaleInvoicePrint
 
                 ' Running totals across the tax rows. For example, rows 100.00/18.00 and
                 ' 200.00/10.00 give 300 and 28.
-                TotalTaxOnAmt = Val(TotalTaxOnAmt) + Val(TotaltAxAmt)
+                TotalTaxOnAmt = Val(TotalTaxOnAmt) + Val(RowTaxOnAmt)
                 Totaltax = Val(Totaltax) + Val(TaxAmt)
                 Rs.MoveNext()
             End While
@@ -161,7 +161,7 @@ Partial Module asModSaleInvoicePrint
             Rs.Open("select * from temp3", ADOcn, 3, 3)
             Rs.AddNew()
             Rs.Fields("InvNo").Value = tempString(i1)
-            Rs.Fields("AccName").Value = TotalOnAmt
+            Rs.Fields("AccName").Value = TaxAccNameList
             Rs.Fields("AccOnAmt").Value = TaxOnAmtList
             Rs.Fields("AccTax").Value = TaxInARow
             ' The format keeps at least two decimals and at most four. For example, 28 becomes
@@ -183,7 +183,7 @@ Partial Module asModSaleInvoicePrint
         ' groups: UV for QFR 'Q' or empty, FUV for 'F' and RUV for 'R'. Each branch zero-fills the
         ' other two groups. UNION ALL followed by SUM per invoice, product, batch and position
         ' then merges them into one row.
-        PrintFooter = "SELECT   invno, pno1, batchno, productPos,ENTTYPE, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, " & _
+        PackVarietySql = "SELECT   invno, pno1, batchno, productPos,ENTTYPE, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, " & _
         "SUM(A4) AS UV5, SUM(A5) AS UV6, SUM(A6) AS UV7, SUM(A7)" & _
         "AS UV8, SUM(A8) AS UV9, SUM(A9) AS UV10, SUM(A10) AS UV11, SUM(A11) " & _
         "AS UV12, SUM(A12) AS UV13, SUM(A13) AS UV14, SUM(A14) AS UV15, SUM(B) " & _
@@ -231,49 +231,49 @@ Partial Module asModSaleInvoicePrint
         " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " & _
         " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, " & _
         "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
-        "FROM ((((" & P_Dtable & " LEFT JOIN (" & PrintFooter & ") AS AA ON (packdetail.productPos=AA.productPos) " & _
+        "FROM ((((" & P_Dtable & " LEFT JOIN (" & PackVarietySql & ") AS AA ON (packdetail.productPos=AA.productPos) " & _
         " AND (packdetail.batchno=AA.batchno) AND (packdetail.pno1=AA.pno1) AND (packdetail.INVNO=AA.INVNO)) LEFT JOIN taxplan ON " & P_Dtable & ".taxper = taxplan.taxname) " & _
         " LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount " & _
         " = party_1.pcode ) LEFT JOIN temp4 ON (packdetail.invno = temp4.InvNo) AND (packdetail.pno1 = temp4.double2) AND (packdetail.batchno = temp4.string4) " & _
         " and (packdetail.recpos = temp4.double3) Where " & P_Dtable & ".invno IN( " & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1) = (1)"
 
         'Master Qry
-        ProdSizeData1 = "Select * From Party"
-        ProdSizeData2 = "Select * From Product"
-        ProdSizeData3 = "Select * From Stock"
-        mainsizedatano = "Select * From Company"
-        detailsizedatano = "Select * From Pcopymaster Where Val(Pcopyno) In (" & strCopyNo & ")"
+        PackPartySql = "Select * From Party"
+        PackProductSql = "Select * From Product"
+        PackStockSql = "Select * From Stock"
+        PackCompanySql = "Select * From Company"
+        PackCopyMasterSql = "Select * From Pcopymaster Where Val(Pcopyno) In (" & strCopyNo & ")"
 
         whc = "Select * From Sizedata Where recordof = '" & newwhc & "'"
-        PrintFooter3 = "Select * From Unit"
+        PackUnitSql = "Select * From Unit"
         ' Chooses the return-detail table that matches the master table. Any other master table
-        ' name leaves PrintFooter4 empty.
-        If LTrim(RTrim(UCase(P_MTable))) = "SALE" Then PrintFooter4 = "Salesreturndetail"
-        If LTrim(RTrim(UCase(P_MTable))) = "PACK" Then PrintFooter4 = "Packreturndetail"
-        If LTrim(RTrim(UCase(P_MTable))) = "TRANSFEROUT" Then PrintFooter4 = "Toutreturndetail"
-        If LTrim(RTrim(UCase(P_MTable))) = "TRANSFERIN" Then PrintFooter4 = "Tinreturndetail"
-        If LTrim(RTrim(UCase(P_MTable))) = "PURCHASE" Then PrintFooter4 = "Purreturndetail"
+        ' name leaves PackReturnTable empty.
+        If LTrim(RTrim(UCase(P_MTable))) = "SALE" Then PackReturnTable = "Salesreturndetail"
+        If LTrim(RTrim(UCase(P_MTable))) = "PACK" Then PackReturnTable = "Packreturndetail"
+        If LTrim(RTrim(UCase(P_MTable))) = "TRANSFEROUT" Then PackReturnTable = "Toutreturndetail"
+        If LTrim(RTrim(UCase(P_MTable))) = "TRANSFERIN" Then PackReturnTable = "Tinreturndetail"
+        If LTrim(RTrim(UCase(P_MTable))) = "PURCHASE" Then PackReturnTable = "Purreturndetail"
         'Return Qry
-        PrintFooter1 = "SELECT " & PrintFooter4 & ".*, taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname, party.pname AS Taxaccountname, party_1.pname AS Postingaccountname FROM " & _
-        "" & PrintFooter4 & " LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & _
-        "" & PrintFooter4 & ".taxtype = taxplan.taxname" & " Where " & PrintFooter4 & ".Creditno IN( " & P_Invno & ")"
+        PackReturnSql = "SELECT " & PackReturnTable & ".*, taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname, party.pname AS Taxaccountname, party_1.pname AS Postingaccountname FROM " & _
+        "" & PackReturnTable & " LEFT JOIN ((taxplan LEFT JOIN party ON taxplan.account = party.pcode) LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & _
+        "" & PackReturnTable & ".taxtype = taxplan.taxname" & " Where " & PackReturnTable & ".Creditno IN( " & P_Invno & ")"
 
         'Print Footer
-        PrintFooter2 = "Select * From Doctor"
+        PackDoctorSql = "Select * From Doctor"
         ' The queries are joined with "::" and split again below. Their order (main, detail,
         ' party, product, stock, company, copy master, sizedata, unit, returns, doctor) must match
         ' the order of the tables in the report. Inserting or removing a query shifts every
         ' binding after it.
-        excutequery = querystr & "::" & excutequery & "::" & ProdSizeData1 & "::" & ProdSizeData2 & "::" & ProdSizeData3 & "::" & mainsizedatano & "::" & detailsizedatano & "::" & whc & "::" & PrintFooter3 & "::" & PrintFooter1 & "::" & PrintFooter2
+        excutequery = querystr & "::" & excutequery & "::" & PackPartySql & "::" & PackProductSql & "::" & PackStockSql & "::" & PackCompanySql & "::" & PackCopyMasterSql & "::" & whc & "::" & PackUnitSql & "::" & PackReturnSql & "::" & PackDoctorSql
 
-        FilePath = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno IN (" & P_Invno & ")"
-        FileErase = "Select Count(" & PrintFooter4 & ".Pno1) From " & PrintFooter4 & " Where " & PrintFooter4 & ".Pno1 = Product.Pno1 And " & PrintFooter4 & ".Creditno IN (" & P_Invno & ")"
+        DtlCountSql = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno IN (" & P_Invno & ")"
+        RetCountSql = "Select Count(" & PackReturnTable & ".Pno1) From " & PackReturnTable & " Where " & PackReturnTable & ".Pno1 = Product.Pno1 And " & PackReturnTable & ".Creditno IN (" & P_Invno & ")"
         ' Step one clears compdetail for products that appear in these invoices or their returns.
         ' Without it, the next statement would append to text left over from earlier prints.
-        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & FilePath & ")<>null,(" & FilePath & "),0) > (0) Or iif((" & FileErase & ")<>null,(" & FileErase & "),0) > (0)", ADOcn, 2, 2, -1)
+        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & DtlCountSql & ")<>null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ")<>null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
         ' Step two rebuilds compdetail as the component names joined with " + ". For example,
         ' components A and B give "A + B".
-        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & FilePath & ")<>null,(" & FilePath & "),0) > (0) Or iif((" & FileErase & ")<>null,(" & FileErase & "),0) > (0)", ADOcn, 2, 2, -1)
+        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DtlCountSql & ")<>null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ")<>null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
 
         'Create Recordset to get data from Database.
         Dim DelStr() As String, counter2 As Integer

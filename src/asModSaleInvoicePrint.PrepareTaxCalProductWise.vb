@@ -9,16 +9,16 @@ Partial Module asModSaleInvoicePrint
         Dim PSaletaxrs As Double
         Dim SURCAL As Double, PSaletax As Double, exicisaccount As Integer, SALERATE As Double
         Dim iscalcli As Double, TCALCULATE As Double
-        Dim invnop As String, Combinedinvno As String
+        Dim invnop As String, advMno As String
         Dim flagsno As String, s As String = String.Empty, CALINFREE As Boolean
         Dim pno1 As Integer, batchno As String, Amountt As Double, Taxonrate As Integer
-        Dim unitopname As String, surNON As Double, salertastkalc As Double, camnttax As Double
+        Dim advProdName As String, surNON As Double, salertastkalc As Double, camnttax As Double
         Dim CADISRS As Double
         '********************
         Dim douTaxAMT, douTaxPercent, douAmount As Double
-        Dim orgmrp As Double, strrecordchk As String
-        Dim RecPos As Integer
-        Dim stpaper, stcgst, stsgst, stigst, stslicingcharg As String
+        Dim orgmrp As Double, advStateName As String
+        Dim advPno1 As Integer
+        Dim stvat, stcgst, stsgst, stigst, stslicingcharg As String
         Dim sthsn, stprodtaxaption As String
         Dim dotxrs, dounittaxamt, douothchrg, douHSNDis, dopacking As Double
         Dim TaxOnRateRS, douTaxOnRate As Double
@@ -34,7 +34,7 @@ Partial Module asModSaleInvoicePrint
         dotxrs = 0
         TOTSELTAX = 0
         CessTotal = 0
-        stpaper = ""
+        stvat = ""
         stcgst = ""
         stsgst = ""
         stigst = ""
@@ -94,19 +94,19 @@ Partial Module asModSaleInvoicePrint
                 If Mno <> flagsno Then
 
                     If cnt > 1 Then
-                        conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
-                        stpaper = "" : stcgst = "" : stsgst = ""
+                        conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(advMno, "'", "''") & "','" & Replace(stvat, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(advProdName, "'", "''") & "','" & Replace(advStateName, "'", "''") & "'," & tax1 & "," & advPno1 & ",'" & Replace(sthsn, "'", "''") & "')")
+                        stvat = "" : stcgst = "" : stsgst = ""
                     End If
                 End If
                 tax1 = RS_temp4.Fields("OnAmount").Value
                 Tax = RS_temp4.Fields("TaxAmount").Value
-                unitopname = RS_temp4.Fields("product").Value
-                Combinedinvno = RS_temp4.Fields("mno").Value
-                strrecordchk = RS_temp4.Fields("StateName").Value
-                RecPos = RS_temp4.Fields("pno1").Value
+                advProdName = RS_temp4.Fields("product").Value
+                advMno = RS_temp4.Fields("mno").Value
+                advStateName = RS_temp4.Fields("StateName").Value
+                advPno1 = RS_temp4.Fields("pno1").Value
                 sthsn = RS_temp4.Fields("hsn").Value
                 If RS_temp4.Fields("GSTTYPE").Value = 0 Then
-                    stpaper = tax1 & "|PMS|" & Tax & "|PMS|" & RS_temp4.Fields("TaxPercent").Value & "|PMS|" & RS_temp4.Fields("pname").Value & "|PMS|" & RS_temp4.Fields("StructureName").Value
+                    stvat = tax1 & "|PMS|" & Tax & "|PMS|" & RS_temp4.Fields("TaxPercent").Value & "|PMS|" & RS_temp4.Fields("pname").Value & "|PMS|" & RS_temp4.Fields("StructureName").Value
                 ElseIf RS_temp4.Fields("GSTTYPE").Value = 1 Then
                     stcgst = tax1 & "|PMS|" & Tax & "|PMS|" & RS_temp4.Fields("TaxPercent").Value & "|PMS|" & RS_temp4.Fields("pname").Value & "|PMS|" & RS_temp4.Fields("StructureName").Value
                 ElseIf RS_temp4.Fields("GSTTYPE").Value = 2 Then
@@ -120,7 +120,7 @@ Partial Module asModSaleInvoicePrint
             End While
 
             If cnt > 0 Then
-                conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(Combinedinvno, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(unitopname, "'", "''") & "','" & Replace(strrecordchk, "'", "''") & "'," & tax1 & "," & RecPos & ",'" & Replace(sthsn, "'", "''") & "')")
+                conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2,string6) values('" & Replace(advMno, "'", "''") & "','" & Replace(stvat, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(advProdName, "'", "''") & "','" & Replace(advStateName, "'", "''") & "'," & tax1 & "," & advPno1 & ",'" & Replace(sthsn, "'", "''") & "')")
             End If
             conn.Close()
             Exit Sub
@@ -156,7 +156,7 @@ Partial Module asModSaleInvoicePrint
         clsRs.Open("select taxplan.*,taxplanstructure.GSTTYPE  from taxplan left join taxplanstructure on taxplan.account=taxplanstructure.AccountNo  order by orderby", conn, 3, 1) '************************
 
         While RS_temp4.EOF = False
-            stpaper = ""
+            stvat = ""
             stcgst = ""
             stsgst = ""
             stigst = ""
@@ -363,7 +363,7 @@ Partial Module asModSaleInvoicePrint
                     douTaxAMT = 0
                     douTaxAMT = RG_DecimalUpto_NEW(TaxAmount, intDecimal)
                     If Val(clsRs.Fields("GSTTYPE").Value.ToString) = 0 Then
-                        stpaper = TaxOnRateRS & "|PMS|" & douTaxAMT & "|PMS|" & clsRs.Fields("percent").Value
+                        stvat = TaxOnRateRS & "|PMS|" & douTaxAMT & "|PMS|" & clsRs.Fields("percent").Value
                     ElseIf Val(clsRs.Fields("GSTTYPE").Value.ToString) = 1 Then
                         stcgst = TaxOnRateRS & "|PMS|" & douTaxAMT & "|PMS|" & clsRs.Fields("percent").Value
                     ElseIf Val(clsRs.Fields("GSTTYPE").Value.ToString) = 2 Then
@@ -383,7 +383,7 @@ Partial Module asModSaleInvoicePrint
             pno1 = RS_temp4.Fields("pno1").Value
             batchno = RS_temp4.Fields("batchno").Value
             invnop = RS_temp4.Fields("invno").Value
-            conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,double1,double2,double3,string5,string6) values('" & Replace(invnop, "'", "''") & "','" & Replace(stpaper, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(batchno, "'", "''") & "'," & TaxOnRateRS & "," & pno1 & "," & RS_temp4.Fields("recpos").Value & ",'" & Replace(stigst, "'", "''") & "','" & Replace(stslicingcharg, "'", "''") & "')")
+            conn.Execute("insert into temp4(InvNo,string1,string2,string3,string4,double1,double2,double3,string5,string6) values('" & Replace(invnop, "'", "''") & "','" & Replace(stvat, "'", "''") & "','" & Replace(stcgst, "'", "''") & "','" & Replace(stsgst, "'", "''") & "','" & Replace(batchno, "'", "''") & "'," & TaxOnRateRS & "," & pno1 & "," & RS_temp4.Fields("recpos").Value & ",'" & Replace(stigst, "'", "''") & "','" & Replace(stslicingcharg, "'", "''") & "')")
             RS_temp4.MoveNext()
         End While
         conn.Close()

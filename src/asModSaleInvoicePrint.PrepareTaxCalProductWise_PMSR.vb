@@ -59,13 +59,13 @@ Partial Module asModSaleInvoicePrint
             End If
             rst.Open(discStr, con, 3, -1)
             Dim noRecds As Integer = 0, onAmt As Double = 0, taxAmt As Double = 0
-            Dim prodct As String, mnorec As String, stateRec As String, taxPlnStrt As Integer
+            Dim prodct As String, mnorec As String, stateRec As String, pnoRec As Integer
             Dim act As String, prevmno As String
             While rst.EOF = False
                 act = rst.Fields("mno").Value
                 If act <> prevmno Then
                     If noRecds > 0 Then
-                        con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & taxPlnStrt & ")")
+                        con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & pnoRec & ")")
                     End If
                     ssgst = "" : CSS = "" : ssgst2 = ""
                 End If
@@ -74,7 +74,7 @@ Partial Module asModSaleInvoicePrint
                 prodct = rst.Fields("product").Value
                 mnorec = rst.Fields("mno").Value
                 stateRec = rst.Fields("StateName").Value
-                taxPlnStrt = rst.Fields("pno1").Value
+                pnoRec = rst.Fields("pno1").Value
                 If Val(rst.Fields("GSTTYPE").Value.ToString) = 0 Then
                     ssgst = onAmt & "|PMS|" & taxAmt & "|PMS|" & rst.Fields("TaxPercent").Value & "|PMS|" & rst.Fields("pname").Value & "|PMS|" & rst.Fields("StructureName").Value
                 ElseIf Val(rst.Fields("GSTTYPE").Value.ToString) = 1 Then
@@ -87,7 +87,7 @@ Partial Module asModSaleInvoicePrint
                 rst.MoveNext()
             End While
             If noRecds > 0 Then
-                con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & taxPlnStrt & ")")
+                con.Execute("insert into temp4(InvNo,string1,string2,string3,string4,string5,double1,double2) values(" & "'" & Replace(mnorec, "'", "''") & "','" & Replace(ssgst, "'", "''") & "','" & Replace(CSS, "'", "''") & "','" & Replace(ssgst2, "'", "''") & "','" & Replace(prodct, "'", "''") & "','" & Replace(stateRec, "'", "''") & "'," & onAmt & "," & pnoRec & ")")
             End If
             rst.Close()
             con.Close()

@@ -31,10 +31,10 @@ Partial Module asModSaleInvoicePrint
         Dim pPath As String = String.Empty
         Dim sqlTempRecNo As String = String.Empty
         Dim I As Integer
-        Dim cnnmoney As ADODB.Connection
+        Dim cnnPrescription As ADODB.Connection
 
-        cnnmoney = New ADODB.Connection
-        cnnmoney.Open(ConnectionString)
+        cnnPrescription = New ADODB.Connection
+        cnnPrescription.Open(ConnectionString)
 
         Dim objReportDoc As New ReportDocument
         Dim sourceDir As String
@@ -51,13 +51,13 @@ Partial Module asModSaleInvoicePrint
         ' Temp4 is emptied first because the layout reads it unfiltered (SqlTemp4). It must then
         ' hold only this prescription's row.
         With RsPrescriptionDiagnosisDetail
-            .Open("delete * from Temp4", cnnmoney, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            .Open("delete * from Temp4", cnnPrescription, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         End With
 
         RsPrescriptionDiagnosisDetail = New ADODB.Recordset
         SqlPrescriptionDiagnosisDetail = "SELECT * FROM prescriptionDiagnosisDetail WHERE SNO='" & Replace(P_Invno, "'", "''") & "'"
         With RsPrescriptionDiagnosisDetail
-            .Open(SqlPrescriptionDiagnosisDetail, cnnmoney, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            .Open(SqlPrescriptionDiagnosisDetail, cnnPrescription, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             If .RecordCount > 0 Then
                 .MoveFirst()
             End If
@@ -86,7 +86,7 @@ Partial Module asModSaleInvoicePrint
         With NewRsTemp
             ' TOP 1 opens Temp4 only to get an updatable recordset for AddNew. The pessimistic
             ' lock allows the write.
-            .Open("SELECT TOP 1 * FROM TEMP4", cnnmoney, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
+            .Open("SELECT TOP 1 * FROM TEMP4", cnnPrescription, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
             .AddNew()
             .Fields("sno").Value = P_Invno
             .Fields("TempField").Value = tDiagnosisName
@@ -100,7 +100,7 @@ Partial Module asModSaleInvoicePrint
         ' Finds money vouchers adjusted against this prescription, matching totype
         ' case-insensitively. Only the first matching row is used below.
         sqlTempRecNo = "select [money].mdate,adjustvalue.* from [money] inner join adjustvalue on [money].mno=adjustvalue.fromno where tono='" & Replace(P_Invno, "'", "''") & "' and UCASE(totype)='PRESCRIPTION'"
-        rstCmAdjSaleInv.Open(sqlTempRecNo, cnnmoney, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        rstCmAdjSaleInv.Open(sqlTempRecNo, cnnPrescription, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         Dim CMNo As String = ""
         Dim CMDate As String = ""
@@ -135,7 +135,7 @@ Partial Module asModSaleInvoicePrint
         Dim pMargin As CrystalDecisions.Shared.PageMargins
         For I = 0 To UBound(arr)
             objRecordSet(I) = New ADODB.Recordset
-            objRecordSet(I).Open(arr(I), cnnmoney, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            objRecordSet(I).Open(arr(I), cnnPrescription, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         Next I
 
         ' An empty name falls back to the default prescription layout.
@@ -203,7 +203,7 @@ Partial Module asModSaleInvoicePrint
         RsPrescriptionDiagnosisDetail.Close()
         NewRsTemp.Close()
         rstCmAdjSaleInv.Close()
-        cnnmoney.Close()
+        cnnPrescription.Close()
 
         ' When Sk_TempReport.rpt is present, it is copied over the named layout in WArea and then
         ' deleted.
@@ -237,10 +237,10 @@ Partial Module asModSaleInvoicePrint
         Dim Frm As New Sk_FrmReport
         Dim F As Sk_FrmReport = Frm
         With F
-            Dim cnnSaleInvoice As ADODB.Connection
-            Dim rstSaleInvoice As ADODB.Recordset
-            Dim rstDeclaration As ADODB.Recordset
-            Dim rsampdis As ADODB.Recordset
+            Dim cnnMjournal As ADODB.Connection
+            Dim rstMjournal As ADODB.Recordset
+            Dim rstMjournalDetail As ADODB.Recordset
+            Dim rstVchtype As ADODB.Recordset
             Dim rstParty As ADODB.Recordset
             Dim rstCompany As ADODB.Recordset
             Dim rstPcopymaster As ADODB.Recordset
@@ -253,36 +253,36 @@ Partial Module asModSaleInvoicePrint
             Dim pTable5 As CrystalDecisions.CrystalReports.Engine.Table
             Dim obj As Object
             Dim Nocopy As Integer
-            Dim InStr As String
+            Dim PcopyList As String
 
             Nocopy = NoofCopies
-            InStr = ""
+            PcopyList = ""
 
             ' Builds the copy-number list for Pcopymaster. NoofCopies 3 gives "'1','2','3'", and
             ' zero or less gives "'1'".
             If Val(Nocopy) > 0 Then
                 I = 1
                 Do Until Val(I) > Val(Nocopy)
-                    If InStr = "" Then
-                        InStr = "'" & I & "'"
+                    If PcopyList = "" Then
+                        PcopyList = "'" & I & "'"
                     Else
-                        InStr = InStr & "," & "'" & I & "'"
+                        PcopyList = PcopyList & "," & "'" & I & "'"
                     End If
                     I = I + 1
                 Loop
             Else
-                InStr = "'1'"
+                PcopyList = "'1'"
             End If
 
-            cnnSaleInvoice = New ADODB.Connection
-            rstSaleInvoice = New ADODB.Recordset
-            rstDeclaration = New ADODB.Recordset
-            rsampdis = New ADODB.Recordset
+            cnnMjournal = New ADODB.Connection
+            rstMjournal = New ADODB.Recordset
+            rstMjournalDetail = New ADODB.Recordset
+            rstVchtype = New ADODB.Recordset
             rstParty = New ADODB.Recordset
             rstCompany = New ADODB.Recordset
             rstPcopymaster = New ADODB.Recordset
 
-            cnnSaleInvoice.Open(ConnectionString)
+            cnnMjournal.Open(ConnectionString)
             .Text = "Print Preview"
 
             rptApp = Nothing
@@ -307,16 +307,16 @@ Partial Module asModSaleInvoicePrint
             RG_PrepareTaxCalProductWise(SNo, 777, 0, "")
 
             ' Both sides are trimmed, so padded voucher numbers still match.
-            rstSaleInvoice.Open("Select Mjournal.*,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1 ,temp4.string6 as HSNCODE From Mjournal left join temp4 on Mjournal.mno=temp4.invno Where Ltrim(Rtrim(Mno)) = '" & Replace(LTrim(RTrim(P_Mno)), "'", "''") & "'", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rstDeclaration.Open("Select * From  Mjournaldetail Where Ltrim(Rtrim(Mno)) = '" & Replace(LTrim(RTrim(P_Mno)), "'", "''") & "'", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rsampdis.Open("Select * From Vchtype", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rstParty.Open("Select * From Party", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rstCompany.Open("Select * From Company", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
-            rstPcopymaster.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & InStr & ")", cnnSaleInvoice, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstMjournal.Open("Select Mjournal.*,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1 ,temp4.string6 as HSNCODE From Mjournal left join temp4 on Mjournal.mno=temp4.invno Where Ltrim(Rtrim(Mno)) = '" & Replace(LTrim(RTrim(P_Mno)), "'", "''") & "'", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstMjournalDetail.Open("Select * From  Mjournaldetail Where Ltrim(Rtrim(Mno)) = '" & Replace(LTrim(RTrim(P_Mno)), "'", "''") & "'", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstVchtype.Open("Select * From Vchtype", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstParty.Open("Select * From Party", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstCompany.Open("Select * From Company", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rstPcopymaster.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & PcopyList & ")", cnnMjournal, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
-            pTable.SetDataSource(rstSaleInvoice)
-            pTable1.SetDataSource(rstDeclaration)
-            pTable2.SetDataSource(rsampdis)
+            pTable.SetDataSource(rstMjournal)
+            pTable1.SetDataSource(rstMjournalDetail)
+            pTable2.SetDataSource(rstVchtype)
             pTable3.SetDataSource(rstParty)
             pTable4.SetDataSource(rstCompany)
             pTable5.SetDataSource(rstPcopymaster)
@@ -354,13 +354,13 @@ Partial Module asModSaleInvoicePrint
                 Sk_ExportCrystalReport(rptApp, P_Type, "MJRL-" & P_Mno, 1)
             End If
 
-            rstSaleInvoice.Close()
-            rstDeclaration.Close()
-            rsampdis.Close()
+            rstMjournal.Close()
+            rstMjournalDetail.Close()
+            rstVchtype.Close()
             rstParty.Close()
             rstCompany.Close()
             rstPcopymaster.Close()
-            cnnSaleInvoice.Close()
+            cnnMjournal.Close()
 
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 obj = CreateObject("Scripting.FilesystemObject") : sourceDir = WArea & "\Sk_TempReport.rpt" : DBDestDir = WArea & "\" & P_RptName

@@ -32,7 +32,7 @@ Partial Module asModSaleInvoicePrint
         Dim i1 As Integer
         Dim invno1 As String
         Dim invno2 As String
-        Dim ColumnA() As String
+        Dim InvNoParts() As String
         Dim iRecCnt1 As Integer
         Dim str1, str2, str3 As String
         Dim ldblTaxOnAmt, ldblTaxAmt As Double
@@ -75,12 +75,12 @@ Partial Module asModSaleInvoicePrint
             invno2 = P_Invno
             ' P_Invno is a comma-separated list of invoice numbers. Each part is wrapped in single
             ' quotes, with inner quotes doubled.
-            ColumnA = Split(invno2, ",")
-            For i1 = LBound(ColumnA) To UBound(ColumnA)
+            InvNoParts = Split(invno2, ",")
+            For i1 = LBound(InvNoParts) To UBound(InvNoParts)
                 If invno1 = "" Then
-                    invno1 = "'" + Replace(ColumnA(i1), "'", "''") + "'"
+                    invno1 = "'" + Replace(InvNoParts(i1), "'", "''") + "'"
                 Else
-                    invno1 = (invno1) + "," + "'" + Replace(ColumnA(i1), "'", "''") + "'"
+                    invno1 = (invno1) + "," + "'" + Replace(InvNoParts(i1), "'", "''") + "'"
                 End If
             Next
             ' P_Invno is ByRef, so the caller's variable now holds the quoted list. For example,
@@ -90,10 +90,10 @@ Partial Module asModSaleInvoicePrint
             ' temp3 is emptied once, before the loop, so that it ends with exactly one row per
             ' invoice in this call.
             Rs.Open("delete from temp3", RecCon, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-            For i1 = LBound(ColumnA) To UBound(ColumnA)
+            For i1 = LBound(InvNoParts) To UBound(InvNoParts)
                 ' This runs for each invoice before Invtaxdetail is read for it, and it takes the
                 ' raw, unquoted invoice number.
-                SK_InvTaxDetail(ColumnA(i1), RecCon, 3, 1, "")
+                SK_InvTaxDetail(InvNoParts(i1), RecCon, 3, 1, "")
                 myAdjBillno = ""
                 myAdjBillDate = ""
                 myAdjBillGross = ""
@@ -101,7 +101,7 @@ Partial Module asModSaleInvoicePrint
                 myAdjBalance = ""
 
                 If Rs.State = 1 Then Rs.Close()
-                Rs.Open("Select * From Invtaxdetail Where Invno = '" + Replace(ColumnA(i1), "'", "''") + "' And Val(Type) = '" & SalePurchase & "'", RecCon, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+                Rs.Open("Select * From Invtaxdetail Where Invno = '" + Replace(InvNoParts(i1), "'", "''") + "' And Val(Type) = '" & SalePurchase & "'", RecCon, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
                 iRecCnt1 = Rs.RecordCount
                 strAccName = ""
                 strTaxOnAmt = ""
@@ -152,7 +152,7 @@ Partial Module asModSaleInvoicePrint
                 If Rs.State = 1 Then Rs.Close()
                 Rs.Open("select * from temp3", RecCon, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Rs.AddNew()
-                Rs.Fields("InvNo").Value = ColumnA(i1)
+                Rs.Fields("InvNo").Value = InvNoParts(i1)
                 Rs.Fields("AccName").Value = strAccName
                 Rs.Fields("AccOnAmt").Value = strTaxOnAmt
                 Rs.Fields("AccTax").Value = strTaxAmt
@@ -298,7 +298,7 @@ Partial Module asModSaleInvoicePrint
         Dim Crystalapp As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim invno1 As String
         Dim invno2 As String
-        Dim ColumnA() As String
+        Dim InvNoParts() As String
         Dim i1 As Integer
         Dim SalePurchase As String
         Dim strCopy As String
@@ -332,12 +332,12 @@ Partial Module asModSaleInvoicePrint
 
             SalePurchase = "3"
             invno2 = P_Invno
-            ColumnA = Split(invno2, ",")
-            For i1 = LBound(ColumnA) To UBound(ColumnA)
+            InvNoParts = Split(invno2, ",")
+            For i1 = LBound(InvNoParts) To UBound(InvNoParts)
                 If invno1 = "" Then
-                    invno1 = "'" + Replace(ColumnA(i1), "'", "''") + "'"
+                    invno1 = "'" + Replace(InvNoParts(i1), "'", "''") + "'"
                 Else
-                    invno1 = (invno1) + "," + "'" + Replace(ColumnA(i1), "'", "''") + "'"
+                    invno1 = (invno1) + "," + "'" + Replace(InvNoParts(i1), "'", "''") + "'"
                 End If
             Next
             P_Invno = invno1

@@ -17,47 +17,47 @@ Partial Module asModSaleInvoicePrint
         ' Because of Resume Next below, any failing statement shows its message and execution
         ' carries on with the next line.
         On Error GoTo Errhandler
-        Dim W_UnitStr As String = String.Empty, W_UnitString As String = String.Empty, objReportPharma As String = String.Empty
-        Dim RG_OtherDetail As String = String.Empty, W_tbl As String = String.Empty, W_Return As String = String.Empty
+        Dim W_RetCountSql As String = String.Empty, W_DtlCountSql As String = String.Empty, W_AllSql As String = String.Empty
+        Dim RG_OtherDetail As String = String.Empty, W_tbl As String = String.Empty, W_UnitSql As String = String.Empty
         Dim W_Sizedetail As String = String.Empty, W_Pcopymaster As String = String.Empty, W_CompanyDetail As String = String.Empty
         Dim W_Stockdetail As String = String.Empty, W_ProductDetail As String = String.Empty, W_Partyddetail As String = String.Empty
-        Dim W_OtherDetail As String = String.Empty, W_ReportName As String = String.Empty, strAns As String = String.Empty
+        Dim W_OtherDetail As String = String.Empty, W_MainSql As String = String.Empty, W_TempRpt As String = String.Empty
         Dim W_pcode As Integer, W_CurBal As String
         Dim TblRptconn As Connection, TblRptRecordset As Recordset, TblRptRecordset2 As Recordset, TblRptRecordset4 As Recordset
         Dim vopt As String, W_Invnolist As String, Vinvno As String
-        Dim W_ProName As String, W_Add1 As String, W_Add2 As String
+        Dim W_AccNameList As String, W_TaxOnAmtList As String, W_TaxAmtList As String
         Dim strforminv As String, strInvFolder As String
         Dim loopvar As Integer, no_var As Integer
         Dim Rptfilt As String, Vauth As String
         Dim i As Integer, j As Integer
         Dim RepTbl() As Recordset
         Dim W_Temp As Integer, W_Counter As Integer
-        Dim Commaindx As Integer
+        Dim W_CopyNo As Integer
         Dim TmpArr() As String, Tmpstr1() As String
         Dim Ind As Integer
-        Dim VPrintName As String
+        Dim W_RptFile As String
         Dim W_BillAdjNo As String, W_BillAdjDate As String, W_BillAdjGross As String, W_AdjAmount As String, W_AdjOSAmount As String
-        Dim w_PartCode As String, W_PerAmt As String, W_Quantity As String
-        Dim W_AmtAmt As Double, W_TaxAmt As Double
+        Dim W_TaxAccName As String, W_TaxOnAmt As String, W_RowTaxAmt As String
+        Dim W_TotTaxOnAmt As Double, W_TaxAmt As Double
         Dim RG_TaxCalSP_Variety As String
         Dim W_objFile As Object
 
-        Dim W_paystring As String = String.Empty
+        Dim W_CopyList As String = String.Empty
         SK_PurchaseInvPreview = Nothing
         Dim OBJFRMREPORT As New Sk_FrmReport()
         Dim FRMREPORT As Sk_FrmReport = OBJFRMREPORT
         ' This builds the copy-number list for Pcopymaster. For example, NoofCopies=3 gives
         ' '1','2','3'. Zero or less gives a single copy, '1'.
         If Val(NoofCopies) > 0 Then
-            For Commaindx = 1 To Val(NoofCopies)
-                If W_paystring = "" Then
-                    W_paystring = "'" & Commaindx & "'"
+            For W_CopyNo = 1 To Val(NoofCopies)
+                If W_CopyList = "" Then
+                    W_CopyList = "'" & W_CopyNo & "'"
                 Else
-                    W_paystring = W_paystring & ",'" & Commaindx & "'"
+                    W_CopyList = W_CopyList & ",'" & W_CopyNo & "'"
                 End If
             Next
         Else
-            W_paystring = "'1'"
+            W_CopyList = "'1'"
         End If
 
         TblRptconn = New ADODB.Connection
@@ -103,54 +103,54 @@ Partial Module asModSaleInvoicePrint
             If TblRptRecordset2.State = 1 Then TblRptRecordset2.Close()
             TblRptRecordset2.Open("Select * From Invtaxdetail Where Invno = '" & Replace(TmpArr(Ind), "'", "''") & "' And Val(Type) = '" & vopt & "'", TblRptconn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             loopvar = TblRptRecordset2.RecordCount
-            W_ProName = ""
-            W_Add1 = ""
-            W_Add2 = ""
-            W_AmtAmt = 0
+            W_AccNameList = ""
+            W_TaxOnAmtList = ""
+            W_TaxAmtList = ""
+            W_TotTaxOnAmt = 0
             W_TaxAmt = 0
             While Not TblRptRecordset2.EOF
                 ' A blank account name is stored as BLANK, which keeps a visible line for that
                 ' row.
                 If TblRptRecordset2.Fields("Accountname").Value <> "" Then
-                    w_PartCode = TblRptRecordset2.Fields("Accountname").Value
+                    W_TaxAccName = TblRptRecordset2.Fields("Accountname").Value
                 Else
-                    w_PartCode = "BLANK"
+                    W_TaxAccName = "BLANK"
                 End If
                 ' An empty amount is written as 0.00. Otherwise it is shown with two decimals, for
                 ' example 1234.5 becomes 1234.50.
                 If TblRptRecordset2.Fields("TaxOnAmt").Value.ToString <> "" Then
-                    W_PerAmt = Format(TblRptRecordset2.Fields("TaxOnAmt").Value, "########0.00")
+                    W_TaxOnAmt = Format(TblRptRecordset2.Fields("TaxOnAmt").Value, "########0.00")
                 Else
-                    W_PerAmt = "0.00"
+                    W_TaxOnAmt = "0.00"
                 End If
                 If TblRptRecordset2.Fields("TaxAmt").Value.ToString <> "" Then
-                    W_Quantity = Format(TblRptRecordset2.Fields("TaxAmt").Value, "########0.00")
+                    W_RowTaxAmt = Format(TblRptRecordset2.Fields("TaxAmt").Value, "########0.00")
                 Else
-                    W_Quantity = "0.00"
+                    W_RowTaxAmt = "0.00"
                 End If
                 ' The three texts are built in step, joined by vbCr, so line k of AccName,
                 ' AccOnAmt and AccTax describes the same tax row. For example, rows A/100/5 and
                 ' B/200/24 give "A" vbCr "B", "100.00" vbCr "200.00" and "5.00" vbCr "24.00".
-                If W_ProName = "" Then
-                    W_ProName = w_PartCode
+                If W_AccNameList = "" Then
+                    W_AccNameList = W_TaxAccName
                 Else
-                    W_ProName = W_ProName & vbCr & w_PartCode
+                    W_AccNameList = W_AccNameList & vbCr & W_TaxAccName
                 End If
-                If W_Add1 = "" Then
-                    W_Add1 = W_PerAmt
+                If W_TaxOnAmtList = "" Then
+                    W_TaxOnAmtList = W_TaxOnAmt
                 Else
-                    W_Add1 = W_Add1 & vbCr & W_PerAmt
+                    W_TaxOnAmtList = W_TaxOnAmtList & vbCr & W_TaxOnAmt
                 End If
-                If W_Add2 = "" Then
-                    W_Add2 = W_Quantity
+                If W_TaxAmtList = "" Then
+                    W_TaxAmtList = W_RowTaxAmt
                 Else
-                    W_Add2 = W_Add2 & vbCr & W_Quantity
+                    W_TaxAmtList = W_TaxAmtList & vbCr & W_RowTaxAmt
                 End If
 
                 ' Totals are summed from the formatted two-decimal strings, so each row is rounded
                 ' before adding. With the rows above, TotalOnTaxAmt is 300 and TotalTaxAmt is 29.
-                W_AmtAmt = Val(W_AmtAmt) + Val(W_PerAmt)
-                W_TaxAmt = Val(W_TaxAmt) + Val(W_Quantity)
+                W_TotTaxOnAmt = Val(W_TotTaxOnAmt) + Val(W_TaxOnAmt)
+                W_TaxAmt = Val(W_TaxAmt) + Val(W_RowTaxAmt)
 
                 TblRptRecordset2.MoveNext()
             End While
@@ -159,12 +159,12 @@ Partial Module asModSaleInvoicePrint
             TblRptRecordset2.Open("select * from temp3", TblRptconn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             TblRptRecordset2.AddNew()
             TblRptRecordset2.Fields("InvNo").Value = TmpArr(Ind)
-            TblRptRecordset2.Fields("AccName").Value = W_ProName
-            TblRptRecordset2.Fields("AccOnAmt").Value = W_Add1
-            TblRptRecordset2.Fields("AccTax").Value = W_Add2
+            TblRptRecordset2.Fields("AccName").Value = W_AccNameList
+            TblRptRecordset2.Fields("AccOnAmt").Value = W_TaxOnAmtList
+            TblRptRecordset2.Fields("AccTax").Value = W_TaxAmtList
             ' This format gives two to four decimals, for example 300 becomes 300.00 and 12.345
             ' becomes 12.345.
-            TblRptRecordset2.Fields("TotalOnTaxAmt").Value = Format(Val(W_AmtAmt), "########0.00##")
+            TblRptRecordset2.Fields("TotalOnTaxAmt").Value = Format(Val(W_TotTaxOnAmt), "########0.00##")
             TblRptRecordset2.Fields("TotalTaxAmt").Value = Format(Val(W_TaxAmt), "########0.00##")
             TblRptRecordset2.Fields("pcode").Value = W_pcode
             TblRptRecordset2.Fields("curbal").Value = W_CurBal
@@ -223,7 +223,7 @@ Partial Module asModSaleInvoicePrint
 
         ' The LEFT JOINs keep an invoice on the report even when its party, area, state or sales
         ' hierarchy is missing. Each extra join is nested in parentheses, as Access SQL requires.
-        W_ReportName = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ,TEMP3.AccOnAmt As AccOnAmt,TEMP3.AccTax As AccTax," & _
+        W_MainSql = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ,TEMP3.AccOnAmt As AccOnAmt,TEMP3.AccTax As AccTax," & _
                         "TEMP3.TotalOnTaxAmt As TotalOnTaxAmt,TEMP3.TotalTaxAmt As TotalTaxAmt, district.districtname As districtname, area.areaname As areaname, state.statename As statename, msr.msrname As msrname, asm.asmname As asmname, rsm.rsmname As rsmname, dsm.dsmname As dsmname," & _
                         "TEMP3.AdjBillno As AdjBillno, TEMP3.AdjBillDate As AdjBillDate," & _
                          "TEMP3.AdjBillGross As AdjBillGross,TEMP3.AdjAmt As AdjAmt, TEMP3.AdjBalance As AdjBalance  FROM (((((" & P_MTable & " LEFT JOIN party ON " & P_MTable & ".pcode = " & _
@@ -275,9 +275,9 @@ Partial Module asModSaleInvoicePrint
         W_ProductDetail = "Select * From Product"
         W_Stockdetail = "Select * From Stock"
         W_CompanyDetail = "Select * From Company"
-        W_Pcopymaster = "Select * From Pcopymaster Where Val(Pcopyno) In (" & W_paystring & ")"
+        W_Pcopymaster = "Select * From Pcopymaster Where Val(Pcopyno) In (" & W_CopyList & ")"
         W_Sizedetail = "Select * From Sizedata Where recordof = '" & Vauth & "'"
-        W_Return = "Select * From Unit"
+        W_UnitSql = "Select * From Unit"
 
         ' The return detail table follows P_MTable, with case and surrounding spaces ignored. For
         ' any other value W_tbl stays empty, and the return queries built from it will not parse.
@@ -334,26 +334,26 @@ Partial Module asModSaleInvoicePrint
         ' The order of these ten queries must match the order of the tables in the report layout,
         ' because each table i is bound to RepTbl(i). None of the SQL may contain "::", since that
         ' is the separator used to split them again.
-        objReportPharma = W_ReportName & "::" & W_OtherDetail & "::" & W_Partyddetail & "::" & W_ProductDetail & "::" & W_Stockdetail & "::" & W_CompanyDetail & "::" & W_Pcopymaster & "::" & W_Sizedetail & "::" & W_Return & "::" & RG_OtherDetail
+        W_AllSql = W_MainSql & "::" & W_OtherDetail & "::" & W_Partyddetail & "::" & W_ProductDetail & "::" & W_Stockdetail & "::" & W_CompanyDetail & "::" & W_Pcopymaster & "::" & W_Sizedetail & "::" & W_UnitSql & "::" & RG_OtherDetail
 
         'unit
-        W_UnitString = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".Sno IN (" & P_Invno & ")"
+        W_DtlCountSql = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".Sno IN (" & P_Invno & ")"
 
-        W_UnitStr = "Select Count(" & W_tbl & ".Pno1) From " & W_tbl & " Where " & W_tbl & ".Pno1 = Product.Pno1 And " & W_tbl & ".Creditno IN (" & P_Invno & ")"
+        W_RetCountSql = "Select Count(" & W_tbl & ".Pno1) From " & W_tbl & " Where " & W_tbl & ".Pno1 = Product.Pno1 And " & W_tbl & ".Creditno IN (" & P_Invno & ")"
 
         ' This clears compdetail first so that the next statement builds it fresh. Without it,
         ' component names would be appended to those left by an earlier run. The filter limits it
         ' to products on these invoices or their returns.
         TblRptRecordset.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) " & _
-                                            "ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & W_UnitString & ")<>null,(" & W_UnitString & "),0) > (0) Or iif((" & W_UnitStr & ")<>null,(" & W_UnitStr & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+                                            "ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & W_DtlCountSql & ")<>null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ")<>null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Each component name is appended with " + " between names. For example, components X and
         ' Y give "X + Y".
         TblRptRecordset.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) " & _
-                                              "ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & W_UnitString & ")<>null,(" & W_UnitString & "),0) > (0) Or iif((" & W_UnitStr & ")<>null,(" & W_UnitStr & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+                                              "ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & W_DtlCountSql & ")<>null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ")<>null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' no_var is the highest index, one less than the number of queries.
-        Tmpstr1 = Split(objReportPharma, "::")
+        Tmpstr1 = Split(W_AllSql, "::")
         no_var = UBound(Tmpstr1)
         ReDim RepTbl(no_var)
         For loopvar = LBound(Tmpstr1) To UBound(Tmpstr1)
@@ -433,13 +433,13 @@ Partial Module asModSaleInvoicePrint
             RepTbl(i).Close()
         Next
         ' When the temporary layout exists, it is copied over P_RptName in WArea and then deleted.
-        strAns = "Sk_TempReport.rpt"
-        If Sk_FileExists(strAns) Then
+        W_TempRpt = "Sk_TempReport.rpt"
+        If Sk_FileExists(W_TempRpt) Then
             W_objFile = CreateObject("Scripting.FilesystemObject")
-            strAns = WArea & "\Sk_TempReport.rpt"
-            VPrintName = WArea & "\" & P_RptName
-            W_objFile.CopyFile(strAns, VPrintName)
-            W_objFile.DeleteFile(strAns)
+            W_TempRpt = WArea & "\Sk_TempReport.rpt"
+            W_RptFile = WArea & "\" & P_RptName
+            W_objFile.CopyFile(W_TempRpt, W_RptFile)
+            W_objFile.DeleteFile(W_TempRpt)
         End If
 
         FRMREPORT = Nothing

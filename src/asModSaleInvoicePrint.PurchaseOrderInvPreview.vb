@@ -13,13 +13,13 @@ Partial Module asModSaleInvoicePrint
         Dim pRs As Recordset
         Dim pStrConn As String 'String Variable tO Make a DataBaseConnection
         Dim RsDup As Recordset     'For Declaration Of RecordSet for CrystalReports
-        Dim pCmpRs As Recordset, pPrdRs As Recordset, pstockRS As Recordset, pCmpRs1 As Recordset, pcopyRs As Recordset
+        Dim pPartyRs As Recordset, pPrdRs As Recordset, pstockRS As Recordset, pCmpRs1 As Recordset, pcopyRs As Recordset
         Dim strSQL As String, strSQL2 As String
         Dim pRow, pExcCount As Integer      'Integer variable
-        Dim PayStr As String
+        Dim ExportFilePath As String
         'Crystal Reports Variable Declaration
         Dim XCRpt As CrystalDecisions.CrystalReports.Engine.ReportDocument
-        Dim ReplyAns As Object
+        Dim FsoRpt As Object
         Dim kPrintStr As String, NPrintStr As String
         Dim RepF As New Sk_FrmReport
         Dim tstr As String, tStrr As String
@@ -58,7 +58,7 @@ Partial Module asModSaleInvoicePrint
         pCn = New Connection
         pRs = New Recordset
         RsDup = New Recordset
-        pCmpRs = New Recordset
+        pPartyRs = New Recordset
         pPrdRs = New Recordset
         pstockRS = New Recordset
         pCmpRs1 = New Recordset
@@ -239,7 +239,7 @@ Partial Module asModSaleInvoicePrint
         RsDup.Open(strSQL2, pCn, 3, -1)
 
         'k If any Change in Query So Change in Table Variables Below
-        pCmpRs.Open("Select * From Party", pCn, 3, -1)
+        pPartyRs.Open("Select * From Party", pCn, 3, -1)
 
 
         'k If any Change in Query So Change in Table Variables Below
@@ -259,7 +259,7 @@ Partial Module asModSaleInvoicePrint
 
         tableC.SetDataSource(pRs)
         tableSC.SetDataSource(RsDup)
-        PartyName.SetDataSource(pCmpRs)
+        PartyName.SetDataSource(pPartyRs)
         ProductTable.SetDataSource(pPrdRs)
         StockTable.SetDataSource(pstockRS)
         Company.SetDataSource(pCmpRs1)
@@ -310,16 +310,16 @@ Partial Module asModSaleInvoicePrint
 
         Else
             kPrintStr = P_Invtype & "-" & P_Invno
-            PayStr = Sk_ExportCrystalReport(XCRpt, P_Type, kPrintStr, 1)
-            If LTrim(RTrim(PayStr)) <> "" Then
+            ExportFilePath = Sk_ExportCrystalReport(XCRpt, P_Type, kPrintStr, 1)
+            If LTrim(RTrim(ExportFilePath)) <> "" Then
                 ' 3 is the Win32 show command for a maximized window.
-                ShellExecute(RepF.Handle.ToInt32, "Open", PayStr, Nothing, Nothing, 3)
+                ShellExecute(RepF.Handle.ToInt32, "Open", ExportFilePath, Nothing, Nothing, 3)
             End If
         End If
 
         pRs.Close()
         RsDup.Close()
-        pCmpRs.Close()
+        pPartyRs.Close()
         pPrdRs.Close()
         pstockRS.Close()
         pCmpRs1.Close()
@@ -328,11 +328,11 @@ Partial Module asModSaleInvoicePrint
         ' A leftover Sk_TempReport.rpt is copied over the report file in WArea and then deleted.
         ' CopyFile overwrites by default.
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            ReplyAns = CreateObject("Scripting.FilesystemObject")
+            FsoRpt = CreateObject("Scripting.FilesystemObject")
             kPrintStr = WArea & "\" & "Sk_TempReport.rpt"
 
             NPrintStr = WArea & "\" & P_RptName
-            With ReplyAns
+            With FsoRpt
                 .CopyFile(kPrintStr, NPrintStr)
                 .DeleteFile(kPrintStr)
             End With

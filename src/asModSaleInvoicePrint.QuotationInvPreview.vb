@@ -7,8 +7,8 @@ Partial Module asModSaleInvoicePrint
         On Error Resume Next
         Dim MySrt1 As String = String.Empty
         Dim AccTax As String, AccOnAmt As String, AccName As String, TmpString As String
-        Dim RptLen As Integer
-        Dim TotalTax As Double, TotalTaxAmt As Double
+        Dim TaxRowCnt As Integer
+        Dim TotOnTaxSum As Double, TotalTaxAmt As Double
         Dim InvType As String
         Dim PkList As String
         Dim CntVar As Integer
@@ -89,16 +89,16 @@ Partial Module asModSaleInvoicePrint
 
                 If Rs.State = ADODB.ObjectStateEnum.adStateOpen Then Rs.Close()
                 Rs.Open("Select * From Invtaxdetail Where Invno = '" & Replace(ArrInv(cntFr), "'", "''") & "' And Val(Type) = '" & InvType & "'", Cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-                RptLen = Rs.RecordCount
-                Dim TOTAL1 As String
-                Dim TOTAL2 As String
+                TaxRowCnt = Rs.RecordCount
+                Dim AccOnAmtList As String
+                Dim AccTaxList As String
 
                 TmpString = ""
-                TOTAL1 = ""
-                TOTAL2 = ""
+                AccOnAmtList = ""
+                AccTaxList = ""
 
 
-                TotalTax = 0
+                TotOnTaxSum = 0
                 TotalTaxAmt = 0
 
                 Do While Not Rs.EOF
@@ -130,21 +130,21 @@ Partial Module asModSaleInvoicePrint
                         TmpString = TmpString & vbCr & AccName
                     End If
 
-                    If TOTAL1 = "" Then
-                        TOTAL1 = AccOnAmt
+                    If AccOnAmtList = "" Then
+                        AccOnAmtList = AccOnAmt
                     Else
-                        TOTAL1 = TOTAL1 & vbCr & AccOnAmt
+                        AccOnAmtList = AccOnAmtList & vbCr & AccOnAmt
                     End If
 
-                    If TOTAL2 = "" Then
-                        TOTAL2 = AccTax
+                    If AccTaxList = "" Then
+                        AccTaxList = AccTax
                     Else
-                        TOTAL2 = TOTAL2 & vbCr & AccTax
+                        AccTaxList = AccTaxList & vbCr & AccTax
                     End If
 
                     ' Totals are summed from the values already formatted to two decimals, so they
                     ' match the printed lines.
-                    TotalTax = Val(TotalTax) + Val(AccOnAmt)
+                    TotOnTaxSum = Val(TotOnTaxSum) + Val(AccOnAmt)
                     TotalTaxAmt = Val(TotalTaxAmt) + Val(AccTax)
 
                     Rs.MoveNext()
@@ -159,10 +159,10 @@ Partial Module asModSaleInvoicePrint
                 Rs.AddNew()
                 Rs.Fields("InvNo").Value = ArrInv(cntFr)
                 Rs.Fields("AccName").Value = TmpString
-                Rs.Fields("AccOnAmt").Value = TOTAL1
-                Rs.Fields("AccTax").Value = TOTAL2
+                Rs.Fields("AccOnAmt").Value = AccOnAmtList
+                Rs.Fields("AccTax").Value = AccTaxList
                 ' The format keeps at least two decimals and at most four.
-                Rs.Fields("TotalOnTaxAmt").Value = Format(Val(TotalTax), "########0.00##")
+                Rs.Fields("TotalOnTaxAmt").Value = Format(Val(TotOnTaxSum), "########0.00##")
                 Rs.Fields("TotalTaxAmt").Value = Format(Val(TotalTaxAmt), "########0.00##")
                 Rs.UpdateBatch(ADODB.AffectEnum.adAffectCurrent)
 

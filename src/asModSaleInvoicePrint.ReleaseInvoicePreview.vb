@@ -39,7 +39,7 @@ Partial Module asModSaleInvoicePrint
 		Dim vForm As Sk_FrmReport = ReportForm
         Dim Copylst As String
         Dim Cntcopy As Integer
-        Dim vApp As Object
+        Dim FsoObj As Object
         Pcp = NoofCopies
         Copylst = ""
         If Val(Pcp) > 0 Then
@@ -149,11 +149,11 @@ Partial Module asModSaleInvoicePrint
         Report.Close()
         Report.Dispose()
         If Sk_FileExists("Sk_TempReport.rpt") Then
-            vApp = CreateObject("Scripting.FilesystemObject")
+            FsoObj = CreateObject("Scripting.FilesystemObject")
             TMPSource = WArea & "\Sk_TempReport.rpt"
             RepPath = WArea & "\" & P_RptName
-            vApp.CopyFile(TMPSource, RepPath)
-            vApp.DeleteFile(TMPSource)
+            FsoObj.CopyFile(TMPSource, RepPath)
+            FsoObj.DeleteFile(TMPSource)
         End If
         vForm = Nothing
         ReportForm.Close()

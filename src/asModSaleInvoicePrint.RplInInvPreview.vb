@@ -8,31 +8,31 @@ Partial Module asModSaleInvoicePrint
         On Error Resume Next
         Dim strpath As String
         Dim vpath As String
-        Dim vfilename As String
-        Dim strview As String = String.Empty
+        Dim strmasterqry As String
+        Dim strstockqry As String = String.Empty
         Dim strpview As String = String.Empty
         Dim strsndry As String = String.Empty
-        Dim strbatch As String = String.Empty
+        Dim strallqry As String = String.Empty
         Dim strCompany As String = String.Empty
-        Dim strstock As String = String.Empty
-        Dim strqview As String = String.Empty
-        Dim strbmaster As String = String.Empty
+        Dim strproductqry As String = String.Empty
+        Dim strdetailqry As String = String.Empty
+        Dim strpartyqry As String = String.Empty
         Dim strpcopy As String
         Dim Acname As String
         Dim TaxAmt, TaxOnAmt As String
         Dim Total, Total1 As Double
         Dim rcno, i, k As Integer
-        Dim strsplit As String
-        Dim ASPLIT As String
-        Dim strrcno As String
+        Dim straccnm As String
+        Dim stronamt As String
+        Dim strtaxamount As String
         Dim cn As New ADODB.Connection
         Dim rs As New ADODB.Recordset
         Dim rs1 As ADODB.Recordset()
-        Dim abc, pqr As String
+        Dim strinvlist, strinvnos As String
         Dim TempArray As String()
         Dim ReportName As String
         Dim TempArray1 As String()
-        Dim sqlppcopy As String
+        Dim strvarietyqry As String
         Dim rpt As ReportDocument
         Dim ObjFSO As Object
         Dim Fm As New Sk_FrmReport
@@ -61,16 +61,16 @@ Partial Module asModSaleInvoicePrint
             .Text = "Print Preview"
         End With
 
-        pqr = P_Invno
-        TempArray = Split(pqr, ",")
+        strinvnos = P_Invno
+        TempArray = Split(strinvnos, ",")
         For i = LBound(TempArray) To UBound(TempArray)
-            If abc = "" Then
-                abc = TempArray(i)
+            If strinvlist = "" Then
+                strinvlist = TempArray(i)
             Else
-                abc = abc + "," + TempArray(i)
+                strinvlist = strinvlist + "," + TempArray(i)
             End If
         Next i
-        P_Invno = abc
+        P_Invno = strinvlist
         With rs
             If .State = 1 Then .Close()
             .Open("delete from temp3", cn, 3, -1)
@@ -90,37 +90,37 @@ Partial Module asModSaleInvoicePrint
             Total = 0
             Do While Not rs.EOF
                 If rs.Fields("Accountname").Value.ToString <> "" Then
-                    strsplit = rs.Fields("Accountname").Value
+                    straccnm = rs.Fields("Accountname").Value
                 Else
-                    strsplit = "BLANK"
+                    straccnm = "BLANK"
                 End If
                 If rs.Fields("TaxOnAmt").Value.ToString <> "" Then
-                    ASPLIT = Format(rs.Fields("TaxOnAmt").Value, "########0.00")
+                    stronamt = Format(rs.Fields("TaxOnAmt").Value, "########0.00")
                 Else
-                    ASPLIT = "0.00"
+                    stronamt = "0.00"
                 End If
                 If rs.Fields("TaxAmt").Value.ToString <> "" Then
-                    strrcno = Format(rs.Fields("TaxAmt").Value, "########0.00")
+                    strtaxamount = Format(rs.Fields("TaxAmt").Value, "########0.00")
                 Else
-                    strrcno = "0.00"
+                    strtaxamount = "0.00"
                 End If
                 If Acname = "" Then
-                    Acname = strsplit
+                    Acname = straccnm
                 Else
-                    Acname = Acname + vbCr + strsplit
+                    Acname = Acname + vbCr + straccnm
                 End If
                 If TaxOnAmt = "" Then
-                    TaxOnAmt = ASPLIT
+                    TaxOnAmt = stronamt
                 Else
-                    TaxOnAmt = TaxOnAmt + vbCr + ASPLIT
+                    TaxOnAmt = TaxOnAmt + vbCr + stronamt
                 End If
                 If TaxAmt = "" Then
-                    TaxAmt = strrcno
+                    TaxAmt = strtaxamount
                 Else
-                    TaxAmt = TaxAmt + vbCr + strrcno
+                    TaxAmt = TaxAmt + vbCr + strtaxamount
                 End If
-                Total = Val(Total) + Val(ASPLIT)
-                Total1 = Val(Total1) + Val(strrcno)
+                Total = Val(Total) + Val(stronamt)
+                Total1 = Val(Total1) + Val(strtaxamount)
                 rs.MoveNext()
             Loop
             With rs
@@ -136,9 +136,9 @@ Partial Module asModSaleInvoicePrint
                 .UpdateBatch(ADODB.AffectEnum.adAffectCurrent)
             End With
         Next i
-        vfilename = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ,temp3.AccOnAmt As AccOnAmt, temp3.AccTax As AccTax,temp3.TotalOnTaxAmt As TotalOnTaxAmt,temp3.TotalTaxAmt As TotalTaxAmt FROM " & P_MTable & " left join temp3 on " & P_MTable & ".creditno=temp3.caseqty WHERE " & P_MTable & ".creditno in (" & P_Invno & ")"
+        strmasterqry = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ,temp3.AccOnAmt As AccOnAmt, temp3.AccTax As AccTax,temp3.TotalOnTaxAmt As TotalOnTaxAmt,temp3.TotalTaxAmt As TotalTaxAmt FROM " & P_MTable & " left join temp3 on " & P_MTable & ".creditno=temp3.caseqty WHERE " & P_MTable & ".creditno in (" & P_Invno & ")"
         RG_PrepareTaxCalProductWise(P_Invno, 13, 0, "")
-        sqlppcopy = "SELECT invno, pno1, batchno, productPos,EntType, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, SUM(A4) AS UV5, " & _
+        strvarietyqry = "SELECT invno, pno1, batchno, productPos,EntType, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, SUM(A4) AS UV5, " & _
           "SUM(A5) AS UV6, SUM(A6) AS UV7, SUM(A7)AS UV8, SUM(A8) AS UV9, SUM(A9) AS UV10, SUM(A10) AS UV11, SUM(A11) AS UV12, SUM(A12) AS UV13, " & _
           "SUM(A13) AS UV14, SUM(A14) AS UV15, SUM(B) AS FUV1,SUM(B1) AS FUV2, SUM(B2) AS FUV3, SUM(B3) AS FUV4, SUM(B4) AS FUV5, SUM(B5) AS FUV6, " & _
           "SUM(B6) AS FUV7, SUM(B7) AS FUV8, SUM(B8) AS FUV9, SUM(B9)AS FUV10, SUM(B10) AS FUV11, SUM(B11) AS FUV12, SUM(B12) AS FUV13, SUM(B13) " & _
@@ -162,26 +162,26 @@ Partial Module asModSaleInvoicePrint
           "[13] AS C12,[14] AS C13, [15] AS C14 FROM InDetailVariety InDetailVariety_1 WHERE (QFR = 'R') AND (Val(invno) IN (" & P_Invno & "))) derivedtbl_1 " & _
           "GROUP BY invno, pno1, batchno, productPos,EntType"
 
-        strqview = "SELECT replaceindetail.*,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1,temp4.string6, " & _
+        strdetailqry = "SELECT replaceindetail.*,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1,temp4.string6, " & _
          " AA.UV1 As UV1, AA.UV2 As UV2, AA.UV3 As UV3,AA.UV4 As UV4,AA.UV5 As UV5,AA.UV6 As UV6,AA.UV7 As UV7,AA.UV8 As UV8,AA.UV9 As UV9,AA.UV10 As UV10, " & _
          " AA.UV11 As UV11,AA.UV12 As UV12,AA.UV13 As UV13,AA.UV14 As UV14,AA.UV15 As UV15,AA.FUV1 As FUV1,AA.FUV2 As FUV2,AA.FUV3 As FUV3,AA.FUV4 As FUV4,AA.FUV5 As FUV5, " & _
          " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " & _
          " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, " & _
          "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15 " & _
-         "from (replaceindetail LEFT JOIN (" & sqlppcopy & ") AS AA " & _
+         "from (replaceindetail LEFT JOIN (" & strvarietyqry & ") AS AA " & _
          "ON (replaceindetail.productPos=AA.productPos)  AND (replaceindetail.batchno=AA.batchno) AND (replaceindetail.pno1=AA.pno1) " & _
          "AND (replaceindetail.creditno=Val(AA.INVNO))) " & _
          "LEFT JOIN temp4 ON (replaceindetail.AutoInc = temp4.double3) AND (replaceindetail.batchno = temp4.string4) AND (replaceindetail.pno1 = temp4.double2) and " & _
          " (replaceindetail.creditno = val( temp4.invno))" & _
          " Where Ltrim(Rtrim(replaceindetail.creditno)) in (" & LTrim(RTrim(P_Invno)) & ") AND IIF(AA.EntType IS NOT NULL,AA.EntType,3401)=(3401)"
 
-        strbmaster = "Select * From Party"
-        strstock = "Select * From Product"
-        strview = "Select * From Stock"
+        strpartyqry = "Select * From Party"
+        strproductqry = "Select * From Product"
+        strstockqry = "Select * From Stock"
         strCompany = "Select * From Company"
         strpcopy = "Select * From Pcopymaster Where Val(Pcopyno) In (" & S & ")"
-        strbatch = vfilename & "::" & strqview & "::" & strbmaster & "::" & strstock & "::" & strview & "::" & strCompany & "::" & strpcopy
-        TempArray1 = Split(strbatch, "::")
+        strallqry = strmasterqry & "::" & strdetailqry & "::" & strpartyqry & "::" & strproductqry & "::" & strstockqry & "::" & strCompany & "::" & strpcopy
+        TempArray1 = Split(strallqry, "::")
         ReDim rs1(UBound(TempArray1))
         For i = 0 To UBound(TempArray1)
             rs1(i) = New ADODB.Recordset

@@ -16,19 +16,19 @@ Partial Module asModSaleInvoicePrint
         Dim mRs As New ADODB.Recordset
         Dim mCSq8 As String = String.Empty
         Dim mCSq9 As String = String.Empty
-        Dim accOnTaxMT, AmountMT, TaxAmtMT As String, TaxAmt1, AccOnAmt1 As Double, ni, j As Integer
+        Dim accOnTaxMT, AccNameMT, TaxAmtMT As String, TaxAmt1, AccOnAmt1 As Double, ni, j As Integer
         Dim mcn As New ADODB.Connection
         Dim RsMTax1 As New ADODB.Recordset
         Dim rs12 As ADODB.Recordset()
-        Dim AmountMTmain, accOnTaxMTmain, TaxAmtMTmain As String
+        Dim AccNameMTmain, accOnTaxMTmain, TaxAmtMTmain As String
         Dim a, b As String()
         Dim GetInvNumbers As String
         Dim inv0 As String
 
         Dim report As CrystalDecisions.CrystalReports.Engine.ReportDocument
-        Dim MRES As Object
-        Dim per As New Sk_FrmReport
-        Dim cn As Sk_FrmReport = per
+        Dim FsoObj As Object
+        Dim ReportFrm As New Sk_FrmReport
+        Dim PreviewFrm As Sk_FrmReport = ReportFrm
         Dim NoofCopiesjk As Integer
         NoofCopiesjk = NoofCopies
         Dim PCNo As String = "", NoCopies As Integer
@@ -51,7 +51,7 @@ Partial Module asModSaleInvoicePrint
         End If
         mcn.Open(ConnectionString)
 
-        cn.Text = "Print Preview"
+        PreviewFrm.Text = "Print Preview"
         GetInvNumbers = P_Invno
         ' P_Invno is ByRef, so the caller also gets the normalised list. Val keeps only the
         ' leading number of each entry, e.g. "12,15x" becomes "12,15". Invariant culture keeps '.'
@@ -77,7 +77,7 @@ Partial Module asModSaleInvoicePrint
             ' Single quotes are doubled so the invoice number stays inside the string literal.
             RsMTax1.Open("Select * From Invtaxdetail Where Invno = '" & Replace(a(ni), "'", "''") & "' And Val(Type) = '14'", mcn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             j = RsMTax1.RecordCount
-            AmountMTmain = ""
+            AccNameMTmain = ""
             accOnTaxMTmain = ""
             TaxAmtMTmain = ""
             AccOnAmt1 = 0
@@ -86,9 +86,9 @@ Partial Module asModSaleInvoicePrint
                 ' Blank values become "BLANK" or "0.00" so the three Chr(13)-joined columns always
                 ' have the same number of lines and line k of each refers to the same tax row.
                 If RsMTax1("Accountname").Value.ToString <> "" Then
-                    AmountMT = RsMTax1("Accountname").Value
+                    AccNameMT = RsMTax1("Accountname").Value
                 Else
-                    AmountMT = "BLANK"
+                    AccNameMT = "BLANK"
                 End If
                 If RsMTax1("TaxOnAmt").Value.ToString <> "" Then
                     accOnTaxMT = Format(RsMTax1("TaxOnAmt").Value, "########0.00")
@@ -100,10 +100,10 @@ Partial Module asModSaleInvoicePrint
                 Else
                     TaxAmtMT = "0.00"
                 End If
-                If AmountMTmain = "" Then
-                    AmountMTmain = AmountMT
+                If AccNameMTmain = "" Then
+                    AccNameMTmain = AccNameMT
                 Else
-                    AmountMTmain = AmountMTmain & Chr(13) & AmountMT
+                    AccNameMTmain = AccNameMTmain & Chr(13) & AccNameMT
                 End If
                 If accOnTaxMTmain = "" Then
                     accOnTaxMTmain = accOnTaxMT
@@ -126,7 +126,7 @@ Partial Module asModSaleInvoicePrint
             ' caseqty holds the invoice number as passed, unconverted. It is the key the main
             ' query joins on.
             RsMTax1("caseqty").Value = a(ni)
-            RsMTax1("AccName").Value = AmountMTmain
+            RsMTax1("AccName").Value = AccNameMTmain
             RsMTax1("AccOnAmt").Value = accOnTaxMTmain
             RsMTax1("AccTax").Value = TaxAmtMTmain
             ' The format keeps two to four decimals, e.g. 150 gives "150.00" and 1.23456 gives
@@ -214,29 +214,29 @@ Partial Module asModSaleInvoicePrint
         report.PrintOptions.ApplyPageMargins(margins)
         report.PrintOptions.PrinterName = PrinterNamejk
 
-        cn.Sk_CViewer.ReportSource = report
-        cn.Sk_CViewer.Zoom(100)
+        PreviewFrm.Sk_CViewer.ReportSource = report
+        PreviewFrm.Sk_CViewer.Zoom(100)
         ' Blocks until the preview closes. The report and connection are closed only afterwards,
         ' because the viewer still reads from them.
-        cn.ShowDialog()
+        PreviewFrm.ShowDialog()
         report.Close()
         mcn.Close()
 
-        Dim result As String
-        result = "Sk_TempReport.rpt"
+        Dim TempRptName As String
+        TempRptName = "Sk_TempReport.rpt"
         ' When Sk_TempReport.rpt is found, it is copied over the report file at WArea\P_RptName
         ' and then deleted.
-        If Sk_FileExists(result) = True Then
-            MRES = CreateObject("Scripting.FilesystemObject")
+        If Sk_FileExists(TempRptName) = True Then
+            FsoObj = CreateObject("Scripting.FilesystemObject")
             Dim deleteReportFilePath As String
             Dim DestReportFilePath As String
             deleteReportFilePath = WArea & "\Sk_TempReport.rpt"
             DestReportFilePath = WArea & "\" & P_RptName
-            MRES.CopyFile(deleteReportFilePath, DestReportFilePath)
-            MRES.DeleteFile(deleteReportFilePath)
+            FsoObj.CopyFile(deleteReportFilePath, DestReportFilePath)
+            FsoObj.DeleteFile(deleteReportFilePath)
         End If
-        cn = Nothing
-        per.Close()
+        PreviewFrm = Nothing
+        ReportFrm.Close()
 
     End Function
 End Module

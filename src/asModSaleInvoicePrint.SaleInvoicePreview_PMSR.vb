@@ -14,8 +14,8 @@ Partial Module asModSaleInvoicePrint
         Dim SK_TransQueries As String = String.Empty
         Dim Sk_MainT As String = String.Empty
         Dim Sk_DetT As String = String.Empty
-        Dim Sk_Summt As String = String.Empty
-        Dim Sk_AccT As String = String.Empty
+        Dim Sk_DoctorT As String = String.Empty
+        Dim Sk_PcopyT As String = String.Empty
         Dim Sk_StockT As String = String.Empty
         Dim Sk_ProductT As String = String.Empty
         Dim sk_partyt As String = String.Empty
@@ -47,7 +47,7 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_DFields As String
         Dim Sk_MDFields As String
         Dim Sk_TObject As Object
-        Dim Sk_CFields As String
+        Dim Sk_TempRptFile As String
         Dim Sk_Invno As String
         Dim Sk_ArrInvno() As String
         Dim Sk_Type As String
@@ -93,10 +93,10 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_objValue As String
         Dim Sk_Int As String
         Dim Sk_Report1 As CrystalDecisions.CrystalReports.Engine.ReportDocument
-        Dim Sk_ProOrderstr As String = ""
+        Dim Sk_CopyNoList As String = ""
         Dim sk_Str As String
         Dim sk_Ctr As Integer
-        Dim sk_ArrInvnostr() As String
+        Dim sk_ArrQueries() As String
         Dim sk_filvo As String
         Dim sk_filva As String
         Dim TempString As String = ""
@@ -130,7 +130,7 @@ Partial Module asModSaleInvoicePrint
         Dim Sk_SubFormula As String
         Dim Sk_Strs As String
         Dim Sk_ArrObjs() As Object
-        Dim Sk_Totrows As String
+        Dim Sk_DetQry As String
         Dim SK_TransRs As ADODB.Recordset
         Dim Sk_ArrSrpts() As CrystalDecisions.CrystalReports.Engine.ReportObject
         Dim Sk_SubRpt As CrystalDecisions.CrystalReports.Engine.ReportObject
@@ -157,12 +157,12 @@ Partial Module asModSaleInvoicePrint
         Dim SK_AccName As String
         Dim SK_AccOnamt As String
         Dim SK_Acctx As String
-        Dim SK_Bnewgross As String
+        Dim SK_Badjno As String
         Dim SK_Bsignedgross As String
-        Dim SK_Bref As String
+        Dim SK_Badjamt As String
         Dim SK_Bindate As String
         Dim AddStringbalance As String = ""
-        Dim SK_PartyNm As Object
+        Dim SK_Pcode As Object
         Dim SK_CurBal As Object
         Dim SK_NEW_LOGIC_FLAG As Boolean
         Dim Sk_ExtraAdjRemarks1 As String
@@ -178,21 +178,21 @@ Partial Module asModSaleInvoicePrint
         SK_CopyCnt = NoofCopies
         If (Val(NoofCopies) = 0) Then NoofCopies = 1
 
-        Sk_ProOrderstr = ""
+        Sk_CopyNoList = ""
         ' Builds the copy-number list that filters Pcopymaster. A count of 3 gives "'1','2','3'";
         ' zero or a negative count gives "'1'".
         If Val(SK_CopyCnt) > 0 Then
             I = 1
             While Val(I) <= Val(SK_CopyCnt)
-                If Sk_ProOrderstr = "" Then
-                    Sk_ProOrderstr = "'" & I & "'"
+                If Sk_CopyNoList = "" Then
+                    Sk_CopyNoList = "'" & I & "'"
                 Else
-                    Sk_ProOrderstr = Sk_ProOrderstr & "," & "'" & I & "'"
+                    Sk_CopyNoList = Sk_CopyNoList & "," & "'" & I & "'"
                 End If
                 I = I + 1
             End While
         Else
-            Sk_ProOrderstr = "'1'"
+            Sk_CopyNoList = "'1'"
         End If
 
         Dim SK_TInvNo As String = ""
@@ -227,12 +227,12 @@ Partial Module asModSaleInvoicePrint
             ' These are reset for every invoice because the adjustment routine only runs when
             ' ShowAdj is True. Without the reset, the previous invoice's adjustment text would be
             ' written into this invoice's temp3 row.
-            SK_Bnewgross = ""
+            SK_Badjno = ""
             SK_Bindate = ""
             SK_Bsignedgross = ""
-            SK_Bref = ""
+            SK_Badjamt = ""
             AddStringbalance = ""
-            If ShowAdj = True Then Call Sk_BillAdjustmentDetail_PMSR(SK_TInvnoArr(I), 1, Adodbcon, SK_Bnewgross, SK_Bindate, SK_Bsignedgross, SK_Bref, AddStringbalance, Nothing, Nothing)
+            If ShowAdj = True Then Call Sk_BillAdjustmentDetail_PMSR(SK_TInvnoArr(I), 1, Adodbcon, SK_Badjno, SK_Bindate, SK_Bsignedgross, SK_Badjamt, AddStringbalance, Nothing, Nothing)
 
             If SK_TransRs.State = ADODB.ObjectStateEnum.adStateOpen Then SK_TransRs.Close()
             SK_TransRs.Open("Select * From Invtaxdetail Where Invno ='" & Replace(SK_TInvnoArr(I), "'", "''") & "' And Val(Type) = '" & Sk_Type & "'", Adodbcon, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
@@ -301,9 +301,9 @@ Partial Module asModSaleInvoicePrint
             SK_TransRs.Fields("AccTax").Value = SK_Acctx
             SK_TransRs.Fields("TotalOnTaxAmt").Value = Sk_TaxOnamtTot
             SK_TransRs.Fields("TotalTaxAmt").Value = Sk_Taxamttot
-            SK_TransRs.Fields("pcode").Value = SK_PartyNm
+            SK_TransRs.Fields("pcode").Value = SK_Pcode
             SK_TransRs.Fields("curbal").Value = SK_CurBal
-            SK_TransRs.Fields("AdjBillno").Value = SK_Bnewgross
+            SK_TransRs.Fields("AdjBillno").Value = SK_Badjno
             ' An empty adjustment date is stored as Null rather than as an empty string in the
             ' date column.
             If SK_Bindate <> "" Then
@@ -312,7 +312,7 @@ Partial Module asModSaleInvoicePrint
                 SK_TransRs.Fields("AdjBillDate").Value = DBNull.Value
             End If
             SK_TransRs.Fields("AdjBillGross").Value = SK_Bsignedgross
-            SK_TransRs.Fields("AdjAmt").Value = SK_Bref
+            SK_TransRs.Fields("AdjAmt").Value = SK_Badjamt
             SK_TransRs.Fields("AdjBalance").Value = AddStringbalance
             SK_TransRs.Fields("ExtraAdjAccount").Value = Sk_ExtraAdjAccName
             SK_TransRs.Fields("ExtraAdjOnAmount").Value = Sk_ExtraAdjOnAmount
@@ -354,7 +354,7 @@ Partial Module asModSaleInvoicePrint
         ' fields [1] and [2] and summed per invno, pno1, batchno and productPos. A Q row of 2 and
         ' 5 plus an F row of 1 and 0 gives 2, 5, 1, 0, 0, 0. The join names SALEDETAIL, so the
         ' query only resolves when P_Dtable is SaleDetail.
-        Sk_Totrows = "SELECT " & P_Dtable & ".*,taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname,party.pname AS Taxaccountname," & _
+        Sk_DetQry = "SELECT " & P_Dtable & ".*,taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname,party.pname AS Taxaccountname," & _
                      " party_1.pname AS Postingaccountname,pack.invdate as Challandate,  temp4.string1, temp4.string2, temp4.string3, temp4.double1, " & _
                      " AA.QuantityStrip as QuantityStrip,AA.QuantityTab as QuantityTab,AA.QTYFREESTRIP as QTYFREESTRIP,AA.QTYFREETAB as QTYFREETAB, " & _
                      " AA.RPLQTYSTRIP as RPLQTYSTRIP,AA.RPLQTYTAB as RPLQTYTAB" & _
@@ -378,8 +378,8 @@ Partial Module asModSaleInvoicePrint
         sk_xcom = "Select * From Company"
         ' Limits Pcopymaster to copy numbers 1 through the copy count, comparing Val(Pcopyno) with
         ' the quoted list built above.
-        Sk_AccT = "Select * From Pcopymaster Where Val(Pcopyno) In (" & Sk_ProOrderstr & ")"
-        Sk_Summt = "Select * From Doctor"
+        Sk_PcopyT = "Select * From Pcopymaster Where Val(Pcopyno) In (" & Sk_CopyNoList & ")"
+        Sk_DoctorT = "Select * From Doctor"
         Sk_UnitT = "Select * From Unit"
 
         ' Sk_DetT stays empty when P_MTable matches none of these names, and the returns query
@@ -423,14 +423,14 @@ Partial Module asModSaleInvoicePrint
         ' .rpt must therefore list its tables as header, lines, Party, Product, Stock, Company,
         ' Pcopymaster, Doctor, Unit, returns. Any "::" inside a query, including one inside an
         ' invoice number, would shift every later table by one.
-        SK_QueryString = Sk_FQry + "::" + Sk_Totrows + "::" + sk_partyt + "::" + Sk_ProductT + "::" + Sk_StockT + "::" _
-        + sk_xcom + "::" + Sk_AccT + "::" + Sk_Summt + "::" + Sk_UnitT + "::" + SK_TransQueries
-        sk_ArrInvnostr = Split(SK_QueryString, "::")
-        I = UBound(sk_ArrInvnostr)
+        SK_QueryString = Sk_FQry + "::" + Sk_DetQry + "::" + sk_partyt + "::" + Sk_ProductT + "::" + Sk_StockT + "::" _
+        + sk_xcom + "::" + Sk_PcopyT + "::" + Sk_DoctorT + "::" + Sk_UnitT + "::" + SK_TransQueries
+        sk_ArrQueries = Split(SK_QueryString, "::")
+        I = UBound(sk_ArrQueries)
         ReDim Sk_ObjectRs(I)
-        For sk_Ctr = LBound(sk_ArrInvnostr) To UBound(sk_ArrInvnostr)
+        For sk_Ctr = LBound(sk_ArrQueries) To UBound(sk_ArrQueries)
             Sk_ObjectRs(sk_Ctr) = New ADODB.RecordsetClass
-            Sk_ObjectRs(sk_Ctr).Open(sk_ArrInvnostr(sk_Ctr), Adodbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockUnspecified)
+            Sk_ObjectRs(sk_Ctr).Open(sk_ArrQueries(sk_Ctr), Adodbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockUnspecified)
         Next
 
         Sk_Report = New CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -527,10 +527,10 @@ Partial Module asModSaleInvoicePrint
         ' P_RptName and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then
             Sk_TObject = CreateObject("Scripting.FilesystemObject")
-            Sk_CFields = WArea & "\" & "Sk_TempReport.rpt"
+            Sk_TempRptFile = WArea & "\" & "Sk_TempReport.rpt"
             Sk_NewRPath = WArea & "\" & P_RptName
-            Sk_TObject.CopyFile(Sk_CFields, Sk_NewRPath)
-            Sk_TObject.DeleteFile(Sk_CFields)
+            Sk_TObject.CopyFile(Sk_TempRptFile, Sk_NewRPath)
+            Sk_TObject.DeleteFile(Sk_TempRptFile)
         End If
         Sk_PreviewForm = Nothing
         Sk_ClsReport.Close()

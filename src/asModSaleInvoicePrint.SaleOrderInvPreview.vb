@@ -10,7 +10,7 @@ Partial Module asModSaleInvoicePrint
         Dim TotalOnTaxAmt As Double : Dim Party As Integer
         Dim Invdate As Date : Dim i, Ncopy As Integer : Dim VCopy As String
         Dim Invno() As String : Dim TotString As String : Dim UsedStringQuotes As String
-        Dim strCon As String : Dim VTable1 As ADODB.Connection : Dim VTable2 As ADODB.Recordset
+        Dim AccNameRow As String : Dim VTable1 As ADODB.Connection : Dim VTable2 As ADODB.Recordset
         Dim VTable8 As ADODB.Recordset : Dim VTable9 As ADODB.Recordset
         Dim StrGCode As String = String.Empty
         Dim CrTables As CrystalDecisions.CrystalReports.Engine.Table
@@ -21,7 +21,7 @@ Partial Module asModSaleInvoicePrint
         Dim VTable5 As New ADODB.Recordset
         Dim VTable6 As New ADODB.Recordset() : Dim VTable7 As New ADODB.Recordset
         Dim VTablePrintCopy As New ADODB.Recordset()
-        Dim StrSupp As New ADODB.Recordset()
+        Dim RsSupp As New ADODB.Recordset()
         Dim crReportDocument As ReportDocument
         Dim RptOrderDetail As CrystalDecisions.CrystalReports.Engine.Table
         Dim Rptproducts As CrystalDecisions.CrystalReports.Engine.Table
@@ -30,7 +30,7 @@ Partial Module asModSaleInvoicePrint
         Dim RptPrintCopy As CrystalDecisions.CrystalReports.Engine.Table
         Dim RptParty As CrystalDecisions.CrystalReports.Engine.Table
         Dim vstartinvno As Integer
-        Dim TmpSupplierstrVar As String
+        Dim VarietyQry As String
         Dim Billprev As New Sk_FrmReport
         Dim ReportPreview As Sk_FrmReport = Billprev : Dim SuppSt As String
         Ncopy = NoofCopies
@@ -86,12 +86,12 @@ Partial Module asModSaleInvoicePrint
             TotString = "11"
 
             SuppSt = " "
-            If StrSupp.State = 1 Then StrSupp.Close()
+            If RsSupp.State = 1 Then RsSupp.Close()
 
             strsql = "SELECT top 1 party.pname as supp FROM (OrderIndetail INNER JOIN Factorymaster ON OrderIndetail.FactoryNo = Factorymaster.Sno) INNER JOIN party ON Factorymaster.Suppliercode = Party.pcode WHERE OrderIndetail.sno= " & Invno(vstartinvno)
-            StrSupp.Open(strsql, VTable1, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-            If StrSupp.RecordCount > 0 Then
-                SuppSt = StrSupp.Fields("supp").Value
+            RsSupp.Open(strsql, VTable1, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
+            If RsSupp.RecordCount > 0 Then
+                SuppSt = RsSupp.Fields("supp").Value
             Else
                 SuppSt = " "
             End If
@@ -112,9 +112,9 @@ Partial Module asModSaleInvoicePrint
 
             Do While VTable2.EOF = False
                 If Not VTable2.Fields("Accountname").Value.ToString = "" Then
-                    strCon = VTable2.Fields("Accountname").Value
+                    AccNameRow = VTable2.Fields("Accountname").Value
                 Else
-                    strCon = "BLANK"
+                    AccNameRow = "BLANK"
                 End If
 
                 If Not VTable2.Fields("TaxOnAmt").Value.ToString = "" Then
@@ -130,9 +130,9 @@ Partial Module asModSaleInvoicePrint
                 End If
 
                 If AccName = "" Then
-                    AccName = strCon
+                    AccName = AccNameRow
                 Else
-                    AccName = AccName & vbCr & strCon
+                    AccName = AccName & vbCr & AccNameRow
                 End If
 
                 If AccOnAmt = "" Then
@@ -197,7 +197,7 @@ Partial Module asModSaleInvoicePrint
 
         Call RG_PrepareTaxCalProductWise(P_Invno, 11, 0, "")
 
-        TmpSupplierstrVar = "SELECT invno, pno1, batchno, productPos,EntType, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, SUM(A4) AS UV5, SUM(A5) AS UV6, SUM(A6) AS UV7, " & _
+        VarietyQry = "SELECT invno, pno1, batchno, productPos,EntType, SUM(A) AS UV1, SUM(A1) AS UV2, SUM(A2) AS UV3, SUM(A3) AS UV4, SUM(A4) AS UV5, SUM(A5) AS UV6, SUM(A6) AS UV7, " & _
             "SUM(A7)AS UV8, SUM(A8) AS UV9, SUM(A9) AS UV10, SUM(A10) AS UV11, SUM(A11) AS UV12, SUM(A12) AS UV13, SUM(A13) AS UV14, SUM(A14) AS UV15, " & _
             "SUM(B) AS FUV1," & _
             "SUM(B1) AS FUV2, SUM(B2) AS FUV3, SUM(B3) AS FUV4, SUM(B4) AS FUV5, SUM(B5) AS FUV6, SUM(B6) AS FUV7, SUM(B7) AS FUV8, SUM(B8) AS FUV9, SUM(B9)AS FUV10, " & _
@@ -228,7 +228,7 @@ Partial Module asModSaleInvoicePrint
               " AA.FUV6 As FUV6,AA.FUV7 As FUV7,AA.FUV8 As FUV8,AA.FUV9 As FUV9,AA.FUV10 As FUV10,AA.FUV11 As FUV11,AA.FUV12 As FUV12,AA.FUV13 As FUV13,AA.FUV14 As FUV14,AA.FUV15 As FUV15, " & _
               " AA.RUV1 As RUV1,AA.RUV2 As RUV2,AA.RUV3 As RUV3,AA.RUV4 As RUV4,AA.RUV5 As RUV5,AA.RUV6 As RUV6,AA.RUV7 As RUV7,AA.RUV8 As RUV8,AA.RUV9 As RUV9,AA.RUV10 As RUV10, " & _
               "AA.RUV11 As RUV11,AA.RUV12 As RUV12,AA.RUV13 As RUV13,AA.RUV14 As RUV14,AA.RUV15 As RUV15" & _
-              " FROM (((orderindetail LEFT JOIN (" & TmpSupplierstrVar & ") AS AA ON (orderindetail.productPos=AA.productPos)  AND (orderindetail.batchno=AA.batchno) AND (orderindetail.pno1=AA.pno1)" & _
+              " FROM (((orderindetail LEFT JOIN (" & VarietyQry & ") AS AA ON (orderindetail.productPos=AA.productPos)  AND (orderindetail.batchno=AA.batchno) AND (orderindetail.pno1=AA.pno1)" & _
               " AND (orderindetail.sno=Val(AA.INVNO))) LEFT JOIN product ON orderindetail.pno1 = product.pno1) LEFT JOIN unit ON product.unit = unit.unitno) LEFT JOIN temp4 ON" & _
               " (orderindetail.sno = Val(temp4.InvNo)) AND (orderindetail.pno1 = temp4.double2)" & _
               " AND (orderindetail.batchno = temp4.string4) and (orderindetail.autoinc = temp4.double3)" & _

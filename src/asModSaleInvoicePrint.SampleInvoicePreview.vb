@@ -16,10 +16,10 @@ Partial Module asModSaleInvoicePrint
 
         Dim mRptPath, mDataTable As String
         Dim mPrintCopy, Pqty As Double
-        Dim mCopy, mtaxPayer As Integer
+        Dim mCopy, mTaxRows As Integer
         Dim mPrintDate As Date
         Dim Pcode, I As Integer
-        Dim mCopyItem, PT_SQL As String
+        Dim mCopyItem, mTaxType As String
         Dim mTax, mDiscount, mFTaxaxable, mDiscountA As Double
         Dim mtaxableamt, mtaxamt As String
         Dim mInvNo, mJoin, Mfrom, Mto As String
@@ -27,15 +27,15 @@ Partial Module asModSaleInvoicePrint
         Dim mCurbal As String
         Dim Mcomp As String
         Dim I3, Mtotcopy As Integer
-        Dim MDTCopy As String
-        Dim MDTCopyArry() As String
+        Dim MInvList As String
+        Dim MInvArry() As String
         Dim xInvno, Mrecord As String
         Dim Fn2 As Integer
 
         Dim MRecordset3 As New ADODB.Recordset
         Dim Mrs_company As New ADODB.Recordset
-        Dim MRs_area_Klm As New ADODB.Recordset
-        Dim DG_TYPE As New ADODB.Recordset
+        Dim MRs_stock As New ADODB.Recordset
+        Dim MRs_copy As New ADODB.Recordset
         Dim MrMSR As New ADODB.Recordset
         Dim MrDist As New ADODB.Recordset
         Dim Ptable As String
@@ -48,8 +48,8 @@ Partial Module asModSaleInvoicePrint
         Dim MCallFormO As New Sk_FrmReport
         Dim MCallform As Sk_FrmReport = MCallFormO
         Dim strFileToSearch As String
-        Dim MIcreate As Object
-        Dim PdfFile As String
+        Dim MFso As Object
+        Dim mRptFile As String
         Dim P_Path As String
 
 
@@ -76,21 +76,21 @@ Partial Module asModSaleInvoicePrint
         xInvno = P_Invno
         ' The comma list is turned into a quoted SQL list, with apostrophes doubled, e.g. A1,B2
         ' becomes 'A1','B2'. Items are not trimmed and duplicates are kept.
-        MDTCopyArry = Split(xInvno, ",")
+        MInvArry = Split(xInvno, ",")
 
-        For I3 = LBound(MDTCopyArry) To UBound(MDTCopyArry)
+        For I3 = LBound(MInvArry) To UBound(MInvArry)
 
-            If MDTCopy = "" Then
-                MDTCopy = "'" & Replace(MDTCopyArry(I3), "'", "''") & "'"
+            If MInvList = "" Then
+                MInvList = "'" & Replace(MInvArry(I3), "'", "''") & "'"
             Else
-                MDTCopy = MDTCopy & "," & "'" & Replace(MDTCopyArry(I3), "'", "''") & "'"
+                MInvList = MInvList & "," & "'" & Replace(MInvArry(I3), "'", "''") & "'"
             End If
 
         Next
 
         ' P_Invno is ByRef, so the caller's variable holds the quoted list after return. Every IN
         ' clause below depends on this form.
-        P_Invno = MDTCopy
+        P_Invno = MInvList
 
         Dim asMModuleConnection As Connection
         Dim asModRecordSet, asModRecordSet1, asModRecordSet2 As Recordset
@@ -108,10 +108,10 @@ Partial Module asModSaleInvoicePrint
         asModRecordSet.Open("delete from temp3", asMModuleConnection, ADODB.CursorTypeEnum.adOpenStatic)
 
         'Start Loop For Print Multiple Invoice
-        For I3 = LBound(MDTCopyArry) To UBound(MDTCopyArry)
+        For I3 = LBound(MInvArry) To UBound(MInvArry)
 
             If asModRecordSet.State = 1 Then asModRecordSet.Close()
-            asModRecordSet.Open("select invdate,pcode,printcopy from " & P_MTable & " where invno ='" & Replace(MDTCopyArry(I3), "'", "''") & "'", asMModuleConnection, 3, 2)
+            asModRecordSet.Open("select invdate,pcode,printcopy from " & P_MTable & " where invno ='" & Replace(MInvArry(I3), "'", "''") & "'", asMModuleConnection, 3, 2)
 
             ' When the invoice is not in the master table, Pcode keeps the value from the previous
             ' invoice in the list.
@@ -130,18 +130,18 @@ Partial Module asModSaleInvoicePrint
 
             'MOdify on 26-07-07 Start
 
-            PT_SQL = "7"
+            mTaxType = "7"
 
-            SK_InvTaxDetail(MDTCopyArry(I3), asMModuleConnection, 7, 0, "")
+            SK_InvTaxDetail(MInvArry(I3), asMModuleConnection, 7, 0, "")
             If asModRecordSet.State = 1 Then asModRecordSet.Close()
             ' Only tax rows of type 7 are read, the same code passed to SK_InvTaxDetail just
             ' above.
-            asModRecordSet.Open("Select * From Invtaxdetail Where Invno = '" & Replace(CStr(MDTCopyArry(I3)), "'", "''") & "' And Val(Type) = '" & CStr(PT_SQL) & "'", asMModuleConnection, 3)
-            mtaxPayer = asModRecordSet.RecordCount
+            asModRecordSet.Open("Select * From Invtaxdetail Where Invno = '" & Replace(CStr(MInvArry(I3)), "'", "''") & "' And Val(Type) = '" & CStr(mTaxType) & "'", asMModuleConnection, 3)
+            mTaxRows = asModRecordSet.RecordCount
 
             '' Get Invoice Tax Detail....
             Dim MaAccountname As String = ""
-            Dim MaCATEGORY As String = ""
+            Dim MaTaxable As String = ""
             Dim MaTax As String = ""
             Dim MTotTaxableAmt As Double = 0
             Dim MTotTaxAmt As Double = 0
@@ -174,10 +174,10 @@ Partial Module asModSaleInvoicePrint
                     MaAccountname = MaAccountname & Chr(13) & Mstring
                 End If
 
-                If MaCATEGORY = "" Then
-                    MaCATEGORY = mtaxableamt
+                If MaTaxable = "" Then
+                    MaTaxable = mtaxableamt
                 Else
-                    MaCATEGORY = MaCATEGORY & Chr(13) & mtaxableamt
+                    MaTaxable = MaTaxable & Chr(13) & mtaxableamt
                 End If
                 If MaTax = "" Then
                     MaTax = mtaxamt
@@ -197,10 +197,10 @@ Partial Module asModSaleInvoicePrint
             ' One temp3 row is added per invoice. A duplicated invoice number gives two rows, and
             ' the left join on InvNo then repeats its master row.
             asModRecordSet.AddNew()
-            asModRecordSet.Fields("InvNo").Value = MDTCopyArry(I3)
+            asModRecordSet.Fields("InvNo").Value = MInvArry(I3)
 
             asModRecordSet.Fields("AccName").Value = MaAccountname  ' Account
-            asModRecordSet.Fields("AccOnAmt").Value = MaCATEGORY    'Taxable Amout
+            asModRecordSet.Fields("AccOnAmt").Value = MaTaxable    'Taxable Amout
             asModRecordSet.Fields("AccTax").Value = MaTax           'Tax
             asModRecordSet.Fields("TotalOnTaxAmt").Value = Format(Val(MTotTaxableAmt), "########0.00##")
             asModRecordSet.Fields("TotalTaxAmt").Value = Format(Val(MTotTaxAmt), "########0.00##")
@@ -295,11 +295,11 @@ Partial Module asModSaleInvoicePrint
         'Call all Master
         asModRecordSet2.Open("Select * From Party", asMModuleConnection, 3) '<----------<<<
         MRecordset3.Open("Select * From Product", asMModuleConnection, 3) '<----------<<<
-        MRs_area_Klm.Open("Select * From Stock", asMModuleConnection, 3) '<----------<<<
+        MRs_stock.Open("Select * From Stock", asMModuleConnection, 3) '<----------<<<
         Mrs_company.Open("Select * From Company", asMModuleConnection, 3) '<----------<<<
         ' Only copy types listed in mCopyItem are given to the report, so one report page set is
         ' printed per copy type.
-        DG_TYPE.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & mCopyItem & ")", asMModuleConnection, 3) '<----------<<<
+        MRs_copy.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & mCopyItem & ")", asMModuleConnection, 3) '<----------<<<
 
         MrMSR.Open("Select * From Msr", asMModuleConnection, 3)
         MrDist.Open("Select * From District", asMModuleConnection, 3)
@@ -311,9 +311,9 @@ Partial Module asModSaleInvoicePrint
         Itable2.SetDataSource(asModRecordSet1)
         Itable3.SetDataSource(asModRecordSet2)
         Itable4.SetDataSource(MRecordset3)
-        Itable5.SetDataSource(MRs_area_Klm)
+        Itable5.SetDataSource(MRs_stock)
         Itable6.SetDataSource(Mrs_company)
-        Itable7.SetDataSource(DG_TYPE)
+        Itable7.SetDataSource(MRs_copy)
 
         Itable8.SetDataSource(MrMSR)
         Itable9.SetDataSource(MrDist)
@@ -402,12 +402,12 @@ Partial Module asModSaleInvoicePrint
             ' A leftover Sk_TempReport.rpt is copied over the report named by P_RptName, replacing
             ' it, and then deleted.
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
-                MIcreate = CreateObject("Scripting.FilesystemObject")
+                MFso = CreateObject("Scripting.FilesystemObject")
 
                 strFileToSearch = WArea & "\" & "Sk_TempReport.rpt"
-                PdfFile = WArea & "\" & P_RptName
-                MIcreate.CopyFile(strFileToSearch, PdfFile)
-                MIcreate.DeleteFile(strFileToSearch)
+                mRptFile = WArea & "\" & P_RptName
+                MFso.CopyFile(strFileToSearch, mRptFile)
+                MFso.DeleteFile(strFileToSearch)
             End If
             MCallform = Nothing
         End If
@@ -417,9 +417,9 @@ Partial Module asModSaleInvoicePrint
         asModRecordSet1.Close()
         asModRecordSet2.Close()
         MRecordset3.Close()
-        MRs_area_Klm.Close()
+        MRs_stock.Close()
         Mrs_company.Close()
-        DG_TYPE.Close()
+        MRs_copy.Close()
         MrMSR.Close()
         MrDist.Close()
         asMModuleConnection.Close()

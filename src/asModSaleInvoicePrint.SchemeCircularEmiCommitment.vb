@@ -15,7 +15,7 @@ Partial Module asModSaleInvoicePrint
 
     Public Function rKPurchaseSchemeCirCular(ByVal P_RptName As String, ByVal P_Invno As String, Optional ByVal P_Type As Integer = 0, Optional ByVal P_PrtSetup As Integer = 0, Optional ByVal P_Papersize As Integer = 0, Optional ByVal P_Height As Integer = 0, Optional ByVal P_Width As Integer = 0, Optional ByVal P_Orientation As Integer = 0, Optional ByVal P_Top As Integer = 0, Optional ByVal P_Bottom As Integer = 0, Optional ByVal P_Left As Integer = 0, Optional ByVal P_Right As Integer = 0, Optional ByVal NoofCopies As Integer = 0, Optional ByVal P_ProdOrder As Integer = 0) As Object
         On Error Resume Next
-        Dim CSql As String
+        Dim ExportFilePath As String
         Dim FromFile As String
         Dim ToFile As String
 
@@ -24,9 +24,9 @@ Partial Module asModSaleInvoicePrint
         Dim SqlPrints As String = String.Empty
         Dim SqlPrints1 As String = String.Empty
         Dim CompField1 As String = String.Empty
-        Dim CompField2 As String = String.Empty
+        Dim SCompany As String = String.Empty
         Dim ArFlds As String = String.Empty
-        Dim PartyCity As String = String.Empty
+        Dim SCopyMaster As String = String.Empty
         Dim cmpTitleField As String = String.Empty
         Dim SSName As String = String.Empty
         Dim SPName As String = String.Empty
@@ -42,7 +42,7 @@ Partial Module asModSaleInvoicePrint
         Dim RptFileName As String
         Dim Rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim FsO As Object
-        Dim AdoStr As String
+        Dim ExportDocName As String
 
         Dim TmpRecordset() As ADODB.Recordset
         Dim frmRepView As New Sk_FrmReport
@@ -72,9 +72,9 @@ Partial Module asModSaleInvoicePrint
 
             SSName = "SELECT * from party"
             SPName = "Select * from Product"
-            CompField2 = "SELECT * FROM company"
-            PartyCity = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
-            SqlPrints = SInvmain & "::" & SInvdet & "::" & SSName & "::" & SPName & "::" & CompField2 & "::" & PartyCity
+            SCompany = "SELECT * FROM company"
+            SCopyMaster = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
+            SqlPrints = SInvmain & "::" & SInvdet & "::" & SSName & "::" & SPName & "::" & SCompany & "::" & SCopyMaster
 
 
             Arr = Split(SqlPrints, "::")
@@ -107,14 +107,14 @@ Partial Module asModSaleInvoicePrint
                 .Close()
 
             Else
-                AdoStr = "SCHEMECIRCULAR" & "-" & P_Invno
+                ExportDocName = "SCHEMECIRCULAR" & "-" & P_Invno
 
-                CSql = Sk_ExportCrystalReport(Rpt, P_Type, AdoStr, 1)
+                ExportFilePath = Sk_ExportCrystalReport(Rpt, P_Type, ExportDocName, 1)
 
-                If LTrim(RTrim(CSql)) <> "" Then
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
                     Dim arg As String
                     arg = "Open"
-                    ShellExecute(frmRepView.Handle.ToInt32, arg, CSql, vbNullString, vbNullString, vbMaximizedFocus)
+                    ShellExecute(frmRepView.Handle.ToInt32, arg, ExportFilePath, vbNullString, vbNullString, vbMaximizedFocus)
                 End If
             End If
             ConAdoTemp.Close()
@@ -131,7 +131,7 @@ Partial Module asModSaleInvoicePrint
     End Function
     Public Function rkEMIPreview(ByVal P_RptName As String, ByVal P_Invno As String, Optional ByVal P_Type As Integer = 0, Optional ByVal P_PrtSetup As Integer = 0, Optional ByVal P_Papersize As Integer = 0, Optional ByVal P_Height As Integer = 0, Optional ByVal P_Width As Integer = 0, Optional ByVal P_Orientation As Integer = 0, Optional ByVal P_Top As Integer = 0, Optional ByVal P_Bottom As Integer = 0, Optional ByVal P_Left As Integer = 0, Optional ByVal P_Right As Integer = 0, Optional ByVal NoofCopies As Integer = 0, Optional ByVal P_ProdOrder As Integer = 0) As Object
         On Error Resume Next
-        Dim CSql As String
+        Dim ExportFilePath As String
         Dim FromFile As String
         Dim ToFile As String
 
@@ -139,11 +139,11 @@ Partial Module asModSaleInvoicePrint
 
         Dim SqlPrints As String = String.Empty
         Dim SqlPrints1 As String = String.Empty
-        Dim CompField1 As String = String.Empty
-        Dim CompField2 As String = String.Empty
-        Dim ArFlds As String = String.Empty
+        Dim SCompany As String = String.Empty
+        Dim SCopyMaster As String = String.Empty
+        Dim SJournalDet As String = String.Empty
         Dim PartyCity As String = String.Empty
-        Dim cmpTitleField As String = String.Empty
+        Dim SJournal As String = String.Empty
         Dim SSName As String = String.Empty
         Dim SPName As String = String.Empty
         Dim SInvmain As String = String.Empty
@@ -158,7 +158,7 @@ Partial Module asModSaleInvoicePrint
         Dim RptFileName As String
         Dim Rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim FsO As Object
-        Dim AdoStr As String
+        Dim ExportDocName As String
 
         Dim TmpRecordset() As ADODB.Recordset
         Dim frmRepView As New Sk_FrmReport
@@ -187,15 +187,15 @@ Partial Module asModSaleInvoicePrint
             SInvdet = "SELECT * from EMIDETAIL WHERE EMINO in (" & P_Invno & ") "
 
             SSName = "SELECT * from party"
-            CompField1 = "SELECT * FROM company"
-            CompField2 = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
-            cmpTitleField = "SELECT * FROM journal"
-            ArFlds = "SELECT * FROM journaldetail"
+            SCompany = "SELECT * FROM company"
+            SCopyMaster = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
+            SJournal = "SELECT * FROM journal"
+            SJournalDet = "SELECT * FROM journaldetail"
             PartyCity = "SELECT * from party"
             SqlPrints = "SELECT * from party"
 
             SqlPrints1 = "SELECT * from party"
-            SPName = SInvmain & "::" & SInvdet & "::" & SSName & "::" & CompField1 & "::" & CompField2 & "::" & cmpTitleField & "::" & ArFlds & "::" & PartyCity & "::" & SqlPrints & "::" & SqlPrints1
+            SPName = SInvmain & "::" & SInvdet & "::" & SSName & "::" & SCompany & "::" & SCopyMaster & "::" & SJournal & "::" & SJournalDet & "::" & PartyCity & "::" & SqlPrints & "::" & SqlPrints1
 
 
             Arr = Split(SPName, "::")
@@ -228,14 +228,14 @@ Partial Module asModSaleInvoicePrint
                 .Close()
 
             Else
-                AdoStr = "EMI" & "-" & P_Invno
+                ExportDocName = "EMI" & "-" & P_Invno
 
-                CSql = Sk_ExportCrystalReport(Rpt, P_Type, AdoStr, 1)
+                ExportFilePath = Sk_ExportCrystalReport(Rpt, P_Type, ExportDocName, 1)
 
-                If LTrim(RTrim(CSql)) <> "" Then
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
                     Dim arg As String
                     arg = "Open"
-                    ShellExecute(frmRepView.Handle.ToInt32, arg, CSql, vbNullString, vbNullString, vbMaximizedFocus)
+                    ShellExecute(frmRepView.Handle.ToInt32, arg, ExportFilePath, vbNullString, vbNullString, vbMaximizedFocus)
                 End If
             End If
             ConAdoTemp.Close()
@@ -253,7 +253,7 @@ Partial Module asModSaleInvoicePrint
 
     Public Function rKCommittMentInfo(ByVal P_RptName As String, ByVal P_Invno As String, Optional ByVal P_Type As Integer = 0, Optional ByVal P_PrtSetup As Integer = 0, Optional ByVal P_Papersize As Integer = 0, Optional ByVal P_Height As Integer = 0, Optional ByVal P_Width As Integer = 0, Optional ByVal P_Orientation As Integer = 0, Optional ByVal P_Top As Integer = 0, Optional ByVal P_Bottom As Integer = 0, Optional ByVal P_Left As Integer = 0, Optional ByVal P_Right As Integer = 0, Optional ByVal NoofCopies As Integer = 0, Optional ByVal P_ProdOrder As Integer = 0) As Object
         On Error Resume Next
-        Dim CSql As String
+        Dim ExportFilePath As String
         Dim FromFile As String
         Dim ToFile As String
 
@@ -261,11 +261,11 @@ Partial Module asModSaleInvoicePrint
 
         Dim SqlPrints As String = String.Empty
         Dim SqlPrints1 As String = String.Empty
-        Dim CompField1 As String = String.Empty
-        Dim CompField2 As String = String.Empty
-        Dim ArFlds As String = String.Empty
-        Dim PartyCity As String = String.Empty
-        Dim cmpTitleField As String = String.Empty
+        Dim SDistrict As String = String.Empty
+        Dim SMsr As String = String.Empty
+        Dim SCopyMaster As String = String.Empty
+        Dim SSale As String = String.Empty
+        Dim SCompany As String = String.Empty
         Dim SSName As String = String.Empty
         Dim SPName As String = String.Empty
         Dim SInvmain As String = String.Empty
@@ -280,7 +280,7 @@ Partial Module asModSaleInvoicePrint
         Dim RptFileName As String
         Dim Rpt As New CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim FsO As Object
-        Dim AdoStr As String
+        Dim ExportDocName As String
 
         Dim TmpRecordset() As ADODB.Recordset
         Dim frmRepView As New Sk_FrmReport
@@ -309,17 +309,17 @@ Partial Module asModSaleInvoicePrint
             SInvdet = "SELECT * from commttdetail WHERE commttno in (" & P_Invno & ") "
 
             SSName = "SELECT * from party"
-            CompField1 = "SELECT * from district"
-            CompField2 = "SELECT * from msr"
-            cmpTitleField = "SELECT * FROM company"
-            ArFlds = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
-            PartyCity = "SELECT * FROM Sale"
+            SDistrict = "SELECT * from district"
+            SMsr = "SELECT * from msr"
+            SCompany = "SELECT * FROM company"
+            SCopyMaster = "SELECT * from PCopymaster where val(Pcopyno) in (" & Str & ")"
+            SSale = "SELECT * FROM Sale"
             SqlPrints = "SELECT * FROM transferout"
             SqlPrints1 = "SELECT * FROM openingbalance"
 
 
 
-            SPName = SInvmain & "::" & SInvdet & "::" & SSName & "::" & CompField1 & "::" & CompField2 & "::" & cmpTitleField & "::" & ArFlds & "::" & PartyCity & "::" & SqlPrints & "::" & SqlPrints1
+            SPName = SInvmain & "::" & SInvdet & "::" & SSName & "::" & SDistrict & "::" & SMsr & "::" & SCompany & "::" & SCopyMaster & "::" & SSale & "::" & SqlPrints & "::" & SqlPrints1
 
             Arr = Split(SPName, "::")
 
@@ -352,14 +352,14 @@ Partial Module asModSaleInvoicePrint
                 .Close()
 
             Else
-                AdoStr = "CommitmentInfo" & "-" & P_Invno
+                ExportDocName = "CommitmentInfo" & "-" & P_Invno
 
-                CSql = Sk_ExportCrystalReport(Rpt, P_Type, AdoStr, 1)
+                ExportFilePath = Sk_ExportCrystalReport(Rpt, P_Type, ExportDocName, 1)
 
-                If LTrim(RTrim(CSql)) <> "" Then
+                If LTrim(RTrim(ExportFilePath)) <> "" Then
                     Dim arg As String
                     arg = "Open"
-                    ShellExecute(frmRepView.Handle.ToInt32, arg, CSql, vbNullString, vbNullString, vbMaximizedFocus)
+                    ShellExecute(frmRepView.Handle.ToInt32, arg, ExportFilePath, vbNullString, vbNullString, vbMaximizedFocus)
                 End If
             End If
             ConAdoTemp.Close()

@@ -17,7 +17,7 @@ Partial Module asModSaleInvoicePrint
         Dim FFPath As String
         Dim SourceFile, DestinationFile, TmpString As String
         Dim JK As Integer
-        Dim QRCodeAllinkey As String
+        Dim CopyNoList As String
         Dim id As Integer
 
         Dim xrfrm As New Sk_FrmReport
@@ -35,19 +35,19 @@ Partial Module asModSaleInvoicePrint
 
         ' Builds one quoted copy number per copy. For example, NoofCopies 3 gives "'1','2','3'".
         ' Zero or a negative count still gives "'1'", so at least one copy row is selected below.
-        QRCodeAllinkey = ""
+        CopyNoList = ""
         If Val(JK) > 0 Then
             id = 1
             Do Until Val(id) > Val(JK)
-                If QRCodeAllinkey = "" Then
-                    QRCodeAllinkey = "'" & id & "'"
+                If CopyNoList = "" Then
+                    CopyNoList = "'" & id & "'"
                 Else
-                    QRCodeAllinkey = QRCodeAllinkey & "," & "'" & id & "'"
+                    CopyNoList = CopyNoList & "," & "'" & id & "'"
                 End If
                 id = id + 1
             Loop
         Else
-            QRCodeAllinkey = "'1'"
+            CopyNoList = "'1'"
         End If
 
         Con = New ADODB.Connection
@@ -323,7 +323,7 @@ Partial Module asModSaleInvoicePrint
 
         CMPSTR.Open("Select * From Company", Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         ' Selects one copy-master row per copy number from 1 to NoofCopies.
-        PCMTRSTR.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & QRCodeAllinkey & ")", Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        PCMTRSTR.Open("Select * From Pcopymaster Where Val(Pcopyno) In (" & CopyNoList & ")", Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         cTab.SetDataSource(MSTR)
         PTab.SetDataSource(PNSTR)

@@ -14,7 +14,7 @@ Partial Module asModSaleInvoicePrint
         ' with missing data.
         On Error Resume Next
         Dim FSO As Object
-        Dim TempSFile, NewSFile, SReportName, Exten As String
+        Dim TempSFile, NewSFile, SReportName, ExpFileName As String
         Dim Str As String = String.Empty
         Dim K As Integer
         Dim TempStr As String
@@ -214,9 +214,9 @@ Partial Module asModSaleInvoicePrint
                 .ShowDialog()
             Else
                 ' Uses the raw P_Invno, so invoice 45 exports under the name "SUR-45".
-                Exten = "SUR-" & P_Invno
+                ExpFileName = "SUR-" & P_Invno
                 Dim Sk_ExpMsg As String
-                Sk_ExpMsg = Sk_ExportCrystalReport(Sk_Report, P_Type, Exten, 1)
+                Sk_ExpMsg = Sk_ExportCrystalReport(Sk_Report, P_Type, ExpFileName, 1)
                 ' The file is opened only when the export returns a path that is not blank.
                 If LTrim(RTrim(Sk_ExpMsg)) <> "" Then
                     ShellExecute(SK_Frmrpt.Handle.ToInt32, "Open", Sk_ExpMsg, vbNullString, vbNullString, vbMaximizedFocus)

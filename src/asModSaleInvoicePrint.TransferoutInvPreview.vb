@@ -38,17 +38,17 @@ Partial Module asModSaleInvoicePrint
         Dim StrSql12 As String
         Dim StrSql13 As String
         Dim STR_VOU As String
-        Dim YesNoMails As String
+        Dim ExportedFilePath As String
         Dim Pcopyno As String
         Dim Copies As Integer
         Dim TotalCopies As Integer
-        Dim YesNoMail As String
+        Dim ExportFileName As String
         Dim ObjFSo As Object
         Dim DestFile As String
         Dim SourceFile As String
         Dim StrAtchFile As Object
         Dim strTaxaccount As String
-        Dim NetPercent As Double
+        Dim NetTaxOnAmt As Double
         Dim NetTaxAmt As Double
         Dim StrTaxOnAmtDetail, StrTaxAmtDetail As String
         Dim m As Integer
@@ -58,10 +58,10 @@ Partial Module asModSaleInvoicePrint
         Dim Invdate As Date
         Dim ShowCurrentBal As String
         Dim Balance As Double
-        Dim OnAmtAccMainStr, OnAmtAccountDetail As String
+        Dim StrAccNameDetail, OnAmtAccountDetail As String
         Dim StrAdjBillno, StrAdjBilldate, StrAdjGross, StrAdjAdjamt, StrAdjBalance, StrInvNo As String
         Dim Temp1 As Integer
-        Dim ProdOrder As String
+        Dim InvTaxType As String
         Dim j As Integer
         Dim SqlList() As String
         Dim rcnt As Integer
@@ -101,28 +101,28 @@ Partial Module asModSaleInvoicePrint
         SalesInvCon.Open(ConnectionString)
         MyF.Text = "Print Preview"
 
-        ProdOrder = "2"
+        InvTaxType = "2"
 
         Dim BillInv() As String
 
         StrInvNo = P_Invno
         BillInv = Split(StrInvNo, ",")
 
-        Dim str_Show_Biid As String
+        Dim QuotedInvList As String
         Dim pm As CrystalDecisions.Shared.PageMargins
 
         ' Turns the raw list "A1,B2" into 'A1','B2' with embedded quotes doubled. Every later IN
         ' (...) takes this form from P_Invno, while BillInv keeps the raw values and escapes them
         ' at each use. An empty P_Invno yields a single empty element, so the list becomes ''.
         For j = LBound(BillInv) To UBound(BillInv)
-            If str_Show_Biid = "" Then
-                str_Show_Biid = "'" & SqlLiteralText(BillInv(j)) & "'"
+            If QuotedInvList = "" Then
+                QuotedInvList = "'" & SqlLiteralText(BillInv(j)) & "'"
             Else
-                str_Show_Biid = str_Show_Biid & ",'" & SqlLiteralText(BillInv(j)) & "'"
+                QuotedInvList = QuotedInvList & ",'" & SqlLiteralText(BillInv(j)) & "'"
             End If
         Next
 
-        P_Invno = str_Show_Biid
+        P_Invno = QuotedInvList
 
         If tempAdoRs.State = 1 Then tempAdoRs.Close()
         ' temp3 is emptied once, before the loop, so it holds exactly one row per invoice of this
@@ -140,12 +140,12 @@ Partial Module asModSaleInvoicePrint
             Sk_BillAdjustmentDetail(BillInv(j), 2, SalesInvCon, StrAdjBillno, StrAdjBilldate, StrAdjGross, StrAdjAdjamt, StrAdjBalance, Nothing, Nothing)
 
             If tempAdoRs.State = 1 Then tempAdoRs.Close()
-            tempAdoRs.Open("Select * From Invtaxdetail Where Invno = '" & SqlLiteralText(BillInv(j)) & "' And Val(Type) = '" & ProdOrder & "'", SalesInvCon, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            tempAdoRs.Open("Select * From Invtaxdetail Where Invno = '" & SqlLiteralText(BillInv(j)) & "' And Val(Type) = '" & InvTaxType & "'", SalesInvCon, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             m = tempAdoRs.RecordCount
-            OnAmtAccMainStr = "" : OnAmtAccountDetail = "" : StrTaxAmtDetail = ""
+            StrAccNameDetail = "" : OnAmtAccountDetail = "" : StrTaxAmtDetail = ""
 
-            ' NetPercent sums TaxOnAmt values, not percentages.
-            NetPercent = 0 : NetTaxAmt = 0
+            ' NetTaxOnAmt sums the TaxOnAmt values.
+            NetTaxOnAmt = 0 : NetTaxAmt = 0
 
             While tempAdoRs.EOF = False
                 If tempAdoRs.Fields("Accountname").Value.ToString <> "" Then strTaxaccount = tempAdoRs.Fields("Accountname").Value Else strTaxaccount = "BLANK"
@@ -158,11 +158,11 @@ Partial Module asModSaleInvoicePrint
                 ' The three strings are parallel lists split by vbCr, one line per tax row. An
                 ' empty account name becomes "BLANK" so that the lines of all three columns stay
                 ' aligned.
-                If OnAmtAccMainStr = "" Then OnAmtAccMainStr = strTaxaccount Else OnAmtAccMainStr = OnAmtAccMainStr & vbCr & strTaxaccount
+                If StrAccNameDetail = "" Then StrAccNameDetail = strTaxaccount Else StrAccNameDetail = StrAccNameDetail & vbCr & strTaxaccount
                 If OnAmtAccountDetail = "" Then OnAmtAccountDetail = StrTaxOnAmtDetail Else OnAmtAccountDetail = OnAmtAccountDetail & vbCr & StrTaxOnAmtDetail
                 If StrTaxAmtDetail = "" Then StrTaxAmtDetail = StrTaxAmt Else StrTaxAmtDetail = StrTaxAmtDetail & vbCr & StrTaxAmt
 
-                NetPercent = Val(NetPercent) + Val(StrTaxOnAmtDetail)
+                NetTaxOnAmt = Val(NetTaxOnAmt) + Val(StrTaxOnAmtDetail)
                 NetTaxAmt = Val(NetTaxAmt) + Val(StrTaxAmt)
                 tempAdoRs.MoveNext()
             End While
@@ -204,12 +204,12 @@ Partial Module asModSaleInvoicePrint
             tempAdoRs.Open("select * from temp3", SalesInvCon, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             tempAdoRs.AddNew()
             tempAdoRs.Fields("InvNo").Value = BillInv(j)
-            tempAdoRs.Fields("AccName").Value = OnAmtAccMainStr
+            tempAdoRs.Fields("AccName").Value = StrAccNameDetail
             tempAdoRs.Fields("AccOnAmt").Value = OnAmtAccountDetail
             tempAdoRs.Fields("AccTax").Value = StrTaxAmtDetail
             ' This format keeps two to four decimals. For example, 12.3456 stays 12.3456 and 12.3
             ' becomes 12.30.
-            tempAdoRs.Fields("TotalOnTaxAmt").Value = Format(Val(NetPercent), "########0.00##")
+            tempAdoRs.Fields("TotalOnTaxAmt").Value = Format(Val(NetTaxOnAmt), "########0.00##")
             tempAdoRs.Fields("TotalTaxAmt").Value = Format(Val(NetTaxAmt), "########0.00##")
             tempAdoRs.Fields("pcode").Value = Pcode
             tempAdoRs.Fields("curbal").Value = ShowCurrentBal
@@ -452,12 +452,12 @@ Partial Module asModSaleInvoicePrint
                 MyF.Sk_CViewer.Zoom(100)
                 MyF.ShowDialog()
             Else
-                YesNoMail = "TOUT-" & P_Invno
-                YesNoMails = Sk_ExportCrystalReport(RPt, P_Type, YesNoMail, 1)
-                If LTrim(RTrim(YesNoMails)) <> "" Then
+                ExportFileName = "TOUT-" & P_Invno
+                ExportedFilePath = Sk_ExportCrystalReport(RPt, P_Type, ExportFileName, 1)
+                If LTrim(RTrim(ExportedFilePath)) <> "" Then
                     ' The last argument, 3, asks the shell to open the exported file maximized.
                     ' The export is opened only when a path came back.
-                    ShellExecute(ObjF.Handle.ToInt32, "Open", YesNoMails, vbNullString, vbNullString, 3)
+                    ShellExecute(ObjF.Handle.ToInt32, "Open", ExportedFilePath, vbNullString, vbNullString, 3)
                 End If
             End If
 

@@ -15,27 +15,27 @@ Partial Module asModSaleInvoicePrint
         Dim UserFile As String
         Dim SourceFile As String
         Dim strPrintName As String
-        Dim QtyWhere As String = String.Empty
-        Dim PQty As String = String.Empty
+        Dim ReturnCountQry As String = String.Empty
+        Dim DetailCountQry As String = String.Empty
         Dim Query As String = String.Empty
         Dim PrintTaxInvPurQuery As String = String.Empty
-        Dim TransferoutDetailQry As String = String.Empty
+        Dim ReturnDetailTable As String = String.Empty
         Dim UnitQry As String = String.Empty
         Dim SizeDataQuery As String = String.Empty
-        Dim PrintSign As String = String.Empty
+        Dim PCopyQuery As String = String.Empty
         Dim CompanyQuery As String = String.Empty
         Dim StockQuery As String = String.Empty
         Dim ProductQuery As String = String.Empty
         Dim PartyQry As String = String.Empty
         Dim PrintTaxInvQuery As String = String.Empty
-        Dim TransferOutDetailInvoiceBatch As String = String.Empty
+        Dim TransferOutMasterQry As String = String.Empty
 
         ' Because of this, any failing query, field or file step is skipped and the run goes
         ' on. A missing table or column does not stop the run; it only leaves a recordset
         ' empty or closed.
         On Error Resume Next
         Dim RowCntr As Integer
-        Dim CaseNo As Integer
+        Dim SizeRowNo As Integer
         Dim RecordOfType As String
         Dim Tcntr As Integer
         Dim AccTax_Renamed As String
@@ -45,7 +45,7 @@ Partial Module asModSaleInvoicePrint
         Dim TotaltonTax As Double
         Dim AccCount As Integer
         Dim cntr As Integer
-        Dim P_Pass As String
+        Dim InvTaxType As String
         Dim PrintCopyNo As Integer
         Dim PCopyWhere As String
         Dim CopyCntr As Integer
@@ -69,8 +69,8 @@ Partial Module asModSaleInvoicePrint
         Dim AdjAmt As String
         Dim AdjBalance As String
         Dim Rpt1 As CrystalDecisions.CrystalReports.Engine.ReportDocument
-        Dim MFields() As String
-        Dim NextRowNo As Integer
+        Dim QueryArr() As String
+        Dim LastQueryIdx As Integer
         Dim Loopcntr As Integer
         Dim TblCntr As Integer
         Dim SubCntr As Integer
@@ -107,7 +107,7 @@ Partial Module asModSaleInvoicePrint
         Och.Open(ConnectionString, "", "", -1)
 
         Sk_FrmRpt.Text = "Print Preview"
-        P_Pass = "2"
+        InvTaxType = "2"
 
         ' Each number is quoted and its single quotes are doubled, so "A1,B2" becomes
         ' 'A1','B2'. Spaces next to the commas are kept inside the quotes. Every IN (...) list
@@ -129,7 +129,7 @@ Partial Module asModSaleInvoicePrint
         rsAcctax.Open("delete from temp3", Och, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         For cntr = LBound(FilterInvnos) To UBound(FilterInvnos)
             ' This call runs before the Invtaxdetail query below, which reads the same invoice
-            ' with Type 2 (P_Pass).
+            ' with Type 2 (InvTaxType).
             SK_InvTaxDetail(FilterInvnos(cntr), Och, 2, 0, "")
             AdjBillno = ""
             AdjBillDate = ""
@@ -140,7 +140,7 @@ Partial Module asModSaleInvoicePrint
             Call Sk_BillAdjustmentDetail(FilterInvnos(cntr), 2, Och, AdjBillno, AdjBillDate, AdjBillGross, AdjAmt, AdjBalance, Nothing, Nothing)
 
             If rsAcctax.State = 1 Then rsAcctax.Close()
-            rsAcctax.Open("Select * From Invtaxdetail Where Invno = '" & Replace(FilterInvnos(cntr), "'", "''") & "' And Val(Type) = '" & P_Pass & "'", Och, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            rsAcctax.Open("Select * From Invtaxdetail Where Invno = '" & Replace(FilterInvnos(cntr), "'", "''") & "' And Val(Type) = '" & InvTaxType & "'", Och, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
             AccCount = rsAcctax.RecordCount
             AccName = ""
@@ -254,12 +254,12 @@ Partial Module asModSaleInvoicePrint
         ' the number of detail rows keep their own RecPos. The detail recordset is reopened
         ' for every size row.
         rsdetail.Open("Select * From Sizedata Where recordof = '" & RecordOfType & "' And Rno in (" & P_Invno & ") Order By Pno1,Batchno,Autono", Och, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
-        CaseNo = 0
+        SizeRowNo = 0
         While rsdetail.EOF = False
             rsPharmaInvoice.Open("Select * From " & P_Dtable & " Where Invno in (" & P_Invno & ") Order By Pno1,Batchno,Recpos", Och, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             RowCntr = 0
             While rsPharmaInvoice.EOF = False
-                If Val(RowCntr) = Val(CaseNo) Then
+                If Val(RowCntr) = Val(SizeRowNo) Then
                     rsdetail.Fields("RecPos").Value = rsPharmaInvoice.Fields("Recpos").Value
                     Exit While
                 End If
@@ -267,7 +267,7 @@ Partial Module asModSaleInvoicePrint
                 rsPharmaInvoice.MoveNext()
             End While
             rsPharmaInvoice.Close()
-            CaseNo = CaseNo + 1
+            SizeRowNo = SizeRowNo + 1
             rsdetail.UpdateBatch(AffectEnum.adAffectCurrent)
             rsdetail.UpdateBatch(AffectEnum.adAffectCurrent)
             rsdetail.MoveNext()
@@ -276,7 +276,7 @@ Partial Module asModSaleInvoicePrint
         ' P_MTable and P_Dtable are spliced in as table names without quoting. PackInfo has
         ' its quotes doubled and comes back as a constant column on every row. temp3 joins on
         ' invno, so it must already hold this run's rows.
-        TransferOutDetailInvoiceBatch = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ," & "temp3.AccOnAmt As AccOnAmt, temp3.AccTax As AccTax," & "temp3.TotalOnTaxAmt As TotalOnTaxAmt,temp3.TotalTaxAmt As TotalTaxAmt, " & "district.districtname As districtname, area.areaname As areaname, state.statename As statename, " & "msr.msrname As msrname, asm.asmname As asmname, rsm.rsmname As rsmname, " & "dsm.dsmname As dsmname,temp3.AdjBillno As AdjBillno, temp3.AdjBillDate As AdjBillDate," & "temp3.AdjBillGross As AdjBillGross,temp3.AdjAmt As AdjAmt, temp3.AdjBalance As AdjBalance, " & "Party_S.Pname as SalesMan,TEMP3.curbal As Curbal,'" & Replace(PackInfo, "'", "''") & "' as PackInfo " & " FROM ((((((" & P_MTable & " LEFT JOIN party ON " & P_MTable & ".pcode = party.pcode) " & "LEFT JOIN (msr LEFT JOIN (asm LEFT JOIN (rsm LEFT JOIN dsm ON rsm.dsmno = dsm.dsmno)" & " ON asm.rsmno = rsm.rsmno) ON msr.asmno = asm.asmno) ON party.msrno = msr.msrno) " & "LEFT JOIN district ON party.partydistrict = district.districtno) LEFT JOIN area ON district.areano = area.areano) " & "LEFT JOIN state ON area.stateno = state.stateno) Left Join Party as Party_S on " & P_MTable & ".SalesPersonno = Party_S.Pcode) LEFT JOIN temp3 on  " & P_MTable & ".invno =temp3.invno " & " Where " & P_MTable & ".invno in (" & P_Invno & ") And " & P_MTable & ".Type = '" & Replace(P_Invtype, "'", "''") & "'"
+        TransferOutMasterQry = "SELECT " & P_MTable & ".*,TEMP3.Accname As Accname ," & "temp3.AccOnAmt As AccOnAmt, temp3.AccTax As AccTax," & "temp3.TotalOnTaxAmt As TotalOnTaxAmt,temp3.TotalTaxAmt As TotalTaxAmt, " & "district.districtname As districtname, area.areaname As areaname, state.statename As statename, " & "msr.msrname As msrname, asm.asmname As asmname, rsm.rsmname As rsmname, " & "dsm.dsmname As dsmname,temp3.AdjBillno As AdjBillno, temp3.AdjBillDate As AdjBillDate," & "temp3.AdjBillGross As AdjBillGross,temp3.AdjAmt As AdjAmt, temp3.AdjBalance As AdjBalance, " & "Party_S.Pname as SalesMan,TEMP3.curbal As Curbal,'" & Replace(PackInfo, "'", "''") & "' as PackInfo " & " FROM ((((((" & P_MTable & " LEFT JOIN party ON " & P_MTable & ".pcode = party.pcode) " & "LEFT JOIN (msr LEFT JOIN (asm LEFT JOIN (rsm LEFT JOIN dsm ON rsm.dsmno = dsm.dsmno)" & " ON asm.rsmno = rsm.rsmno) ON msr.asmno = asm.asmno) ON party.msrno = msr.msrno) " & "LEFT JOIN district ON party.partydistrict = district.districtno) LEFT JOIN area ON district.areano = area.areano) " & "LEFT JOIN state ON area.stateno = state.stateno) Left Join Party as Party_S on " & P_MTable & ".SalesPersonno = Party_S.Pcode) LEFT JOIN temp3 on  " & P_MTable & ".invno =temp3.invno " & " Where " & P_MTable & ".invno in (" & P_Invno & ") And " & P_MTable & ".Type = '" & Replace(P_Invtype, "'", "''") & "'"
 
         ' This runs before any report recordset is opened.
         RG_PrepareTaxCalProductWise(P_Invno, 1, 0, "")
@@ -292,7 +292,7 @@ Partial Module asModSaleInvoicePrint
             ProductQuery = "Select * From Product"
             StockQuery = "Select * From Stock"
             CompanyQuery = "Select * From Company"
-            PrintSign = "Select * From Pcopymaster Where Val(Pcopyno) In (" & PCopyWhere & ")"
+            PCopyQuery = "Select * From Pcopymaster Where Val(Pcopyno) In (" & PCopyWhere & ")"
             SizeDataQuery = "Select * From Doctor"
             UnitQry = "Select * From Unit"
         Else
@@ -300,59 +300,59 @@ Partial Module asModSaleInvoicePrint
             ProductQuery = "Select * From Product"
             StockQuery = "Select * From Stock"
             CompanyQuery = "Select * From Company"
-            PrintSign = "Select * From Pcopymaster Where Val(Pcopyno) In (" & PCopyWhere & ")"
+            PCopyQuery = "Select * From Pcopymaster Where Val(Pcopyno) In (" & PCopyWhere & ")"
             SizeDataQuery = "Select * From Sizedata Where recordof = '" & RecordOfType & "'"
             UnitQry = "Select * From Unit"
         End If
-        ' Any other P_MTable leaves TransferoutDetailQry empty, and the return query then has
+        ' Any other P_MTable leaves ReturnDetailTable empty, and the return query then has
         ' no table. Its join conditions name Toutreturndetail, so only TRANSFEROUT gives a
         ' query that resolves. A Null EntType counts as 3302 here.
         If LTrim(RTrim(UCase(P_MTable))) = "SALE" Then
-            TransferoutDetailQry = "Salesreturndetail"
+            ReturnDetailTable = "Salesreturndetail"
         End If
         If LTrim(RTrim(UCase(P_MTable))) = "PACK" Then
-            TransferoutDetailQry = "Packreturndetail"
+            ReturnDetailTable = "Packreturndetail"
         End If
         If LTrim(RTrim(UCase(P_MTable))) = "TRANSFEROUT" Then
-            TransferoutDetailQry = "Toutreturndetail"
+            ReturnDetailTable = "Toutreturndetail"
         End If
         If LTrim(RTrim(UCase(P_MTable))) = "TRANSFERIN" Then
-            TransferoutDetailQry = "Tinreturndetail"
+            ReturnDetailTable = "Tinreturndetail"
         End If
 
         If LTrim(RTrim(UCase(P_MTable))) = "PURCHASE" Then
-            TransferoutDetailQry = "Purreturndetail"
+            ReturnDetailTable = "Purreturndetail"
         End If
-        PrintTaxInvPurQuery = "SELECT " & TransferoutDetailQry & ".*, taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname, party.pname AS Taxaccountname, " & " party_1.pname AS Postingaccountname,AA.QuantityStrip as QuantityStrip,AA.QuantityTab as QuantityTab," & "AA.QTYFREESTRIP as QTYFREESTRIP,AA.QTYFREETAB as QTYFREETAB, " & " AA.RPLQTYSTRIP as RPLQTYSTRIP,AA.RPLQTYTAB as RPLQTYTAB" & " FROM ((" & TransferoutDetailQry & " LEFT JOIN (SELECT invno, pno1, batchno, productPos,ENTTYPE, SUM(A) AS QuantityStrip, SUM(A1) AS  QuantityTab, SUM(B) AS QTYFREESTRIP, SUM(B1) AS QTYFREETAB, SUM(C) AS RPLQTYSTRIP, SUM(C1) AS RPLQTYTAB" & " FROM (SELECT invno, pno1, batchno, productPos,ENTTYPE, [1] AS A, [2] AS A1, 0 AS B, 0 AS B1, 0.00 AS C, 0 AS C1 " & " FROM  InDetailVariety  WHERE  (QFR = 'Q') AND (invno In(" & P_Invno & "))" & " Union All " & " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, [1] AS B, [2] AS B1, 0.00 AS C, 0.00 AS C1 " & "FROM InDetailVariety InDetailVariety_2 WHERE (QFR = 'F') AND (invno In(" & P_Invno & "))" & " Union All " & " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, 0 AS B, 0 AS B1, [1] AS C, [2] AS C1 " & "FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno In(" & P_Invno & ")))  AS derivedtbl_1 " & " GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (Toutreturndetail.productPos=AA.productPos)" & " AND (Toutreturndetail.batchno=AA.batchno) AND (Toutreturndetail.pno1=AA.pno1) AND" & " (Toutreturndetail.Creditno=AA.INVNO)) " & " LEFT JOIN((taxplan LEFT JOIN party ON taxplan.account = party.pcode)" & " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & TransferoutDetailQry & ".taxtype = taxplan.taxname)" & " WHERE " & TransferoutDetailQry & ".Creditno IN(" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1)" & " = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
+        PrintTaxInvPurQuery = "SELECT " & ReturnDetailTable & ".*, taxplan.percent AS Taxpercent, taxplan.printname AS TaxPrintname, party.pname AS Taxaccountname, " & " party_1.pname AS Postingaccountname,AA.QuantityStrip as QuantityStrip,AA.QuantityTab as QuantityTab," & "AA.QTYFREESTRIP as QTYFREESTRIP,AA.QTYFREETAB as QTYFREETAB, " & " AA.RPLQTYSTRIP as RPLQTYSTRIP,AA.RPLQTYTAB as RPLQTYTAB" & " FROM ((" & ReturnDetailTable & " LEFT JOIN (SELECT invno, pno1, batchno, productPos,ENTTYPE, SUM(A) AS QuantityStrip, SUM(A1) AS  QuantityTab, SUM(B) AS QTYFREESTRIP, SUM(B1) AS QTYFREETAB, SUM(C) AS RPLQTYSTRIP, SUM(C1) AS RPLQTYTAB" & " FROM (SELECT invno, pno1, batchno, productPos,ENTTYPE, [1] AS A, [2] AS A1, 0 AS B, 0 AS B1, 0.00 AS C, 0 AS C1 " & " FROM  InDetailVariety  WHERE  (QFR = 'Q') AND (invno In(" & P_Invno & "))" & " Union All " & " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, [1] AS B, [2] AS B1, 0.00 AS C, 0.00 AS C1 " & "FROM InDetailVariety InDetailVariety_2 WHERE (QFR = 'F') AND (invno In(" & P_Invno & "))" & " Union All " & " SELECT invno, pno1, batchno, productPos,ENTTYPE, 0 AS A, 0 AS A1, 0 AS B, 0 AS B1, [1] AS C, [2] AS C1 " & "FROM InDetailVariety InDetailVariety_1 WHERE  (QFR = 'R') AND (invno In(" & P_Invno & ")))  AS derivedtbl_1 " & " GROUP BY invno, pno1, batchno, productPos,ENTTYPE)  AS AA ON (Toutreturndetail.productPos=AA.productPos)" & " AND (Toutreturndetail.batchno=AA.batchno) AND (Toutreturndetail.pno1=AA.pno1) AND" & " (Toutreturndetail.Creditno=AA.INVNO)) " & " LEFT JOIN((taxplan LEFT JOIN party ON taxplan.account = party.pcode)" & " LEFT JOIN party AS party_1 ON taxplan.taxplanaccount = party_1.pcode) ON " & ReturnDetailTable & ".taxtype = taxplan.taxname)" & " WHERE " & ReturnDetailTable & ".Creditno IN(" & P_Invno & ") And IIF(taxplan.orderby Is Not Null,taxplan.orderby,1)" & " = (1) AND IIF(AA.EntType IS NOT NULL,AA.EntType,3302)=(3302)"
 
         ' The order of the queries here is the order of the report's tables, because tables
         ' are bound by index below. No query text may contain "::".
-        Query = TransferOutDetailInvoiceBatch & "::" & PrintTaxInvQuery & "::" & PartyQry & "::" & ProductQuery & "::" & StockQuery & "::" & CompanyQuery & "::" & PrintSign & "::" & SizeDataQuery & "::" & UnitQry & "::" & PrintTaxInvPurQuery
+        Query = TransferOutMasterQry & "::" & PrintTaxInvQuery & "::" & PartyQry & "::" & ProductQuery & "::" & StockQuery & "::" & CompanyQuery & "::" & PCopyQuery & "::" & SizeDataQuery & "::" & UnitQry & "::" & PrintTaxInvPurQuery
 
-        ' PQty and QtyWhere are correlated subqueries on Product.Pno1. They pick the products
-        ' that appear on these invoices or on their return details.
-        PQty = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".Invno in (" & P_Invno & ")"
+        ' DetailCountQry and ReturnCountQry are correlated subqueries on Product.Pno1. They
+        ' pick the products that appear on these invoices or on their return details.
+        DetailCountQry = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".Invno in (" & P_Invno & ")"
 
-        QtyWhere = "Select Count(" & TransferoutDetailQry & ".Pno1) From " & TransferoutDetailQry & " Where " & TransferoutDetailQry & ".Pno1 = Product.Pno1 And " & TransferoutDetailQry & ".Creditno in (" & P_Invno & ")"
+        ReturnCountQry = "Select Count(" & ReturnDetailTable & ".Pno1) From " & ReturnDetailTable & " Where " & ReturnDetailTable & ".Pno1 = Product.Pno1 And " & ReturnDetailTable & ".Creditno in (" & P_Invno & ")"
 
         ' compdetail is cleared first because the next update appends to it. Without the
         ' clear, names from earlier runs would pile up.
-        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = null Where iif((" & PQty & ")<>null,(" & PQty & "),0) > (0) Or iif((" & QtyWhere & ")<>null,(" & QtyWhere & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = null Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ")<>null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Each joined component appends its name, so a product with two components ends as
         ' "Name1 + Name2". No order is given for the names.
-        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & PQty & ")<>null,(" & PQty & "),0) > (0) Or iif((" & QtyWhere & ")<>null,(" & QtyWhere & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ")<>null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
-        MFields = Split(Query, "::")
+        QueryArr = Split(Query, "::")
 
-        NextRowNo = UBound(MFields)
+        LastQueryIdx = UBound(QueryArr)
 
-        ReDim RS(0 To NextRowNo)
+        ReDim RS(0 To LastQueryIdx)
 
-        For Loopcntr = LBound(MFields) To UBound(MFields)
+        For Loopcntr = LBound(QueryArr) To UBound(QueryArr)
             RS(Loopcntr) = New Recordset
 
-            RS(Loopcntr).Open(MFields(Loopcntr), Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockUnspecified)
+            RS(Loopcntr).Open(QueryArr(Loopcntr), Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockUnspecified)
         Next
 
         Rpt1 = New CrystalDecisions.CrystalReports.Engine.ReportDocument

@@ -23,7 +23,7 @@ Partial Module asModSaleInvoicePrint
         Dim J As Integer
         Dim I As Integer
         Dim BackUpTargetPath, BackUpSourcePath As String
-        Dim ImportFilename As String
+        Dim VhrExportName As String
         Dim ExportInvno As String
         Dim MInvno As String
 
@@ -168,12 +168,12 @@ Partial Module asModSaleInvoicePrint
         '==========================================================================================================================================
 
         '*************************Voucher
-        Dim GridView As String
+        Dim VoucherQry As String
         ' Left joins keep every voucher row even when temp3 or temp4 has no matching invoice;
         ' temp3 must already be filled by the loop above.
-        GridView = "Select Voucher.*,temp3.AdjBillno As AdjBillno,temp3.AdjBillDate As AdjBillDate, temp3.AdjBillGross As AdjBillGross,temp3.AdjAmt As AdjAmt,temp3.AdjBalance As AdjBalance, temp3.AdjBillSno As AdjBillSno,temp3.AdjBillSDate As AdjBillSDate,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1 ,temp4.string6 as HSNCODE  From (Voucher left join temp3 on Voucher.Mno=temp3.invno) left join temp4 on Voucher.mno=temp4.invno  Where Ltrim(Rtrim(Mno)) in(" & LTrim(RTrim(P_Invno)) & ")"
+        VoucherQry = "Select Voucher.*,temp3.AdjBillno As AdjBillno,temp3.AdjBillDate As AdjBillDate, temp3.AdjBillGross As AdjBillGross,temp3.AdjAmt As AdjAmt,temp3.AdjBalance As AdjBalance, temp3.AdjBillSno As AdjBillSno,temp3.AdjBillSDate As AdjBillSDate,temp4.string1,temp4.string2,temp4.string3,temp4.string4,temp4.string5,temp4.double1 ,temp4.string6 as HSNCODE  From (Voucher left join temp3 on Voucher.Mno=temp3.invno) left join temp4 on Voucher.mno=temp4.invno  Where Ltrim(Rtrim(Mno)) in(" & LTrim(RTrim(P_Invno)) & ")"
 
-        THead.Open(GridView, MyCn, 3, -1)
+        THead.Open(VoucherQry, MyCn, 3, -1)
 
         TDetail.Open("Select * From  Voucherdetail Where Ltrim(Rtrim(Mno)) IN (" & LTrim(RTrim(P_Invno)) & ")", MyCn, 3, -1)
 
@@ -245,9 +245,9 @@ Partial Module asModSaleInvoicePrint
             '===================================================
         Else
 
-            ImportFilename = "VHR" & "-" & P_Vno
+            VhrExportName = "VHR" & "-" & P_Vno
             Dim P_Path As String
-            P_Path = Sk_ExportCrystalReport(Rptvoucher, P_Type, ImportFilename, 1)
+            P_Path = Sk_ExportCrystalReport(Rptvoucher, P_Type, VhrExportName, 1)
             ' A blank path skips opening the exported file.
             If LTrim(RTrim(P_Path)) <> "" Then
                 ShellExecute(frmPrintPreview.Handle.ToInt32, "Open", P_Path, Nothing, Nothing, 3)

@@ -34,7 +34,7 @@ Partial Module asModSaleInvoicePrint
 
         Dim rs As New ADODB.Recordset
 
-        Dim RecType, Hpos, noofcopy As Integer
+        Dim RecType, Hpos, printSetRows As Integer
         Dim SaveRecType As Integer
         Dim EndPage As Integer
         Dim N_Bodies, FirstPage, LastPage As Short
@@ -158,18 +158,18 @@ Partial Module asModSaleInvoicePrint
 
             defaultPrinterset = 0
 
-            noofcopy = 0
-            ' The defaultprintset parameter is read only for printer output. Here noofcopy holds
-            ' the number of rows that query returned, not a copy count.
+            printSetRows = 0
+            ' The defaultprintset parameter is read only for printer output. printSetRows holds
+            ' the number of rows that query returned.
             If PrintToDevice = "PRINTER" Then
                 'First Part
                 'to check wether user want to set printer at Printing time
                 SQLstGl = "SELECT FiledValue2 FROM parameter2 WHERE FieldName1='defaultprintset'"
                 pSet.Open(SQLstGl, RsPrint, 3, -1)
 
-                noofcopy = pSet.RecordCount
+                printSetRows = pSet.RecordCount
 
-                If noofcopy > 0 Then
+                If printSetRows > 0 Then
                     ' Only a stored value of 2 changes behaviour below, where it forces the
                     ' per-record, per-copy printer loops.
                     If pSet.Fields("FiledValue2").Value <> "" And Not IsDBNull(pSet.Fields("FiledValue2").Value) = True Then
