@@ -5,7 +5,6 @@ Imports ADODB
 Imports System.IO
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
-Imports System.Runtime.InteropServices
 Partial Module asModSaleInvoicePrint
 
     ''' <summary>
