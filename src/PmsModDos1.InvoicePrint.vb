@@ -1306,7 +1306,7 @@ SPrint:
                                 ' PrnLine. With PrnLine 66 and footersize 10, that happens at D1
                                 ' 55 (55 + 10 + 1 = 66).
                                 If (Mytable900.Fields("pagewithoutheader").Value = 0) Then
-                                    If ((D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0 And PrnLine > 0) Then
+                                    If (PrnLine > 0 AndAlso (D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0) Then
                                         PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                         GoTo PageBreak
                                     End If
@@ -1383,7 +1383,7 @@ SPrint:
                                 End If
 
                                 If (Mytable900.Fields("pagewithoutheader").Value = 0) Then
-                                    If (((D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0 And PrnLine > 0)) Then
+                                    If ((PrnLine > 0 AndAlso (D1 + Mytable900.Fields("footersize").Value + 1) Mod PrnLine = 0)) Then
                                         PrintLine(1, TAB(PageBreakCol), "Pg: " & PC & " Cont.. on Pg: " & PC + 1)
                                         GoTo PageBreak
                                     End If

@@ -1134,7 +1134,7 @@ PrintProduct:
                         End If
                         mydetailtable.MoveNext()
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Then
-                            If ((PrintLines + Mytable900.Fields("footersize").Value + 1) Mod TotalLines = 0 And TotalLines > 0) Then
+                            If (TotalLines > 0 AndAlso (PrintLines + Mytable900.Fields("footersize").Value + 1) Mod TotalLines = 0) Then
                                 Print(1, TAB(45), "Pg: " & PageNo & " Cont.. on Pg: " & PageNo + 1)
                                 GoTo PageEnd
                             End If
@@ -1181,7 +1181,7 @@ PrintProduct:
                             Next SpaceLine
                         End If
                         If Mytable900.Fields("pagewithoutheader").Value = 0 Then
-                            If ((PrintLines + Mytable900.Fields("footersize").Value + 1) Mod TotalLines = 0 And TotalLines > 0) Then
+                            If (TotalLines > 0 AndAlso (PrintLines + Mytable900.Fields("footersize").Value + 1) Mod TotalLines = 0) Then
                                 Print(1, TAB(50), "Pg: " & PageNo & " Cont.. on Pg: " & PageNo + 1)
                                 GoTo PageEnd
                             End If

@@ -356,7 +356,7 @@ Back:
                         ' reach a multiple of the page length. With SlipPageLength 33 and footersize 8 it
                         ' fires at xPosition 24 and 57. It jumps to SlipFooter to print the footer, then
                         ' returns to Back to start the next page.
-                        If ((xPosition + Mytable900.Fields("footersize").Value + 1) Mod SlipPageLength = 0) And SlipPageLength > 0 Then
+                        If SlipPageLength > 0 AndAlso ((xPosition + Mytable900.Fields("footersize").Value + 1) Mod SlipPageLength = 0) Then
                             PrintLine(1, TAB(60), "Cont.. on Next Page")
                             GoTo SlipFooter
                         End If

@@ -1525,7 +1525,7 @@ Line1:
                         ' and footersize 8 the break comes when LineCount reaches 27. MoveNext
                         ' runs before this check, so after the jump to LINE2 the EOF test
                         ' there knows whether another page is needed.
-                        If (LineCount + Mytable900.Fields("footersize").Value + 1) Mod TotPage = 0 And TotPage > 0 Then
+                        If TotPage > 0 AndAlso (LineCount + Mytable900.Fields("footersize").Value + 1) Mod TotPage = 0 Then
                             PrintLine(1, TAB(60), "Cont.. on Next Page")
                             GoTo LINE2
                         End If
