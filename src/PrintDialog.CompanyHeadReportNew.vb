@@ -65,19 +65,19 @@ Partial Friend Class PrintDialog
                 PrintStr = PrintStr & X & Chr(13)
                 CompanyHeadDosGeneralReportNew = CompanyHeadDosGeneralReportNew + 1
             End If
-            ' address1, address2, city and pincode are joined with no separator between them. Only
-            ' the joined text is trimmed.
+            ' address1, address2, city and pincode are joined with a space between them. The parts
+            ' after address1 are trimmed, and then the joined text.
             X = ""
             Flen = 80
             X = Mytable1000.Fields("address1").Value
             If Len(LTrim(RTrim(Mytable1000.Fields("address2").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("address2").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("address2").Value))
             End If
             If Len(LTrim(RTrim(Mytable1000.Fields("city").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("city").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("city").Value))
             End If
             If Len(LTrim(RTrim(Mytable1000.Fields("pincode").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
             End If
             X = LTrim(RTrim(X))
             NameLen = Len(X)
@@ -164,13 +164,13 @@ Partial Friend Class PrintDialog
             Flen = 80 * 1.7
             X = Mytable1000.Fields("address1").Value
             If Len(LTrim(RTrim(Mytable1000.Fields("address2").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("address2").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("address2").Value))
             End If
             If Len(LTrim(RTrim(Mytable1000.Fields("city").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("city").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("city").Value))
             End If
             If Len(LTrim(RTrim(Mytable1000.Fields("pincode").Value))) > 0 Then
-                X = X & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
+                X = X & " " & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
             End If
             X = LTrim(RTrim(X))
             NameLen = Len(X)

@@ -56,16 +56,15 @@ Partial Friend Class PrintDialog
             PrnHead = ""
             lineWidthTab = 80
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("address1").Value
-            ' The address parts are joined with no separator, so any spacing must already be in
-            ' the stored values.
+            ' The address parts are joined with a space between them.
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))
             End If
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))
             End If
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)
@@ -146,13 +145,13 @@ Partial Friend Class PrintDialog
             lineWidthTab = 136
             PrnHead = PmsModDos1.Mytable1000.Fields.Item("address1").Value
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("address2").Value))
             End If
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("city").Value))
             End If
             If Len(LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))) > 0 Then
-                PrnHead = PrnHead & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))
+                PrnHead = PrnHead & " " & LTrim(RTrim(PmsModDos1.Mytable1000.Fields.Item("pincode").Value))
             End If
             PrnHead = LTrim(RTrim(PrnHead))
             Spaces = Len(PrnHead)

@@ -148,13 +148,13 @@ Partial Friend Class PrintDialog
         slen = 80
         svar = Mytable1000.Fields("address1").Value
         If Len(LTrim(RTrim(Mytable1000.Fields("address2").Value))) > 0 Then
-            svar = svar + LTrim(RTrim(Mytable1000.Fields("address2").Value))
+            svar = svar + " " + LTrim(RTrim(Mytable1000.Fields("address2").Value))
         End If
         If Len(LTrim(RTrim(Mytable1000.Fields("city").Value))) > 0 Then
-            svar = svar + LTrim(RTrim(Mytable1000.Fields("city").Value))
+            svar = svar + " " + LTrim(RTrim(Mytable1000.Fields("city").Value))
         End If
         If Len(LTrim(RTrim(Mytable1000.Fields("pincode").Value))) > 0 Then
-            svar = svar + LTrim(RTrim(Mytable1000.Fields("pincode").Value))
+            svar = svar + " " + LTrim(RTrim(Mytable1000.Fields("pincode").Value))
         End If
         svar = LTrim(RTrim(svar))
         y = Len(svar)

@@ -42,13 +42,13 @@ Partial Module pmsModDos2
 
         mname = Mytable1000.Fields("address1").Value
         If Len(LTrim(RTrim(Mytable1000.Fields("address2").Value))) > 0 Then
-            mname = mname & LTrim(RTrim(Mytable1000.Fields("address2").Value))
+            mname = mname & " " & LTrim(RTrim(Mytable1000.Fields("address2").Value))
         End If
         If Len(LTrim(RTrim(Mytable1000.Fields("city").Value))) > 0 Then
-            mname = mname & LTrim(RTrim(Mytable1000.Fields("city").Value))
+            mname = mname & " " & LTrim(RTrim(Mytable1000.Fields("city").Value))
         End If
         If Len(LTrim(RTrim(Mytable1000.Fields("pincode").Value))) > 0 Then
-            mname = mname & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
+            mname = mname & " " & LTrim(RTrim(Mytable1000.Fields("pincode").Value))
         End If
 
         mname = LTrim(RTrim(mname))
