@@ -8,7 +8,7 @@ Partial Module pmsModDos2
         On Error Resume Next
 
         Dim i, c As Object
-        Dim e As Object
+        Dim e As New ADODB.Recordset
         Dim Tsales, TextAmount, TextPaid, TextDues, Tpaid, Tdues, Tamount, Error_Renamed, Tcount, Pcount, Scount As Object
         Dim DueDays As Short
         Dim Tot(11) As String
@@ -113,7 +113,7 @@ Partial Module pmsModDos2
                         ' Only the exact text "SALE" counts as a sale. Every other type prints as
                         ' a transfer.
                         If .Fields("type").Value = "SALE" Then
-                            e.Seek("=", .Fields("invno").Value)
+                            OpenDosByValues(e, "select numberd from sale where invno=?", .Fields("invno").Value)
                             If e.Fields("numberd").Value > 0 Then
                                 Print(1, TAB(1), "Sale-" & LTrim(RTrim(Str(e.Fields("numberd").Value))))
                             Else

@@ -23,11 +23,12 @@ Namespace AccessEngine
             Return cn
         End Function
 
-        ''' <summary>Translates the Access SQL the program uses and SQLite lacks: TOP n, UPDATE t INNER JOIN, Val(x) = 'n' and In ('n', ...), LTrim(RTrim(x)) In (n, ...) compared as numbers, Delete * From, Left(), #m-d-yyyy# dates, + beside quoted text.
+        ''' <summary>Translates the Access SQL the program uses and SQLite lacks: TOP n, UPDATE t INNER JOIN, (SELECT …) UNION (SELECT …), Val(x) = 'n' and In ('n', ...), LTrim(RTrim(x)) In (n, ...) compared as numbers, Delete * From, Left(), #m-d-yyyy# dates, + beside quoted text.
         ''' Val, UCase, Left, Len, Nz and CStr are SQL functions (below); IIf, Trim, InStr, True/False SQLite has.</summary>
         Public Function Translate(ByVal sql As String) As String
             Dim top As Match = Regex.Match(sql, "^(\s*select\s+)top\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If top.Success Then sql = top.Groups(1).Value & sql.Substring(top.Length) & " LIMIT " & top.Groups(2).Value
+            sql = Regex.Replace(sql, "^\s*\(\s*(select\b[\s\S]*?)\)\s*(union(?:\s+all)?)\s*\(\s*(select\b[\s\S]*)\)", "$1 $2 $3", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "^\s*update\s+(\w+)\s+inner\s+join\s+([\s\S]+?)\s+on\s+([^()]+?)\s+set\s+\1\.(\w+)\s*=\s*([\s\S]+?)\s+where\s+([\s\S]*)$", "UPDATE $1 SET $4 = $5 FROM $2 WHERE ($3) AND ($6)", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "(\bval\s*\([^()]*\)\s*(?:=|<>)\s*)'(-?[\d.]+)'", "$1$2", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "(\bval\s*\([^()]*\)\s+in\s*\()([^()]*)\)", Function(m) m.Groups(1).Value & Regex.Replace(m.Groups(2).Value, "'(-?[\d.]+)'", "$1") & ")", RegexOptions.IgnoreCase)
