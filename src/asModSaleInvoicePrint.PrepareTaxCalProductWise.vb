@@ -156,6 +156,9 @@ Partial Module asModSaleInvoicePrint
         clsRs.Open("select taxplan.*,taxplanstructure.GSTTYPE  from taxplan left join taxplanstructure on taxplan.account=taxplanstructure.AccountNo  order by orderby", conn, 3, 1) '************************
 
         While RS_temp4.EOF = False
+            TOTTaxOnAmo = 0
+            TOTSELTAX = 0
+            CessTotal = 0
             stvat = ""
             stcgst = ""
             stsgst = ""

@@ -180,6 +180,16 @@ Public Class DatabaseTests
         Assert.Equal({"S1/1/1000|PMS|60|PMS|6/1000|PMS|60|PMS|6", "S1/2/200|PMS|5|PMS|2.5/200|PMS|5|PMS|2.5"}, Query(db, "select invno, double3, string2, string3 from temp4 order by double3"))
     End Sub
 
+    ''' <summary>A plan calculated on the rate (CalculateOn 1) taxes each line on its own amount, not on the lines' taxes before it.</summary>
+    <Fact>
+    Public Sub ProductWiseTaxStartsEachLineFromItsOwnAmount()
+        Dim db As String = Use("insert into taxplan(taxname, account, orderby, TaxOnRate, TaxOnFree, percent, afterbefore, LessPerOnAmt, CalculateOn, taxsur) values ('VAT5', 205, 1, 1, '0', 5, 1, 0, '1', 0);" &
+            "insert into saledetail(invno, recpos, pno1, batchno, taxper, quantity, freequantity, rate, mrp, orgmrp, amount, discount, discountper, disfornet, discountrs) values " &
+            "('S1', 1, 11, 'B11', 'VAT5', 10, 0, 100, 150, 0, 1000, 0, 0, 0, 0), ('S1', 2, 12, 'B12', 'VAT5', 4, 0, 50, 60, 0, 200, 0, 0, 0, 0);")
+        Bounded(Sub() asModSaleInvoicePrint.RG_PrepareTaxCalProductWise("'S1'"))
+        Assert.Equal({"1000|PMS|50|PMS|5", "200|PMS|10|PMS|5"}, Query(db, "select string1 from temp4 order by double3"))
+    End Sub
+
     ''' <summary>The prescription report empties Temp4 (delete * from Temp4) and adds its diagnoses through SELECT TOP 1 * FROM TEMP4 and AddNew.</summary>
     <Fact>
     Public Sub PrescriptionRewritesTemp4WithItsDiagnoses()
