@@ -360,7 +360,7 @@ Partial Module asModSaleInvoicePrint
 
                             For i = 1 To N_Bodies
 
-                                SK_MoneyPrintPreview(pData, recno, RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, N_Bodies, ItBt, InWordAt, forMail)
+                                SK_MoneyPrintPreview(pData, recno, RecType, Hpos, BtmLnstyle, line10, line11, RHTyp, line12, line13, line14, line15, 1, ItBt, InWordAt, forMail)
 
                             Next
 

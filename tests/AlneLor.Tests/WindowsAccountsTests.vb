@@ -116,6 +116,15 @@ Public Class WindowsAccountsTests
         Assert.NotEqual("0.00 Dr.", bal(0)) : Assert.Equal("0.00 Dr.", bal(1))
     End Sub
 
+    ''' <summary>Two copies of a receipt to the printer: one report a copy, each with one copy label.</summary>
+    <Fact>
+    Public Sub TwoCopiesOfAReceiptToThePrinterPrintEachCopyOnce()
+        Dim out As String = WindowsPrintTests.Print(Database(), "G_MONEY2_WIN_V7", "R1", "PRINTER", "2")
+        Dim reports = out.Split({"=== report to printer PRN ==="}, StringSplitOptions.None).Skip(1).ToList()
+        Assert.Equal(2, reports.Count)
+        Assert.All(reports, Sub(r) Assert.Single(WindowsPrintTests.Rows(r, "Pcopymaster")))
+    End Sub
+
     ''' <summary>Two journals printed together: the second, with no Cr line, shows no credit balance rather than the first journal's debit party's.</summary>
     <Fact>
     Public Sub JournalsTextExportGiveAJournalWithNoCreditLineNoCreditBalance()
