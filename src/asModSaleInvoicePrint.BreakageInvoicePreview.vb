@@ -72,8 +72,8 @@ Partial Module asModSaleInvoicePrint
 
         DetailCountQry = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno in (" & P_Invno & ")"
 
-        SkRs2.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0)", SkCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
-        SkRs2.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0)", SkCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        SkRs2.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & DetailCountQry & ") Is Not Null,(" & DetailCountQry & "),0) > (0)", SkCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        SkRs2.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DetailCountQry & ") Is Not Null,(" & DetailCountQry & "),0) > (0)", SkCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         SkRs1.Open("Select * From " & P_MTable & " Where Invno in (" & LTrim(RTrim(P_Invno)) & ")", SkCnn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 

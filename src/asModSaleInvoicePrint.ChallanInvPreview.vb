@@ -202,8 +202,8 @@ Partial Module asModSaleInvoicePrint
         ' The first update empties compdetail for every product on the selected challans. Only
         ' then does the second update append each linked comp name with " + ". Without this order,
         ' names from earlier prints would keep piling up.
-        Rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & Fstr & ")<>null,(" & Fstr & "),0) > (0)", cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
-        Rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & Fstr & ")<>null,(" & Fstr & "),0) > (0)", cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
+        Rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & Fstr & ") Is Not Null,(" & Fstr & "),0) > (0)", cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
+        Rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & Fstr & ") Is Not Null,(" & Fstr & "),0) > (0)", cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
         'Part Code for COMPANY = Rename for Composite
 
         rs.Open(PartyStr, cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)

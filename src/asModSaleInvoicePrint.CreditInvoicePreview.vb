@@ -38,7 +38,7 @@ Partial Module asModSaleInvoicePrint
         Dim Report As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim Tbl_Credit As CrystalDecisions.CrystalReports.Engine.Table, Tbl_InvDetail As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Party As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Product As CrystalDecisions.CrystalReports.Engine.Table
         Dim Tbl_Stock As CrystalDecisions.CrystalReports.Engine.Table, Tbl_Company As CrystalDecisions.CrystalReports.Engine.Table, Tbl_pcopyName As CrystalDecisions.CrystalReports.Engine.Table, Tbl_SizeData As CrystalDecisions.CrystalReports.Engine.Table, Tbl_owner As CrystalDecisions.CrystalReports.Engine.Table
-        Dim MQuery As String, TmpQry As Integer, TempQurey As String
+        Dim MQuery As String, TmpQry As String, TempQurey As String
         Dim Myslno As Integer
         Dim TmpMasterTable As String
         Dim Query As String
@@ -230,10 +230,10 @@ Partial Module asModSaleInvoicePrint
         ' compdetail must be cleared before the next statement appends the composition names.
         ' Otherwise the names would pile up on every print. With compositions A and B the
         ' result is "A + B".
-        RsInvDetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & TmpQry & ")<>null,(" & TmpQry & "),0) > (0) ", Cn, 2, 2)
+        RsInvDetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & TmpQry & ") Is Not Null,(" & TmpQry & "),0) > (0) ", Cn, 2, 2)
         RsInvDetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " &
-          "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) " &
-          "Where iif((" & TmpQry & ")<>null,(" & TmpQry & "),0) > (0)", Cn, 2, 2)
+          "SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) " &
+          "Where iif((" & TmpQry & ") Is Not Null,(" & TmpQry & "),0) > (0)", Cn, 2, 2)
 
         If Rs_Credit.State = 1 Then Rs_Credit.Close()
         Rs_Credit.Open(TempQurey, Cn, 3, -1)

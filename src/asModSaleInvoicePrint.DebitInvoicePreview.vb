@@ -242,8 +242,8 @@ Partial Module asModSaleInvoicePrint
 
         sqlstr2 = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".Creditno in (" & P_Invno & ")"
 
-        Rs6.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & sqlstr2 & ")<>null,(" & sqlstr2 & "),0) > (0)", cn, 2, 2)
-        Rs6.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & sqlstr2 & ")<>null,(" & sqlstr2 & "),0) > (0)", cn, 2, 2)
+        Rs6.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & sqlstr2 & ") Is Not Null,(" & sqlstr2 & "),0) > (0)", cn, 2, 2)
+        Rs6.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & sqlstr2 & ") Is Not Null,(" & sqlstr2 & "),0) > (0)", cn, 2, 2)
 
         Rs.Open(sqlstr1, cn, 3, -1)
         ' Runs before the detail query, which reads temp4 joined on invoice, product, batch and

@@ -113,10 +113,10 @@ Partial Module asModSaleInvoicePrint
         ' Clears the component text of each product on this invoice before it is rebuilt. Without
         ' this, every preview would append the names again. An action query leaves mRs1 closed, so
         ' it can be opened again.
-        mRs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & CRiteriaProd & ")<>null,(" & CRiteriaProd & "),0) > (0)", Cn, 2, 2)
+        mRs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & CRiteriaProd & ") Is Not Null,(" & CRiteriaProd & "),0) > (0)", Cn, 2, 2)
         ' Sets the component text to the component name, or appends it after " + " when text is
         ' already there.
-        mRs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & CRiteriaProd & ")<>null,(" & CRiteriaProd & "),0) > (0)", Cn, 2, 2)
+        mRs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & CRiteriaProd & ") Is Not Null,(" & CRiteriaProd & "),0) > (0)", Cn, 2, 2)
 
 
         mRs.Open("Select * From " & P_MTable & " Where Invno IN( " & InvNo & ")", Cn,

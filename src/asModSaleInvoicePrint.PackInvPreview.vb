@@ -270,10 +270,10 @@ Partial Module asModSaleInvoicePrint
         RetCountSql = "Select Count(" & PackReturnTable & ".Pno1) From " & PackReturnTable & " Where " & PackReturnTable & ".Pno1 = Product.Pno1 And " & PackReturnTable & ".Creditno IN (" & P_Invno & ")"
         ' Step one clears compdetail for products that appear in these invoices or their returns.
         ' Without it, the next statement would append to text left over from earlier prints.
-        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & DtlCountSql & ")<>null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ")<>null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
+        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & DtlCountSql & ") Is Not Null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ") Is Not Null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
         ' Step two rebuilds compdetail as the component names joined with " + ". For example,
         ' components A and B give "A + B".
-        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DtlCountSql & ")<>null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ")<>null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
+        RsQr.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DtlCountSql & ") Is Not Null,(" & DtlCountSql & "),0) > (0) Or iif((" & RetCountSql & ") Is Not Null,(" & RetCountSql & "),0) > (0)", ADOcn, 2, 2, -1)
 
         'Create Recordset to get data from Database.
         Dim DelStr() As String, counter2 As Integer

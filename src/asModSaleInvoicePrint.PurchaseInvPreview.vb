@@ -345,12 +345,12 @@ Partial Module asModSaleInvoicePrint
         ' component names would be appended to those left by an earlier run. The filter limits it
         ' to products on these invoices or their returns.
         TblRptRecordset.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) " & _
-                                            "ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & W_DtlCountSql & ")<>null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ")<>null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+                                            "ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & W_DtlCountSql & ") Is Not Null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ") Is Not Null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Each component name is appended with " + " between names. For example, components X and
         ' Y give "X + Y".
         TblRptRecordset.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) " & _
-                                              "ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & W_DtlCountSql & ")<>null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ")<>null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+                                              "ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & W_DtlCountSql & ") Is Not Null,(" & W_DtlCountSql & "),0) > (0) Or iif((" & W_RetCountSql & ") Is Not Null,(" & W_RetCountSql & "),0) > (0)", TblRptconn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' no_var is the highest index, one less than the number of queries.
         Tmpstr1 = Split(W_AllSql, "::")

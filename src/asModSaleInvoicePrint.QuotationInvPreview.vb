@@ -195,10 +195,10 @@ Partial Module asModSaleInvoicePrint
 
             ' compdetail is cleared before the next update rebuilds it from comp names. If the
             ' order were reversed, names would pile up on every print.
-            Rs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & MySrt1 & ")<>null,(" & MySrt1 & "),0) > (0)", Cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
+            Rs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & MySrt1 & ") Is Not Null,(" & MySrt1 & "),0) > (0)", Cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
 
             Rs1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " &
-                  "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & MySrt1 & ")<>null,(" & MySrt1 & "),0) > (0)", Cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
+                  "SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & MySrt1 & ") Is Not Null,(" & MySrt1 & "),0) > (0)", Cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockPessimistic)
 
             ' The join and filter name quotation directly, so P_MTable must be that table for this
             ' query to work.

@@ -235,8 +235,8 @@ Partial Module asModSaleInvoicePrint
         ' Product rows for the chosen invoices have compdetail cleared first, then rebuilt from
         ' their component names joined by " + ". Without the clear, names from earlier runs would
         ' be appended again.
-        asModRecordSet1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & mSql1 & ")<>null,(" & mSql1 & "),0) > (0)", asMModuleConnection, 2, 2)
-        asModRecordSet1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & mSql1 & ")<>null,(" & mSql1 & "),0) > (0)", asMModuleConnection, 2, 2)
+        asModRecordSet1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & mSql1 & ") Is Not Null,(" & mSql1 & "),0) > (0)", asMModuleConnection, 2, 2)
+        asModRecordSet1.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & mSql1 & ") Is Not Null,(" & mSql1 & "),0) > (0)", asMModuleConnection, 2, 2)
 
         'END Update Temp4
 

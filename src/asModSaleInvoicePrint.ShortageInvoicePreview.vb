@@ -97,13 +97,13 @@ Partial Module asModSaleInvoicePrint
         ' compdetail. The two updates must run in this order.
         PNSTR.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno" & _
             " SET product.compdetail = null" & _
-            " Where iif((" & SQL1 & ")<>null,(" & SQL1 & "),0) > (0)", Con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+            " Where iif((" & SQL1 & ") Is Not Null,(" & SQL1 & "),0) > (0)", Con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Fills compdetail with component names from comp, joined with " + " when a value is
         ' already present.
         PNSTR.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno" & _
-            " SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname)" & _
-            " Where iif((" & SQL1 & ")<>null,(" & SQL1 & "),0) > (0)", Con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+            " SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname)" & _
+            " Where iif((" & SQL1 & ") Is Not Null,(" & SQL1 & "),0) > (0)", Con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
         MSTR.Open("Select * From " & P_MTable & " Where Invno in (" & InvList & ")", Con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
 
         ' Splits OutDetailVariety rows by QFR. 'Q', or a null QFR, goes to UV1-UV15, 'F' goes to

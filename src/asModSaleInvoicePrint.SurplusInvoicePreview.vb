@@ -79,11 +79,11 @@ Partial Module asModSaleInvoicePrint
             InvNo = Sk_NumericInList(P_Invno)
             ' This is a subquery tied to the Product row being updated. It counts that product's
             ' detail lines on this invoice, so only products on the invoice are touched.
-            Str = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno = " & "(" & InvNo & ")"
+            Str = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno IN " & "(" & InvNo & ")"
             ' Printing writes to the database. compdetail is cleared first so the next statement
             ' rebuilds it from the linked [comp] names and does not add to an older value.
-            Sk_RsProd.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & Str & ")<>null,(" & Str & "),0) > (0)", SCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-            Sk_RsProd.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & Str & ")<>null,(" & Str & "),0) > (0)", SCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+            Sk_RsProd.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & Str & ") Is Not Null,(" & Str & "),0) > (0)", SCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+            Sk_RsProd.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & Str & ") Is Not Null,(" & Str & "),0) > (0)", SCnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             Sk_RsMaster.Open("Select * From " & P_MTable & " Where Invno in (" & InvNo & ")", SCnn, CursorTypeEnum.adOpenStatic)
             ' Turns InDetailVariety rows into one row per invno, pno1, batchno, productPos and
             ' EntType. Columns [1]..[15] go to UV1..UV15 for QFR 'Q' or null, FUV1..FUV15 for 'F',

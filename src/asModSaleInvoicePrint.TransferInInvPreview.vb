@@ -218,11 +218,11 @@ Partial Module asModSaleInvoicePrint
             ' names onto text from an earlier run. The update touches only products that appear on
             ' these invoices or their returns.
             rsSize.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno" _
-           & " SET product.compdetail = null Where iif((" & detailCountSql & ")<>null,(" & detailCountSql & "),0) > (0) Or iif((" & returnCountSql & ")<>null,(" & returnCountSql & "),0) > (0)", dbConn, 2, 2)
+           & " SET product.compdetail = null Where iif((" & detailCountSql & ") Is Not Null,(" & detailCountSql & "),0) > (0) Or iif((" & returnCountSql & ") Is Not Null,(" & returnCountSql & "),0) > (0)", dbConn, 2, 2)
             ' Builds a list of component names joined with " + ". For example, components X and Y
             ' give "X + Y".
             rsSize.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno" _
-           & " SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & detailCountSql & ")<>null,(" & detailCountSql & "),0) > (0) Or iif((" & returnCountSql & ")<>null,(" & returnCountSql & "),0) > (0)", dbConn, 2, 2)
+           & " SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & detailCountSql & ") Is Not Null,(" & detailCountSql & "),0) > (0) Or iif((" & returnCountSql & ") Is Not Null,(" & returnCountSql & "),0) > (0)", dbConn, 2, 2)
             ' copyNo is reused here as the top index. Ten queries give copyNo 9 and an array of
             ' 0..9.
             queryList = Split(allQueries, "::") : copyNo = UBound(queryList)

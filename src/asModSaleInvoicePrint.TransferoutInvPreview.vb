@@ -358,13 +358,13 @@ Partial Module asModSaleInvoicePrint
         ' compdetail is cleared first so the next update builds a fresh list instead of appending
         ' to the one left by an earlier print. Only products that appear in this run's detail or
         ' return-detail rows are touched.
-        AdoBt.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & strsql8 & ")<>null,(" & strsql8 & "),0) > (0) Or iif((" & strsql1 & ")<>null,(" & strsql1 & "),0) > (0)", _
+        AdoBt.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno SET product.compdetail = null Where iif((" & strsql8 & ") Is Not Null,(" & strsql8 & "),0) > (0) Or iif((" & strsql1 & ") Is Not Null,(" & strsql1 & "),0) > (0)", _
                     SalesInvCon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Joins the component names of each product with " + ". For example, two linked components
         ' X and Y give "X + Y".
         AdoBt.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & _
-                    "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & strsql8 & ")<>null,(" & strsql8 & "),0) > (0) Or iif((" & strsql1 & ")<>null,(" & strsql1 & "),0) > (0)", _
+                    "SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & strsql8 & ") Is Not Null,(" & strsql8 & "),0) > (0) Or iif((" & strsql1 & ") Is Not Null,(" & strsql1 & "),0) > (0)", _
                     SalesInvCon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         SqlList = Split(strsql7, "::")

@@ -337,11 +337,11 @@ Partial Module asModSaleInvoicePrint
 
         ' compdetail is cleared first because the next update appends to it. Without the
         ' clear, names from earlier runs would pile up.
-        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = null Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ")<>null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = null Where iif((" & DetailCountQry & ") Is Not Null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ") Is Not Null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         ' Each joined component appends its name, so a product with two components ends as
         ' "Name1 + Name2". No order is given for the names.
-        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = iif(product.compdetail<>null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DetailCountQry & ")<>null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ")<>null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
+        rsdetail.Open("UPDATE product INNER JOIN (prodcompdetail INNER JOIN [comp] ON prodcompdetail.compno = [comp].compno) ON product.pno1 = prodcompdetail.pno " & "SET product.compdetail = iif(product.compdetail Is Not Null,product.compdetail + ' + ' + [comp].compname,[comp].compname) Where iif((" & DetailCountQry & ") Is Not Null,(" & DetailCountQry & "),0) > (0) Or iif((" & ReturnCountQry & ") Is Not Null,(" & ReturnCountQry & "),0) > (0)", Och, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockPessimistic)
 
         QueryArr = Split(Query, "::")
 

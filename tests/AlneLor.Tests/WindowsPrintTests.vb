@@ -17,7 +17,7 @@ Public Class WindowsPrintTests
         Return FormatsDatabase(formats, inProcess,
             "insert into party(pcode, pname) values (101, 'Ravi Medicals'), (102, 'Cipla Distributors'), (201, 'CGST Output 6'), (202, 'SGST Output 6'), (301, 'Cash');" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 201, 6, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 6%'), ('GST12', 202, 201, 6, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 6%');" &
-            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into company(name) values ('Alne Pharma');" &
+            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into comp(compno, compname) values (1, 'Paracetamol IP'); insert into prodcompdetail(pno, compno) values ('11', 1); insert into company(name) values ('Alne Pharma');" &
             "insert into Credit(creditno, pcode, Creditdate, Gross) values ('3', 101, '2026-04-10', 336);" &
             "insert into creditdetail(creditno, AutoInc, pno1, batchno, quantity, quantityfree, rate, rate1, rate2, mrp, amount, taxtype, status, scheme, discount, discountper, orgrate) values " &
             "('3', 1, 11, 'B11', 2, 0, 100, 100, 0, 150, 200, 'GST12', 'R', '', 0, 0, 0), ('3', 2, 12, 'B12', 1, 0, 100, 100, 0, 140, 100, 'GST12', 'R', '', 0, 0, 0);" &
@@ -88,6 +88,7 @@ Public Class WindowsPrintTests
         Assert.Matches("Tablecreditdetail\(2rows\)1:.*?AutoInc=1;.*?pno1=11;.*?Taxpercent=6;TaxPrintname=CGST6%;.*?string1=200\|PMS\|12\|PMS\|6;.*?2:.*?AutoInc=2;.*?pno1=12;.*?string1=100\|PMS\|6\|PMS\|6;", text)
         ' Each size row is paired with its detail line.
         Assert.Matches("TableSizedata\(2rows\)1:.*?Autono=1;.*?RecPos=1;.*?2:.*?Autono=2;.*?RecPos=2;", text)
+        Assert.Contains("compdetail=ParacetamolIP", text)
     End Sub
 
     <Fact>
@@ -106,6 +107,7 @@ Public Class WindowsPrintTests
         Assert.Contains("invno = CD-77", purchase)
         Assert.Contains("AccOnAmt = 560.00" & vbCr & "560.00", purchase) : Assert.Contains("AccTax = 33.60" & vbCr & "33.60", purchase) : Assert.Contains("TotalTaxAmt = 67.2", purchase)
         Assert.Equal({"pno1 = 11", "pno1 = 12"}, Rows(s, "Purchasedetail").Select(Function(r) r.Single(Function(c) c.StartsWith("pno1 = "))))
+        Assert.Contains("compdetail = Paracetamol IP", Rows(s, "Product").First())
     End Sub
 
     <Fact>

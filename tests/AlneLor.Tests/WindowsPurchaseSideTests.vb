@@ -25,7 +25,7 @@ Public Class WindowsPurchaseSideTests
             "insert into party(pcode, pname, msrno, partydistrict) values (101, 'Ravi Medicals', 1, 1), (102, 'Cipla Distributors', 1, 1), (201, 'CGST Input 6', 0, 0), (202, 'Purchase GST 12', 0, 0), (203, 'SGST Input 6', 0, 0);" &
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 202, 6, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 6%'), ('GST12', 203, 202, 6, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 6%');" &
-            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
+            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into comp(compno, compname) values (1, 'Paracetamol IP'); insert into prodcompdetail(pno, compno) values ('11', 1); insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
             "insert into Purchase(sno, invno, pcode, Invdate, Gross) values ('42', 'RC-42', 102, '2026-04-07', 500), ('43', 'RC-43', 102, '2026-04-08', 300);" &
             "insert into purrevchargedetail(sno, invtype, productPos, pno1, batchno, quantity, freequantity, purchaserate, mrp, total, Taxplan, discountamount, discountper) values " &
             "('42', 'PUR', 1, 11, 'B11', 2, 0, 100, 150, 200, 'GST12', 0, 0), ('42', 'PUR', 2, 12, 'B12', 3, 0, 100, 140, 300, 'GST12', 0, 0), ('43', 'PUR', 1, 11, 'B11', 1, 0, 100, 150, 100, 'GST12', 0, 0), ('43', 'PUR', 2, 12, 'B12', 2, 0, 100, 140, 200, 'GST12', 0, 0);" &
@@ -65,6 +65,7 @@ Public Class WindowsPurchaseSideTests
         Assert.Equal({"1/11/3", "1/12/4", "2/11/5", "2/12/3"}, Values(s, "challandetail", "sno", "pno1", "qtybilled"))
         Assert.Equal({"240|PMS|14.4|PMS|6", "320|PMS|19.2|PMS|6", "400|PMS|24|PMS|6", "240|PMS|14.4|PMS|6"}, Values(s, "challandetail", "string1"))
         Assert.Contains("Cipla Distributors", Values(s, "Party", "pname"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -78,6 +79,7 @@ Public Class WindowsPurchaseSideTests
         End Using
         Assert.Matches("TableTransferin\(2rows\)1:.*?invno=TI-1;.*?Accname=CGSTInput6SGSTInput6;AccOnAmt=700.00700.00;AccTax=42.0042.00;.*?2:.*?invno=TI-2;.*?AccOnAmt=380.00380.00;AccTax=22.8022.80;", text)
         Assert.Matches("TableTransferindetail\(4rows\)1:.*?pno1=11;.*?sno=1;.*?string1=400\|PMS\|24\|PMS\|6;.*?2:.*?pno1=12;.*?sno=1;.*?3:.*?pno1=11;.*?sno=2;.*?4:.*?pno1=12;.*?sno=2;.*?string1=200\|PMS\|12\|PMS\|6;", text)
+        Assert.Contains("compdetail=ParacetamolIP", text)
     End Sub
 
     <Fact>
@@ -103,6 +105,7 @@ Public Class WindowsPurchaseSideTests
         Dim s As String = TextExport(Database(), "G_DEBIT4_WIN_V7", "1,2", "DBT-'1','2'.txt")
         Assert.Equal({"1/102/500/30", "2/102/240/14.4"}, Values(s, "Debit", "creditno", "pcode", "TotalOnTaxAmt", "TotalTaxAmt"))
         Assert.Equal({"1/11/100|PMS|6|PMS|6", "1/12/150|PMS|9|PMS|6", "2/11/100|PMS|6|PMS|6", "2/12/20|PMS|1.2|PMS|6"}, Values(s, "Debitdetail", "creditno", "pno1", "string1"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -127,6 +130,7 @@ Public Class WindowsPurchaseSideTests
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Shortage", "invno", "pcode", "Gross"))
         ' The variety subquery put the whole list into Val(), which failed the detail query.
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Shortagedetail", "invno", "pno1", "quantity", "amount"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -135,6 +139,7 @@ Public Class WindowsPurchaseSideTests
         ' Not only the first number of the list.
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Surplus", "invno", "pcode", "Gross"))
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Surplusdetail", "invno", "pno1", "quantity", "amount"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -143,5 +148,6 @@ Public Class WindowsPurchaseSideTests
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Breakage", "invno", "pcode", "Gross"))
         ' The variety subquery put the whole list into Val(), which failed the detail query.
         Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Breakagedetail", "invno", "pno1", "quantity", "amount"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 End Class

@@ -24,7 +24,7 @@ Public Class WindowsSaleSideTests
             "insert into msr(msrno, msrname, asmno) values (1, 'MSR One', 1); insert into district(districtno, districtname, areano) values (1, 'Pune', 1);" &
             "insert into taxplan(taxname, account, taxplanaccount, percent, orderby, TaxOnRate, TaxOnFree, afterbefore, CalculateOn, LessPerOnAmt, taxsur, TaxInQty, schemewisetaxplan, printname) values ('GST12', 201, 301, 12, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'GST 12%')," &
             "('GST5', 203, 301, 2.5, 1, 1, '0', 0, '2', 0, 0, 0, 0, 'CGST 2.5%'), ('GST5', 204, 301, 2.5, 2, 1, '0', 0, '2', 0, 0, 0, 0, 'SGST 2.5%');" &
-            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into Stock(pno1, batchno, mrp) values (11, 'B11', 150), (12, 'B12', 140);" &
+            "insert into product(pno1, pname) values (11, 'Paracip 500'), (12, 'Azee 250'); insert into comp(compno, compname) values (1, 'Paracetamol IP'); insert into prodcompdetail(pno, compno) values ('11', 1); insert into Stock(pno1, batchno, mrp) values (11, 'B11', 150), (12, 'B12', 140);" &
             "insert into company(name) values ('Alne Pharma'); insert into Pcopymaster(Pcopyno) values ('1'), ('2');" &
             "insert into pack(invno, pcode, Invdate, Gross, printcopy) values ('1', 101, '2026-04-10', 336, 0), ('2', 101, '2026-04-11', 224, 0), ('3', 101, '2026-04-12', 210, 0);" &
             "insert into packdetail" & lines("invno, RecPos, productPos, pno1, batchno, quantity, freequantity, mrp, amount", {"'1', 1, 1, 11, 'B11', 2, 0, 150, 200", "'1', 2, 2, 12, 'B12', 1, 1, 140, 100", "'2', 1, 1, 11, 'B11', 1, 0, 150, 100", "'2', 2, 2, 12, 'B12', 1, 0, 140, 100", "'3', 1, 1, 11, 'B11', 1, 0, 150, 100", "'3', 2, 2, 12, 'B12', 1, 0, 140, 100"}) &
@@ -77,6 +77,7 @@ Public Class WindowsSaleSideTests
         Dim items = WindowsPrintTests.Rows(s, "packdetail")
         Assert.Equal({"1/11/2", "1/12/1", "2/11/1", "2/12/1"}, items.Select(Function(r) Cell(r, "invno") & "/" & Cell(r, "pno1") & "/" & Cell(r, "quantity")))
         Assert.Equal({"200|PMS|24|PMS|12", "100|PMS|12|PMS|12", "100|PMS|12|PMS|12", "100|PMS|12|PMS|12"}, Col(items, "string1"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -135,6 +136,7 @@ Public Class WindowsSaleSideTests
         Assert.Equal({"600.00", "900.00"}, Col(sample, "AccOnAmt")) : Assert.Equal({"72.00", "108.00"}, Col(sample, "AccTax"))
         Assert.Equal({"4", "2", "6", "3"}, Col(WindowsPrintTests.Rows(s, "sampledetail"), "quantity"))
         Assert.Equal("MSR One", Col(WindowsPrintTests.Rows(s, "Msr"), "msrname").Single())
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -148,6 +150,7 @@ Public Class WindowsSaleSideTests
         End Using
         Assert.Matches("TableQuotation\(2rows\)1:.*?invno=A1;.*?Accname=GSTOutput12;AccOnAmt=700.00;AccTax=84.00;.*?2:.*?invno=A2;.*?AccOnAmt=100.00;AccTax=12.00;", text)
         Assert.Matches("TableQuotationdetail\(3rows\)1:.*?invno=A1;.*?;quantity=5;.*?2:.*?invno=A1;.*?;quantity=2;.*?3:.*?invno=A2;.*?;quantity=1;.*?TableParty", text)
+        Assert.Contains("compdetail=ParacetamolIP", text)
     End Sub
 
     <Fact>
@@ -155,6 +158,7 @@ Public Class WindowsSaleSideTests
         Dim s As String = TextExport(Database(), "G_HOLD_WIN_V7", "1", "HOLD-1.txt")
         Assert.Contains("Gross = 700", WindowsPrintTests.Rows(s, "hold").Single())
         Assert.Equal({"4", "3"}, Col(WindowsPrintTests.Rows(s, "holddetail"), "quantity"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -162,6 +166,7 @@ Public Class WindowsSaleSideTests
         Dim s As String = TextExport(Database(), "G_release_WIN_V7", "1,2", "REL-1,2.txt")
         Assert.Equal({"500", "200"}, Col(WindowsPrintTests.Rows(s, "release"), "Gross"))
         Assert.Equal({"1/2", "1/3", "2/2"}, WindowsPrintTests.Rows(s, "releasedetail").Select(Function(r) Cell(r, "invno") & "/" & Cell(r, "quantity")))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
@@ -172,6 +177,7 @@ Public Class WindowsSaleSideTests
         Assert.Equal({"400.00", "100.00"}, Col(tout, "AccOnAmt")) : Assert.Equal({"48.00", "12.00"}, Col(tout, "AccTax"))
         Assert.Equal({"Cipla Distributors", "Cipla Distributors"}, Col(tout, "SalesMan")) : Assert.Equal({"0.00 Dr.", "0.00 Dr."}, Col(tout, "Curbal"))
         Assert.Equal({"200|PMS|24|PMS|12", "200|PMS|24|PMS|12", "100|PMS|12|PMS|12"}, Col(WindowsPrintTests.Rows(s, "transferoutdetail"), "string1"))
+        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
     End Sub
 
     <Fact>
