@@ -140,6 +140,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
         rptConn.Close()
+        ReportCD.Close()
+        ReportCD.Dispose()
         ' A leftover Sk_TempReport.rpt is copied over the report template in WArea and then
         ' deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then
@@ -272,6 +274,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
         rptConn.Close()
+        ReportCD.Close()
+        ReportCD.Dispose()
         If Sk_FileExists("Sk_TempReport.rpt") Then
             DispFso = CreateObject("Scripting.FilesystemObject")
             RSTemp = WArea & "\Sk_TempReport.rpt"
@@ -426,6 +430,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
         rptConn.Close()
+        ReportCD.Close()
+        ReportCD.Dispose()
         If Sk_FileExists("Sk_TempReport.rpt") Then
             DispFso = CreateObject("Scripting.FilesystemObject")
             RSTemp = WArea & "\Sk_TempReport.rpt"
