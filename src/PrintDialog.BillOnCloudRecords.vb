@@ -20,7 +20,7 @@ Partial Friend Class PrintDialog
     ''' </summary>
     Public Sub CreateDefaultBillOnCloudRecords(ByVal dtDist As DataTable, ByVal tg As Integer)
 
-        Dim cn As Object
+        Dim cn As New OleDbConnection(ConnectionString)
 
         Dim db As Integer = 0
         Dim rName As String = ""
@@ -31,7 +31,7 @@ Partial Friend Class PrintDialog
 
             rName = "BillOnCloud_SALE"
             rptName = "BILLSONCLOUD_SALE.rpt"
-        ElseIf tg = 1102 Then
+        ElseIf tg = 1202 Then
 
             rName = "BillOnCloud_PACK"
             rptName = "BILLSONCLOUD_PACK.rpt"
@@ -76,7 +76,9 @@ Partial Friend Class PrintDialog
                 cmd.Connection = cn
                 cmd.CommandText = sql
                 cmd.CommandType = CommandType.Text
+                cn.Open()
                 cmd.ExecuteNonQuery()
+                cn.Close()
             End Using
 
         End If

@@ -73,7 +73,7 @@ Err_Renamed:
         Dim DefaultPrintDestination As Object
         Dim defCopiesQuery As Object
         Dim J As Object
-        Dim GPrintHFlex As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid
+        Dim GPrintHFlex As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid = PTempFormforPrint
         On Error GoTo Err_Renamed
         rloadrpt = False
         chk_defprint.Checked = False
@@ -448,7 +448,7 @@ Err_Renamed:
             On Error Resume Next
             Dim TMenuDisp As Object
             Dim kl As Object
-            Dim GPrintHFlex As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid
+            Dim GPrintHFlex As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid = PTempFormforPrint
             If MenuDisp = 100 Then
                 TMenuDisp = 1
             Else

@@ -141,8 +141,9 @@ PrnErr:
     End Function
 
     ''' <summary>
-    ''' Builds header text from the distributionparameter row. Because of On Error Resume Next, a
-    ''' failing line is skipped, and if no row is found the function returns without a value.
+    ''' Builds header text from the distributionparameter row of the format chosen in Combo1.
+    ''' Because of On Error Resume Next, a failing line is skipped, and if no row is found the
+    ''' function returns without a value.
     ''' </summary>
     Function CompanyHeadDosGeneral4HalfCustom(PrintSize As Integer, Optional MyTempSale As ADODB.Recordset = Nothing) As Object
         On Error Resume Next
@@ -173,6 +174,7 @@ PrnErr:
 
         Dim rsDistPara As New ADODB.Recordset
 
+        Selpara = Combo1.Text
         rsDistPara.Open("select * from distributionparameter where recordname='" & Selpara & "'", GlobalConnection, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
         If Not rsDistPara.RecordCount > 0 Then
             rsDistPara.Close()
