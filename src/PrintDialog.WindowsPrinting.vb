@@ -74,8 +74,8 @@ Partial Friend Class PrintDialog
 
     End Function
     Public Function WindowsPrinting(ByVal PFRM As PrintDialog, ByVal Txfile As String)
-        ' Any failing statement is skipped and execution continues, so a failed move or open gives
-        ' no error here.
+        ' Any failing statement is skipped and execution continues, so a failed move gives no error
+        ' here; a print file that cannot be opened ends the function without printing.
         On Error Resume Next
         '************************************Apr.08.2008
         Dim Procno
@@ -102,7 +102,9 @@ Partial Friend Class PrintDialog
         Printer.KillDoc()
         Printer.FontSize = 10
         Printer.FontName = "Courier New"
+        Err.Clear()
         FileOpen(4, WAreaAppPath & "\OPERATION\PRINTING" & Txfile, OpenMode.Input, OpenAccess.Default, OpenShare.Default, -1)
+        If Err.Number <> 0 Then Exit Function
         Procno = 1
         While Not VB.EOF(4)
             MyString = LineInput(4)
