@@ -1768,7 +1768,7 @@ PageBreak:
                     If (D1 >= Mytable900.Fields("pagelength").Value) Then
                     Else
                         FdPgLen = Mytable900.Fields("pagelength").Value - D1
-                        For SpaceLp = 1 To Mytable900.Fields("pagelength").Value - FdPgLen
+                        For SpaceLp = 1 To FdPgLen
                             PrintLine(1, " ")
                         Next
                     End If

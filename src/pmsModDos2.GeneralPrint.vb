@@ -1439,7 +1439,7 @@ PageEnd:
                     If PrintLines >= Mytable900.Fields("pagelength").Value Then
                     Else
                         Ilp = Mytable900.Fields("pagelength").Value - PrintLines
-                        For TailLine = 1 To Mytable900.Fields("pagelength").Value - Ilp
+                        For TailLine = 1 To Ilp
                             Print(1, " ")
                         Next
                     End If
