@@ -76,6 +76,7 @@ Partial Friend Class PrintDialog
         Dim V_Val1, V_Val2, V_Val3, V_Val11, V_LVal, V_TdVal, V_StrLen, V_LenHead, V_LenHeadR, V_SpaceChar, V_FistChr, V_Achar, V_LineSpacing As Object
         Dim RightC, LeftC, V_RightC, V_LeftC, tbl, tbl2 As Object
 
+        V_AddChar = Combo1.Text
         V_Header = 0
         V_HeaderSize = 0
         ' With a custom heading, captions are centred in HeaderSize characters taken from

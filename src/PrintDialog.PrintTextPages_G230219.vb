@@ -32,6 +32,7 @@ Partial Friend Class PrintDialog
         Dim SubCnt As Integer
         Dim End_Col, Col_Cnt, From_Col_G As Object
         Dim P_RowCur, P_RowEnd, P_ColStart, P_ColEnd, P_AllCol As Object
+        StrQr = Combo1.Text
         ' A custom header width comes from the HeaderSize field, and centring then uses that width
         ' instead of P_CharPerLine.
         If PmsModDos1.Mytable328.Fields("CustomHeadReport").Value = True Then

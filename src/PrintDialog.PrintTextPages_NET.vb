@@ -50,6 +50,7 @@ Partial Friend Class PrintDialog
         SelectCmd = "select * from parameter"
         BaseCmd = New OleDbDataAdapter(SelectCmd, CmpCon)
         BaseCmd.Fill(DtPrintDetails)
+        SK_DistrPrintID = Combo1.Text
         SK_CustHdng = 0 'CustomHeader
         CustomHdSize = 0
         ' A custom header is used only when the first parameter row has CustomHeadReport set. Its
