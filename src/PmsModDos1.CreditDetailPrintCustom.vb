@@ -664,7 +664,7 @@ Partial Module PmsModDos1
                         End If
                         CellCount = CellCount + 1
                         shortHeaderColPos(CellCount) = DistPara.Fields("RplQtyCol").Value
-                        quantity.Value = ""
+                        rate.Value = ""
                         If Mycommand.Fields("RUV2").Value <> 0 Then
                             If DistPrintPara.Fields("qtyfreelot").Value = 7 Then
                                 quantity.Value = RSet(LTrim(quantity.Value) & "/" & LTrim(Str(Mycommand.Fields("RUV2").Value)) & "", Len(quantity.Value))
