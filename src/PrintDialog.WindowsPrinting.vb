@@ -75,7 +75,8 @@ Partial Friend Class PrintDialog
     End Function
     Public Function WindowsPrinting(ByVal PFRM As PrintDialog, ByVal Txfile As String)
         ' Any failing statement is skipped and execution continues, so a failed move gives no error
-        ' here; a print file that cannot be opened ends the function without printing.
+        ' here; a cancelled printer choice, or a print file that cannot be opened, ends the function
+        ' without printing.
         On Error Resume Next
         '************************************Apr.08.2008
         Dim Procno
@@ -96,7 +97,7 @@ Partial Friend Class PrintDialog
         ' Txfile is appended straight to both folder paths, so it must begin with a path
         ' separator.
         My.Computer.FileSystem.MoveFile(WAreaAppPath & Txfile, FilePath & Txfile, True)
-        PFRM.CommonDialog1.ShowDialog()
+        If PFRM.CommonDialog1.ShowDialog() <> DialogResult.OK Then Exit Function
 
         K_Change_Text_File(WAreaAppPath & "\OPERATION\PRINTING" & Txfile)
         Printer.KillDoc()
