@@ -916,7 +916,7 @@ Partial Module PmsModDos1
                                 Else
                                     Print(1, TAB(CShort(x1 + HeaderColPos(j1))), "|" & shortHeaderColHead(i))
                                 End If
-                                LastCol = HeaderColPos(x1 + j1) + Len(shortHeaderColHead(i)) + 1
+                                LastCol = x1 + HeaderColPos(j1) + Len(shortHeaderColHead(i)) + 1
                                 Exit For
                             End If
                         Next
