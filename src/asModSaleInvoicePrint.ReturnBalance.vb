@@ -34,9 +34,8 @@ Partial Module asModSaleInvoicePrint
         End If
         cprs.Open(qur, GlobalConnection, 3, -1)
         ' yearstartdate is the lower bound of every range: yearfrom from the first company row.
-        ' Each range turns both dates to text and rearranges characters 4-5, 1-2 and 7-10. That
-        ' assumes a dd/MM/yyyy short date and produces #MM-dd-yyyy# literals, which Access reads
-        ' month first.
+        ' Each range writes both dates as #MM-dd-yyyy# literals, which Access reads month first,
+        ' whatever the machine's short date format.
         yearstartdate = cprs.Fields("yearfrom").Value
         cprs.Close()
         ' The debit opening counts positive and the credit opening negative, the same sign
@@ -69,7 +68,7 @@ Partial Module asModSaleInvoicePrint
             ' true only for account 6. newprset becomes True when account 6 has a non-Null
             ' otheradj total in the range. Debit notes are then summed for account 6 only when
             ' this probe finds no such total.
-            qur = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,iif(sum(purchase.otheradj)>0,sum(purchase.otheradj),sum(purchase.otheradj)*(-1) )as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt from purchase where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & acc & "=6"
+            qur = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,iif(sum(purchase.otheradj)>0,sum(purchase.otheradj),sum(purchase.otheradj)*(-1) )as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt from purchase where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & acc & "=6"
             prs1 = Nothing
             prs1 = New ADODB.Recordset
             prs1.Open(qur, GlobalConnection, 3, -1)
@@ -84,50 +83,50 @@ Partial Module asModSaleInvoicePrint
             ' 2. Sales, transfers out and debit notes go to billtot on the debit side. Purchases,
             ' transfers in and credit notes go to purtot on the credit side.
             qur = "select sum(sale.gross) as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from sale where invdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from sale where invdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2)  and pcode = " & LTrim(Str(acc))
             Dim prs121 As String = "select sum(transferout.gross) as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from transferout where invdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from transferout where invdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2) and  postinginaccount = true and pcode = " & LTrim(Str(acc))
             Dim prs131 As String = "select sum(debit.gross) as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from debit where creditdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from debit where creditdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2) and postinginaccount = true and pcode = " & LTrim(Str(acc))
             Dim prs141 As String = "select '0.00' as billtot,sum(purchase.invamt) as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from purchase where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from purchase where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2) and pcode = " & LTrim(Str(acc))
             Dim prs151 As String = "select '0.00' as billtot,sum(transferin.invamt) as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from transferin where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from transferin where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2) and postinginaccount = true and pcode = " & LTrim(Str(acc))
             Dim prs161 As String = "select '0.00' as billtot,sum(credit.gross) as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from credit where creditdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & prs.Fields("accounttype").Value &
+                " from credit where creditdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & prs.Fields("accounttype").Value &
                 " in(1,2) and pcode = " & LTrim(Str(acc)) & " and postinginaccount = true"
             ' The remaining branches use the same literal trick to post whole-book totals to fixed
             ' accounts. Account 2 gets net purchases and transfers in, 6 gets debit notes or
             ' otheradj, 7 gets credit notes, and 3 gets net sales and transfers out.
             Dim prs18 As String = "select '0.00' as billtot,'0.00' as purtot,sum(purchase.total+purchase.exciseamt+purchase.kotamt-purchase.proddis) as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from purchase where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & acc & "=2"
+                " from purchase where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & acc & "=2"
             Dim prs19 As String = "select '0.00' as billtot,'0.00' as purtot,sum(transferin.total+transferin.exciseamt+transferin.kotamt-transferin.proddis) as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from transferin where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and postinginaccount = true and " & acc & "=2"
+                " from transferin where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and postinginaccount = true and " & acc & "=2"
             Dim prs201 As String
             If newprset = True Then
                 ' When an otheradj total exists, debit notes still return rows, but every column
                 ' is filler, so they add nothing.
                 prs201 = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from debit where creditdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and postinginaccount = true and " & acc & "=6"
+                " from debit where creditdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and postinginaccount = true and " & acc & "=6"
             Else
                 prs201 = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,sum(debit.amount-debit.lessdiscount) as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from debit where creditdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and postinginaccount = true and " & acc & "=6"
+                " from debit where creditdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and postinginaccount = true and " & acc & "=6"
             End If
             ' The iif yields the absolute value of the otheradj total; for example, -150 posts as
             ' 150.
             Dim prs211 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,iif(sum(purchase.otheradj)>0,sum(purchase.otheradj),sum(purchase.otheradj)*(-1) )as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from purchase where sdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & acc & "=6"
+                " from purchase where sdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & acc & "=6"
             Dim prs24 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,sum(credit.amount - credit.lessdiscount) as saleactot,'0.00' as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from credit where creditdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and postinginaccount = true and " & acc & "=7"
+                " from credit where creditdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and postinginaccount = true and " & acc & "=7"
             Dim prs25 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,sum(sale.total-sale.prodwisediscount) as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from sale where invdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and " & acc & "=3"
+                " from sale where invdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and " & acc & "=3"
             Dim prs26 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,sum(transferout.total-prodwisediscount) as saleactot236,'0.00' as mf1,'0.00' as mt" &
-                " from transferout where invdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "# and postinginaccount = true and " & acc & "=3"
+                " from transferout where invdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "# and postinginaccount = true and " & acc & "=3"
             ' UNION ALL matches columns by position. Every branch must therefore list the same
             ' eight columns in the same order, with '0.00' filler where it contributes nothing.
             ' The outer sums fold all branches into a single row.
@@ -139,27 +138,27 @@ Partial Module asModSaleInvoicePrint
             ' This second union covers this party's lines in money, voucher, journal, footer and
             ' mjournal entries. Credit amounts go to mf1 and debit amounts go to mt.
             Dim prs311 As String = "Select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,sum(moneydetail.cramount) as mf1,'0.00' as mt" &
-                " from moneydetail left join [money] on moneydetail.mno = [money].mno where ([money].mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and moneydetail.pcode = " & LTrim(Str(acc))
+                " from moneydetail left join [money] on moneydetail.mno = [money].mno where ([money].mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and moneydetail.pcode = " & LTrim(Str(acc))
             Dim prs321 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,sum(voucherdetail.cramount) as mf1,'0.00' as mt" &
-                " from voucherdetail left join voucher on voucherdetail.mno = voucher.mno where (voucher.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and voucherdetail.pcode = " & LTrim(Str(acc))
+                " from voucherdetail left join voucher on voucherdetail.mno = voucher.mno where (voucher.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and voucherdetail.pcode = " & LTrim(Str(acc))
             Dim prs131m As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,sum(journaldetail.cramount) as mf1,'0.00' as mt" &
-               " from journaldetail left join journal on journaldetail.mno = journal.mno where (journal.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and journaldetail.pcode = " & LTrim(Str(acc))
+               " from journaldetail left join journal on journaldetail.mno = journal.mno where (journal.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and journaldetail.pcode = " & LTrim(Str(acc))
             Dim prs341 As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,sum(footerdetail.cramount) as mf1,'0.00' as mt" &
-                " from footerdetail where (mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and footerdetail.pcode = " & LTrim(Str(acc))
+                " from footerdetail where (mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and footerdetail.pcode = " & LTrim(Str(acc))
             Dim pts As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,sum(mjournaldetail.cramount) as mf1,'0.00' as mt" &
-                " from mjournaldetail left join mjournal on mjournaldetail.mno = mjournal.mno where (mjournal.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and mjournaldetail.pcode = " & LTrim(Str(acc))
+                " from mjournaldetail left join mjournal on mjournaldetail.mno = mjournal.mno where (mjournal.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and mjournaldetail.pcode = " & LTrim(Str(acc))
             Dim prsq As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,sum(moneydetail.dramount) as mt" &
-                " from moneydetail left join [money] on moneydetail.mno = [money].mno  where ([money].mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and moneydetail.pcode = " & LTrim(Str(acc))
+                " from moneydetail left join [money] on moneydetail.mno = [money].mno  where ([money].mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and moneydetail.pcode = " & LTrim(Str(acc))
             ' prs18 and prs201 are reused here only after the first union string has been built.
             ' Reassigning them any earlier would change the bill totals.
             prs18 = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,sum(voucherdetail.dramount) as mt" &
-                " from voucherdetail left join voucher on voucherdetail.mno = voucher.mno where (voucher.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and voucherdetail.pcode = " & LTrim(Str(acc))
+                " from voucherdetail left join voucher on voucherdetail.mno = voucher.mno where (voucher.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and voucherdetail.pcode = " & LTrim(Str(acc))
             Dim ptj As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,sum(journaldetail.dramount) as mt" &
-                " from journaldetail left join journal on journaldetail.mno = journal.mno where (journal.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and journaldetail.pcode = " & LTrim(Str(acc))
+                " from journaldetail left join journal on journaldetail.mno = journal.mno where (journal.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and journaldetail.pcode = " & LTrim(Str(acc))
             prs201 = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,sum(footerdetail.dramount) as mt" &
-                " from footerdetail where (mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and footerdetail.pcode = " & LTrim(Str(acc))
+                " from footerdetail where (mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and footerdetail.pcode = " & LTrim(Str(acc))
             Dim ptc As String = "select '0.00' as billtot,'0.00' as purtot,'0.00' as puractot,'0.00' as puractot227,'0.00' as saleactot,'0.00' as saleactot236,'0.00' as mf1,sum(mjournaldetail.dramount) as mt" &
-                " from mjournaldetail left join mjournal on mjournaldetail.mno = mjournal.mno where (mjournal.mdate between #" & Mid(yearstartdate, 4, 2) & "-" & Mid(yearstartdate, 1, 2) & "-" & Mid(yearstartdate, 7, 4) & "# and #" & Mid(tilldate, 4, 2) & "-" & Mid(tilldate, 1, 2) & "-" & Mid(tilldate, 7, 4) & "#) and mjournaldetail.pcode = " & LTrim(Str(acc))
+                " from mjournaldetail left join mjournal on mjournaldetail.mno = mjournal.mno where (mjournal.mdate between #" & Format(yearstartdate, "MM-dd-yyyy") & "# and #" & Format(tilldate, "MM-dd-yyyy") & "#) and mjournaldetail.pcode = " & LTrim(Str(acc))
             qur = "select sum(billtot) as billtot1,sum(purtot) as purtot1,sum(puractot) as puractot1,sum(puractot227) as puractot2,sum(saleactot) as saleactot1,sum(saleactot236) as saleactot2,sum(mf1) as mf11,sum(mt) as mt1" &
                 " from( " & prs311 & Chr(13) & " UNION all " & Chr(13) & prs321 & Chr(13) & " UNION all " & Chr(13) & prs131m & Chr(13) & " UNION all " & Chr(13) & prs341 & Chr(13) & " UNION all " & Chr(13) & pts & Chr(13) & " UNION all " & Chr(13) & prsq & Chr(13) & " UNION all " & Chr(13) & prs18 & Chr(13) & " UNION all " & Chr(13) & ptj & Chr(13) & " UNION all " & Chr(13) & prs201 & Chr(13) & " UNION all " & Chr(13) & ptc & ")"
             Dim prs27 As ADODB.Recordset = Nothing

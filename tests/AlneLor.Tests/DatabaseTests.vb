@@ -80,18 +80,20 @@ Public Class DatabaseTests
     End Sub
 
     ''' <summary>ReturnBalance sums the party's entries between #m-d-yyyy# dates (the year start and the day before the date asked),
-    ''' which it makes from the short date text of a dd/MM/yyyy system.</summary>
+    ''' on a dd/MM/yyyy system and on a month-first one.</summary>
     <Fact>
     Public Sub BalanceCountsTheEntriesFromTheYearStartToTheDayBefore()
         Use("insert into company(yearfrom) values ('2024-04-01'); insert into party(pcode, pname, accounttype, dropening, cropening) values (101, 'City Medicals', 1, 1000, 0);" &
             "insert into sale(invno, invdate, pcode, gross) values ('S1', '2024-03-31', 101, 50), ('S2', '2024-05-10', 101, 500), ('S3', '2024-06-15', 101, 700);" &
             "insert into money(mno, mdate) values ('M1', '2024-05-20'); insert into moneydetail(mno, pcode, cramount, dramount) values ('M1', 101, 300, 0);")
-        Dim balance As Object = Nothing
-        Bounded(Sub()
-                    Thread.CurrentThread.CurrentCulture = New CultureInfo("en-GB")
-                    balance = asModSaleInvoicePrint.ReturnBalance(101, #6/15/2024#)
-                End Sub)
-        Assert.Equal(1200.0, CDbl(balance))
+        For Each culture In {"en-GB", "en-US"}
+            Dim balance As Object = Nothing
+            Bounded(Sub()
+                        Thread.CurrentThread.CurrentCulture = New CultureInfo(culture)
+                        balance = asModSaleInvoicePrint.ReturnBalance(101, #6/15/2024#)
+                    End Sub)
+            Assert.Equal(1200.0, CDbl(balance))
+        Next
     End Sub
 
     ''' <summary>Sk_BillAdjustmentDetail lists a sale's credit note and receipt numbered 'CDT-' + creditno and 'MRT-' + mno, with balances.</summary>
