@@ -721,6 +721,8 @@ Line1:
 
                         ElseIf (Mytable900.Fields("qtyfreelot").Value = 6 Or Mytable900.Fields("qtyfreelot").Value = 7 Or Mytable900.Fields("qtyfreelot").Value = 8) Then
 
+                            If rs301.State = 1 Then rs301.Close()
+                            TempUCh = ""
                             rs301.Open("SELECT unitname.unitname FROM ((product LEFT JOIN Unit ON product.unit=unit.unitno) LEFT JOIN unitdetail ON unit.unitno=unitdetail.unitno)LEFT JOIN UnitName ON unitdetail.unitNameNo=UnitName.Sno WHERE pno1=" & rs41.Fields("pno1").Value, GlobalConnection, 3, -1)
 
                             sd = 0
