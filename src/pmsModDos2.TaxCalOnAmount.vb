@@ -88,6 +88,8 @@ Partial Module pmsModDos2
             If d > 0 Then e = e - ((e * d) / 100)
 
             Dim Tax1, Tax2 As Double
+            ' f as it stands before this row, so that the account's figure takes only this row's amount.
+            Dim RowStartF As Object = f
             Tax1 = 0
             Tax2 = 0
             ' The base is rounded to 2 decimals before any rate is applied.
@@ -131,9 +133,9 @@ Partial Module pmsModDos2
                 ElseIf rs.Fields("taxsur").Value = 3 Then
                     a = g
                 End If
-                ' This adds the running total f, rounded to 2 places, so the result depends on
-                ' where the account's rows fall in the order.
-                If rs.Fields("account").Value = acname Then Tax7 = Tax7 + Val(Format(f, "##########0.00"))
+                ' This adds what this row added to f, rounded to 2 places; a surcharge row adds
+                ' nothing.
+                If rs.Fields("account").Value = acname Then Tax7 = Tax7 + Val(Format(f - RowStartF, "##########0.00"))
             End If
             rs.MoveNext()
         End While
