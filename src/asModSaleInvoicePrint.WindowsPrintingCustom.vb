@@ -105,13 +105,13 @@ Partial Module asModSaleInvoicePrint
             ' headline10 holds the report file name, which is looked up relative to WArea.
             pData = rs.Fields("headline10").Value
 
-            ' A missing report file shows a message, closes the connection and then runs End. End
-            ' terminates the whole application, not just this function.
+            ' A missing report file shows a message, closes the connection and returns, so that
+            ' the menu window stays open for another format instead of the program ending.
             If System.IO.File.Exists(WArea & "\" & pData) = False Then
                 MsgBox("Printing Report File: " & pData & " For Format: " & DocName & " At Location: " & WArea & " Is Not Found!" & Chr(13) & "Please Choose Other Format!", MsgBoxStyle.Information, "Report Format")
                 RsPrint.Close()
                 noprint = Nothing
-                End
+                Exit Function
             End If
 
             ItBt = Val(rs.Fields("ProductOrder").Value)

@@ -36,9 +36,11 @@ Public Class WindowsPrintTests
         Return RunProgram(String.Join("|PMS|", format, format, recno, "0", "0", copies, device, "", "x", "admin", ConnectionFor(dbFile), "/tmp", "PRN"))
     End Function
 
-    ''' <summary>Clicks the menu window's item (its line names D:\…\pms12.accdb, found through PMS_DATA_DIR); the listing of the viewer it opens, which is closed. No other window may open.</summary>
-    Friend Shared Function Menu(dbFile As String, item As Func(Of MDIParent1, ToolStripMenuItem)) As String
-        Dim listing As String = Nothing, others As New List(Of String)
+    ''' <summary>Clicks the menu window's item (its line names D:\…\pms12.accdb, found through PMS_DATA_DIR); the listing of the viewer it opens, which is closed. No other window may open,
+    ''' unless <paramref name="others"/> is given to take the titles of the other windows, which are closed too.</summary>
+    Friend Shared Function Menu(dbFile As String, item As Func(Of MDIParent1, ToolStripMenuItem), Optional others As List(Of String) = Nothing) As String
+        Dim listing As String = Nothing, noOthers As Boolean = others Is Nothing
+        If noOthers Then others = New List(Of String)
         Environment.SetEnvironmentVariable("PMS_DATA_DIR", Path.GetDirectoryName(dbFile))
         Dim t As New Thread(Sub()
                                 Dim tm As New System.Windows.Forms.Timer With {.Interval = 200}
@@ -61,6 +63,7 @@ Public Class WindowsPrintTests
         Finally
             Environment.SetEnvironmentVariable("PMS_DATA_DIR", Nothing)
         End Try
+        If Not noOthers Then Return listing
         Assert.Empty(others)
         Assert.NotNull(listing)
         Return listing
@@ -108,6 +111,14 @@ Public Class WindowsPrintTests
         Assert.Contains("AccOnAmt = 560.00" & vbCr & "560.00", purchase) : Assert.Contains("AccTax = 33.60" & vbCr & "33.60", purchase) : Assert.Contains("TotalTaxAmt = 67.2", purchase)
         Assert.Equal({"pno1 = 11", "pno1 = 12"}, Rows(s, "Purchasedetail").Select(Function(r) r.Single(Function(c) c.StartsWith("pno1 = "))))
         Assert.Contains("compdetail = Paracetamol IP", Rows(s, "Product").First())
+    End Sub
+
+    ''' <summary>A format whose report file is missing: the item says so, and the menu window stays open for another.</summary>
+    <Fact>
+    Public Sub MenuItemOfAFormatWithoutItsReportFileSaysSo()
+        Dim others As New List(Of String)
+        Assert.Null(Menu(NewDatabase("insert into distributionparameter(recordname, remarksstyle, headline10) values ('G_PUR1_WIN_V7', 2102, 'Missing.rpt');"), Function(m) m.PurchaseEntryToolStripMenuItem, others))
+        Assert.Equal({"Report Format"}, others)
     End Sub
 
     <Fact>
