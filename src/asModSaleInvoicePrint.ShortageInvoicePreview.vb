@@ -91,7 +91,7 @@ Partial Module asModSaleInvoicePrint
 
         ' This is a correlated count. Product.Pno1 comes from the outer UPDATE, so the updates
         ' below touch only products that have detail rows on the invoice.
-        SQL1 = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno in (" & Val(P_Invno) & ")"
+        SQL1 = "Select Count(" & P_Dtable & ".Pno1) From " & P_Dtable & " Where " & P_Dtable & ".Pno1 = Product.Pno1 And " & P_Dtable & ".invno in (" & InvList & ")"
 
         ' Clears compdetail first, because the next update builds the value from the existing
         ' compdetail. The two updates must run in this order.

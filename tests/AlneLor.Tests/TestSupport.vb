@@ -20,6 +20,14 @@ Public Module TestSupport
         Return file
     End Function
 
+    ''' <summary>Runs <paramref name="sql"/> on the database file <paramref name="dbFile"/>.</summary>
+    Public Sub Execute(dbFile As String, sql As String)
+        Using con As New SqliteConnection("Data Source=" & dbFile), cmd As New SqliteCommand(sql, con)
+            con.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     ''' <summary>The connection string the accounting system hands over, for a database file.</summary>
     Public Function ConnectionFor(dbFile As String) As String
         Return "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbFile & ";Persist Security Info=False"

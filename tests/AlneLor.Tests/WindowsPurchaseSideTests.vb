@@ -126,11 +126,16 @@ Public Class WindowsPurchaseSideTests
 
     <Fact>
     Public Sub ShortageTextExportHasBothShortagesWithTheirLines()
-        Dim s As String = TextExport(Database(), "G_SHORTAGE_WIN_V7", "1,2", "SHRT-1,2.txt")
+        Dim db As String = Database()
+        ' Product 13, of the same component, is on the second shortage only.
+        Execute(db, "insert into product(pno1, pname) values (13, 'Dolo 650'); insert into prodcompdetail(pno, compno) values ('13', 1);" &
+            "insert into shortagedetail(invno, productPos, pno1, batchno, quantity, rate, amount) values ('2', 3, 13, 'B13', 1, 10, 10);")
+        Dim s As String = TextExport(db, "G_SHORTAGE_WIN_V7", "1,2", "SHRT-1,2.txt")
         Assert.Equal({"1/101/70", "2/101/50"}, Values(s, "Shortage", "invno", "pcode", "Gross"))
         ' The variety subquery put the whole list into Val(), which failed the detail query.
-        Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20"}, Values(s, "Shortagedetail", "invno", "pno1", "quantity", "amount"))
-        Assert.Contains("Paracetamol IP", Values(s, "Product", "compdetail"))
+        Assert.Equal({"1/11/1/30", "1/12/2/40", "2/11/1/30", "2/12/1/20", "2/13/1/10"}, Values(s, "Shortagedetail", "invno", "pno1", "quantity", "amount"))
+        Assert.Contains("11/Paracetamol IP", Values(s, "Product", "pno1", "compdetail"))
+        Assert.Contains("13/Paracetamol IP", Values(s, "Product", "pno1", "compdetail"))
     End Sub
 
     <Fact>
