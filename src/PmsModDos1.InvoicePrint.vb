@@ -963,7 +963,7 @@ SReplace:
                                         Else
 
                                             If (Mytable901.Fields("MrpTotalwithFree").Value = False) Then
-                                                TaxCalOnAmt = TaxCalOnAmtProduct(Mytable6.Fields("rate").Value, Mytable6.Fields("mrp").Value, Mytable6.Fields("quantity").Value, Mytable6.Fields("freequantity").Value, Mytable6.Fields("discountper").Value, Mytable6.Fields("taxper").Value)
+                                                TaxCalOnAmt = TaxCalOnAmtProduct(Mytable6.Fields("rate").Value, Mytable6.Fields("mrp").Value, Mytable6.Fields("quantity").Value, 0, Mytable6.Fields("discountper").Value, Mytable6.Fields("taxper").Value)
                                             Else
                                                 TaxCalOnAmt = TaxCalOnAmtProduct(Mytable6.Fields("rate").Value, Mytable6.Fields("mrp").Value, Mytable6.Fields("quantity").Value, Mytable6.Fields("freequantity").Value, Mytable6.Fields("discountper").Value, Mytable6.Fields("taxper").Value)
                                             End If

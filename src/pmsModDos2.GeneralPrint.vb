@@ -466,7 +466,7 @@ NextPage:
                                         If Len(mydetailtable.Fields("productprintname").Value) > 0 Then
                                             ProductName = mydetailtable.Fields("productprintname").Value
                                         Else
-                                            ProductName = mydetailtable.Fields("productprintname").Value
+                                            ProductName = mydetailtable.Fields("pname").Value
                                         End If
 
                                         RecNo = NoOfLinesMemo(ProductName)
@@ -582,7 +582,7 @@ ProductLine:
                             ColumnHeadPrint(CurCol) = Mytable900.Fields("casescol").Value
                             TotCases = ""
                             If Mytable900.Fields("casecalculation").Value = False Then
-                                If MyCasting >= 0 Then
+                                If MyCasting > 0 Then
                                     If (mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting = Int((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting) Then
                                         TotCases = LTrim(RTrim(Str(CDbl(Format((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting, "########0")))))
                                     Else
@@ -598,7 +598,7 @@ ProductLine:
                                 TotCases = RetPackUnit(mydetailtable.Fields("pno1").Value, mydetailtable.Fields("packing").Value, APack, (mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value), MyCasting, mydetailtable)
                                 ColumnHead(CurCol) = TotCases
                             End If
-                            CTCases = CTCases + ((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting)
+                            If MyCasting <> 0 Then CTCases = CTCases + ((mydetailtable.Fields("quantity").Value + mydetailtable.Fields("freequantity").Value + mydetailtable.Fields("repqty").Value) / MyCasting)
                         End If
 
                         If (Mytable900.Fields("batch").Value = True) Then
@@ -1038,7 +1038,7 @@ ProductLine:
                                     End If
                                 Else
                                     If Mytable901.Fields("MrpTotalwithFree").Value = False Then
-                                        MyTotalMrp = TaxCalOnAmtProduct(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, mydetailtable.Fields("freequantity").Value, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value)
+                                        MyTotalMrp = TaxCalOnAmtProduct(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, 0, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value)
                                     Else
                                         MyTotalMrp = TaxCalOnAmtProduct(mydetailtable.Fields("rate").Value, mydetailtable.Fields("mrp").Value, mydetailtable.Fields("quantity").Value, mydetailtable.Fields("freequantity").Value, mydetailtable.Fields("discountper").Value, mydetailtable.Fields("taxper").Value)
                                     End If
