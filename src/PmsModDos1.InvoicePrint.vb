@@ -1654,7 +1654,7 @@ PageBreak:
                                     D1 = 0
                                     If (Mytable900.Fields("companyhead").Value = True) Then
                                         If (Mytable900.Fields("customhead").Value = False) Then
-                                            KHeadR = CompanyHeadDosGeneral4Half()(HeadIdx)
+                                            KHeadR = CompanyHeadDosGeneral4Half()
                                         Else
                                             Dim RetHead As Short = 0
                                             KHeadR = HeaderDosGeneralCustom(Mytable4, RetHead)
