@@ -692,6 +692,7 @@ Partial Module PmsModDos1
 
                 End If
                 '''custom
+                disc.Value = ""
                 If Mycommand.Fields("discountper").Value > 0 Then
                     disc.Value = RSet(Format(Mycommand.Fields("discountper").Value, "#0.00"), Len(disc.Value))
 
