@@ -156,8 +156,8 @@ Partial Module asModSaleInvoicePrint
                 Else
                     AicTax = AicTax & vbCr & TStr2
                 End If
-                Acc2OnAmt = Val(Acc2OnAmt) + Val(TStr1)
-                Acc2Tax = Val(Acc2Tax) + Val(TStr2)
+                Acc2OnAmt = Val(Acc2OnAmt) + CDbl(TStr1)
+                Acc2Tax = Val(Acc2Tax) + CDbl(TStr2)
                 rs.MoveNext()
             Loop
             If rs.State = 1 Then rs.Close()

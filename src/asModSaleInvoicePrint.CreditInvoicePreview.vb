@@ -139,8 +139,8 @@ Partial Module asModSaleInvoicePrint
                     tAccTaxList = tAccTaxList & vbCr & tAccTaxAmt
                 End If
                 ' The totals add up the rounded values, not the raw field values.
-                tTaxOnAmt = Val(tTaxOnAmt) + Val(tAccOnAmt)
-                tTaxAmt = Val(tTaxAmt) + Val(tAccTaxAmt)
+                tTaxOnAmt = Val(tTaxOnAmt) + CDbl(tAccOnAmt)
+                tTaxAmt = Val(tTaxAmt) + CDbl(tAccTaxAmt)
                 Rs_Credit.MoveNext()
             Loop
 

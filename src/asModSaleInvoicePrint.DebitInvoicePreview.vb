@@ -142,8 +142,8 @@ Partial Module asModSaleInvoicePrint
                 End If
                 ' Totals add the already formatted strings, so each amount is rounded to two
                 ' decimals before summing. For example, 100 and 50.5 give 150.5.
-                TotTaxOnAmt = Val(TotTaxOnAmt) + Val(R2)
-                TotTaxAmt = Val(TotTaxAmt) + Val(R3)
+                TotTaxOnAmt = Val(TotTaxOnAmt) + CDbl(R2)
+                TotTaxAmt = Val(TotTaxAmt) + CDbl(R3)
                 Rs.MoveNext()
             Loop
 

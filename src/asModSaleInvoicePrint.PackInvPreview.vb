@@ -153,8 +153,8 @@ Partial Module asModSaleInvoicePrint
 
                 ' Running totals across the tax rows. For example, rows 100.00/18.00 and
                 ' 200.00/10.00 give 300 and 28.
-                TotalTaxOnAmt = Val(TotalTaxOnAmt) + Val(RowTaxOnAmt)
-                Totaltax = Val(Totaltax) + Val(TaxAmt)
+                TotalTaxOnAmt = Val(TotalTaxOnAmt) + CDbl(RowTaxOnAmt)
+                Totaltax = Val(Totaltax) + CDbl(TaxAmt)
                 Rs.MoveNext()
             End While
             If Rs.State = 1 Then Rs.Close()

@@ -145,8 +145,8 @@ Partial Module asModSaleInvoicePrint
                     End If
                     ' The totals add the two-decimal strings, not the raw field values. Each row
                     ' is rounded before it is summed.
-                    ldblTaxOnAmt = Val(ldblTaxOnAmt) + Val(str2)
-                    ldblTaxAmt = Val(ldblTaxAmt) + Val(str3)
+                    ldblTaxOnAmt = Val(ldblTaxOnAmt) + CDbl(str2)
+                    ldblTaxAmt = Val(ldblTaxAmt) + CDbl(str3)
                     Rs.MoveNext()
                 End While
                 If Rs.State = 1 Then Rs.Close()

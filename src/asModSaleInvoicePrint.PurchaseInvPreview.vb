@@ -149,8 +149,8 @@ Partial Module asModSaleInvoicePrint
 
                 ' Totals are summed from the formatted two-decimal strings, so each row is rounded
                 ' before adding. With the rows above, TotalOnTaxAmt is 300 and TotalTaxAmt is 29.
-                W_TotTaxOnAmt = Val(W_TotTaxOnAmt) + Val(W_TaxOnAmt)
-                W_TaxAmt = Val(W_TaxAmt) + Val(W_RowTaxAmt)
+                W_TotTaxOnAmt = Val(W_TotTaxOnAmt) + CDbl(W_TaxOnAmt)
+                W_TaxAmt = Val(W_TaxAmt) + CDbl(W_RowTaxAmt)
 
                 TblRptRecordset2.MoveNext()
             End While

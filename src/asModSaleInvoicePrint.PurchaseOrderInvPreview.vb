@@ -147,8 +147,8 @@ Partial Module asModSaleInvoicePrint
 
                 ' Totals add the already formatted two-decimal strings. For example, amounts of
                 ' 100 and 50.5 give PAmt "100.00" & vbCr & "50.50" and TAmt 150.5.
-                TAmt = Val(TAmt) + Val(SAmt)
-                TTax = Val(TTax) + Val(Stax)
+                TAmt = Val(TAmt) + CDbl(SAmt)
+                TTax = Val(TTax) + CDbl(Stax)
                 pRs.MoveNext()
             Loop
             If pRs.State = 1 Then pRs.Close()

@@ -144,8 +144,8 @@ Partial Module asModSaleInvoicePrint
 
                     ' Totals are summed from the values already formatted to two decimals, so they
                     ' match the printed lines.
-                    TotOnTaxSum = Val(TotOnTaxSum) + Val(AccOnAmt)
-                    TotalTaxAmt = Val(TotalTaxAmt) + Val(AccTax)
+                    TotOnTaxSum = Val(TotOnTaxSum) + CDbl(AccOnAmt)
+                    TotalTaxAmt = Val(TotalTaxAmt) + CDbl(AccTax)
 
                     Rs.MoveNext()
                 Loop

@@ -119,8 +119,8 @@ Partial Module asModSaleInvoicePrint
                 Else
                     TaxAmt = TaxAmt + vbCr + strtaxamount
                 End If
-                Total = Val(Total) + Val(stronamt)
-                Total1 = Val(Total1) + Val(strtaxamount)
+                Total = Val(Total) + CDbl(stronamt)
+                Total1 = Val(Total1) + CDbl(strtaxamount)
                 rs.MoveNext()
             Loop
             With rs

@@ -116,8 +116,8 @@ Partial Module asModSaleInvoicePrint
                     TaxAmtMTmain = TaxAmtMTmain & Chr(13) & TaxAmtMT
                 End If
                 ' Running totals for the invoice, e.g. taxable amounts 100.00 and 50.00 give 150.
-                AccOnAmt1 = Val(AccOnAmt1) + Val(accOnTaxMT)
-                TaxAmt1 = Val(TaxAmt1) + Val(TaxAmtMT)
+                AccOnAmt1 = Val(AccOnAmt1) + CDbl(accOnTaxMT)
+                TaxAmt1 = Val(TaxAmt1) + CDbl(TaxAmtMT)
                 RsMTax1.MoveNext()
             Loop
             If RsMTax1.State = 1 Then RsMTax1.Close()

@@ -147,8 +147,8 @@ Partial Module asModSaleInvoicePrint
                     AccTax = AccTax & vbCr & TaxAmt
                 End If
 
-                TotalOnTaxAmt = Val(TotalOnTaxAmt) + Val(OnTaxAmt)
-                TotalTaxAmt = Val(TotalTaxAmt) + Val(TaxAmt)
+                TotalOnTaxAmt = Val(TotalOnTaxAmt) + CDbl(OnTaxAmt)
+                TotalTaxAmt = Val(TotalTaxAmt) + CDbl(TaxAmt)
 
                 VTable2.MoveNext()
             Loop

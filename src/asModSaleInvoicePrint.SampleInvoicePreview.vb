@@ -185,10 +185,10 @@ Partial Module asModSaleInvoicePrint
                     MaTax = MaTax & Chr(13) & mtaxamt
                 End If
 
-                ' The Format pattern has no group separators, so Val reads the whole formatted
-                ' amount.
-                MTotTaxableAmt = Val(MTotTaxableAmt) + Val(mtaxableamt)
-                MTotTaxAmt = Val(MTotTaxAmt) + Val(mtaxamt)
+                ' The Format pattern has no group separators, so CDbl reads the whole formatted
+                ' amount, in the machine's decimal mark.
+                MTotTaxableAmt = Val(MTotTaxableAmt) + CDbl(mtaxableamt)
+                MTotTaxAmt = Val(MTotTaxAmt) + CDbl(mtaxamt)
                 asModRecordSet.MoveNext()
             End While
             'MOdify on 26-07-07 End

@@ -162,8 +162,8 @@ Partial Module asModSaleInvoicePrint
                 If OnAmtAccountDetail = "" Then OnAmtAccountDetail = StrTaxOnAmtDetail Else OnAmtAccountDetail = OnAmtAccountDetail & vbCr & StrTaxOnAmtDetail
                 If StrTaxAmtDetail = "" Then StrTaxAmtDetail = StrTaxAmt Else StrTaxAmtDetail = StrTaxAmtDetail & vbCr & StrTaxAmt
 
-                NetTaxOnAmt = Val(NetTaxOnAmt) + Val(StrTaxOnAmtDetail)
-                NetTaxAmt = Val(NetTaxAmt) + Val(StrTaxAmt)
+                NetTaxOnAmt = Val(NetTaxOnAmt) + CDbl(StrTaxOnAmtDetail)
+                NetTaxAmt = Val(NetTaxAmt) + CDbl(StrTaxAmt)
                 tempAdoRs.MoveNext()
             End While
             If tempAdoRs.State = 1 Then tempAdoRs.Close()

@@ -189,8 +189,8 @@ Partial Module asModSaleInvoicePrint
 
                 ' The totals are summed from the values already rounded to 2 decimals, so they
                 ' match the printed lines rather than the raw amounts.
-                TotaltonTax = Val(TotaltonTax) + Val(AccOnamt_Renamed)
-                TotalTax = Val(TotalTax) + Val(AccTax_Renamed)
+                TotaltonTax = Val(TotaltonTax) + CDbl(AccOnamt_Renamed)
+                TotalTax = Val(TotalTax) + CDbl(AccTax_Renamed)
                 rsAcctax.MoveNext()
             End While
             If rsAcctax.State = 1 Then rsAcctax.Close()

@@ -1,4 +1,5 @@
 Imports System.Diagnostics
+Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports AlneLor
@@ -198,6 +199,16 @@ Public Class WindowsSaleSideTests
         Dim outHead As String() = WindowsPrintTests.Rows(rout, "replaceout").Single()
         Assert.Contains("Gross = 560", outHead) : Assert.Contains("AccOnAmt = 500.00", outHead) : Assert.Contains("AccTax = 60.00", outHead)
         Assert.Equal({"11", "12"}, Col(WindowsPrintTests.Rows(rout, "replaceoutdetail"), "pno1"))
+        ' Where the decimal mark is a comma, the totals keep the fractions of the amounts: 3 x 100.10 and 2 x 100.10.
+        Dim db As String = Database(True)
+        Execute(db, "update replaceoutdetail set rate = 100.1 where invno = 1;")
+        CultureInfo.DefaultThreadCurrentCulture = New CultureInfo("de-DE")
+        Try
+            outHead = WindowsPrintTests.Rows(WindowsPrintTests.Menu(db, Function(m) m.ReplaceOutToolStripMenuItem), "replaceout").Single()
+        Finally
+            CultureInfo.DefaultThreadCurrentCulture = Nothing
+        End Try
+        Assert.Contains("TotalOnTaxAmt = 500,5", outHead) : Assert.Contains("TotalTaxAmt = 60,06", outHead)
     End Sub
 
     <Fact>
