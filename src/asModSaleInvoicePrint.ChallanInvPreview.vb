@@ -343,6 +343,8 @@ Partial Module asModSaleInvoicePrint
             rscompany.Close()
             rsPrintCopy.Close()
             cn.Close()
+            rptReport.Close()
+            rptReport.Dispose()
             ' If a Sk_TempReport.rpt is found, it is copied over the layout file named by
             ' P_RptName and then deleted.
             If Sk_FileExists("Sk_TempReport.rpt") = True Then

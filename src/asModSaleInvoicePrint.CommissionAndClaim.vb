@@ -87,6 +87,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
         cn.Close()
+        rptDoc.Close()
+        rptDoc.Dispose()
 
         If Sk_FileExists("Sk_TempReport.rpt") Then
             k = CreateObject("Scripting.FilesystemObject")
@@ -177,6 +179,8 @@ Partial Module asModSaleInvoicePrint
             End If
         End If
         cn.Close()
+        rptDoc.Close()
+        rptDoc.Dispose()
 
         If Sk_FileExists("Sk_TempReport.rpt") Then
             k = CreateObject("Scripting.FilesystemObject")

@@ -391,6 +391,8 @@ Partial Module asModSaleInvoicePrint
             Rs_pcopyName.Close()
             Rs_SizeData.Close()
             Cn.Close()
+            Report.Close()
+            Report.Dispose()
 
             ' When Sk_TempReport.rpt exists, it is copied over P_RptName in WArea and then
             ' deleted.

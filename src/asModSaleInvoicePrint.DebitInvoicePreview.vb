@@ -393,6 +393,8 @@ Partial Module asModSaleInvoicePrint
         Rs8.Close()
         Rs9.Close()
         cn.Close()
+        MyRpt.Close()
+        MyRpt.Dispose()
         ' When Sk_TempReport.rpt exists, it is copied over P_RptName in WArea and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
             FsoObj = CreateObject("Scripting.FilesystemObject")

@@ -133,6 +133,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             Cndb.Close()
+            CR.Close()
+            CR.Dispose()
 
             ' If a leftover Sk_TempReport.rpt is found, it is copied over the template named
             ' P_RptName in WArea and then deleted.
@@ -266,6 +268,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             Cndb.Close()
+            CR.Close()
+            CR.Dispose()
 
             If Sk_FileExists("Sk_TempReport.rpt") Then
                 fs = CreateObject("Scripting.FilesystemObject")
@@ -389,6 +393,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             Cndb.Close()
+            CR.Close()
+            CR.Dispose()
 
             If Sk_FileExists("Sk_TempReport.rpt") Then
                 fs = CreateObject("Scripting.FilesystemObject")

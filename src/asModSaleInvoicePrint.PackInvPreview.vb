@@ -381,6 +381,8 @@ Partial Module asModSaleInvoicePrint
                 Rs1(i).Close()
             Next
             ADOcn.Close()
+            Sk_Report.Close()
+            Sk_Report.Dispose()
             ' When a temporary copy of the report exists, it is copied over the report file and
             ' then deleted.
             If Sk_FileExists("Sk_TempReport.rpt") Then

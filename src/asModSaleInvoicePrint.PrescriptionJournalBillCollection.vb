@@ -361,6 +361,8 @@ Partial Module asModSaleInvoicePrint
             rstCompany.Close()
             rstPcopymaster.Close()
             cnnMjournal.Close()
+            rptApp.Close()
+            rptApp.Dispose()
 
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 obj = CreateObject("Scripting.FilesystemObject") : sourceDir = WArea & "\Sk_TempReport.rpt" : DBDestDir = WArea & "\" & P_RptName
@@ -509,6 +511,8 @@ Partial Module asModSaleInvoicePrint
             End If
 
             CnnBillAdjustment.Close()
+            objReportDoc.Close()
+            objReportDoc.Dispose()
 
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 obj = CreateObject("Scripting.FilesystemObject") : sourceDir = WArea & "\Sk_TempReport.rpt" : DBDestDir = WArea & "\" & P_RptName

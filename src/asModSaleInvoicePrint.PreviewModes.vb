@@ -70,6 +70,8 @@ Partial Module asModSaleInvoicePrint
                 FSO.DeleteFile(FileSource)
             End If
         End With
+        Report.Close()
+        Report.Dispose()
         Exit Sub
 L0:
         LogErrorjk("RG_DayBookPrint", Err().Number, ErrorToString(), Erl())
@@ -119,6 +121,8 @@ L0:
             .ShowDialog()
             ' The connection is closed only after the modal preview returns.
             Connection.Close()
+            Report.Close()
+            Report.Dispose()
             Dim FileSource As String
             Dim FileDestination As String
             Dim FSO As Object
@@ -219,6 +223,8 @@ L0:
             For I = LBound(stRarr) To UBound(stRarr)
                 RSet(I).Close()
             Next I
+            Report.Close()
+            Report.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 FSO = CreateObject("Scripting.FilesystemObject")
                 FileSource = WArea & "\Sk_TempReport.rpt"
@@ -298,6 +304,8 @@ L0:
         End With
         rd.Close()
         RDCO.Close()
+        Report.Close()
+        Report.Dispose()
 
         If Sk_FileExists("Sk_TempReport.rpt") = True Then
             FSO = CreateObject("Scripting.FilesystemObject")

@@ -432,6 +432,8 @@ Partial Module asModSaleInvoicePrint
         For i = LBound(RepTbl) To UBound(RepTbl)
             RepTbl(i).Close()
         Next
+        cryRpt.Close()
+        cryRpt.Dispose()
         ' When the temporary layout exists, it is copied over P_RptName in WArea and then deleted.
         W_TempRpt = "Sk_TempReport.rpt"
         If Sk_FileExists(W_TempRpt) Then

@@ -324,6 +324,8 @@ Partial Module asModSaleInvoicePrint
         pstockRS.Close()
         pCmpRs1.Close()
         pCn.Close()
+        XCRpt.Close()
+        XCRpt.Dispose()
 
         ' A leftover Sk_TempReport.rpt is copied over the report file in WArea and then deleted.
         ' CopyFile overwrites by default.

@@ -347,6 +347,8 @@ Partial Module asModSaleInvoicePrint
             Rs8.Close()
             Rs9.Close()
             Cn.Close()
+            Rep.Close()
+            Rep.Dispose()
 
         End With
         frm.Close()

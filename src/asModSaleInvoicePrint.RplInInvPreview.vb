@@ -209,6 +209,8 @@ Partial Module asModSaleInvoicePrint
         v.ShowDialog()
         rpt.Close()
         cn.Close()
+        rpt.Close()
+        rpt.Dispose()
         ab = "Sk_TempReport.rpt"
 
         If Sk_FileExists(ab) = True Then

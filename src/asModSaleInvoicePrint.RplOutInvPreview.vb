@@ -221,6 +221,8 @@ Partial Module asModSaleInvoicePrint
         PreviewFrm.ShowDialog()
         report.Close()
         mcn.Close()
+        report.Close()
+        report.Dispose()
 
         Dim TempRptName As String
         TempRptName = "Sk_TempReport.rpt"

@@ -523,6 +523,8 @@ Partial Module asModSaleInvoicePrint
             Sk_ObjectRs(Sk_Recno).Close()
         Next
         Adodbcon.Close()
+        Sk_Report.Close()
+        Sk_Report.Dispose()
         ' When Sk_TempReport.rpt exists, the copy in WArea is copied over the report file named by
         ' P_RptName and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") Then

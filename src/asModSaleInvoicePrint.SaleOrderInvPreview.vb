@@ -294,6 +294,8 @@ Partial Module asModSaleInvoicePrint
                 FilePath = Sk_ExportCrystalReport(crReportDocument, P_Type, Str, 1) : If Not LTrim(RTrim(FilePath)) = "" Then ShellExecute(Billprev.Handle.ToInt32(), "Open", FilePath, Nothing, Nothing, 3)
             End If
             VTable2.Close() : VTable8.Close() : VTable9.Close() : VTable5.Close() : VTable6.Close() : VTable7.Close() : VTablePrintCopy.Close() : VTable1.Close()
+            crReportDocument.Close()
+            crReportDocument.Dispose()
             '***** Delete Temp Report file
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 FileSys = CreateObject("Scripting.FilesystemObject")

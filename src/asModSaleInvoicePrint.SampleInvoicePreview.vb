@@ -423,6 +423,8 @@ Partial Module asModSaleInvoicePrint
         MrMSR.Close()
         MrDist.Close()
         asMModuleConnection.Close()
+        rptdocument1.Close()
+        rptdocument1.Dispose()
         MCallFormO.Close()
 
 

@@ -118,6 +118,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             ConAdoTemp.Close()
+            Rpt.Close()
+            Rpt.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 FsO = CreateObject("Scripting.FilesystemObject")
                 FromFile = WArea & "\Sk_TempReport.rpt"
@@ -239,6 +241,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             ConAdoTemp.Close()
+            Rpt.Close()
+            Rpt.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 FsO = CreateObject("Scripting.FilesystemObject")
                 FromFile = WArea & "\Sk_TempReport.rpt"
@@ -363,6 +367,8 @@ Partial Module asModSaleInvoicePrint
                 End If
             End If
             ConAdoTemp.Close()
+            Rpt.Close()
+            Rpt.Dispose()
             If Sk_FileExists("Sk_TempReport.rpt") = True Then
                 FsO = CreateObject("Scripting.FilesystemObject")
                 FromFile = WArea & "\Sk_TempReport.rpt"

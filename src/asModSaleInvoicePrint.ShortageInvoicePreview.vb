@@ -432,6 +432,8 @@ Partial Module asModSaleInvoicePrint
         PCMTRSTR.Close()
 
         Con.Close()
+        myReportDocument.Close()
+        myReportDocument.Dispose()
 
         ' When Sk_TempReport.rpt exists, it is copied over P_RptName in WArea and then deleted.
         If Sk_FileExists("Sk_TempReport.rpt") = True Then

@@ -291,6 +291,8 @@ Partial Module asModSaleInvoicePrint
                 reportRecordsets(rsIndex).Close()
             Next rsIndex
             dbConn.Close()
+            rptDoc.Close()
+            rptDoc.Dispose()
             ' When a temporary layout exists, it is copied over P_RptName in WArea and then
             ' deleted.
             If Sk_FileExists("Sk_TempReport.rpt") Then

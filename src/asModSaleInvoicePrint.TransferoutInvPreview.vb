@@ -465,6 +465,8 @@ Partial Module asModSaleInvoicePrint
                 SalesAdoRs(rcnt).Close()
             Next
             SalesInvCon.Close()
+            RPt.Close()
+            RPt.Dispose()
             ' A temporary report file, when present, overwrites P_RptName under WArea and is then
             ' deleted.
             If Sk_FileExists("Sk_TempReport.rpt") = True Then

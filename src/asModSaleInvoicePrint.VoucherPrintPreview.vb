@@ -268,6 +268,8 @@ Partial Module asModSaleInvoicePrint
         TPcopy.Close()
 
         MyCn.Close()
+        Rptvoucher.Close()
+        Rptvoucher.Dispose()
 
         ' When Sk_TempReport.rpt exists, it is copied over the report file in WArea and then
         ' deleted.
