@@ -453,7 +453,7 @@ NextPage:
                             ElseIf Mytable901.RecordCount > 0 Then
                                 If UCase(LTrim(RTrim(Mytable900.Fields("recordname").Value))) = UCase(LTrim(RTrim(Mytable901.Fields("recordname").Value))) Then
                                     If Mytable901.Fields("ProductMultiLine").Value = False Then
-                                        If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
+                                        If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value & ""))) > 0 Then
                                             CurCol = CurCol + 1
                                             ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
                                             ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
@@ -463,7 +463,7 @@ NextPage:
                                             ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("pname").Value), 1, ProSize - 1), ProSize)
                                         End If
                                     Else
-                                        If Len(mydetailtable.Fields("productprintname").Value) > 0 Then
+                                        If Len(mydetailtable.Fields("productprintname").Value & "") > 0 Then
                                             ProductName = mydetailtable.Fields("productprintname").Value
                                         Else
                                             ProductName = mydetailtable.Fields("pname").Value
@@ -486,7 +486,7 @@ ProductLine:
                                         End If
                                     End If
                                 Else
-                                    If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
+                                    If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value & ""))) > 0 Then
                                         CurCol = CurCol + 1
                                         ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
                                         ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
@@ -497,7 +497,7 @@ ProductLine:
                                     End If
                                 End If
                             Else
-                                If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value))) > 0 Then
+                                If Len(RTrim(LTrim(mydetailtable.Fields("ProductPrintName").Value & ""))) > 0 Then
                                     CurCol = CurCol + 1
                                     ColumnHeadPrint(CurCol) = Mytable900.Fields("productcol").Value
                                     ColumnHead(CurCol) = AlignLeft(Ms + Mid(RTrim(mydetailtable.Fields("ProductPrintName").Value), 1, ProSize - 1), ProSize)
