@@ -15,7 +15,7 @@ Partial Module PmsModDos1
         ' or an empty recordset therefore leaves a cell blank or keeps an earlier value, and the
         ' print still finishes.
         On Error Resume Next
-        Dim SpaceLp, LineLp, FooterTotal, HeadIdx, AGLp, TotLn, TotLp, FillLp, SpLp, PadLp As Object
+        Dim SpaceLp, LineLp, FooterTotal, AGLp, TotLn, TotLp, FillLp, SpLp, PadLp As Object
         Dim NII, Line11, Ln, i, RPCode, HC4, HC2, HC1, RDetail, RHeader, ShortLp, PrnC As Object
         Dim MfgPrintSize, IntselPS As Short
         Dim PrintItemArr() As String

@@ -387,7 +387,6 @@ Partial Module asModSaleInvoicePrint
             ocrux2.Close()
             cn.Close()
             mfrm.Close()
-            ocrux2.Close()
             ocrux2.Dispose()
             ' As in the journal preview, a found Sk_TempReport.rpt replaces prodconversion.rpt in
             ' WArea and is then removed.

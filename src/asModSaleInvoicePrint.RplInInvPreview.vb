@@ -209,7 +209,6 @@ Partial Module asModSaleInvoicePrint
         v.ShowDialog()
         rpt.Close()
         cn.Close()
-        rpt.Close()
         rpt.Dispose()
         ab = "Sk_TempReport.rpt"
 

@@ -221,7 +221,6 @@ Partial Module asModSaleInvoicePrint
         PreviewFrm.ShowDialog()
         report.Close()
         mcn.Close()
-        report.Close()
         report.Dispose()
 
         Dim TempRptName As String

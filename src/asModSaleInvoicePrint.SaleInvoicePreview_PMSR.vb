@@ -523,7 +523,6 @@ Partial Module asModSaleInvoicePrint
             Sk_ObjectRs(Sk_Recno).Close()
         Next
         Adodbcon.Close()
-        Sk_Report.Close()
         Sk_Report.Dispose()
         ' When Sk_TempReport.rpt exists, the copy in WArea is copied over the report file named by
         ' P_RptName and then deleted.

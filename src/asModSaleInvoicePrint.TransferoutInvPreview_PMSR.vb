@@ -459,7 +459,6 @@ Partial Module asModSaleInvoicePrint
             Next
 
             Och.Close()
-            Rpt1.Close()
             Rpt1.Dispose()
 
             ' When Sk_TempReport.rpt exists, it is copied over the layout file P_RptName in

@@ -11,12 +11,7 @@ Public Module TestSupport
         Dim dir As String = Path.Combine(Path.GetTempPath(), "alnelor-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim file As String = Path.Combine(dir, "pms12.accdb")
-        Using con As New SqliteConnection("Data Source=" & file)
-            con.Open()
-            Using cmd As New SqliteCommand(System.IO.File.ReadAllText(Path.Combine(ProgramDir, "db", "pms12.sql")) & vbLf & rows, con)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Execute(file, System.IO.File.ReadAllText(Path.Combine(ProgramDir, "db", "pms12.sql")) & vbLf & rows)
         Return file
     End Function
 
